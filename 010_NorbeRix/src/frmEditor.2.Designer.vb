@@ -1,0 +1,53 @@
+Partial Class frmEditor
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents ContextMenu_Text_BulletsAndNumbering As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuItem1 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ContextMenu_Text_InsertTable As System.Windows.Forms.ToolStripMenuItem
+    Private WithEvents _mnuItem_contextMenu_Text_MergeCells As System.Windows.Forms.ToolStripMenuItem
+    Private WithEvents _mnuItem_contextMenu_Text_SplitCells As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents _mnuItem_contextMenu_Text_TableProperties As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents _contextMenu_TextFrames As ContextMenuStrip
+    Friend WithEvents _mnuItem_contextMenu_TextFrames_Cut As ToolStripMenuItem
+    Friend WithEvents _mnuItem_contextMenu_TextFrames_Copy As ToolStripMenuItem
+    Friend WithEvents _mnuItem_contextMenu_TextFrames_Paste As ToolStripMenuItem
+    Friend WithEvents _contextMenu_Images As ContextMenuStrip
+    Friend WithEvents _mnuItem_contextMenu_Images_Cut As ToolStripMenuItem
+    Friend WithEvents _mnuItem_contextMenu_Images_Copy As ToolStripMenuItem
+    Friend WithEvents _mnuItem_contextMenu_Images_Paste As ToolStripMenuItem
+    Friend WithEvents menuItem2 As ToolStripSeparator
+    Private WithEvents _mnuItem_contextMenu_Images_bringToFront As ToolStripMenuItem
+    Private WithEvents _mnuItem_contextMenu_Images_bringToFront_bringToFront As ToolStripMenuItem
+    Private WithEvents _mnuItem_contextMenu_Images_bringToFront_bringForward As ToolStripMenuItem
+    Private WithEvents _mnuItem_contextMenu_Images_bringToFront_bringInFrontOfText As ToolStripMenuItem
+    Private WithEvents _mnuItem_contextMenu_Images_sendToBack As ToolStripMenuItem
+    Private WithEvents _mnuItem_contextMenu_Images_sendToBack_sendToBack As ToolStripMenuItem
+    Private WithEvents _mnuItem_contextMenu_Images_sendToBack_sendBackward As ToolStripMenuItem
+    Private WithEvents _mnuItem_contextMenu_Images_sendToBack_sendBehindText As ToolStripMenuItem
+    Private WithEvents _toolStripSep_contextMenu_images_belowZOrder As ToolStripSeparator
+    Private WithEvents _mnuItem_contextMenu_Images_textWrapping As ToolStripMenuItem
+    Private WithEvents _mnuItem_contextMenu_Images_textWrapping_inLineWithText As ToolStripMenuItem
+    Private WithEvents _mnuItem_contextMenu_Images_textWrapping_topAndBottom As ToolStripMenuItem
+    Private WithEvents _mnuItem_contextMenu_Images_textWrapping_square As ToolStripMenuItem
+    Private WithEvents _mnuItem_contextMenu_Images_textWrapping_behindText As ToolStripMenuItem
+    Private WithEvents _mnuItem_contextMenu_Images_textWrapping_inFrontOfText As ToolStripMenuItem
+    Friend WithEvents toolStripSeparator5 As ToolStripSeparator
+    Friend WithEvents ContextMenu_Images_FormatImage As ToolStripMenuItem
+    Friend WithEvents ColorDialog1 As ColorDialog
+    Friend WithEvents btnUscita As ToolStripButton
+    Friend WithEvents ToolStripSeparator7 As ToolStripSeparator
+    Friend WithEvents ToolStripSeparator8 As ToolStripSeparator
+    Friend WithEvents btnTabella As ToolStripButton
+    Friend WithEvents PanelPregeo As System.Windows.Forms.Panel
+    Friend WithEvents TbPregeo As ToolStrip
+    Friend WithEvents ListBlocchi As ComboBox
+    Friend WithEvents LblTit1 As Label
+    Friend WithEvents BtnConfRel As Button
+    Friend WithEvents TxtBlocco As TextBox
+    Friend WithEvents BtnInsertBlocco As Button
+    Friend WithEvents BtnElimBlocco As Button
+    Friend WithEvents BtnModifBlocco As Button
+    Friend WithEvents BtnAggBlocco As Button
+    Friend WithEvents BtnElimRel As Button
+    Friend WithEvents TbConfini As ToolStrip
+End Class

@@ -1,0 +1,379 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
+Partial Class FrmSurvPad
+    Inherits System.Windows.Forms.Form
+
+    'Form esegue l'override del metodo Dispose per pulire l'elenco dei componenti.
+    <System.Diagnostics.DebuggerNonUserCode()>
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        Try
+            If disposing AndAlso components IsNot Nothing Then
+                components.Dispose()
+            End If
+        Finally
+            MyBase.Dispose(disposing)
+        End Try
+    End Sub
+
+    'Richiesto da Progettazione Windows Form
+    Private components As System.ComponentModel.IContainer
+
+    'NOTA: la procedura che segue è richiesta da Progettazione Windows Form
+    'Può essere modificata in Progettazione Windows Form.  
+    'Non modificarla mediante l'editor del codice.
+    <System.Diagnostics.DebuggerStepThrough()>
+    Private Sub InitializeComponent()
+        Me.components = New System.ComponentModel.Container()
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(FrmSurvPad))
+        Me.lbl_istruz = New System.Windows.Forms.Label()
+        Me.Panel1 = New System.Windows.Forms.Panel()
+        Me.BtnImpFile = New System.Windows.Forms.Button()
+        Me.LblTit1 = New System.Windows.Forms.Label()
+        Me.BtnAvanti1 = New System.Windows.Forms.Button()
+        Me.ListaTablet = New System.Windows.Forms.ListView()
+        Me.BtnGetDevice = New System.Windows.Forms.Button()
+        Me.Panel3 = New System.Windows.Forms.Panel()
+        Me.BtnImp = New System.Windows.Forms.Button()
+        Me.BtnIndietro3 = New System.Windows.Forms.Button()
+        Me.Label2 = New System.Windows.Forms.Label()
+        Me.ListaRilievi = New System.Windows.Forms.ListView()
+        Me.Panel2 = New System.Windows.Forms.Panel()
+        Me.BtnIndietro2 = New System.Windows.Forms.Button()
+        Me.BtnAvanti2 = New System.Windows.Forms.Button()
+        Me.Label1 = New System.Windows.Forms.Label()
+        Me.ListaMemorie = New System.Windows.Forms.ListView()
+        Me.ImageList1 = New System.Windows.Forms.ImageList(Me.components)
+        Me.Label3 = New System.Windows.Forms.Label()
+        Me.OpPuntiSurvX = New System.Windows.Forms.CheckBox()
+        Me.OpElimDoppie = New System.Windows.Forms.CheckBox()
+        Me.OpSistRif = New System.Windows.Forms.CheckBox()
+        Me.OpElabLib = New System.Windows.Forms.CheckBox()
+        Me.OpImpImg = New System.Windows.Forms.CheckBox()
+        Me.BtnClose = New System.Windows.Forms.Button()
+        Me.Panel1.SuspendLayout()
+        Me.Panel3.SuspendLayout()
+        Me.Panel2.SuspendLayout()
+        Me.SuspendLayout()
+        '
+        'lbl_istruz
+        '
+        Me.lbl_istruz.AutoSize = True
+        Me.lbl_istruz.BackColor = System.Drawing.Color.Transparent
+        Me.lbl_istruz.Font = New System.Drawing.Font("Microsoft Sans Serif", 9.0!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.lbl_istruz.ForeColor = System.Drawing.SystemColors.GrayText
+        Me.lbl_istruz.Location = New System.Drawing.Point(65, 10)
+        Me.lbl_istruz.Name = "lbl_istruz"
+        Me.lbl_istruz.Size = New System.Drawing.Size(362, 30)
+        Me.lbl_istruz.TabIndex = 88
+        Me.lbl_istruz.Text = "Seleziona la periferica (tablet) dove è installato SurPad" & Global.Microsoft.VisualBasic.ChrW(13) & Global.Microsoft.VisualBasic.ChrW(10) & "o importa d" &
+            "irettamente il file"
+        '
+        'Panel1
+        '
+        Me.Panel1.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
+        Me.Panel1.Controls.Add(Me.BtnImpFile)
+        Me.Panel1.Controls.Add(Me.LblTit1)
+        Me.Panel1.Controls.Add(Me.BtnAvanti1)
+        Me.Panel1.Controls.Add(Me.ListaTablet)
+        Me.Panel1.Controls.Add(Me.BtnGetDevice)
+        Me.Panel1.Location = New System.Drawing.Point(6, 66)
+        Me.Panel1.Name = "Panel1"
+        Me.Panel1.Size = New System.Drawing.Size(450, 270)
+        Me.Panel1.TabIndex = 84
+        '
+        'BtnImpFile
+        '
+        Me.BtnImpFile.Image = CType(resources.GetObject("BtnImpFile.Image"), System.Drawing.Image)
+        Me.BtnImpFile.ImageAlign = System.Drawing.ContentAlignment.MiddleLeft
+        Me.BtnImpFile.Location = New System.Drawing.Point(132, 223)
+        Me.BtnImpFile.Name = "BtnImpFile"
+        Me.BtnImpFile.Size = New System.Drawing.Size(120, 40)
+        Me.BtnImpFile.TabIndex = 91
+        Me.BtnImpFile.Text = "Importa file"
+        Me.BtnImpFile.UseVisualStyleBackColor = True
+        '
+        'LblTit1
+        '
+        Me.LblTit1.BackColor = System.Drawing.SystemColors.ControlDarkDark
+        Me.LblTit1.Font = New System.Drawing.Font("Microsoft Sans Serif", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.LblTit1.ForeColor = System.Drawing.SystemColors.ControlLightLight
+        Me.LblTit1.Location = New System.Drawing.Point(6, 6)
+        Me.LblTit1.Name = "LblTit1"
+        Me.LblTit1.Size = New System.Drawing.Size(438, 18)
+        Me.LblTit1.TabIndex = 90
+        Me.LblTit1.Text = "Lista delle periferiche collegate"
+        '
+        'BtnAvanti1
+        '
+        Me.BtnAvanti1.Image = CType(resources.GetObject("BtnAvanti1.Image"), System.Drawing.Image)
+        Me.BtnAvanti1.ImageAlign = System.Drawing.ContentAlignment.MiddleRight
+        Me.BtnAvanti1.Location = New System.Drawing.Point(334, 223)
+        Me.BtnAvanti1.Name = "BtnAvanti1"
+        Me.BtnAvanti1.Size = New System.Drawing.Size(110, 40)
+        Me.BtnAvanti1.TabIndex = 6
+        Me.BtnAvanti1.Text = "Avanti"
+        Me.BtnAvanti1.UseVisualStyleBackColor = True
+        '
+        'ListaTablet
+        '
+        Me.ListaTablet.HideSelection = False
+        Me.ListaTablet.Location = New System.Drawing.Point(6, 27)
+        Me.ListaTablet.Name = "ListaTablet"
+        Me.ListaTablet.Size = New System.Drawing.Size(438, 190)
+        Me.ListaTablet.TabIndex = 5
+        Me.ListaTablet.UseCompatibleStateImageBehavior = False
+        '
+        'BtnGetDevice
+        '
+        Me.BtnGetDevice.Image = CType(resources.GetObject("BtnGetDevice.Image"), System.Drawing.Image)
+        Me.BtnGetDevice.ImageAlign = System.Drawing.ContentAlignment.MiddleLeft
+        Me.BtnGetDevice.Location = New System.Drawing.Point(6, 223)
+        Me.BtnGetDevice.Name = "BtnGetDevice"
+        Me.BtnGetDevice.Size = New System.Drawing.Size(120, 40)
+        Me.BtnGetDevice.TabIndex = 1
+        Me.BtnGetDevice.Text = "Aggiorna"
+        Me.BtnGetDevice.UseVisualStyleBackColor = True
+        '
+        'Panel3
+        '
+        Me.Panel3.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
+        Me.Panel3.Controls.Add(Me.BtnImp)
+        Me.Panel3.Controls.Add(Me.BtnIndietro3)
+        Me.Panel3.Controls.Add(Me.Label2)
+        Me.Panel3.Controls.Add(Me.ListaRilievi)
+        Me.Panel3.Location = New System.Drawing.Point(6, 66)
+        Me.Panel3.Name = "Panel3"
+        Me.Panel3.Size = New System.Drawing.Size(450, 270)
+        Me.Panel3.TabIndex = 86
+        '
+        'BtnImp
+        '
+        Me.BtnImp.Image = CType(resources.GetObject("BtnImp.Image"), System.Drawing.Image)
+        Me.BtnImp.ImageAlign = System.Drawing.ContentAlignment.MiddleLeft
+        Me.BtnImp.Location = New System.Drawing.Point(334, 223)
+        Me.BtnImp.Name = "BtnImp"
+        Me.BtnImp.Size = New System.Drawing.Size(110, 40)
+        Me.BtnImp.TabIndex = 95
+        Me.BtnImp.Text = "Importa"
+        Me.BtnImp.UseVisualStyleBackColor = True
+        '
+        'BtnIndietro3
+        '
+        Me.BtnIndietro3.Image = CType(resources.GetObject("BtnIndietro3.Image"), System.Drawing.Image)
+        Me.BtnIndietro3.ImageAlign = System.Drawing.ContentAlignment.MiddleLeft
+        Me.BtnIndietro3.Location = New System.Drawing.Point(218, 223)
+        Me.BtnIndietro3.Name = "BtnIndietro3"
+        Me.BtnIndietro3.Size = New System.Drawing.Size(110, 40)
+        Me.BtnIndietro3.TabIndex = 94
+        Me.BtnIndietro3.Text = "Indietro"
+        Me.BtnIndietro3.UseVisualStyleBackColor = True
+        '
+        'Label2
+        '
+        Me.Label2.BackColor = System.Drawing.SystemColors.ControlDarkDark
+        Me.Label2.Font = New System.Drawing.Font("Microsoft Sans Serif", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.Label2.ForeColor = System.Drawing.SystemColors.ControlLightLight
+        Me.Label2.Location = New System.Drawing.Point(6, 6)
+        Me.Label2.Name = "Label2"
+        Me.Label2.Size = New System.Drawing.Size(438, 18)
+        Me.Label2.TabIndex = 92
+        Me.Label2.Text = "Lista dei rilievi in memoria"
+        '
+        'ListaRilievi
+        '
+        Me.ListaRilievi.HideSelection = False
+        Me.ListaRilievi.Location = New System.Drawing.Point(6, 27)
+        Me.ListaRilievi.Name = "ListaRilievi"
+        Me.ListaRilievi.Size = New System.Drawing.Size(438, 190)
+        Me.ListaRilievi.TabIndex = 0
+        Me.ListaRilievi.UseCompatibleStateImageBehavior = False
+        '
+        'Panel2
+        '
+        Me.Panel2.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
+        Me.Panel2.Controls.Add(Me.BtnIndietro2)
+        Me.Panel2.Controls.Add(Me.BtnAvanti2)
+        Me.Panel2.Controls.Add(Me.Label1)
+        Me.Panel2.Controls.Add(Me.ListaMemorie)
+        Me.Panel2.Location = New System.Drawing.Point(6, 66)
+        Me.Panel2.Name = "Panel2"
+        Me.Panel2.Size = New System.Drawing.Size(450, 270)
+        Me.Panel2.TabIndex = 85
+        '
+        'BtnIndietro2
+        '
+        Me.BtnIndietro2.Image = CType(resources.GetObject("BtnIndietro2.Image"), System.Drawing.Image)
+        Me.BtnIndietro2.ImageAlign = System.Drawing.ContentAlignment.MiddleLeft
+        Me.BtnIndietro2.Location = New System.Drawing.Point(218, 223)
+        Me.BtnIndietro2.Name = "BtnIndietro2"
+        Me.BtnIndietro2.Size = New System.Drawing.Size(110, 40)
+        Me.BtnIndietro2.TabIndex = 93
+        Me.BtnIndietro2.Text = "Indietro"
+        Me.BtnIndietro2.UseVisualStyleBackColor = True
+        '
+        'BtnAvanti2
+        '
+        Me.BtnAvanti2.Image = CType(resources.GetObject("BtnAvanti2.Image"), System.Drawing.Image)
+        Me.BtnAvanti2.ImageAlign = System.Drawing.ContentAlignment.MiddleRight
+        Me.BtnAvanti2.Location = New System.Drawing.Point(334, 223)
+        Me.BtnAvanti2.Name = "BtnAvanti2"
+        Me.BtnAvanti2.Size = New System.Drawing.Size(110, 40)
+        Me.BtnAvanti2.TabIndex = 92
+        Me.BtnAvanti2.Text = "Avanti"
+        Me.BtnAvanti2.UseVisualStyleBackColor = True
+        '
+        'Label1
+        '
+        Me.Label1.BackColor = System.Drawing.SystemColors.ControlDarkDark
+        Me.Label1.Font = New System.Drawing.Font("Microsoft Sans Serif", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.Label1.ForeColor = System.Drawing.SystemColors.ControlLightLight
+        Me.Label1.Location = New System.Drawing.Point(6, 6)
+        Me.Label1.Name = "Label1"
+        Me.Label1.Size = New System.Drawing.Size(438, 18)
+        Me.Label1.TabIndex = 91
+        Me.Label1.Text = "Lista delle memorie disponibili"
+        '
+        'ListaMemorie
+        '
+        Me.ListaMemorie.HideSelection = False
+        Me.ListaMemorie.Location = New System.Drawing.Point(6, 27)
+        Me.ListaMemorie.Name = "ListaMemorie"
+        Me.ListaMemorie.Size = New System.Drawing.Size(438, 190)
+        Me.ListaMemorie.TabIndex = 6
+        Me.ListaMemorie.UseCompatibleStateImageBehavior = False
+        '
+        'ImageList1
+        '
+        Me.ImageList1.ImageStream = CType(resources.GetObject("ImageList1.ImageStream"), System.Windows.Forms.ImageListStreamer)
+        Me.ImageList1.TransparentColor = System.Drawing.Color.Transparent
+        Me.ImageList1.Images.SetKeyName(0, "tablet")
+        Me.ImageList1.Images.SetKeyName(1, "disco")
+        Me.ImageList1.Images.SetKeyName(2, "rilievo_surv_pad")
+        '
+        'Label3
+        '
+        Me.Label3.BackColor = System.Drawing.SystemColors.ControlDarkDark
+        Me.Label3.Font = New System.Drawing.Font("Microsoft Sans Serif", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.Label3.ForeColor = System.Drawing.SystemColors.ControlLightLight
+        Me.Label3.Location = New System.Drawing.Point(459, 72)
+        Me.Label3.Name = "Label3"
+        Me.Label3.Size = New System.Drawing.Size(290, 18)
+        Me.Label3.TabIndex = 93
+        Me.Label3.Text = "Opzioni di importazione"
+        '
+        'OpPuntiSurvX
+        '
+        Me.OpPuntiSurvX.AutoSize = True
+        Me.OpPuntiSurvX.Location = New System.Drawing.Point(465, 96)
+        Me.OpPuntiSurvX.Name = "OpPuntiSurvX"
+        Me.OpPuntiSurvX.Size = New System.Drawing.Size(214, 17)
+        Me.OpPuntiSurvX.TabIndex = 94
+        Me.OpPuntiSurvX.Text = "Importa coordinate elaborate da SurPad"
+        Me.OpPuntiSurvX.UseVisualStyleBackColor = True
+        '
+        'OpElimDoppie
+        '
+        Me.OpElimDoppie.AutoSize = True
+        Me.OpElimDoppie.Location = New System.Drawing.Point(465, 119)
+        Me.OpElimDoppie.Name = "OpElimDoppie"
+        Me.OpElimDoppie.Size = New System.Drawing.Size(160, 17)
+        Me.OpElimDoppie.TabIndex = 95
+        Me.OpElimDoppie.Text = "Elimina misure GNSS doppie"
+        Me.OpElimDoppie.UseVisualStyleBackColor = True
+        '
+        'OpSistRif
+        '
+        Me.OpSistRif.AutoSize = True
+        Me.OpSistRif.Location = New System.Drawing.Point(465, 142)
+        Me.OpSistRif.Name = "OpSistRif"
+        Me.OpSistRif.Size = New System.Drawing.Size(161, 17)
+        Me.OpSistRif.TabIndex = 97
+        Me.OpSistRif.Text = "Importa sistema di riferimento"
+        Me.OpSistRif.UseVisualStyleBackColor = True
+        '
+        'OpElabLib
+        '
+        Me.OpElabLib.AutoSize = True
+        Me.OpElabLib.Location = New System.Drawing.Point(465, 188)
+        Me.OpElabLib.Name = "OpElabLib"
+        Me.OpElabLib.Size = New System.Drawing.Size(283, 17)
+        Me.OpElabLib.TabIndex = 98
+        Me.OpElabLib.Text = "Elabora automaticamente (senza controllo sulle misure)"
+        Me.OpElabLib.UseVisualStyleBackColor = True
+        '
+        'OpImpImg
+        '
+        Me.OpImpImg.AutoSize = True
+        Me.OpImpImg.Location = New System.Drawing.Point(465, 165)
+        Me.OpImpImg.Name = "OpImpImg"
+        Me.OpImpImg.Size = New System.Drawing.Size(189, 17)
+        Me.OpImpImg.TabIndex = 99
+        Me.OpImpImg.Text = "Importa immagini associate ai punti"
+        Me.OpImpImg.UseVisualStyleBackColor = True
+        '
+        'BtnClose
+        '
+        Me.BtnClose.Image = CType(resources.GetObject("BtnClose.Image"), System.Drawing.Image)
+        Me.BtnClose.ImageAlign = System.Drawing.ContentAlignment.MiddleLeft
+        Me.BtnClose.Location = New System.Drawing.Point(639, 296)
+        Me.BtnClose.Name = "BtnClose"
+        Me.BtnClose.Size = New System.Drawing.Size(110, 40)
+        Me.BtnClose.TabIndex = 87
+        Me.BtnClose.Text = "Annulla"
+        Me.BtnClose.UseVisualStyleBackColor = True
+        '
+        'FrmSurvPad
+        '
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.BackColor = System.Drawing.SystemColors.Window
+        Me.ClientSize = New System.Drawing.Size(756, 343)
+        Me.ControlBox = False
+        Me.Controls.Add(Me.OpImpImg)
+        Me.Controls.Add(Me.OpElabLib)
+        Me.Controls.Add(Me.OpSistRif)
+        Me.Controls.Add(Me.OpElimDoppie)
+        Me.Controls.Add(Me.OpPuntiSurvX)
+        Me.Controls.Add(Me.Label3)
+        Me.Controls.Add(Me.lbl_istruz)
+        Me.Controls.Add(Me.BtnClose)
+        Me.Controls.Add(Me.Panel1)
+        Me.Controls.Add(Me.Panel3)
+        Me.Controls.Add(Me.Panel2)
+        Me.Name = "FrmSurvPad"
+        Me.ShowIcon = False
+        Me.ShowInTaskbar = False
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent
+        Me.Text = "Importa rilievo da SurPad"
+        Me.Panel1.ResumeLayout(False)
+        Me.Panel3.ResumeLayout(False)
+        Me.Panel2.ResumeLayout(False)
+        Me.ResumeLayout(False)
+        Me.PerformLayout()
+
+    End Sub
+    Friend WithEvents lbl_istruz As Label
+    Friend WithEvents BtnClose As Button
+    Friend WithEvents Panel1 As Panel
+    Friend WithEvents BtnImpFile As Button
+    Friend WithEvents LblTit1 As Label
+    Friend WithEvents BtnAvanti1 As Button
+    Friend WithEvents ListaTablet As ListView
+    Friend WithEvents BtnGetDevice As Button
+    Friend WithEvents Panel3 As Panel
+    Friend WithEvents BtnImp As Button
+    Friend WithEvents BtnIndietro3 As Button
+    Friend WithEvents Label2 As Label
+    Friend WithEvents ListaRilievi As ListView
+    Friend WithEvents Panel2 As Panel
+    Friend WithEvents BtnIndietro2 As Button
+    Friend WithEvents BtnAvanti2 As Button
+    Friend WithEvents Label1 As Label
+    Friend WithEvents ListaMemorie As ListView
+    Friend WithEvents ImageList1 As ImageList
+    Friend WithEvents Label3 As Label
+    Friend WithEvents OpPuntiSurvX As CheckBox
+    Friend WithEvents OpElimDoppie As CheckBox
+    Friend WithEvents OpSistRif As CheckBox
+    Friend WithEvents OpElabLib As CheckBox
+    Friend WithEvents OpImpImg As CheckBox
+End Class

@@ -1,0 +1,70 @@
+Partial Class ThImport
+
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents TabFormato As System.Windows.Forms.TabPage
+    Friend WithEvents LblTit1 As System.Windows.Forms.Label
+    Friend WithEvents ListFormat As System.Windows.Forms.ListBox
+    Friend WithEvents TabStrum As System.Windows.Forms.TabPage
+    Friend WithEvents lst_stop As System.Windows.Forms.ComboBox
+    Friend WithEvents lst_dati As System.Windows.Forms.ComboBox
+    Friend WithEvents LblTit2 As System.Windows.Forms.Label
+    Friend WithEvents Label15 As System.Windows.Forms.Label
+    Friend WithEvents op_xon As System.Windows.Forms.CheckBox
+    Friend WithEvents op_rts As System.Windows.Forms.CheckBox
+    Friend WithEvents op_dtr As System.Windows.Forms.CheckBox
+    Friend WithEvents TxtTimeOut As System.Windows.Forms.TextBox
+    Friend WithEvents lst_par As System.Windows.Forms.ComboBox
+    Friend WithEvents Label13 As System.Windows.Forms.Label
+    Friend WithEvents Label12 As System.Windows.Forms.Label
+    Friend WithEvents Label11 As System.Windows.Forms.Label
+    Friend WithEvents lst_baud As System.Windows.Forms.ComboBox
+    Friend WithEvents lst_porta As System.Windows.Forms.ComboBox
+    Friend WithEvents Label8 As System.Windows.Forms.Label
+    Friend WithEvents Label10 As System.Windows.Forms.Label
+    Friend WithEvents Label14 As System.Windows.Forms.Label
+    Friend WithEvents TabScarico As System.Windows.Forms.TabPage
+    Friend WithEvents TabRicarico As System.Windows.Forms.TabPage
+    Friend WithEvents BtnClose As System.Windows.Forms.Button
+    Friend WithEvents TxtDatiCOM As System.Windows.Forms.TextBox
+    Friend WithEvents Timer As System.Windows.Forms.Timer
+    Friend WithEvents BtnImpFile As System.Windows.Forms.Button
+    Friend WithEvents ListStrum As System.Windows.Forms.ListBox
+    Friend WithEvents LblTit3 As System.Windows.Forms.Label
+    Friend WithEvents LblTit4 As System.Windows.Forms.Label
+    Friend WithEvents BtnImpStrum As System.Windows.Forms.Button
+    Friend WithEvents BtnInterr As System.Windows.Forms.Button
+    Friend WithEvents BtnScarico As System.Windows.Forms.Button
+    Friend WithEvents LblTit5 As System.Windows.Forms.Label
+    Friend WithEvents LabelCh As System.Windows.Forms.Label
+    Friend WithEvents ListOut As System.Windows.Forms.ListBox
+    Friend WithEvents ListEndRiga As System.Windows.Forms.ComboBox
+    Friend WithEvents Label9 As System.Windows.Forms.Label
+    Friend WithEvents ListEndFile As System.Windows.Forms.ComboBox
+    Friend WithEvents Label7 As System.Windows.Forms.Label
+    Friend WithEvents ListStartFile As System.Windows.Forms.ComboBox
+    Friend WithEvents Label6 As System.Windows.Forms.Label
+    Friend WithEvents OpInvertXY As System.Windows.Forms.CheckBox
+    Friend WithEvents BtnEspFile As System.Windows.Forms.Button
+    Friend WithEvents BtnRicarica As System.Windows.Forms.Button
+    Friend WithEvents BtnInterrOut As System.Windows.Forms.Button
+    Friend WithEvents TxtNomeJob As System.Windows.Forms.TextBox
+    Friend WithEvents ProgBarOut As System.Windows.Forms.ProgressBar
+    Friend WithEvents Label16 As System.Windows.Forms.Label
+    Friend WithEvents LblOut As System.Windows.Forms.Label
+    Friend WithEvents BtnHelp As System.Windows.Forms.Button
+    Friend WithEvents BtnEsempio As System.Windows.Forms.Button
+    Friend WithEvents OpAgg1 As System.Windows.Forms.CheckBox
+    Friend WithEvents OpScaricoFile As System.Windows.Forms.CheckBox
+    Friend WithEvents LblInOut As System.Windows.Forms.Label
+    Friend WithEvents TabProfili As System.Windows.Forms.TabPage
+    Friend WithEvents LblTit6 As System.Windows.Forms.Label
+    Friend WithEvents ListProfili As System.Windows.Forms.ListView
+    Friend WithEvents Label19 As System.Windows.Forms.Label
+    Friend WithEvents TxtNoteProf As System.Windows.Forms.TextBox
+    Friend WithEvents Label18 As System.Windows.Forms.Label
+    Friend WithEvents TxtNomeProf As System.Windows.Forms.TextBox
+    Friend WithEvents BtnImpProf As System.Windows.Forms.Button
+    Friend WithEvents BtnCancProf As System.Windows.Forms.Button
+
+End Class

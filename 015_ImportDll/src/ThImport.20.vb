@@ -1,0 +1,5 @@
+Imports System.Windows.Forms.ListView
+
+Partial Public Class ThImport
+
+End Class

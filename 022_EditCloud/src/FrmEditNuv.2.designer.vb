@@ -1,0 +1,52 @@
+Partial Class FrmEditNuv
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents PicCAD3D As PictureBox
+    Friend WithEvents PopUpSelezione As ContextMenuStrip
+    Friend WithEvents AnnullaUltimoPuntoSelezionatoToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem1 As ToolStripSeparator
+    Friend WithEvents ConfermaSelezioneToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents ProgBar As ProgressBar
+    Friend WithEvents LblNumP As Label
+    Friend WithEvents LblCmd As Label
+    Friend WithEvents TabMenu As MappeInternet.MenuTabControl
+    Friend WithEvents TabFile As TabPage
+    Friend WithEvents TabSelezione As TabPage
+    Friend WithEvents TbFile As ToolStrip
+    Friend WithEvents BtnAnnulla As ToolStripButton
+    Friend WithEvents BtnConferma As ToolStripButton
+    Friend WithEvents OpNewCloud As RadioButton
+    Friend WithEvents OpModifCloud As RadioButton
+    Friend WithEvents ToolStripSeparator1 As ToolStripSeparator
+    Friend WithEvents TabVista As TabPage
+    Friend WithEvents TbVista As ToolStrip
+    Friend WithEvents BtnOrbit As ToolStripButton
+    Friend WithEvents BtnPAN As ToolStripButton
+    Friend WithEvents ToolStripSeparator4 As ToolStripSeparator
+    Friend WithEvents BtnZoomLImiti As ToolStripButton
+    Friend WithEvents BtnZoomFin As ToolStripButton
+    Friend WithEvents BtnOrigVista3D As ToolStripButton
+    Friend WithEvents BtnViste3DMenu As ToolStripDropDownButton
+    Friend WithEvents AltoToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents BassoToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents DestraToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents SinistraToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents FronteToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents RetroToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator5 As ToolStripSeparator
+    Friend WithEvents AssonometricaSOToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents AssonometricaSEToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents AssonometricaNEToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents AssonometricaNOToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator6 As ToolStripSeparator
+    Friend WithEvents LblColori As ToolStripLabel
+    Friend WithEvents ListColorNuv As ToolStripComboBox
+    Friend WithEvents LblPixel As ToolStripLabel
+    Friend WithEvents ListPixSizeNuv As ToolStripComboBox
+    Friend WithEvents BtnSalvaLAS As ToolStripButton
+    Friend WithEvents TbSelezione As ToolStrip
+    Friend WithEvents BtnSelRett As ToolStripButton
+    Friend WithEvents BtnSelCerch As ToolStripButton
+    Friend WithEvents BtnSelLib As ToolStripButton
+    Friend WithEvents BtnselPerc As ToolStripButton
+End Class
