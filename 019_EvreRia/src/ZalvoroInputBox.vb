@@ -1,6 +1,6 @@
 Imports System.Windows.Forms
 
-Public NotInheritable Class ZalvoroInputBox
+Public NotInheritable Class ThpInputBox
     Private Sub New()
     End Sub
 

@@ -1,0 +1,185 @@
+Imports System.Globalization
+Imports System.IO
+Imports System.Reflection
+
+''' <summary>
+''' The suite's start: does the host program's part (settings, translator) and then opens the class of
+''' any part named on the command line:
+'''   Start.exe Class [constructor arguments] [Name=value ...] [Member [arguments]]
+''' A form with no member named is shown, and its own public fields and properties are printed when it
+''' closes; otherwise the member is called and its result and ByRef arguments are printed.
+''' </summary>
+Public Module Program
+
+    Public ReadOnly ResDir As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Res")
+
+    Function Main(args As String()) As Integer
+        Application.EnableVisualStyles()
+        Application.SetCompatibleTextRenderingDefault(False)
+
+        ConfigLib.ConfigManager.InitializeConfig()
+        Dim db As String = Path.Combine(ResDir, "Lingue.db")
+        Language.Lingue.ModGlobalTranslate.InizializzaTraduttore(db)
+        Language.Lingue.ModGlobalTranslate.TradGlob.CaricaTraduzioniInMemoria(db, ConfigLib.ConfigManager.GetSetting("Language", "ITA"))
+
+        If args.Length = 0 Then
+            Console.Error.WriteLine("Usage: Start.exe Class [constructor arguments] [Name=value ...] [Member [arguments]]")
+            Return 1
+        End If
+        Try
+            Return Run(args)
+        Catch ex As TargetInvocationException When ex.InnerException IsNot Nothing
+            Console.Error.WriteLine(ex.InnerException.ToString())
+            Return 2
+        End Try
+    End Function
+
+    Function Run(args As String()) As Integer
+        Dim t As Type = FindType(args(0))
+        If t Is Nothing Then
+            Console.Error.WriteLine("Unknown class: " & args(0))
+            Return 1
+        End If
+        Dim rest As New List(Of String)(args.Skip(1))
+        Dim isModule As Boolean = t.IsAbstract AndAlso t.IsSealed
+
+        ' A member named right after the class (or after its constructor arguments) is called.
+        Dim memberIndex As Integer = rest.FindIndex(Function(a) Not IsAssignment(a) AndAlso HasMember(t, a))
+        Dim member As MethodInfo() = Nothing
+        Dim memberArgs As New List(Of String)
+        If memberIndex >= 0 Then
+            member = t.GetMethods(BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.Static).
+                Where(Function(m) String.Equals(m.Name, rest(memberIndex), StringComparison.OrdinalIgnoreCase)).ToArray()
+            memberArgs.AddRange(rest.Skip(memberIndex + 1))
+            rest.RemoveRange(memberIndex, rest.Count - memberIndex)
+        ElseIf rest.Count > 0 AndAlso Not IsAssignment(rest.Last()) AndAlso t.GetConstructor(Type.EmptyTypes) IsNot Nothing Then
+            Console.Error.WriteLine("Unknown member of " & t.FullName & ": " & rest.Last())
+            Return 1
+        End If
+        Dim assignments = rest.Where(AddressOf IsAssignment).ToList()
+        Dim ctorArgs = rest.Where(Function(a) Not IsAssignment(a)).ToList()
+
+        Dim obj As Object = Nothing
+        Dim allShared As Boolean = member IsNot Nothing AndAlso member.All(Function(m) m.IsStatic)
+        If Not isModule AndAlso Not allShared Then
+            Dim ctor = t.GetConstructors().Where(Function(c) Fits(c.GetParameters(), ctorArgs.Count)).OrderBy(Function(c) c.GetParameters().Length).FirstOrDefault()
+            If ctor Is Nothing Then
+                Console.Error.WriteLine("No constructor of " & t.FullName & " takes " & ctorArgs.Count & " argument(s)")
+                Return 1
+            End If
+            obj = ctor.Invoke(Convert(ctor.GetParameters(), ctorArgs))
+        End If
+        For Each a In assignments
+            Dim name = a.Substring(0, a.IndexOf("="c)), value = a.Substring(a.IndexOf("="c) + 1)
+            Dim flags = BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Static Or BindingFlags.IgnoreCase
+            Dim p = t.GetProperty(name, flags), f = t.GetField(name, flags)
+            If p IsNot Nothing Then
+                p.SetValue(obj, ConvertTo(value, p.PropertyType))
+            ElseIf f IsNot Nothing Then
+                f.SetValue(obj, ConvertTo(value, f.FieldType))
+            Else
+                Console.Error.WriteLine("Unknown property or field of " & t.FullName & ": " & name)
+                Return 1
+            End If
+        Next
+
+        If member Is Nothing Then
+            If TypeOf obj Is Form Then
+                CType(obj, Form).ShowDialog()
+                PrintState(t, obj)
+            End If
+            Return 0
+        End If
+
+        Dim method = member.FirstOrDefault(Function(m) Fits(m.GetParameters(), memberArgs.Count))
+        If method Is Nothing Then
+            Console.Error.WriteLine("No form of " & t.FullName & "." & member(0).Name & " takes " & memberArgs.Count & " argument(s)")
+            Return 1
+        End If
+        Dim pars = method.GetParameters(), values = Convert(pars, memberArgs)
+        Dim result = method.Invoke(If(method.IsStatic, Nothing, obj), values)
+        If method.ReturnType IsNot GetType(Void) Then Console.WriteLine("Result: " & Show(result))
+        For i = 0 To pars.Length - 1
+            If pars(i).ParameterType.IsByRef Then Console.WriteLine(pars(i).Name & ": " & Show(values(i)))
+        Next
+        ' Windows the member opened without waiting for them are kept alive until they close.
+        Do While Application.OpenForms.Count > 0
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        Loop
+        Return 0
+    End Function
+
+    Function FindType(name As String) As Type
+        Dim dir = AppDomain.CurrentDomain.BaseDirectory
+        For Each dll In Directory.GetFiles(dir, "*.dll").Concat(Directory.GetFiles(dir, "*.exe"))
+            Try
+                Dim t = Assembly.LoadFrom(dll).GetType(name, False, True)
+                If t IsNot Nothing Then Return t
+            Catch ex As Exception
+            End Try
+        Next
+        Return Nothing
+    End Function
+
+    Function IsAssignment(a As String) As Boolean
+        Dim i = a.IndexOf("="c)
+        Return i > 0 AndAlso a.Substring(0, i).All(Function(c) Char.IsLetterOrDigit(c) OrElse c = "_"c)
+    End Function
+
+    Function HasMember(t As Type, name As String) As Boolean
+        Return t.GetMethods(BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.Static).
+            Any(Function(m) String.Equals(m.Name, name, StringComparison.OrdinalIgnoreCase))
+    End Function
+
+    Function Fits(pars As ParameterInfo(), count As Integer) As Boolean
+        Return count <= pars.Length AndAlso pars.Skip(count).All(Function(p) p.IsOptional)
+    End Function
+
+    Function Convert(pars As ParameterInfo(), args As List(Of String)) As Object()
+        Dim values(pars.Length - 1) As Object
+        For i = 0 To pars.Length - 1
+            values(i) = If(i < args.Count, ConvertTo(args(i), pars(i).ParameterType), pars(i).DefaultValue)
+        Next
+        Return values
+    End Function
+
+    Function ConvertTo(value As String, t As Type) As Object
+        If t.IsByRef Then t = t.GetElementType()
+        If t Is GetType(String) OrElse t Is GetType(Object) Then Return value
+        If t.IsEnum Then Return [Enum].Parse(t, value, True)
+        If t.IsArray Then
+            Dim parts = value.Split(";"c), arr = Array.CreateInstance(t.GetElementType(), parts.Length)
+            For i = 0 To parts.Length - 1
+                arr.SetValue(ConvertTo(parts(i), t.GetElementType()), i)
+            Next
+            Return arr
+        End If
+        Return System.Convert.ChangeType(value, t, CultureInfo.InvariantCulture)
+    End Function
+
+    Function Show(value As Object) As String
+        If value Is Nothing Then Return "Nothing"
+        If TypeOf value Is Array AndAlso TypeOf value IsNot String Then
+            Return "{" & String.Join(", ", CType(value, Array).Cast(Of Object)().Select(AddressOf Show)) & "}"
+        End If
+        Return System.Convert.ToString(value, CultureInfo.InvariantCulture)
+    End Function
+
+    Sub PrintState(t As Type, obj As Object)
+        Dim flags = BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.Static Or BindingFlags.DeclaredOnly
+        For Each f In t.GetFields(flags).Where(Function(x) Not GetType(ComponentModel.Component).IsAssignableFrom(x.FieldType))
+            Console.WriteLine(f.Name & " = " & Show(f.GetValue(obj)))
+        Next
+        For Each p In t.GetProperties(flags).Where(Function(x) x.CanRead AndAlso x.GetIndexParameters().Length = 0 AndAlso Not GetType(ComponentModel.Component).IsAssignableFrom(x.PropertyType))
+            Dim v As Object
+            Try
+                v = p.GetValue(obj)
+            Catch ex As Exception
+                v = ex.GetBaseException().Message
+            End Try
+            Console.WriteLine(p.Name & " = " & Show(v))
+        Next
+    End Sub
+
+End Module

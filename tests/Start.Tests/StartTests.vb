@@ -1,0 +1,52 @@
+Imports System.IO
+Imports Xunit
+
+Public Class StartTests
+    Public Sub New()
+        TestHost.Init()
+    End Sub
+
+    <Fact>
+    Public Sub OpensAClassByNameAndCallsItsMember()
+        ' 012 and 020: split a line into fields through the start, as a user runs it.
+        Assert.Equal(0, Start.Program.Run({"Pregeo212.VarGlobal", "estrai", "|", "8|P1|100.5|200.25"}))
+        Dim fields = CType(Start.Program.FindType("Pregeo212.VarGlobal").GetField("StrEstr").GetValue(Nothing), String())
+        Assert.Equal({"8", "P1", "100.5", "200.25"}, fields)
+        Assert.Equal(0, Start.Program.Run({"Pregeo208.VarGlobal", "estrai", ";", "a;;b"}))
+        Assert.Equal({"a", "", "b"}, CType(Start.Program.FindType("Pregeo208.VarGlobal").GetField("StrEstr").GetValue(Nothing), String()))
+    End Sub
+
+    <Fact>
+    Public Sub RefusesAnUnknownClassOrMember()
+        Assert.Equal(1, Start.Program.Run({"NoSuch.Class"}))
+        Assert.Equal(1, Start.Program.Run({"Language.Traduttore", "x.db", "NoSuchMember"}))
+        Assert.Equal(1, Start.Program.Run({"Language.Traduttore", "x.db", "Traduci", "a", "b", "c", "d"}))
+    End Sub
+
+    <Fact>
+    Public Sub SetsPropertiesAndConvertsArguments()
+        Assert.Equal(0, Start.Program.Run({"Start.Tests.Sample", "Prefix=>", "Join", "3", "x"}))
+        Assert.Equal(">x|x|x", Sample.Last)
+    End Sub
+
+    <Fact>
+    Public Sub SettingSavedAndReadBack()
+        ConfigLib.ConfigManager.SetSettingOnMemory("TestProbe", "42")
+        ConfigLib.ConfigManager.SaveFileSetting()
+        Assert.Equal("42", ConfigLib.ConfigManager.GetSetting("TestProbe", "0"))
+        Dim file = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "DrasanexN", "config.json")
+        Assert.Contains("""TestProbe"": ""42""", System.IO.File.ReadAllText(file).Replace(""":""", """: """))
+        Assert.Equal("nope", ConfigLib.ConfigManager.GetSetting("TestMissingKey", "nope"))
+        ConfigLib.ConfigManager.SetSetting("ClrProbe", "10, 20, 30")
+        Assert.Equal(Color.FromArgb(10, 20, 30), ConfigLib.ConfigManager.GetSettingColor("ClrProbe", "0, 0, 0"))
+    End Sub
+End Class
+
+Public Class Sample
+    Public Shared Last As String
+    Public Prefix As String = ""
+    Public Function Join(n As Integer, s As String) As String
+        Last = Prefix & String.Join("|", Enumerable.Repeat(s, n))
+        Return Last
+    End Function
+End Class
