@@ -155,6 +155,8 @@ Public Module Program
             Next
             Return arr
         End If
+        Dim conv = ComponentModel.TypeDescriptor.GetConverter(t)
+        If Not t.IsPrimitive AndAlso conv.CanConvertFrom(GetType(String)) Then Return conv.ConvertFromInvariantString(value)
         Return System.Convert.ChangeType(value, t, CultureInfo.InvariantCulture)
     End Function
 

@@ -10,6 +10,10 @@ Public Class cls_THelp
 	''' </summary>
 	Public Property DrasanexDirRes As String
 	''' <summary>
+	''' Folder holding Database\comandi_drasanex.csv and Immagini\, read by CreaDatabaseComandi.
+	''' </summary>
+	Public Property HelpSourceDir As String = "C:\Progetti\DrasanexNET_64\Help"
+	''' <summary>
 	''' Holds the fields of the last line split by estrai; each call replaces it.
 	''' </summary>
 	Private StrEstr() As String
@@ -112,7 +116,7 @@ Public Class cls_THelp
 		'
 		' Se non esiste il file dei comandi allora esce
 		'
-		If (Not System.IO.File.Exists("C:\Progetti\DrasanexNET_64\Help\Database\comandi_drasanex.csv")) Then
+		If (Not System.IO.File.Exists(HelpSourceDir & "\Database\comandi_drasanex.csv")) Then
 			MessageBox.Show("Elenco comandi non trovato", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Warning)
 			Exit Sub
 		End If
@@ -125,7 +129,7 @@ Public Class cls_THelp
 			Dim objConn As SQLiteConnection
 			Dim cmd As SQLiteCommand
 			Using srcsv As StreamReader = New StreamReader(
-			"C:\Progetti\DrasanexNET_64\Help\Database\comandi_drasanex.csv", Encoding.Default)
+			HelpSourceDir & "\Database\comandi_drasanex.csv", Encoding.Default)
 				' creazione archivio
 				'
 				objConn = New SQLiteConnection(StrConnessione)
@@ -213,11 +217,11 @@ Public Class cls_THelp
 							cmd.Parameters.AddWithValue("@note1", "")
 							cmd.Parameters.AddWithValue("@video1", StrEstr(8))
 							' gestione immagine
-							If System.IO.File.Exists("C:\Progetti\DrasanexNET_64\Help\Immagini\" & StrEstr(6)) Then
+							If System.IO.File.Exists(HelpSourceDir & "\Immagini\" & StrEstr(6)) Then
 								' The image file is read whole into the blob; InformazioniComando
 								' tests this column with IsDBNull before decoding it.
 								cmd.Parameters.Add("@image1", System.Data.DbType.Binary).Value =
-								ImageToBlob("C:\Progetti\DrasanexNET_64\Help\Immagini\" & StrEstr(6))
+								ImageToBlob(HelpSourceDir & "\Immagini\" & StrEstr(6))
 							Else
 								cmd.Parameters.AddWithValue("@image1", Nothing)
 							End If

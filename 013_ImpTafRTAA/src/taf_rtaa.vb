@@ -11,7 +11,7 @@ Module taf_rtaa
             ' the municipality code arrive in lower case.
             StrParam = My.Application.CommandLineArgs(My.Application.CommandLineArgs.Count - 1).Trim.ToLower
             NoPar = estrai("~", StrParam)
-            If NoPar >= 2 Then
+            If NoPar >= 4 Then
                 Select Case StrEstr(0)
                     Case "1"
                         ' If the import returns False, the partly written output file is deleted.
