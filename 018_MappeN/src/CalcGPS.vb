@@ -53,6 +53,12 @@ Public Class CalcGPS
         ThpResDir = ResDir
     End Sub
     ''' <summary>
+    ''' Without a resource folder, for the conversions, which need no grid.
+    ''' </summary>
+    Public Sub New()
+        Me.New("")
+    End Sub
+    ''' <summary>
     ''' Latitude and longitude are in radians and the results are in metres. Datum 1 uses fixed
     ''' central meridians for zones 32 and 33, with false eastings of 1500000 and 2520000. Datums 2
     ''' to 4 use the standard zone meridian and a false easting of 500000.
@@ -463,6 +469,85 @@ Public Class CalcGPS
         Dim TL As Double = GridGeoid(ind1, ind2)
         OndulazioneGeoideGenerico = DerY * (LongRad - (OrigLonGeoid + (ind2 - 1) * PassoLonGeoid)) + DerX * (LatRad - (OrigLatGeoid + (ind1 - 1) * PassoLatGeoid)) + CoefInc * (LongRad - (OrigLonGeoid + (ind2 - 1) * PassoLonGeoid)) * (LatRad - (OrigLatGeoid + (ind1 - 1) * PassoLatGeoid)) + TL
         OutGrid = False
+    End Function
+    ''' <summary>
+    ''' Prime-vertical radius N; it equals a at the equator. Datums other than 1 to 4 give 0.
+    ''' </summary>
+    Private Function GranNormale(ByVal fi As Double, ByVal Datum As Int16) As Double
+        Select Case Datum
+            Case 1, 2
+                GranNormale = SaInt / Math.Sqrt(1 - E2Int * (Math.Sin(fi)) ^ 2)
+            Case 3
+                GranNormale = SaWgs84 / Math.Sqrt(1 - E2Wgs84 * (Math.Sin(fi)) ^ 2)
+            Case 4
+                GranNormale = SaBess / Math.Sqrt(1 - E2Bess * (Math.Sin(fi)) ^ 2)
+        End Select
+    End Function
+    Public Sub GeocentricheToGeografiche(ByVal CoX As Double, ByVal CoY As Double, ByVal CoZ As Double, ByVal Datum As Int16, ByRef Latit As Double, ByRef Longit As Double, ByRef h_ell As Double)
+        Dim p01 As Double = Math.Sqrt(CoX * CoX + CoY * CoY)
+        ' On the polar axis the longitude is undefined and p01 / cos would fail, so every output
+        ' is set to 0.
+        If p01 = 0 Then
+            Latit = 0
+            Longit = 0
+            h_ell = 0
+            Return
+        End If
+        Dim a, b As Double
+        Select Case Datum
+            Case 1, 2
+                a = SaInt : b = SbInt
+            Case 3
+                a = SaWgs84 : b = SbWgs84
+            Case 4
+                a = SaBess : b = SbBess
+        End Select
+        ' rho is the reduced latitude; the latitude then comes in one closed-form step, without
+        ' iteration.
+        Dim rho As Double = Math.Atan((CoZ * a) / (p01 * b))
+        Dim e2p As Double = (a ^ 2 - b ^ 2) / (b ^ 2)
+        Dim rRiduz1 As Double = (a ^ 2 - b ^ 2) / (a ^ 2)
+        Latit = Math.Atan((CoZ + e2p * b * (Math.Sin(rho) ^ 3)) / (p01 - rRiduz1 * a * (Math.Cos(rho) ^ 3)))
+        ' The half-angle form returns the longitude over the full circle without quadrant tests.
+        Longit = 2 * Math.Atan(CoY / (CoX + p01))
+        h_ell = p01 / Math.Cos(Latit) - GranNormale(Latit, Datum)
+    End Sub
+    Public Sub GeograficheToGeocentriche(ByVal LatRad As Double, ByVal LongRad As Double, ByVal h_ell As Double, ByVal Datum As Int16, ByRef CoX As Double, ByRef CoY As Double, ByRef CoZ As Double)
+        Dim nFi As Double = GranNormale(LatRad, Datum) 'raggio della grande normale
+        CoX = (nFi + h_ell) * Math.Cos(LatRad) * Math.Cos(LongRad)
+        CoY = (nFi + h_ell) * Math.Cos(LatRad) * Math.Sin(LongRad)
+        ' Z uses N(1-e²) rather than N, because the normal meets the polar axis away from the centre.
+        Select Case Datum
+            Case 1, 2
+                CoZ = (nFi * (1 - E2Int) + h_ell) * Math.Sin(LatRad)
+            Case 3
+                CoZ = (nFi * (1 - E2Wgs84) + h_ell) * Math.Sin(LatRad)
+            Case 4
+                CoZ = (nFi * (1 - E2Bess) + h_ell) * Math.Sin(LatRad)
+        End Select
+    End Sub
+    ''' <summary>
+    ''' Sexagesimal text such as 45°30'15.5" (also with ’ ′ marks, "," decimals, a leading "-") to
+    ''' radians. Text without degree, minute and second fields gives 0.
+    ''' </summary>
+    Public Function DegToRad(ByVal StriAng As String) As Double
+        ' The sign is taken only from a leading "-", so "-0°30'" still comes out negative.
+        Dim flg_Segno As Boolean = StriAng.StartsWith("-")
+        ' Degree and minute marks become "|" separators, so "45°30'15""" becomes "45|30|15".
+        StriAng = StriAng.Replace("°", "|").Replace("'", "|").Replace("""", "").Replace("-", "").Replace(",", ".").Replace("’", "|").Replace("′", "|").Trim()
+        If StriAng.StartsWith("|") Then StriAng = "0" & StriAng
+        ' Exactly three parts are needed: "45°30'" still works because the trailing "|" gives an
+        ' empty third part that Val reads as 0; "45°" gives two parts and returns 0.
+        Dim StrEstr() As String = StriAng.Split({"|"}, StringSplitOptions.None)
+        ' The degrees go into an Int16, so a degree field above 32700 would overflow.
+        If Val(StrEstr(0).Trim()) > 32700 Then Return 0
+        If StrEstr.Length = 3 Then
+            Dim GG As Int16 = CInt(StrEstr(0).Trim())
+            Dim rad As Double = (GG + Val(StrEstr(1).Trim()) / 60 + Val(StrEstr(2).Trim()) / 3600) * Math.PI / 180
+            If flg_Segno Then rad *= -1
+            Return rad
+        End If
+        Return 0
     End Function
     'Funzione che calcola gli assi di curvatura del mondo rappresentato
     Private Sub AssiCurvatura(ByVal sn As Double,

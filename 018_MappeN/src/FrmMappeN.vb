@@ -310,7 +310,7 @@ Public Class FrmMappeN
 
     End Sub
 
-    Private Function CheckForInternetConnection() As Boolean
+    Friend Shared Function CheckForInternetConnection() As Boolean
         Try
             Using client = New WebClient()
                 ' The URL comes from a registry setting with a default. Only opening the stream
@@ -327,7 +327,7 @@ Public Class FrmMappeN
     End Function
 
     '''<summary> Import colori generali funzionamento </summary>
-    Private Function GetColorTheme(TypeC As Short) As Color
+    Friend Shared Function GetColorTheme(TypeC As Short) As Color
         '1=colore sfondo finestra;2=colore sfondo toolbar;3=colore sfondo Ly,3=lbl inverse mode
         Dim clrStr As String
         Try
