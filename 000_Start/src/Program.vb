@@ -148,6 +148,8 @@ Public Module Program
         If t.IsByRef Then t = t.GetElementType()
         If t Is GetType(String) OrElse t Is GetType(Object) Then Return value
         If t.IsEnum Then Return [Enum].Parse(t, value, True)
+        If value = "" AndAlso Not t.IsValueType Then Return Nothing
+        If GetType(Image).IsAssignableFrom(t) Then Return New Bitmap(value)
         If t.IsArray Then
             Dim parts = value.Split(";"c), arr = Array.CreateInstance(t.GetElementType(), parts.Length)
             For i = 0 To parts.Length - 1

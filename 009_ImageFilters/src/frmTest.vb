@@ -628,7 +628,7 @@ Public Class frmTest
 #Region "Fontify"
     Private Sub CreateFontifyPreview()
         If OpenFile Is Nothing OrElse OpenFile.bitmap Is Nothing Then
-            tsiTwoTonePreview.Image = Nothing
+            tsiFontifyPreview.Image = Nothing
             Exit Sub
         End If
 
