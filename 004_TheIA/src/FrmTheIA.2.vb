@@ -10,6 +10,7 @@ Imports System.Security.AccessControl
 Imports Language
 Imports TheIA.TheiaSDK
 Imports ConfigLib
+Imports ConfigLib.ConfigManager
 
 Partial Public Class FrmTheIA
     Inherits Form

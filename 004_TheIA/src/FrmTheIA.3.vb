@@ -339,6 +339,10 @@ Partial Public Class FrmTheIA
 
     End Sub
 
+    Private Sub buttonCancel_Click(sender As Object, e As EventArgs) Handles buttonCancel.Click
+        Interrompi = True
+    End Sub
+
     Private Sub thumb_Paint(sender As Object, e As PaintEventArgs)
         Dim idx As Integer
         idx = PanelImg.Controls.GetChildIndex(CType(sender, Label))

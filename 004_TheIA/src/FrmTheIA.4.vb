@@ -21,9 +21,6 @@ Partial Public Class FrmTheIA
 
     'Variabile per la gestione del salvataggio dei punti
 
-    Public Property AnnullaExp As Boolean
-    Public Property LastNomeP As String
-
 #End Region
 
 #Region "Eventi - Mouse"
@@ -896,6 +893,88 @@ Partial Public Class FrmTheIA
             Return "PUNTO_" & Date.Now.ToString("yyyyMMdd_HHmmss")
         End Try
     End Function
+
+    'Verifica se un nome punto è già usato
+    Private Function NomeEsiste(nome As String) As Boolean
+        Return PointListRil.Any(Function(p) String.Equals(p.Nome, nome, StringComparison.OrdinalIgnoreCase))
+    End Function
+
+    ''' <summary>
+    ''' Restituisce il nome del punto da rilevare e propone in TxtNomeP il successivo. Un nome
+    ''' scritto dall'utente vale anche se già usato (stesso punto su un'altra immagine); quello
+    ''' proposto, se nel frattempo è stato preso, passa al primo libero.
+    ''' </summary>
+    Private Function GeneraNomePunto() As String
+        Dim Nome As String = NomeIniziale.Trim
+        If Not NomeCambiato AndAlso NomeEsiste(Nome) Then Nome = NomePuntoProposto(Nome)
+
+        TxtNomeP.Text = NomePuntoProposto(Nome)
+        NomeCambiato = False
+        Return Nome
+    End Function
+
+    ''' <summary>
+    ''' Cerca il punto già rilevato più vicino entro la tolleranza planimetrica TxtTollIperdet (metri)
+    ''' </summary>
+    Private Function PuntoEsistente(lat As Double, lon As Double, h As Double, ByRef nomeEsistente As String) As Boolean
+        Const RaggioTerra As Double = 6371000.0
+        Dim Toll As Double = Val(TxtTollIperdet.Text.Replace(",", "."))
+        Dim DistMin As Double = Double.MaxValue
+
+        For Each p As PuntoRilievo In PointListRil
+            If p.Posizione Is Nothing OrElse Not p.Posizione.IsValid Then Continue For
+            Dim dN As Double = (p.Posizione.Latitude - lat) * Math.PI / 180 * RaggioTerra
+            Dim dE As Double = (p.Posizione.Longitude - lon) * Math.PI / 180 * RaggioTerra * Math.Cos(lat * Math.PI / 180)
+            Dim Dist As Double = Math.Sqrt(dN * dN + dE * dE)
+            If Dist <= Toll AndAlso Dist < DistMin Then
+                DistMin = Dist
+                nomeEsistente = p.Nome
+            End If
+        Next
+
+        Return DistMin <= Toll
+    End Function
+
+    ''' <summary>
+    ''' Ritaglio 200x200 dell'immagine centrato sul pixel (riga dall'alto), con croce e coordinate
+    ''' </summary>
+    Private Function MakeSnapShot(fileImg As String, pixel As PointF, lat As Double, lon As Double) As Bitmap
+        Const Lato As Integer = 200
+        Dim Snap As New Bitmap(Lato, Lato)
+
+        Using g As Graphics = Graphics.FromImage(Snap)
+            g.Clear(Color.FromArgb(34, 35, 38))
+            Using img As Image = BinaryToImage(File.ReadAllBytes(fileImg))
+                g.DrawImage(img, New Rectangle(CInt(Lato / 2 - pixel.X), CInt(Lato / 2 - pixel.Y), img.Width, img.Height))
+            End Using
+
+            Using pPen As New Pen(Color.Red, 2)
+                g.DrawLine(pPen, Lato \ 2 - 10, Lato \ 2, Lato \ 2 + 10, Lato \ 2)
+                g.DrawLine(pPen, Lato \ 2, Lato \ 2 - 10, Lato \ 2, Lato \ 2 + 10)
+            End Using
+
+            Dim Testo As String = "Lat: " & MyOutFormat(lat, "0.000000") & "  Lon: " & MyOutFormat(lon, "0.000000")
+            Using pFont As New Font("Arial", 8, FontStyle.Regular), pBrush As New SolidBrush(Color.FromArgb(200, 33, 33, 33))
+                Dim dimText As SizeF = g.MeasureString(Testo, pFont)
+                g.FillRectangle(pBrush, 0, Lato - dimText.Height - 2, Lato, dimText.Height + 2)
+                g.DrawString(Testo, pFont, Brushes.White, 2, Lato - dimText.Height - 1)
+            End Using
+        End Using
+
+        Return Snap
+    End Function
+
+    ''' <summary>
+    ''' Riempie la lista a lato con tutti i punti rilevati (idx = indice in PointListRil)
+    ''' </summary>
+    Private Sub AggiornaListaPunti()
+        ListMarker.BeginUpdate()
+        ListMarker.Items.Clear()
+        For i As Integer = 0 To PointListRil.Count - 1
+            ListMarker.Items.Add(New ListViewItem({PointListRil(i).Nome, PointListRil(i).Descrizione, i.ToString}))
+        Next
+        ListMarker.EndUpdate()
+    End Sub
 
 #End Region
 

@@ -540,5 +540,54 @@ Partial Public Class FrmTheIA
         Return value
     End Function
 
+    ''' <summary>
+    ''' Esporta i punti rilevati su file CSV (;), HTML o KML scelto dall'utente
+    ''' </summary>
+    Private Sub SalvaGrigliaPunti()
+        Dim Trad = Language.Lingue.ModGlobalTranslate.TradGlob
+        If PointListRil Is Nothing OrElse PointListRil.Count = 0 Then
+            MessageBox.Show(Trad.Traduci("Nessun punto da esportare", StriLingua, "TabMsg"), Trad.Traduci("Attenzione", StriLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Information)
+            Exit Sub
+        End If
+
+        Using dialog As New SaveFileDialog()
+            dialog.Filter = "CSV (*.csv)|*.csv|HTML (*.html)|*.html|KML (*.kml)|*.kml"
+            dialog.FilterIndex = 1
+            dialog.FileName = "PuntiTheIA"
+            If dialog.ShowDialog() <> DialogResult.OK Then Exit Sub
+
+            Try
+                Select Case dialog.FilterIndex
+                    Case 2
+                        If StriLingua = "ITA" Then SalvaInFormatoHTML(dialog.FileName) Else SaveToHTMLFormat(dialog.FileName)
+                    Case 3
+                        SalvaInFormatoKML(dialog.FileName)
+                    Case Else
+                        SalvaInFormatoCSV(dialog.FileName)
+                End Select
+            Catch ex As Exception
+                MessageBox.Show(Trad.Traduci("Errore inaspettato : ", StriLingua, "TabMsg") & ex.Message, Trad.Traduci("Attenzione", StriLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Writes PointListRil as a semicolon-separated CSV with a header line, numbers with a dot.
+    ''' </summary>
+    Private Sub SalvaInFormatoCSV(nomeFile As String)
+        Using writer As New System.IO.StreamWriter(nomeFile, False, System.Text.Encoding.UTF8)
+            writer.WriteLine("Nome;Descrizione;Codice;Latitudine;Longitudine;Quota;HRMS;VRMS;Data;Ora;Foto")
+            For Each p As PuntoRilievo In PointListRil
+                Dim hrms As Double = Math.Sqrt(Math.Pow(p.Posizione.LatitudeStdDev, 2) + Math.Pow(p.Posizione.LongitudeStdDev, 2))
+                writer.WriteLine(String.Join(";", EscapeCSV(p.Nome), EscapeCSV(p.Descrizione), EscapeCSV(p.Codice),
+                                             MyOutFormat(p.Posizione.Latitude, "0.000000000"), MyOutFormat(p.Posizione.Longitude, "0.000000000"),
+                                             MyOutFormat(p.Posizione.Height, "0.000"), MyOutFormat(hrms, "0.0000"), MyOutFormat(p.Posizione.HeightStdDev, "0.0000"),
+                                             p.Posizione.ComputationTime.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture),
+                                             p.Posizione.ComputationTime.ToString("HH:mm:ss", Globalization.CultureInfo.InvariantCulture),
+                                             EscapeCSV(IO.Path.GetFileName(p.FileImg))))
+            Next
+        End Using
+    End Sub
+
 
 End Class

@@ -667,4 +667,17 @@ Partial Public Class FrmTheIA
         Next
     End Sub
 
+    ''' <summary>
+    ''' Gradi decimali in gradi, minuti e secondi (es. 45°30'15.00"N)
+    ''' </summary>
+    Private Function ConvertToDMS(value As Double, isLatitude As Boolean) As String
+        Dim emisfero As String
+        If isLatitude Then emisfero = If(value >= 0, "N", "S") Else emisfero = If(value >= 0, "E", "W")
+        Dim secondiTot As Double = Math.Round(Math.Abs(value) * 3600, 2)
+        Dim gradi As Integer = CInt(Math.Floor(secondiTot / 3600))
+        Dim minuti As Integer = CInt(Math.Floor((secondiTot - gradi * 3600) / 60))
+        Dim secondi As Double = secondiTot - gradi * 3600 - minuti * 60
+        Return String.Format(Globalization.CultureInfo.InvariantCulture, "{0}°{1:00}'{2:00.00}""{3}", gradi, minuti, secondi, emisfero)
+    End Function
+
 End Class

@@ -386,4 +386,31 @@ Partial Public Class FrmTheIA
         Return risultato
     End Function
 
+    ''' <summary>
+    ''' Ricostruisce la griglia dei punti rilevati (idp = indice in PointListRil)
+    ''' </summary>
+    Private Sub AggiornaGrigliaPunti()
+        If GridPunti.Columns.Count = 0 Then
+            Dim colonne As String(,) = {{"nome", "Nome"}, {"descr", "Descrizione"}, {"code", "Codice"}, {"lat", "Latitudine"}, {"lon", "Longitudine"},
+                                        {"quota", "Quota"}, {"hrms", "HRMS"}, {"vrms", "VRMS"}, {"immagine", "Immagine"}, {"data", "Data"}, {"idp", "idp"}}
+            For c As Integer = 0 To colonne.GetLength(0) - 1
+                Dim col As Integer = GridPunti.Columns.Add(colonne(c, 0), ModGlobalTranslate.TradGlob.Traduci(colonne(c, 1), StriLingua, "TabMsg"))
+                GridPunti.Columns(col).ReadOnly = c > 2
+                GridPunti.Columns(col).SortMode = DataGridViewColumnSortMode.NotSortable
+            Next
+            GridPunti.Columns("idp").Visible = False
+            GridPunti.AllowUserToAddRows = False
+        End If
+
+        GridPunti.Rows.Clear()
+        For i As Integer = 0 To PointListRil.Count - 1
+            Dim p As PuntoRilievo = PointListRil(i)
+            Dim pos As TheiaSDK.PositionResult = If(p.Posizione, New TheiaSDK.PositionResult())
+            GridPunti.Rows.Add(p.Nome, p.Descrizione, p.Codice,
+                               MyOutFormat(pos.Latitude, "0.000000000"), MyOutFormat(pos.Longitude, "0.000000000"), MyOutFormat(pos.Height, "0.000"),
+                               MyOutFormat(Math.Sqrt(pos.LatitudeStdDev ^ 2 + pos.LongitudeStdDev ^ 2), "0.0000"), MyOutFormat(pos.HeightStdDev, "0.0000"),
+                               Path.GetFileName(p.FileImg), pos.ComputationTime.ToString("dd/MM/yyyy HH:mm:ss"), i)
+        Next
+    End Sub
+
 End Class
