@@ -584,7 +584,7 @@ Partial Public Class MeasurementForm
                 ' This case only shows an info box. The outputs are untouched and the END entry is
                 ' still written.
                 MsgBox("Riga ricevuta =" + vbCrLf + Buffer, MsgBoxStyle.Information, "Info temporanee")
-            Case "Leica TPS Tcxxx"
+            Case "Leica TPS TCxxx"
                 MsgBox("Riga ricevuta =" + vbCrLf + Buffer, MsgBoxStyle.Information, "Info temporanee")
             Case "Leica TCR"
                 ' Line breaks are removed before the Try, so they cannot change the label lengths

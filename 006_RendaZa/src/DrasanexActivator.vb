@@ -486,7 +486,7 @@ Public Class DrasanexActivator
     Private Function HasInternetConnection() As Boolean
         Try
             Using ping As New Ping()
-                Dim reply As PingReply = ping.Send("8.8.8.8", 5000)
+                Dim reply As PingReply = ping.Send(ConfigManager.GetSetting("PingHost", "8.8.8.8"), 5000)
                 Return reply.Status = IPStatus.Success
             End Using
         Catch

@@ -218,10 +218,10 @@ Public Class FrmPubNuv
         'la sottostringa più a destra dell'array, che corrisponde alla base dell'url del path, servirà come 
         'directory di base dove caricare sul server tutta la struttura di file sottostante:
 
-        BaseDirectories = DirPathtoUpload.Split("\"c).ToArray
+        BaseDirectories = DirPathtoUpload.TrimEnd("\"c, "/"c).Split("\"c, "/"c)
 
-        ' The last "\"-separated segment becomes the remote base folder, e.g. "C:\out\nuvola"
-        ' gives "nuvola". A trailing "\" would leave an empty segment here.
+        ' The last "\"- or "/"-separated segment becomes the remote base folder, e.g. "C:\out\nuvola"
+        ' or "/out/nuvola" gives "nuvola".
         BaseDirectory = BaseDirectories(BaseDirectories.Length - 1)
         Try
             ' The existing remote folder is renamed before a new one is created. RenameDir's

@@ -1,6 +1,6 @@
 Imports ConfigLib.ConfigManager
 Imports System.Drawing.Drawing2D
-Imports Language.Lingue.ModGlobalTranslate.TradGlob
+Imports Language.Lingue.ModGlobalTranslate
 
 ''' <summary>
 ''' Activation dialog. The caller reads Annulla and the public properties after it closes.

@@ -285,7 +285,7 @@ Public Class frm_reg
 
     Private Sub ShowRapporto(ByVal FileRep As String)
         Using RepEditor As ShowEditor = New ShowEditor()
-            RepEditor.ZalvoroResDir = ZalvoroResDir
+            RepEditor.ThpResDir = ZalvoroResDir
             RepEditor.VisualizzaEditor(FileRep, 2, New Point, 0, 0)
             Me.Cursor = Cursors.Default
         End Using

@@ -12,7 +12,7 @@ Public Class frm_regute
     ''' The language is read once, when the form is created. Changing the setting later does not
     ''' affect an open dialog.
     ''' </summary>
-    Private striLingua As String = ConfigManager.GetSetting(Of String)("Language", "ITA")
+    Private striLingua As String = ConfigManager.GetSetting("Language", "ITA")
 
     Public Sub New()
         ' Chiamata richiesta dalla finestra di progettazione.

@@ -150,9 +150,8 @@ Public Class frmShpIn
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
         NumEntMem = 0
         For i = 1 To NumShp
-            ' Each layer adds its last shape index, not its count. The sum only serves as the zero
-            ' test below, and the loop recomputes each layer's own last index.
-            NumEntMem += Map.Shapefile(HandleLayers(i)).NumShapes - 1
+            ' The shapes of all layers; the sum only serves as the zero test below.
+            NumEntMem += Map.Shapefile(HandleLayers(i)).NumShapes
         Next
 
         If NumEntMem = 0 Then
@@ -301,8 +300,9 @@ Public Class frmShpIn
                                                 ArrayPointY(NumPoint) = CType(shap, Shape).Point(l).y * scala
                                                 ArrayPointZ(NumPoint) = CType(shap, Shape).Point(l).Z * scala
                                             Next
-                                            pz = py + 1
                                         End If
+                                        ' The next part starts after this one, also when this one is skipped.
+                                        pz = py + 1
                                     Next
                                 End If
                             End If

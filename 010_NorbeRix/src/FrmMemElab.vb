@@ -255,7 +255,7 @@ Public Class FrmMemElab
     ''' Traduce tutti i Controlli passatigli.
     ''' </summary>
     ''' <param name="controls"></param>
-    Private Sub TraduciControlli(ByVal controls As Forms.Control.ControlCollection)
+    Private Sub TraduciControlli(ByVal controls As Control.ControlCollection)
         ' CheckBox
         ' Button
         ' GroupBox

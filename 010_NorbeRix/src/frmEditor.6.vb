@@ -1,4 +1,4 @@
-Imports TXTextControl
+﻿Imports TXTextControl
 Imports System.Drawing.Imaging
 Imports System.IO
 Imports System.Drawing.Drawing2D
@@ -659,7 +659,7 @@ Partial Public Class frmEditor
         Next
 
         TreeIndice.EndUpdate()
-        FontTreeView.Dispose()
+        ' The font stays with the tree, which draws its nodes with it: it is not disposed here.
     End Sub
 
     Private Sub TreeIndice_NodeMouseClick(sender As Object, e As System.Windows.Forms.TreeNodeMouseClickEventArgs) Handles TreeIndice.NodeMouseClick

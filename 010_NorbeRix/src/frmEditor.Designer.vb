@@ -1,4 +1,4 @@
-Partial Class frmEditor
+﻿Partial Class frmEditor
     Inherits System.Windows.Forms.Form
 
     'NOTE: The following procedure is required by the Windows Form Designer
@@ -1899,26 +1899,25 @@ Partial Class frmEditor
         '
         'ImgListIndice
         '
-        Me.ImgListIndice.ImageStream = CType(resources.GetObject("ImgListIndice.ImageStream"), System.Windows.Forms.ImageListStreamer)
         Me.ImgListIndice.TransparentColor = System.Drawing.Color.Transparent
-        Me.ImgListIndice.Images.SetKeyName(0, "icn7")
-        Me.ImgListIndice.Images.SetKeyName(1, "icn10")
-        Me.ImgListIndice.Images.SetKeyName(2, "icn3")
-        Me.ImgListIndice.Images.SetKeyName(3, "icn1")
-        Me.ImgListIndice.Images.SetKeyName(4, "icn2")
-        Me.ImgListIndice.Images.SetKeyName(5, "icn4")
-        Me.ImgListIndice.Images.SetKeyName(6, "icn5")
-        Me.ImgListIndice.Images.SetKeyName(7, "icn6")
-        Me.ImgListIndice.Images.SetKeyName(8, "icn9")
-        Me.ImgListIndice.Images.SetKeyName(9, "icn14")
-        Me.ImgListIndice.Images.SetKeyName(10, "icn16")
-        Me.ImgListIndice.Images.SetKeyName(11, "icn15")
-        Me.ImgListIndice.Images.SetKeyName(12, "icn13")
-        Me.ImgListIndice.Images.SetKeyName(13, "icn17")
-        Me.ImgListIndice.Images.SetKeyName(14, "icn12")
-        Me.ImgListIndice.Images.SetKeyName(15, "icn11")
-        Me.ImgListIndice.Images.SetKeyName(16, "icn8")
-        Me.ImgListIndice.Images.SetKeyName(17, "icn18")
+        Me.ImgListIndice.Images.Add("icn7", CType(resources.GetObject("icn7.Image"), System.Drawing.Image))
+        Me.ImgListIndice.Images.Add("icn10", CType(resources.GetObject("icn10.Image"), System.Drawing.Image))
+        Me.ImgListIndice.Images.Add("icn3", CType(resources.GetObject("icn3.Image"), System.Drawing.Image))
+        Me.ImgListIndice.Images.Add("icn1", CType(resources.GetObject("icn1.Image"), System.Drawing.Image))
+        Me.ImgListIndice.Images.Add("icn2", CType(resources.GetObject("icn2.Image"), System.Drawing.Image))
+        Me.ImgListIndice.Images.Add("icn4", CType(resources.GetObject("icn4.Image"), System.Drawing.Image))
+        Me.ImgListIndice.Images.Add("icn5", CType(resources.GetObject("icn5.Image"), System.Drawing.Image))
+        Me.ImgListIndice.Images.Add("icn6", CType(resources.GetObject("icn6.Image"), System.Drawing.Image))
+        Me.ImgListIndice.Images.Add("icn9", CType(resources.GetObject("icn9.Image"), System.Drawing.Image))
+        Me.ImgListIndice.Images.Add("icn14", CType(resources.GetObject("icn14.Image"), System.Drawing.Image))
+        Me.ImgListIndice.Images.Add("icn16", CType(resources.GetObject("icn16.Image"), System.Drawing.Image))
+        Me.ImgListIndice.Images.Add("icn15", CType(resources.GetObject("icn15.Image"), System.Drawing.Image))
+        Me.ImgListIndice.Images.Add("icn13", CType(resources.GetObject("icn13.Image"), System.Drawing.Image))
+        Me.ImgListIndice.Images.Add("icn17", CType(resources.GetObject("icn17.Image"), System.Drawing.Image))
+        Me.ImgListIndice.Images.Add("icn12", CType(resources.GetObject("icn12.Image"), System.Drawing.Image))
+        Me.ImgListIndice.Images.Add("icn11", CType(resources.GetObject("icn11.Image"), System.Drawing.Image))
+        Me.ImgListIndice.Images.Add("icn8", CType(resources.GetObject("icn8.Image"), System.Drawing.Image))
+        Me.ImgListIndice.Images.Add("icn18", CType(resources.GetObject("icn18.Image"), System.Drawing.Image))
         '
         'frmEditor
         '

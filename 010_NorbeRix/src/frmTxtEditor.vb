@@ -196,7 +196,7 @@ Public Class frmTxtEditor
         End If
     End Sub
     ' traduce tutti i controlli del form corrente
-    Private Sub TraduciControlli(ByVal controls As ControlCollection)
+    Private Sub TraduciControlli(ByVal controls As Control.ControlCollection)
         For Each c As Control In controls
             ' Only the first matching type is translated. Child controls are visited below
             ' whatever the type.

@@ -68,10 +68,10 @@ Public Class FrmSelComune
     End Sub
 
     Private Sub btn_annulla_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btn_annulla.Click
-        ' An empty string tells the caller nothing was chosen; the form is hidden, not closed, so
-        ' the value stays readable.
+        ' An empty string tells the caller nothing was chosen; closing a modal dialog does not
+        ' dispose it, so the value stays readable.
         CodeComSel = ""
-        Me.Hide()
+        Me.Close()
 
     End Sub
 
@@ -82,7 +82,7 @@ Public Class FrmSelComune
             ' Column 1 holds the code, so each row needs a second subitem. MultiSelect is off, so
             ' only the first selected row is taken; with none selected the message is shown.
             CodeComSel = ListComuni.SelectedItems(i).SubItems(1).Text
-            Me.Hide()
+            Me.Close()
             Exit Sub
         Next
 

@@ -235,6 +235,10 @@ Public Class GestArch
                         If Not IsDBNull(MyReader.Item("lat")) And Not IsDBNull(MyReader.Item("longi")) Then
                             Lat = GpsCalc.DegToRad(MyReader.Item("lat"))
                             Lon = GpsCalc.DegToRad(MyReader.Item("longi"))
+                        Else
+                            ' A point without lat/long must not take the previous point's position.
+                            Lat = 0
+                            Lon = 0
                         End If
                         GpsCalc.GeograficheToUTM(Lat, Lon, EstXPF, EstYPF, 3, Fuso)
                         ' The bound is inclusive. For example, dx 300 and dy 400 give a

@@ -197,9 +197,9 @@ Public Class frmTAFWeb
         Dim i As Int16
         For i = 0 To ListDis.SelectedItems.Count() - 1
             StrFil = ListDis.SelectedItems(i).Text
-            If System.IO.File.Exists(DrasanexResDir & "\taf\" & StrFil) Then
+            If System.IO.File.Exists(DrasanexResDir & "\Taf\" & StrFil) Then
                 Dim mdShwEdt As New NorbeRix.ShowEditor
-                mdShwEdt.VisualizzaEditor(DrasanexResDir & "\taf\" & StrFil, 4, Nothing, 0, 0)
+                mdShwEdt.VisualizzaEditor(DrasanexResDir & "\Taf\" & StrFil, 4, Nothing, 0, 0)
                 Exit For
             End If
         Next i
@@ -222,7 +222,7 @@ Public Class frmTAFWeb
         FileTAF = ""
 
         ' Without the URL list nothing can be downloaded, so the dialog closes at once.
-        If Not System.IO.File.Exists(DrasanexResDir & "\taf\urltaf.dat") Then
+        If Not System.IO.File.Exists(DrasanexResDir & "\Taf\urltaf.dat") Then
             MessageBox.Show("Non trovo il file degli indirizzi Internet, impossibile scaricare gli archivi TAF", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Me.Close()
             Exit Sub

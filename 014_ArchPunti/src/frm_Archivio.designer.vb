@@ -20,7 +20,7 @@ Partial Class frm_arch
         Me.TxtFindPto = New System.Windows.Forms.TextBox()
         Me.BtnFindPto = New System.Windows.Forms.Button()
         Me.lblInfo = New System.Windows.Forms.Label()
-        Me.TabControl = New ArchPunti.MenuTabControl()
+        Me.TabControl = New TheIA.MenuTabControl()
         Me.TabArch = New System.Windows.Forms.TabPage()
         Me.OpExpLatLonGrid = New System.Windows.Forms.CheckBox()
         Me.TbGestArch = New System.Windows.Forms.ToolStrip()

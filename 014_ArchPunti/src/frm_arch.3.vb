@@ -238,12 +238,12 @@ Partial Public Class frm_arch
                             & GridPunti.Rows(punt - 1).Cells("cz").Value _
                             & Separ _
                             & GridPunti.Rows(punt - 1).Cells("descr").Value
-                    ' With OpExpLatLon checked, three more DegToRad values are added, with "." as
+                    ' With OpExpLatLonGrid (the grid tab's box) checked, lat and longi (through DegToRad) and qt are added, with "." as
                     ' the decimal mark.
-                    If OpExpLatLon.Checked Then
+                    If OpExpLatLonGrid.Checked Then
                         Riga = Riga & Separ & calc.DegToRad(GridPunti.Rows(punt - 1).Cells("lat").Value.ToString).ToString.Replace(",", ".") _
                             & Separ & calc.DegToRad(GridPunti.Rows(punt - 1).Cells("longi").Value.ToString).ToString.Replace(",", ".") _
-                            & Separ & calc.DegToRad(GridPunti.Rows(punt - 1).Cells("qt").Value.ToString).ToString.Replace(",", ".")
+                            & Separ & Val(GridPunti.Rows(punt - 1).Cells("qt").Value.ToString).ToString.Replace(",", ".")
                     End If
                     swOut.WriteLine(Riga)
                 End If
@@ -401,7 +401,8 @@ Partial Public Class frm_arch
             Dim psi = New System.Diagnostics.Process
             psi.StartInfo.FileName = "ImpTafRTAA.exe"
             psi.StartInfo.UseShellExecute = True
-            psi.StartInfo.Arguments = " 1" & "~" & FileTAF_RTAA & "~" & CodeCom & "~" & ThpTempDir & "\archrtaa.tmp"
+            ' One quoted argument, so spaces and the "\" of the paths reach the program unchanged.
+            psi.StartInfo.Arguments = """ 1" & "~" & FileTAF_RTAA & "~" & CodeCom & "~" & ThpTempDir & "\archrtaa.tmp"""
             psi.StartInfo.WindowStyle = ProcessWindowStyle.Normal
             psi.Start()
             psi.WaitForExit()

@@ -695,4 +695,38 @@ Partial Public Class frm_arch
             End If
         Next
     End Sub
+    Private Sub TraduciToolStripDropDownButton(ByVal dropDownButton As ToolStripDropDownButton)
+        ' traduce ricorsivamente tutte le voci del menu partendo da un certo punto
+        For Each subItm As ToolStripItem In dropDownButton.DropDownItems
+            subItm.Text = TradGlob.TraduciDaMemoria(subItm.Text)
+            subItm.ToolTipText = TradGlob.TraduciDaMemoria(subItm.ToolTipText)
+            If TypeOf subItm Is ToolStripMenuItem Then
+                Call TraduciToolStripMenuItems(subItm)
+            End If
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Looks the place typed in TxtLocFind up with the OpenStreetMap geocoder, marks it and
+    ''' centres the map there; when the geocoder cannot be reached or finds nothing, says so.
+    ''' </summary>
+    Private Sub CercaLocalita()
+        Dim Localita As String = TxtLocFind.Text.Trim
+        If Localita = "" Then Exit Sub
+        Try
+            Using wc As New System.Net.WebClient()
+                wc.Encoding = Encoding.UTF8
+                wc.Headers.Add("User-Agent", ConfigManager.GetSetting("AppName", "Drasanex"))
+                Dim risposta As Newtonsoft.Json.Linq.JArray = Newtonsoft.Json.Linq.JArray.Parse(wc.DownloadString("https://nominatim.openstreetmap.org/search?format=json&limit=1&q=" & Uri.EscapeDataString(Localita)))
+                If risposta.Count > 0 Then
+                    Dim pos As New PointLatLng(Val(risposta(0)("lat").ToString), Val(risposta(0)("lon").ToString))
+                    AggiungiMarkerTemporaneo(pos, Localita)
+                    GMapControl.Position = pos
+                    Exit Sub
+                End If
+            End Using
+        Catch ex As Exception
+        End Try
+        MessageBox.Show(TradGlob.Traduci("Località non trovata", striLingua, "TabMsg") & ": " & Localita, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Information)
+    End Sub
 End Class

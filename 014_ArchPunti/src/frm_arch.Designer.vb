@@ -24,7 +24,7 @@ Partial Class frm_arch
     Friend WithEvents BtnEspMappa As Button
     Friend WithEvents Label1 As Label
     Friend WithEvents ListPuntiMappa As CheckedListBox
-    Friend WithEvents TabControl As MenuTabControl
+    Friend WithEvents TabControl As TheIA.MenuTabControl
     Friend WithEvents OpExpLatLon As CheckBox
     Friend WithEvents BtnRenameArch As Button
     Friend WithEvents ListMappe As ComboBox

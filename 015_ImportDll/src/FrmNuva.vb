@@ -1677,7 +1677,7 @@ ProxPunto:
         ConfigLib.ConfigManager.SetSettingOnMemory("NuwaOpCoord", Me.OpPuntiNuwa.Checked.ToString.Trim)
         ConfigLib.ConfigManager.SetSettingOnMemory("NuwaOpDoppie", Me.OpElimDoppie.Checked.ToString.Trim)
         ConfigLib.ConfigManager.SetSettingOnMemory("NuwaOpElabAuto", Me.OpElabLib.Checked.ToString.Trim)
-        My.Settings.Save()
+        ConfigLib.ConfigManager.SaveFileSetting()
     End Sub
 
     Private Sub CaricaOpzioni()

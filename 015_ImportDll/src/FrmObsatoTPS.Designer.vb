@@ -231,7 +231,7 @@ Partial Class FrmObsatoTPS
         '
         'ImageList1
         '
-        Me.ImageList1.ImageStream = CType(resources.GetObject("ImageList1.ImageStream"), System.Windows.Forms.ImageListStreamer)
+        Me.ImageList1.Images.AddRange(New System.Drawing.Image() {My.Resources.tps1_32})
         Me.ImageList1.TransparentColor = System.Drawing.Color.Transparent
         Me.ImageList1.Images.SetKeyName(0, "tps1_32")
         '
@@ -258,7 +258,7 @@ Partial Class FrmObsatoTPS
         '
         'ImageList2
         '
-        Me.ImageList2.ImageStream = CType(resources.GetObject("ImageList2.ImageStream"), System.Windows.Forms.ImageListStreamer)
+        Me.ImageList2.Images.AddRange(New System.Drawing.Image() {My.Resources.icona_cube_a_16})
         Me.ImageList2.TransparentColor = System.Drawing.Color.Transparent
         Me.ImageList2.Images.SetKeyName(0, "icona_cube_a_16")
         '

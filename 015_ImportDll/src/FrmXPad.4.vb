@@ -83,15 +83,15 @@ Partial Public Class FrmXPad
         ReDim EntCAD(NumIndiceEnt)
 
 
-        ReDim LibStaz(0)
-        ReDim LibGPS(0)
-        ReDim LibAllin(0)
-        ReDim LibLatLong(0)
-        ReDim LibLivell(0)
-        ReDim LibXYZ(0)
-        ReDim Inquadramenti(0)
+        ReDim Libretto.LibStaz(0)
+        ReDim Libretto.LibGPS(0)
+        ReDim Libretto.LibAllin(0)
+        ReDim Libretto.LibLatLong(0)
+        ReDim Libretto.LibLivell(0)
+        ReDim Libretto.LibXYZ(0)
+        ReDim Libretto.Inquadramenti(0)
         ' The import time and this title stay in place when the file has no JOB line.
-        DataOra = Format(Now(), "dd/MM/yyyy HH:mm")
+        Libretto.DataOra = Format(Now(), "dd/MM/yyyy HH:mm")
         TitoloInter = "Geomax XPAD / Leica GeoForce"
 
         Dim Rdr As New StreamReader(FileStrum, GetFileEncoding(FileStrum))
@@ -113,28 +113,28 @@ Partial Public Class FrmXPad
                                     ' GPS lines append rovers after it.
                                     indiceGPS += 1
                                     temp = 0
-                                    ReDim Preserve LibGPS(indiceGPS)
-                                    ReDim Preserve LibGPS(indiceGPS).NomePtoRil(temp)
+                                    ReDim Preserve Libretto.LibGPS(indiceGPS)
+                                    ReDim Preserve Libretto.LibGPS(indiceGPS).NomePtoRil(temp)
                                     ' Substring(2) drops the two-letter tag whatever it is.
-                                    LibGPS(indiceGPS).NomeStaz = StrEstr(1).Substring(2)
-                                    LibGPS(indiceGPS).HBase = 0
+                                    Libretto.LibGPS(indiceGPS).NomeStaz = StrEstr(1).Substring(2)
+                                    Libretto.LibGPS(indiceGPS).HBase = 0
                                     ' A bare NT tag means no note and is stored as "Nessuna".
                                     If StrEstr(10) = "NT" Then StrEstr(10) = "Nessuna" Else StrEstr(10) = StrEstr(10).Replace("NT", "")
-                                    LibGPS(indiceGPS).DescrStaz = StrEstr(10)
+                                    Libretto.LibGPS(indiceGPS).DescrStaz = StrEstr(10)
                                     LatD = Val(StrEstr(6).Replace("LT", ""))
                                     LongD = Val(StrEstr(7).Replace("LN", ""))
                                     AltD = Val(StrEstr(8).Replace("HT", ""))
                                     CalcoloGPS.GeograficheToGeocentriche(LatD, LongD, AltD, 3, CartX, CartY, CartZ)
-                                    LibGPS(indiceGPS).Geocentriche.x = CartX
-                                    LibGPS(indiceGPS).Geocentriche.y = CartY
-                                    LibGPS(indiceGPS).Geocentriche.z = CartZ
+                                    Libretto.LibGPS(indiceGPS).Geocentriche.x = CartX
+                                    Libretto.LibGPS(indiceGPS).Geocentriche.y = CartY
+                                    Libretto.LibGPS(indiceGPS).Geocentriche.z = CartZ
                                     ' datagps comes from the last JOB line read, and before any
                                     ' JOB line it holds the default Date value. The start and end
                                     ' times use the clock at import, not the file.
-                                    LibGPS(indiceGPS).DataInizio = Format(datagps, "dd/MM/yyyy")
-                                    LibGPS(indiceGPS).DataFine = Format(datagps, "dd/MM/yyyy")
-                                    LibGPS(indiceGPS).OraInizio = Format(Now, "HH:mm")
-                                    LibGPS(indiceGPS).OraFine = Format(Now, "HH:mm")
+                                    Libretto.LibGPS(indiceGPS).DataInizio = Format(datagps, "dd/MM/yyyy")
+                                    Libretto.LibGPS(indiceGPS).DataFine = Format(datagps, "dd/MM/yyyy")
+                                    Libretto.LibGPS(indiceGPS).OraInizio = Format(Now, "HH:mm")
+                                    Libretto.LibGPS(indiceGPS).OraFine = Format(Now, "HH:mm")
 
                             End Select
 
@@ -145,51 +145,51 @@ Partial Public Class FrmXPad
                                     ' to LibXYZ below. The two type lists overlap but are not
                                     ' equal.
                                     IndiceRif += 1
-                                    ReDim Preserve LibLatLong(IndiceRif)
-                                    LibLatLong(IndiceRif).DescrPtoRil = ""
-                                    LibLatLong(IndiceRif).CodePtoRil = ""
-                                    LibLatLong(IndiceRif).NomePtoRil = ""
-                                    LibLatLong(IndiceRif).Matrice = "0,0,0,0,0,0"
+                                    ReDim Preserve Libretto.LibLatLong(IndiceRif)
+                                    Libretto.LibLatLong(IndiceRif).DescrPtoRil = ""
+                                    Libretto.LibLatLong(IndiceRif).CodePtoRil = ""
+                                    Libretto.LibLatLong(IndiceRif).NomePtoRil = ""
+                                    Libretto.LibLatLong(IndiceRif).Matrice = "0,0,0,0,0,0"
                                     CoordTrovate = False
                                     For index = 0 To 19
                                         If StrEstr(index).Length >= 2 Then
                                             Select Case StrEstr(index).Substring(0, 2).ToUpper
                                                 Case Is = "NM"
-                                                    LibLatLong(IndiceRif).NomePtoRil = StrEstr(index).Replace("NM", "")
+                                                    Libretto.LibLatLong(IndiceRif).NomePtoRil = StrEstr(index).Replace("NM", "")
                                                 Case Is = "LT"
                                                     CoordTrovate = True
-                                                    LibLatLong(IndiceRif).LatPtoRil = Val(StrEstr(index).Replace("LT", ""))
+                                                    Libretto.LibLatLong(IndiceRif).LatPtoRil = Val(StrEstr(index).Replace("LT", ""))
                                                 Case Is = "LN"
                                                     CoordTrovate = True
-                                                    LibLatLong(IndiceRif).LongPtoRil = Val(StrEstr(index).Replace("LN", ""))
+                                                    Libretto.LibLatLong(IndiceRif).LongPtoRil = Val(StrEstr(index).Replace("LN", ""))
                                                 Case Is = "HT"
                                                     CoordTrovate = True
-                                                    LibLatLong(IndiceRif).HEllPtoRil = Val(StrEstr(index).Replace("HT", ""))
+                                                    Libretto.LibLatLong(IndiceRif).HEllPtoRil = Val(StrEstr(index).Replace("HT", ""))
                                                 Case Is = "NT"
                                                     If StrEstr(index) = "NT" Then
-                                                        LibLatLong(IndiceRif).DescrPtoRil = "Nessuna"
+                                                        Libretto.LibLatLong(IndiceRif).DescrPtoRil = "Nessuna"
                                                     Else
-                                                        LibLatLong(IndiceRif).DescrPtoRil = StrEstr(index).Replace("NT", "")
+                                                        Libretto.LibLatLong(IndiceRif).DescrPtoRil = StrEstr(index).Replace("NT", "")
                                                     End If
                                                 Case Is = "CD"
                                                     If StrEstr(index) = "CD" Or StrEstr(index) = "" Then
                                                         ' An empty code takes the upper-cased description
                                                         ' read so far. That description is still empty when
                                                         ' the NT field comes after CD on the line.
-                                                        LibLatLong(IndiceRif).CodePtoRil = LibLatLong(IndiceRif).DescrPtoRil.ToUpper
+                                                        Libretto.LibLatLong(IndiceRif).CodePtoRil = Libretto.LibLatLong(IndiceRif).DescrPtoRil.ToUpper
                                                     Else
-                                                        LibLatLong(IndiceRif).CodePtoRil = StrEstr(index).Replace("CD", "")
+                                                        Libretto.LibLatLong(IndiceRif).CodePtoRil = StrEstr(index).Replace("CD", "")
                                                     End If
                                                 Case Is = "DT"
                                                     ' IsDate and Convert.ToDateTime parse with the
                                                     ' current culture. A date or time they cannot read
                                                     ' is skipped.
                                                     If IsDate(StrEstr(index).Replace("DT", "")) Then
-                                                        LibLatLong(IndiceRif).DataRil = Format(Convert.ToDateTime(StrEstr(index).Replace("DT", "")), "dd/MM/yyyy")
+                                                        Libretto.LibLatLong(IndiceRif).DataRil = Format(Convert.ToDateTime(StrEstr(index).Replace("DT", "")), "dd/MM/yyyy")
                                                     End If
                                                 Case Is = "HM"
                                                     If IsDate(StrEstr(index).Replace("HM", "")) Then
-                                                        LibLatLong(IndiceRif).OraRil = Format(Convert.ToDateTime(StrEstr(index).Replace("HM", "")), "HH:mm:ss")
+                                                        Libretto.LibLatLong(IndiceRif).OraRil = Format(Convert.ToDateTime(StrEstr(index).Replace("HM", "")), "HH:mm:ss")
                                                     End If
                                             End Select
                                         End If
@@ -199,7 +199,7 @@ Partial Public Class FrmXPad
                                     ' both latitude and longitude equal to 0; And binds tighter
                                     ' than Or here. The slot stays allocated and is overwritten by
                                     ' the next accepted point.
-                                    If LibLatLong(IndiceRif).NomePtoRil = "" Or CoordTrovate = False Or LibLatLong(IndiceRif).LatPtoRil = 0 And LibLatLong(IndiceRif).LongPtoRil = 0 Then
+                                    If Libretto.LibLatLong(IndiceRif).NomePtoRil = "" Or CoordTrovate = False Or Libretto.LibLatLong(IndiceRif).LatPtoRil = 0 And Libretto.LibLatLong(IndiceRif).LongPtoRil = 0 Then
                                         IndiceRif -= 1
                                     End If
                                 End If
@@ -211,36 +211,36 @@ Partial Public Class FrmXPad
                                 StrEstr(9) = "TPGPS_HIDDEN_DISTDIST" Or StrEstr(9) = "TPCOGO" Or StrEstr(9) = "TPTPS_STATION" Then
                                 If OpPuntiXPad.Checked Then
                                     IdCoor += 1
-                                    ReDim Preserve LibXYZ(IdCoor)
-                                    LibXYZ(IdCoor).DescrPtoRil = ""
-                                    LibXYZ(IdCoor).CodePtoRil = ""
-                                    LibXYZ(IdCoor).NomePtoRil = ""
+                                    ReDim Preserve Libretto.LibXYZ(IdCoor)
+                                    Libretto.LibXYZ(IdCoor).DescrPtoRil = ""
+                                    Libretto.LibXYZ(IdCoor).CodePtoRil = ""
+                                    Libretto.LibXYZ(IdCoor).NomePtoRil = ""
                                     CoordTrovate = False
                                     For index = 0 To 19
                                         If StrEstr(index).Length >= 2 Then
                                             Select Case StrEstr(index).Substring(0, 2).ToUpper
                                                 Case Is = "NM"
-                                                    LibXYZ(IdCoor).NomePtoRil = StrEstr(index).Replace("NM", "")
+                                                    Libretto.LibXYZ(IdCoor).NomePtoRil = StrEstr(index).Replace("NM", "")
                                                 Case Is = "ET"
                                                     CoordTrovate = True
-                                                    LibXYZ(IdCoor).PosPtoRil.x = Val(StrEstr(index).Replace("ET", ""))
+                                                    Libretto.LibXYZ(IdCoor).PosPtoRil.x = Val(StrEstr(index).Replace("ET", ""))
                                                 Case Is = "NO"
                                                     CoordTrovate = True
-                                                    LibXYZ(IdCoor).PosPtoRil.y = Val(StrEstr(index).Replace("NO", ""))
+                                                    Libretto.LibXYZ(IdCoor).PosPtoRil.y = Val(StrEstr(index).Replace("NO", ""))
                                                 Case Is = "EL"
                                                     CoordTrovate = True
-                                                    LibXYZ(IdCoor).PosPtoRil.z = Val(StrEstr(index).Replace("EL", ""))
+                                                    Libretto.LibXYZ(IdCoor).PosPtoRil.z = Val(StrEstr(index).Replace("EL", ""))
                                                 Case Is = "NT"
-                                                    LibXYZ(IdCoor).DescrPtoRil = StrEstr(index).Replace("NT", "")
+                                                    Libretto.LibXYZ(IdCoor).DescrPtoRil = StrEstr(index).Replace("NT", "")
                                                 Case Is = "CD"
-                                                    LibXYZ(IdCoor).CodePtoRil = StrEstr(index).Replace("CD", "")
+                                                    Libretto.LibXYZ(IdCoor).CodePtoRil = StrEstr(index).Replace("CD", "")
                                             End Select
                                         End If
                                     Next index
 
                                     ' A grid point needs only a name and at least one of ET, NO or
                                     ' EL. Zero coordinates are kept.
-                                    If LibXYZ(IdCoor).NomePtoRil = "" Or CoordTrovate = False Then
+                                    If Libretto.LibXYZ(IdCoor).NomePtoRil = "" Or CoordTrovate = False Then
                                         IdCoor -= 1
                                     End If
 
@@ -263,12 +263,12 @@ Partial Public Class FrmXPad
                             ' The string-to-Date conversion uses the current culture. Text it
                             ' cannot parse throws and ends the import through the Catch.
                             datagps = StrEstr(2) & " " & StrEstr(3)
-                            Titolo = TitoloInter
+                            Libretto.Titolo = TitoloInter
                             ' Annotazioni gets the job note plus the file name after the last
                             ' backslash.
-                            Annotazioni = DesInter & vbCrLf & FileStrum.Substring(FileStrum.LastIndexOf("\") + 1)
+                            Libretto.Annotazioni = DesInter & vbCrLf & FileStrum.Substring(FileStrum.LastIndexOf("\") + 1)
                             ' The job date and time replace the import time set at the start.
-                            DataOra = datagps
+                            Libretto.DataOra = datagps
 
                         Case "LOC" 'Configurazione Sistema Coordinate e GPS
                             ' Only fields 1 and 2 are checked. HZ NONE gives 0, SINGLE or MULTI 1,
@@ -362,33 +362,33 @@ Partial Public Class FrmXPad
                         Case "LMP"
                             If OpSistRif.Checked Then
                                 IndiceRif += 1
-                                ReDim Preserve LibLatLong(IndiceRif)
+                                ReDim Preserve Libretto.LibLatLong(IndiceRif)
                                 ' The name drops its two-letter tag. The grid position comes from
                                 ' fixed fields 9 to 11, with field 10 going to x and field 9 to y.
-                                LibLatLong(IndiceRif).NomePtoRil = StrEstr(4).Substring(2)
-                                LibLatLong(IndiceRif).LatPtoRil = Val(StrEstr(5).Replace("LT", ""))
-                                LibLatLong(IndiceRif).LongPtoRil = Val(StrEstr(6).Replace("LN", ""))
-                                LibLatLong(IndiceRif).HEllPtoRil = Val(StrEstr(7).Replace("HT", ""))
-                                LibLatLong(IndiceRif).DescrPtoRil = "Rif"
-                                LibLatLong(IndiceRif).CodePtoRil = "PR"
-                                LibLatLong(IndiceRif).Matrice = "0,0,0,0,0,0"
+                                Libretto.LibLatLong(IndiceRif).NomePtoRil = StrEstr(4).Substring(2)
+                                Libretto.LibLatLong(IndiceRif).LatPtoRil = Val(StrEstr(5).Replace("LT", ""))
+                                Libretto.LibLatLong(IndiceRif).LongPtoRil = Val(StrEstr(6).Replace("LN", ""))
+                                Libretto.LibLatLong(IndiceRif).HEllPtoRil = Val(StrEstr(7).Replace("HT", ""))
+                                Libretto.LibLatLong(IndiceRif).DescrPtoRil = "Rif"
+                                Libretto.LibLatLong(IndiceRif).CodePtoRil = "PR"
+                                Libretto.LibLatLong(IndiceRif).Matrice = "0,0,0,0,0,0"
                                 ' Each LMP also adds a framing point that pairs the geographic and
                                 ' the grid position under the same name.
                                 indicegpory += 1
-                                ReDim Preserve Inquadramenti(indicegpory)
-                                Inquadramenti(indicegpory).NomePto = LibLatLong(IndiceRif).NomePtoRil
+                                ReDim Preserve Libretto.Inquadramenti(indicegpory)
+                                Libretto.Inquadramenti(indicegpory).NomePto = Libretto.LibLatLong(IndiceRif).NomePtoRil
 
-                                Inquadramenti(indicegpory).PosPto.x = Val(StrEstr(10).Replace("ET", ""))
-                                Inquadramenti(indicegpory).PosPto.y = Val(StrEstr(9).Replace("NO", ""))
-                                Inquadramenti(indicegpory).PosPto.z = Val(StrEstr(11).Replace("EL", ""))
+                                Libretto.Inquadramenti(indicegpory).PosPto.x = Val(StrEstr(10).Replace("ET", ""))
+                                Libretto.Inquadramenti(indicegpory).PosPto.y = Val(StrEstr(9).Replace("NO", ""))
+                                Libretto.Inquadramenti(indicegpory).PosPto.z = Val(StrEstr(11).Replace("EL", ""))
 
                                 ' The first LMP sets the reference only if no GP name has been
                                 ' read yet. An L1P read later overwrites the position.
                                 If idRiferimentoPresenteGPS = "" Then
-                                    idRiferimentoPresenteGPS = LibLatLong(IndiceRif).NomePtoRil
-                                    LatPtoRil = LibLatLong(IndiceRif).LatPtoRil
-                                    LongPtoRil = LibLatLong(IndiceRif).LongPtoRil
-                                    HEllPtoRil = LibLatLong(IndiceRif).HEllPtoRil
+                                    idRiferimentoPresenteGPS = Libretto.LibLatLong(IndiceRif).NomePtoRil
+                                    LatPtoRil = Libretto.LibLatLong(IndiceRif).LatPtoRil
+                                    LongPtoRil = Libretto.LibLatLong(IndiceRif).LongPtoRil
+                                    HEllPtoRil = Libretto.LibLatLong(IndiceRif).HEllPtoRil
                                 End If
                             End If
 
@@ -404,26 +404,26 @@ Partial Public Class FrmXPad
                                     ' Every per-point array is grown to the same bound, so index
                                     ' temp is valid in all of them. New numeric slots start at 0,
                                     ' and the satellite sum in QTY adds onto that.
-                                    ReDim Preserve LibGPS(indiceGPS).NomePtoRil(temp)
-                                    ReDim Preserve LibGPS(indiceGPS).BaselinePtoRil(temp)
-                                    ReDim Preserve LibGPS(indiceGPS).HAntenna(temp)
-                                    ReDim Preserve LibGPS(indiceGPS).CodePtoRil(temp)
-                                    ReDim Preserve LibGPS(indiceGPS).DescrPtoRil(temp)
-                                    ReDim Preserve LibGPS(indiceGPS).Matrice(temp)
-                                    ReDim Preserve LibGPS(indiceGPS).Pdop(temp)
-                                    ReDim Preserve LibGPS(indiceGPS).Gdop(temp)
-                                    ReDim Preserve LibGPS(indiceGPS).Hprec(temp)
-                                    ReDim Preserve LibGPS(indiceGPS).Vprec(temp)
-                                    ReDim Preserve LibGPS(indiceGPS).NSat(temp)
-                                    ReDim Preserve LibGPS(indiceGPS).Qual(temp)
-                                    ReDim Preserve LibGPS(indiceGPS).DataRil(temp)
-                                    ReDim Preserve LibGPS(indiceGPS).OraRil(temp)
-                                    LibGPS(indiceGPS).DataRil(temp) = Format(datagps, "dd/MM/yyyy")
+                                    ReDim Preserve Libretto.LibGPS(indiceGPS).NomePtoRil(temp)
+                                    ReDim Preserve Libretto.LibGPS(indiceGPS).BaselinePtoRil(temp)
+                                    ReDim Preserve Libretto.LibGPS(indiceGPS).HAntenna(temp)
+                                    ReDim Preserve Libretto.LibGPS(indiceGPS).CodePtoRil(temp)
+                                    ReDim Preserve Libretto.LibGPS(indiceGPS).DescrPtoRil(temp)
+                                    ReDim Preserve Libretto.LibGPS(indiceGPS).Matrice(temp)
+                                    ReDim Preserve Libretto.LibGPS(indiceGPS).Pdop(temp)
+                                    ReDim Preserve Libretto.LibGPS(indiceGPS).Gdop(temp)
+                                    ReDim Preserve Libretto.LibGPS(indiceGPS).Hprec(temp)
+                                    ReDim Preserve Libretto.LibGPS(indiceGPS).Vprec(temp)
+                                    ReDim Preserve Libretto.LibGPS(indiceGPS).NSat(temp)
+                                    ReDim Preserve Libretto.LibGPS(indiceGPS).Qual(temp)
+                                    ReDim Preserve Libretto.LibGPS(indiceGPS).DataRil(temp)
+                                    ReDim Preserve Libretto.LibGPS(indiceGPS).OraRil(temp)
+                                    Libretto.LibGPS(indiceGPS).DataRil(temp) = Format(datagps, "dd/MM/yyyy")
                                     For index = 0 To 19
                                         If StrEstr(index).Length >= 2 Then
                                             Select Case StrEstr(index).Substring(0, 2).ToUpper
                                                 Case Is = "PT"
-                                                    LibGPS(indiceGPS).NomePtoRil(temp) = StrEstr(index).Substring(2)
+                                                    Libretto.LibGPS(indiceGPS).NomePtoRil(temp) = StrEstr(index).Substring(2)
                                                 Case Is = "LT"
                                                     ' LatD, LongD and AltD are not reset per line. A GPS
                                                     ' line without LT, LN or HT reuses the value from
@@ -439,18 +439,18 @@ Partial Public Class FrmXPad
                                                     Else
                                                         StrEstr(index) = StrEstr(index).Replace("NT", "")
                                                     End If
-                                                    LibGPS(indiceGPS).DescrPtoRil(temp) = StrEstr(index)
+                                                    Libretto.LibGPS(indiceGPS).DescrPtoRil(temp) = StrEstr(index)
                                                 Case Is = "CD"
                                                     If StrEstr(index) = "CD" Then
                                                         StrEstr(index) = "NN"
                                                     Else
                                                         StrEstr(index) = StrEstr(index).Replace("CD", "")
                                                     End If
-                                                    LibGPS(indiceGPS).CodePtoRil(temp) = StrEstr(index)
+                                                    Libretto.LibGPS(indiceGPS).CodePtoRil(temp) = StrEstr(index)
                                                 Case Is = "UE"
-                                                    LibGPS(indiceGPS).OraRil(temp) = StrEstr(index).Replace("UE", "")
+                                                    Libretto.LibGPS(indiceGPS).OraRil(temp) = StrEstr(index).Replace("UE", "")
                                                 Case Is = "AH"
-                                                    LibGPS(indiceGPS).HAntenna(temp) = Val(StrEstr(index).Replace("AH", ""))
+                                                    Libretto.LibGPS(indiceGPS).HAntenna(temp) = Val(StrEstr(index).Replace("AH", ""))
                                             End Select
                                         End If
                                     Next index
@@ -458,17 +458,17 @@ Partial Public Class FrmXPad
                                     ' the conversion. The baseline is rover minus base in
                                     ' geocentric coordinates: base X 4500000.000 and rover X
                                     ' 4500012.345 give a baseline x of 12.345.
-                                    AltD = AltD + LibGPS(indiceGPS).HAntenna(temp)
+                                    AltD = AltD + Libretto.LibGPS(indiceGPS).HAntenna(temp)
                                     CalcoloGPS.GeograficheToGeocentriche(LatD, LongD, AltD, 3, CartX, CartY, CartZ)
-                                    LibGPS(indiceGPS).BaselinePtoRil(temp).x = CartX - LibGPS(indiceGPS).Geocentriche.x
-                                    LibGPS(indiceGPS).BaselinePtoRil(temp).y = CartY - LibGPS(indiceGPS).Geocentriche.y
-                                    LibGPS(indiceGPS).BaselinePtoRil(temp).z = CartZ - LibGPS(indiceGPS).Geocentriche.z
-                                    LibGPS(indiceGPS).Matrice(temp) = "0,0,0,0,0,0"
+                                    Libretto.LibGPS(indiceGPS).BaselinePtoRil(temp).x = CartX - Libretto.LibGPS(indiceGPS).Geocentriche.x
+                                    Libretto.LibGPS(indiceGPS).BaselinePtoRil(temp).y = CartY - Libretto.LibGPS(indiceGPS).Geocentriche.y
+                                    Libretto.LibGPS(indiceGPS).BaselinePtoRil(temp).z = CartZ - Libretto.LibGPS(indiceGPS).Geocentriche.z
+                                    Libretto.LibGPS(indiceGPS).Matrice(temp) = "0,0,0,0,0,0"
                                     ' These defaults are kept when no QTY or COV line follows:
                                     ' both DOP values are 2 and the covariance string is all
                                     ' zeros.
-                                    LibGPS(indiceGPS).Pdop(temp) = 2
-                                    LibGPS(indiceGPS).Gdop(temp) = 2
+                                    Libretto.LibGPS(indiceGPS).Pdop(temp) = 2
+                                    Libretto.LibGPS(indiceGPS).Gdop(temp) = 2
                                     ' Param_GPS tells the following QTY and COV lines where the
                                     ' last GPS point went. The value 1 means the current base's
                                     ' rover list, 2 means LibLatLong, and 0 means nowhere. QTY and
@@ -479,47 +479,47 @@ Partial Public Class FrmXPad
                             Else 'Se non trova stazione Base GPS importa ripresa GPS come LatLong
                                 '*S* Punti GPS ---------------------------------------------------    
                                 IndiceRif += 1
-                                ReDim Preserve LibLatLong(IndiceRif)
-                                LibLatLong(IndiceRif).DescrPtoRil = ""
-                                LibLatLong(IndiceRif).CodePtoRil = ""
-                                LibLatLong(IndiceRif).NomePtoRil = ""
-                                LibLatLong(IndiceRif).Matrice = "0,0,0,0,0,0"
+                                ReDim Preserve Libretto.LibLatLong(IndiceRif)
+                                Libretto.LibLatLong(IndiceRif).DescrPtoRil = ""
+                                Libretto.LibLatLong(IndiceRif).CodePtoRil = ""
+                                Libretto.LibLatLong(IndiceRif).NomePtoRil = ""
+                                Libretto.LibLatLong(IndiceRif).Matrice = "0,0,0,0,0,0"
                                 CoordTrovate = False
-                                LibLatLong(IndiceRif).DataRil = Format(datagps, "dd/MM/yyyy")
+                                Libretto.LibLatLong(IndiceRif).DataRil = Format(datagps, "dd/MM/yyyy")
                                 For index = 0 To 19
                                     If StrEstr(index).Length >= 2 Then
                                         Select Case StrEstr(index).Substring(0, 2).ToUpper
                                             Case Is = "PT"
-                                                LibLatLong(IndiceRif).NomePtoRil = StrEstr(index).Replace("PT", "")
+                                                Libretto.LibLatLong(IndiceRif).NomePtoRil = StrEstr(index).Replace("PT", "")
                                             Case Is = "LT"
                                                 CoordTrovate = True
-                                                LibLatLong(IndiceRif).LatPtoRil = Val(StrEstr(index).Replace("LT", ""))
+                                                Libretto.LibLatLong(IndiceRif).LatPtoRil = Val(StrEstr(index).Replace("LT", ""))
                                             Case Is = "LN"
                                                 CoordTrovate = True
-                                                LibLatLong(IndiceRif).LongPtoRil = Val(StrEstr(index).Replace("LN", ""))
+                                                Libretto.LibLatLong(IndiceRif).LongPtoRil = Val(StrEstr(index).Replace("LN", ""))
                                             Case Is = "HT"
                                                 CoordTrovate = True
-                                                LibLatLong(IndiceRif).HEllPtoRil = Val(StrEstr(index).Replace("HT", ""))
+                                                Libretto.LibLatLong(IndiceRif).HEllPtoRil = Val(StrEstr(index).Replace("HT", ""))
                                             Case Is = "NT"
                                                 If StrEstr(index) = "NT" Then
                                                     StrEstr(index) = "Nessuna"
                                                 Else
                                                     StrEstr(index) = StrEstr(index).Replace("NT", "")
                                                 End If
-                                                LibLatLong(IndiceRif).DescrPtoRil = StrEstr(index)
+                                                Libretto.LibLatLong(IndiceRif).DescrPtoRil = StrEstr(index)
                                             Case Is = "CD"
                                                 If StrEstr(index) = "CD" Or StrEstr(index) = "" Then
                                                     ' The code fallback depends on field order in the
                                                     ' same way as for PNT points.
-                                                    StrEstr(index) = LibLatLong(IndiceRif).DescrPtoRil.ToUpper
+                                                    StrEstr(index) = Libretto.LibLatLong(IndiceRif).DescrPtoRil.ToUpper
                                                 Else
                                                     StrEstr(index) = StrEstr(index).Replace("CD", "")
                                                 End If
-                                                LibLatLong(IndiceRif).CodePtoRil = StrEstr(index)
+                                                Libretto.LibLatLong(IndiceRif).CodePtoRil = StrEstr(index)
                                             Case Is = "UE"
-                                                LibLatLong(IndiceRif).OraRil = StrEstr(index).Replace("UE", "")
+                                                Libretto.LibLatLong(IndiceRif).OraRil = StrEstr(index).Replace("UE", "")
                                             Case Is = "AH"
-                                                LibLatLong(IndiceRif).HAnt = Val(StrEstr(index).Replace("AH", ""))
+                                                Libretto.LibLatLong(IndiceRif).HAnt = Val(StrEstr(index).Replace("AH", ""))
                                         End Select
                                     End If
                                 Next index
@@ -527,12 +527,12 @@ Partial Public Class FrmXPad
                                 ' point gets its antenna height added to the ellipsoid height, and
                                 ' a rejected one sets Param_GPS to 0 so that QTY and COV are
                                 ' ignored.
-                                If LibLatLong(IndiceRif).NomePtoRil = "" Or CoordTrovate = False Or LibLatLong(IndiceRif).LatPtoRil = 0 And LibLatLong(IndiceRif).LongPtoRil = 0 Then
+                                If Libretto.LibLatLong(IndiceRif).NomePtoRil = "" Or CoordTrovate = False Or Libretto.LibLatLong(IndiceRif).LatPtoRil = 0 And Libretto.LibLatLong(IndiceRif).LongPtoRil = 0 Then
                                     IndiceRif -= 1
                                     Param_GPS = 0
                                 Else
                                     Param_GPS = 2
-                                    LibLatLong(IndiceRif).HEllPtoRil = LibLatLong(IndiceRif).HEllPtoRil + LibLatLong(IndiceRif).HAnt
+                                    Libretto.LibLatLong(IndiceRif).HEllPtoRil = Libretto.LibLatLong(IndiceRif).HEllPtoRil + Libretto.LibLatLong(IndiceRif).HAnt
                                 End If
                                 '--------------------------------------------------------------
                             End If
@@ -547,32 +547,32 @@ Partial Public Class FrmXPad
                                     If StrEstr(index).Length >= 2 Then
                                         Select Case StrEstr(index).Substring(0, 2).ToUpper
                                             Case Is = "PD"
-                                                LibGPS(indiceGPS).Pdop(temp) = Val(StrEstr(index).Replace("PD", ""))
+                                                Libretto.LibGPS(indiceGPS).Pdop(temp) = Val(StrEstr(index).Replace("PD", ""))
                                             Case Is = "GD"
-                                                LibGPS(indiceGPS).Gdop(temp) = Val(StrEstr(index).Replace("GD", ""))
+                                                Libretto.LibGPS(indiceGPS).Gdop(temp) = Val(StrEstr(index).Replace("GD", ""))
                                             Case Is = "PH"
-                                                LibGPS(indiceGPS).Hprec(temp) = Val(StrEstr(index).Replace("PH", ""))
+                                                Libretto.LibGPS(indiceGPS).Hprec(temp) = Val(StrEstr(index).Replace("PH", ""))
                                             Case Is = "PV"
-                                                LibGPS(indiceGPS).Vprec(temp) = Val(StrEstr(index).Replace("PV", ""))
+                                                Libretto.LibGPS(indiceGPS).Vprec(temp) = Val(StrEstr(index).Replace("PV", ""))
                                             Case Is = "GP", "GS", "GA"
                                                 ' The GP, GS and GA counts are added into NSat, so
                                                 ' GP8, GS5 and GA2 give 15.
-                                                LibGPS(indiceGPS).NSat(temp) = LibGPS(indiceGPS).NSat(temp) + Val(StrEstr(index).Replace("GP", "").Replace("GS", "").Replace("GA", ""))
+                                                Libretto.LibGPS(indiceGPS).NSat(temp) = Libretto.LibGPS(indiceGPS).NSat(temp) + Val(StrEstr(index).Replace("GP", "").Replace("GS", "").Replace("GA", ""))
                                             Case Is = "FQ"
                                                 ' Fix-quality text is mapped to a number: RTK_FIXED
                                                 ' 4, RTK_FLOAT 5, DGPS 2, AUTO 1, and anything else
                                                 ' 0.
                                                 Select Case StrEstr(index).Replace("FQ", "")
                                                     Case Is = "RTK_FIXED"
-                                                        LibGPS(indiceGPS).Qual(temp) = 4
+                                                        Libretto.LibGPS(indiceGPS).Qual(temp) = 4
                                                     Case Is = "RTK_FLOAT"
-                                                        LibGPS(indiceGPS).Qual(temp) = 5
+                                                        Libretto.LibGPS(indiceGPS).Qual(temp) = 5
                                                     Case Is = "DGPS"
-                                                        LibGPS(indiceGPS).Qual(temp) = 2
+                                                        Libretto.LibGPS(indiceGPS).Qual(temp) = 2
                                                     Case Is = "AUTO"
-                                                        LibGPS(indiceGPS).Qual(temp) = 1
+                                                        Libretto.LibGPS(indiceGPS).Qual(temp) = 1
                                                     Case Else
-                                                        LibGPS(indiceGPS).Qual(temp) = 0
+                                                        Libretto.LibGPS(indiceGPS).Qual(temp) = 0
                                                 End Select
                                         End Select
                                     End If
@@ -582,27 +582,27 @@ Partial Public Class FrmXPad
                                     If StrEstr(index).Length >= 2 Then
                                         Select Case StrEstr(index).Substring(0, 2).ToUpper
                                             Case Is = "PD"
-                                                LibLatLong(IndiceRif).PDop = Val(StrEstr(index).Replace("PD", ""))
+                                                Libretto.LibLatLong(IndiceRif).PDop = Val(StrEstr(index).Replace("PD", ""))
                                             Case Is = "GD"
-                                                LibLatLong(IndiceRif).GDop = Val(StrEstr(index).Replace("GD", ""))
+                                                Libretto.LibLatLong(IndiceRif).GDop = Val(StrEstr(index).Replace("GD", ""))
                                             Case Is = "PH"
-                                                LibLatLong(IndiceRif).HPrec = Val(StrEstr(index).Replace("PH", ""))
+                                                Libretto.LibLatLong(IndiceRif).HPrec = Val(StrEstr(index).Replace("PH", ""))
                                             Case Is = "PV"
-                                                LibLatLong(IndiceRif).VPrec = Val(StrEstr(index).Replace("PV", ""))
+                                                Libretto.LibLatLong(IndiceRif).VPrec = Val(StrEstr(index).Replace("PV", ""))
                                             Case Is = "GP", "GS", "GA"
-                                                LibLatLong(IndiceRif).NSat = LibLatLong(IndiceRif).NSat + Val(StrEstr(index).Replace("GP", "").Replace("GS", "").Replace("GA", ""))
+                                                Libretto.LibLatLong(IndiceRif).NSat = Libretto.LibLatLong(IndiceRif).NSat + Val(StrEstr(index).Replace("GP", "").Replace("GS", "").Replace("GA", ""))
                                             Case Is = "FQ"
                                                 Select Case StrEstr(index).Replace("FQ", "")
                                                     Case Is = "RTK_FIXED"
-                                                        LibLatLong(IndiceRif).Qual = 4
+                                                        Libretto.LibLatLong(IndiceRif).Qual = 4
                                                     Case Is = "RTK_FLOAT"
-                                                        LibLatLong(IndiceRif).Qual = 5
+                                                        Libretto.LibLatLong(IndiceRif).Qual = 5
                                                     Case Is = "DGPS"
-                                                        LibLatLong(IndiceRif).Qual = 2
+                                                        Libretto.LibLatLong(IndiceRif).Qual = 2
                                                     Case Is = "AUTO"
-                                                        LibLatLong(IndiceRif).Qual = 1
+                                                        Libretto.LibLatLong(IndiceRif).Qual = 1
                                                     Case Else
-                                                        LibLatLong(IndiceRif).Qual = 0
+                                                        Libretto.LibLatLong(IndiceRif).Qual = 0
                                                 End Select
                                         End Select
                                     End If
@@ -641,11 +641,11 @@ Partial Public Class FrmXPad
                                 ' length -1 then throws, which ends the import through the Catch.
                                 NomeStazioneGPS = NomeStazioneGPS.Substring(0, NomeStazioneGPS.Length - 1)
                                 VerificaMatrice(NomeStazioneGPS)
-                                LibGPS(indiceGPS).Matrice(temp) = NomeStazioneGPS
+                                Libretto.LibGPS(indiceGPS).Matrice(temp) = NomeStazioneGPS
                             ElseIf IndiceRif > 0 And Param_GPS = 2 Then
                                 NomeStazioneGPS = NomeStazioneGPS.Substring(0, NomeStazioneGPS.Length - 1)
                                 VerificaMatrice(NomeStazioneGPS)
-                                LibLatLong(IndiceRif).Matrice = NomeStazioneGPS
+                                Libretto.LibLatLong(IndiceRif).Matrice = NomeStazioneGPS
                             End If
 
                         Case "NTE"
@@ -713,105 +713,105 @@ Partial Public Class FrmXPad
                                 ' IdStaz - 1 for the H2/V2/S2 set, and IdStaz for the HA/VA/SD
                                 ' reading.
                                 IdStaz = IdStaz + 3
-                                ReDim Preserve LibStaz(IndiceStaz).NomePtoRil(IdStaz)
-                                ReDim Preserve LibStaz(IndiceStaz).AzimPtoRil(IdStaz)
-                                ReDim Preserve LibStaz(IndiceStaz).ZenPtoRil(IdStaz)
-                                ReDim Preserve LibStaz(IndiceStaz).HPrPtoRil(IdStaz)
-                                ReDim Preserve LibStaz(IndiceStaz).DistPtoRil(IdStaz)
-                                ReDim Preserve LibStaz(IndiceStaz).DescrPtoRil(IdStaz)
-                                ReDim Preserve LibStaz(IndiceStaz).CodePtoRil(IdStaz)
+                                ReDim Preserve Libretto.LibStaz(IndiceStaz).NomePtoRil(IdStaz)
+                                ReDim Preserve Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz)
+                                ReDim Preserve Libretto.LibStaz(IndiceStaz).ZenPtoRil(IdStaz)
+                                ReDim Preserve Libretto.LibStaz(IndiceStaz).HPrPtoRil(IdStaz)
+                                ReDim Preserve Libretto.LibStaz(IndiceStaz).DistPtoRil(IdStaz)
+                                ReDim Preserve Libretto.LibStaz(IndiceStaz).DescrPtoRil(IdStaz)
+                                ReDim Preserve Libretto.LibStaz(IndiceStaz).CodePtoRil(IdStaz)
                                 For index = 1 To 19
                                     If StrEstr(index).Length >= 2 Then
                                         Select Case StrEstr(index).Substring(0, 2).ToUpper
                                             Case Is = "IH"
-                                                LibStaz(IndiceStaz).HStaz = Val(StrEstr(index).Replace("IH", ""))
+                                                Libretto.LibStaz(IndiceStaz).HStaz = Val(StrEstr(index).Replace("IH", ""))
                                             Case Is = "PT"
                                                 ' PT, TH, NT and CD are written to all three slots,
                                                 ' so the three share name, target height, note and
                                                 ' code.
-                                                LibStaz(IndiceStaz).NomePtoRil(IdStaz - 2) = StrEstr(index).Substring(2)
-                                                LibStaz(IndiceStaz).NomePtoRil(IdStaz - 1) = StrEstr(index).Substring(2)
-                                                LibStaz(IndiceStaz).NomePtoRil(IdStaz) = StrEstr(index).Substring(2)
+                                                Libretto.LibStaz(IndiceStaz).NomePtoRil(IdStaz - 2) = StrEstr(index).Substring(2)
+                                                Libretto.LibStaz(IndiceStaz).NomePtoRil(IdStaz - 1) = StrEstr(index).Substring(2)
+                                                Libretto.LibStaz(IndiceStaz).NomePtoRil(IdStaz) = StrEstr(index).Substring(2)
                                             Case Is = "H1"
                                                 ' Angles arrive in radians and are stored in gon as
                                                 ' value × 200 / π, so 1.5707963 becomes 100.0000.
                                                 ' Distances are stored as read.
-                                                LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) = CSng(Val(StrEstr(index).Replace("H1", "")) * 200 / PI)
+                                                Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) = CSng(Val(StrEstr(index).Replace("H1", "")) * 200 / PI)
                                             Case Is = "V1"
-                                                LibStaz(IndiceStaz).ZenPtoRil(IdStaz - 2) = CSng(Val(StrEstr(index).Replace("V1", "")) * 200 / PI)
+                                                Libretto.LibStaz(IndiceStaz).ZenPtoRil(IdStaz - 2) = CSng(Val(StrEstr(index).Replace("V1", "")) * 200 / PI)
                                             Case Is = "S1"
-                                                LibStaz(IndiceStaz).DistPtoRil(IdStaz - 2) = Val(StrEstr(index).Replace("S1", ""))
+                                                Libretto.LibStaz(IndiceStaz).DistPtoRil(IdStaz - 2) = Val(StrEstr(index).Replace("S1", ""))
                                             Case Is = "H2"
-                                                LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) = CSng(Val(StrEstr(index).Replace("H2", "")) * 200 / PI)
+                                                Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) = CSng(Val(StrEstr(index).Replace("H2", "")) * 200 / PI)
                                             Case Is = "V2"
-                                                LibStaz(IndiceStaz).ZenPtoRil(IdStaz - 1) = CSng(Val(StrEstr(index).Replace("V2", "")) * 200 / PI)
+                                                Libretto.LibStaz(IndiceStaz).ZenPtoRil(IdStaz - 1) = CSng(Val(StrEstr(index).Replace("V2", "")) * 200 / PI)
                                             Case Is = "S2"
-                                                LibStaz(IndiceStaz).DistPtoRil(IdStaz - 1) = Val(StrEstr(index).Replace("S2", ""))
+                                                Libretto.LibStaz(IndiceStaz).DistPtoRil(IdStaz - 1) = Val(StrEstr(index).Replace("S2", ""))
                                             Case Is = "TH"
-                                                LibStaz(IndiceStaz).HPrPtoRil(IdStaz - 2) = Val(StrEstr(index).Replace("TH", ""))
-                                                LibStaz(IndiceStaz).HPrPtoRil(IdStaz - 1) = Val(StrEstr(index).Replace("TH", ""))
-                                                LibStaz(IndiceStaz).HPrPtoRil(IdStaz) = Val(StrEstr(index).Replace("TH", ""))
+                                                Libretto.LibStaz(IndiceStaz).HPrPtoRil(IdStaz - 2) = Val(StrEstr(index).Replace("TH", ""))
+                                                Libretto.LibStaz(IndiceStaz).HPrPtoRil(IdStaz - 1) = Val(StrEstr(index).Replace("TH", ""))
+                                                Libretto.LibStaz(IndiceStaz).HPrPtoRil(IdStaz) = Val(StrEstr(index).Replace("TH", ""))
                                             Case Is = "NT"
                                                 If StrEstr(index) = "NT" Then StrEstr(index) = "Nessuna" Else StrEstr(index) = StrEstr(index).Replace("NT", "")
-                                                LibStaz(IndiceStaz).DescrPtoRil(IdStaz - 2) = StrEstr(index)
-                                                LibStaz(IndiceStaz).DescrPtoRil(IdStaz - 1) = StrEstr(index)
-                                                LibStaz(IndiceStaz).DescrPtoRil(IdStaz) = StrEstr(index)
+                                                Libretto.LibStaz(IndiceStaz).DescrPtoRil(IdStaz - 2) = StrEstr(index)
+                                                Libretto.LibStaz(IndiceStaz).DescrPtoRil(IdStaz - 1) = StrEstr(index)
+                                                Libretto.LibStaz(IndiceStaz).DescrPtoRil(IdStaz) = StrEstr(index)
                                             Case Is = "CD"
                                                 ' A bare CD is stored as "NN".
                                                 If StrEstr(index) = "CD" Then StrEstr(index) = "NN" Else StrEstr(index) = StrEstr(index).Replace("CD", "")
-                                                LibStaz(IndiceStaz).CodePtoRil(IdStaz - 2) = StrEstr(index)
-                                                LibStaz(IndiceStaz).CodePtoRil(IdStaz - 1) = StrEstr(index)
-                                                LibStaz(IndiceStaz).CodePtoRil(IdStaz) = StrEstr(index)
+                                                Libretto.LibStaz(IndiceStaz).CodePtoRil(IdStaz - 2) = StrEstr(index)
+                                                Libretto.LibStaz(IndiceStaz).CodePtoRil(IdStaz - 1) = StrEstr(index)
+                                                Libretto.LibStaz(IndiceStaz).CodePtoRil(IdStaz) = StrEstr(index)
                                             Case Is = "HA"
-                                                LibStaz(IndiceStaz).AzimPtoRil(IdStaz) = CSng(Val(StrEstr(index).Replace("HA", "")) * 200 / PI)
+                                                Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz) = CSng(Val(StrEstr(index).Replace("HA", "")) * 200 / PI)
                                             Case Is = "VA"
-                                                LibStaz(IndiceStaz).ZenPtoRil(IdStaz) = CSng(Val(StrEstr(index).Replace("VA", "")) * 200 / PI)
+                                                Libretto.LibStaz(IndiceStaz).ZenPtoRil(IdStaz) = CSng(Val(StrEstr(index).Replace("VA", "")) * 200 / PI)
                                             Case Is = "SD"
-                                                LibStaz(IndiceStaz).DistPtoRil(IdStaz) = Val(StrEstr(index).Replace("SD", ""))
+                                                Libretto.LibStaz(IndiceStaz).DistPtoRil(IdStaz) = Val(StrEstr(index).Replace("SD", ""))
                                         End Select
                                     End If
                                 Next index
 
                                 'PUNTO 5 CAMBIA SEMPRE
                                 '----------------------------------------------------------------------
-                                If LibStaz(IndiceStaz).ZenPtoRil(IdStaz - 2) > 200 Then
+                                If Libretto.LibStaz(IndiceStaz).ZenPtoRil(IdStaz - 2) > 200 Then
                                     'Invertire i due allineamenti
 
-                                    NomeScambio = LibStaz(IndiceStaz).NomePtoRil(IdStaz - 2)
+                                    NomeScambio = Libretto.LibStaz(IndiceStaz).NomePtoRil(IdStaz - 2)
                                     ' When the first set's zenith is above 200 gon, every field of
                                     ' the first and second slots is exchanged. Name, note, code
                                     ' and target height were written identically to both slots, so
                                     ' in effect only azimuth, zenith and distance change places.
-                                    LibStaz(IndiceStaz).NomePtoRil(IdStaz - 2) = LibStaz(IndiceStaz).NomePtoRil(IdStaz - 1)
-                                    LibStaz(IndiceStaz).NomePtoRil(IdStaz - 1) = NomeScambio
+                                    Libretto.LibStaz(IndiceStaz).NomePtoRil(IdStaz - 2) = Libretto.LibStaz(IndiceStaz).NomePtoRil(IdStaz - 1)
+                                    Libretto.LibStaz(IndiceStaz).NomePtoRil(IdStaz - 1) = NomeScambio
 
-                                    NomeScambio = LibStaz(IndiceStaz).DescrPtoRil(IdStaz - 2)
-                                    LibStaz(IndiceStaz).DescrPtoRil(IdStaz - 2) = LibStaz(IndiceStaz).DescrPtoRil(IdStaz - 1)
-                                    LibStaz(IndiceStaz).DescrPtoRil(IdStaz - 1) = NomeScambio
+                                    NomeScambio = Libretto.LibStaz(IndiceStaz).DescrPtoRil(IdStaz - 2)
+                                    Libretto.LibStaz(IndiceStaz).DescrPtoRil(IdStaz - 2) = Libretto.LibStaz(IndiceStaz).DescrPtoRil(IdStaz - 1)
+                                    Libretto.LibStaz(IndiceStaz).DescrPtoRil(IdStaz - 1) = NomeScambio
 
-                                    NomeScambio = LibStaz(IndiceStaz).CodePtoRil(IdStaz - 2)
-                                    LibStaz(IndiceStaz).CodePtoRil(IdStaz - 2) = LibStaz(IndiceStaz).CodePtoRil(IdStaz - 1)
-                                    LibStaz(IndiceStaz).CodePtoRil(IdStaz - 1) = NomeScambio
+                                    NomeScambio = Libretto.LibStaz(IndiceStaz).CodePtoRil(IdStaz - 2)
+                                    Libretto.LibStaz(IndiceStaz).CodePtoRil(IdStaz - 2) = Libretto.LibStaz(IndiceStaz).CodePtoRil(IdStaz - 1)
+                                    Libretto.LibStaz(IndiceStaz).CodePtoRil(IdStaz - 1) = NomeScambio
 
-                                    Azim89 = LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2)
-                                    LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) = LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1)
-                                    LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) = Azim89
+                                    Azim89 = Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2)
+                                    Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) = Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1)
+                                    Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) = Azim89
 
-                                    Azim89 = LibStaz(IndiceStaz).ZenPtoRil(IdStaz - 2)
-                                    LibStaz(IndiceStaz).ZenPtoRil(IdStaz - 2) = LibStaz(IndiceStaz).ZenPtoRil(IdStaz - 1)
-                                    LibStaz(IndiceStaz).ZenPtoRil(IdStaz - 1) = Azim89
+                                    Azim89 = Libretto.LibStaz(IndiceStaz).ZenPtoRil(IdStaz - 2)
+                                    Libretto.LibStaz(IndiceStaz).ZenPtoRil(IdStaz - 2) = Libretto.LibStaz(IndiceStaz).ZenPtoRil(IdStaz - 1)
+                                    Libretto.LibStaz(IndiceStaz).ZenPtoRil(IdStaz - 1) = Azim89
 
-                                    Azim89 = LibStaz(IndiceStaz).HPrPtoRil(IdStaz - 2)
-                                    LibStaz(IndiceStaz).HPrPtoRil(IdStaz - 2) = LibStaz(IndiceStaz).HPrPtoRil(IdStaz - 1)
-                                    LibStaz(IndiceStaz).HPrPtoRil(IdStaz - 1) = Azim89
+                                    Azim89 = Libretto.LibStaz(IndiceStaz).HPrPtoRil(IdStaz - 2)
+                                    Libretto.LibStaz(IndiceStaz).HPrPtoRil(IdStaz - 2) = Libretto.LibStaz(IndiceStaz).HPrPtoRil(IdStaz - 1)
+                                    Libretto.LibStaz(IndiceStaz).HPrPtoRil(IdStaz - 1) = Azim89
 
-                                    Azim89 = LibStaz(IndiceStaz).DistPtoRil(IdStaz - 2)
-                                    LibStaz(IndiceStaz).DistPtoRil(IdStaz - 2) = LibStaz(IndiceStaz).DistPtoRil(IdStaz - 1)
-                                    LibStaz(IndiceStaz).DistPtoRil(IdStaz - 1) = Azim89
+                                    Azim89 = Libretto.LibStaz(IndiceStaz).DistPtoRil(IdStaz - 2)
+                                    Libretto.LibStaz(IndiceStaz).DistPtoRil(IdStaz - 2) = Libretto.LibStaz(IndiceStaz).DistPtoRil(IdStaz - 1)
+                                    Libretto.LibStaz(IndiceStaz).DistPtoRil(IdStaz - 1) = Azim89
                                 End If
                                 '----------------------------------------------------------------------
 
-                                If lastsist = LibStaz(IndiceStaz).NomeStaz And OrientaManuale = 1 Then
+                                If lastsist = Libretto.LibStaz(IndiceStaz).NomeStaz And OrientaManuale = 1 Then
                                     ' Runs only when the station named in the last STB is this
                                     ' station and the setup type is 1; with type 2 the three slots
                                     ' stay as read. The orientation correction in gon is the mean
@@ -820,57 +820,57 @@ Partial Public Class FrmXPad
                                     ' 350.0020 and HA 50.0010 give (150.0000 + 350.0020 - 200) / 2
                                     ' = 150.0010, so lastrifer is 100.0000 and the two faces
                                     ' become 50.0000 and 250.0020.
-                                    lastrifer = (LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) + LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) - 200) / 2
-                                    lastrifer = lastrifer - LibStaz(IndiceStaz).AzimPtoRil(IdStaz)
-                                    LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) = LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) - lastrifer
-                                    LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) = LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) - lastrifer
+                                    lastrifer = (Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) + Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) - 200) / 2
+                                    lastrifer = lastrifer - Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz)
+                                    Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) = Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) - lastrifer
+                                    Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) = Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) - lastrifer
                                     ' Each wrap adds or subtracts 400 once, so only a result
                                     ' within one turn outside 0 to 400 is brought back into range.
-                                    If LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) < 0 Then LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) = 400 + LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1)
-                                    If LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) > 400 Then LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) = LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) - 400
-                                    If LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) < 0 Then LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) = 400 + LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2)
-                                    If LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) > 400 Then LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) = LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) - 400
+                                    If Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) < 0 Then Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) = 400 + Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1)
+                                    If Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) > 400 Then Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) = Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) - 400
+                                    If Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) < 0 Then Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) = 400 + Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2)
+                                    If Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) > 400 Then Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) = Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) - 400
                                     ' The -AC suffix marks the two face readings whose azimuth was
                                     ' shifted by lastrifer. The third slot keeps its text
                                     ' unchanged.
-                                    LibStaz(IndiceStaz).DescrPtoRil(IdStaz - 2) = LibStaz(IndiceStaz).DescrPtoRil(IdStaz - 2) + "-AC"
-                                    LibStaz(IndiceStaz).DescrPtoRil(IdStaz - 1) = LibStaz(IndiceStaz).DescrPtoRil(IdStaz - 1) + "-AC"
-                                    LibStaz(IndiceStaz).CodePtoRil(IdStaz - 2) = LibStaz(IndiceStaz).CodePtoRil(IdStaz - 2) + "-AC"
-                                    LibStaz(IndiceStaz).CodePtoRil(IdStaz - 1) = LibStaz(IndiceStaz).CodePtoRil(IdStaz - 1) + "-AC"
+                                    Libretto.LibStaz(IndiceStaz).DescrPtoRil(IdStaz - 2) = Libretto.LibStaz(IndiceStaz).DescrPtoRil(IdStaz - 2) + "-AC"
+                                    Libretto.LibStaz(IndiceStaz).DescrPtoRil(IdStaz - 1) = Libretto.LibStaz(IndiceStaz).DescrPtoRil(IdStaz - 1) + "-AC"
+                                    Libretto.LibStaz(IndiceStaz).CodePtoRil(IdStaz - 2) = Libretto.LibStaz(IndiceStaz).CodePtoRil(IdStaz - 2) + "-AC"
+                                    Libretto.LibStaz(IndiceStaz).CodePtoRil(IdStaz - 1) = Libretto.LibStaz(IndiceStaz).CodePtoRil(IdStaz - 1) + "-AC"
                                     ' After the shift the first slot is expected to lie near HA.
                                     ' If it is still more than 100 gon away, only the two face
                                     ' azimuths trade places; zeniths, distances and texts stay
                                     ' where they are.
-                                    If Abs(LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) - LibStaz(IndiceStaz).AzimPtoRil(IdStaz)) > 100 Then
-                                        Azim89 = LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2)
-                                        LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) = LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1)
-                                        LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) = Azim89
+                                    If Abs(Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) - Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz)) > 100 Then
+                                        Azim89 = Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2)
+                                        Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) = Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1)
+                                        Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) = Azim89
                                     End If
-                                ElseIf lastsist = LibStaz(IndiceStaz).NomeStaz And OrientaManuale = 2 Then
-                                ElseIf (Abs(LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2)) > 0.1 And Abs(LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1)) > 0.1) Then
+                                ElseIf lastsist = Libretto.LibStaz(IndiceStaz).NomeStaz And OrientaManuale = 2 Then
+                                ElseIf (Abs(Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2)) > 0.1 And Abs(Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1)) > 0.1) Then
                                     ' Both faces must differ from HA by more than 5 gon. Readings
                                     ' already close to HA are treated as oriented and left alone.
-                                    If Abs(LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) - LibStaz(IndiceStaz).AzimPtoRil(IdStaz)) > 5 And Abs(LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) - LibStaz(IndiceStaz).AzimPtoRil(IdStaz)) > 5 Then
+                                    If Abs(Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) - Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz)) > 5 And Abs(Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) - Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz)) > 5 Then
 
                                         ' This is the same correction as in the setup type 1 case,
                                         ' and the worked example there holds here too. It applies
                                         ' to any station, whether or not an STB named it.
-                                        lastrifer = (LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) + LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) - 200) / 2
-                                        lastrifer = lastrifer - LibStaz(IndiceStaz).AzimPtoRil(IdStaz)
-                                        LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) = LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) - lastrifer
-                                        LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) = LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) - lastrifer
-                                        If LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) < 0 Then LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) = 400 + LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1)
-                                        If LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) > 400 Then LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) = LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) - 400
-                                        If LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) < 0 Then LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) = 400 + LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2)
-                                        If LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) > 400 Then LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) = LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) - 400
-                                        LibStaz(IndiceStaz).DescrPtoRil(IdStaz - 2) = LibStaz(IndiceStaz).DescrPtoRil(IdStaz - 2) + "-AC"
-                                        LibStaz(IndiceStaz).DescrPtoRil(IdStaz - 1) = LibStaz(IndiceStaz).DescrPtoRil(IdStaz - 1) + "-AC"
-                                        LibStaz(IndiceStaz).CodePtoRil(IdStaz - 2) = LibStaz(IndiceStaz).CodePtoRil(IdStaz - 2) + "-AC"
-                                        LibStaz(IndiceStaz).CodePtoRil(IdStaz - 1) = LibStaz(IndiceStaz).CodePtoRil(IdStaz - 1) + "-AC"
-                                        If Abs(LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) - LibStaz(IndiceStaz).AzimPtoRil(IdStaz)) > 100 Then
-                                            Azim89 = LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2)
-                                            LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) = LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1)
-                                            LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) = Azim89
+                                        lastrifer = (Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) + Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) - 200) / 2
+                                        lastrifer = lastrifer - Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz)
+                                        Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) = Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) - lastrifer
+                                        Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) = Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) - lastrifer
+                                        If Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) < 0 Then Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) = 400 + Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1)
+                                        If Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) > 400 Then Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) = Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) - 400
+                                        If Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) < 0 Then Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) = 400 + Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2)
+                                        If Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) > 400 Then Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) = Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) - 400
+                                        Libretto.LibStaz(IndiceStaz).DescrPtoRil(IdStaz - 2) = Libretto.LibStaz(IndiceStaz).DescrPtoRil(IdStaz - 2) + "-AC"
+                                        Libretto.LibStaz(IndiceStaz).DescrPtoRil(IdStaz - 1) = Libretto.LibStaz(IndiceStaz).DescrPtoRil(IdStaz - 1) + "-AC"
+                                        Libretto.LibStaz(IndiceStaz).CodePtoRil(IdStaz - 2) = Libretto.LibStaz(IndiceStaz).CodePtoRil(IdStaz - 2) + "-AC"
+                                        Libretto.LibStaz(IndiceStaz).CodePtoRil(IdStaz - 1) = Libretto.LibStaz(IndiceStaz).CodePtoRil(IdStaz - 1) + "-AC"
+                                        If Abs(Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) - Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz)) > 100 Then
+                                            Azim89 = Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2)
+                                            Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) = Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1)
+                                            Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) = Azim89
                                         End If
                                     End If
                                 End If
@@ -881,42 +881,42 @@ Partial Public Class FrmXPad
                                 ' the line. A genuine HA or VA of exactly 0 can be replaced by a
                                 ' later HA or VA.
                                 IdStaz = IdStaz + 1
-                                ReDim Preserve LibStaz(IndiceStaz).NomePtoRil(IdStaz)
-                                ReDim Preserve LibStaz(IndiceStaz).AzimPtoRil(IdStaz)
-                                ReDim Preserve LibStaz(IndiceStaz).ZenPtoRil(IdStaz)
-                                ReDim Preserve LibStaz(IndiceStaz).HPrPtoRil(IdStaz)
-                                ReDim Preserve LibStaz(IndiceStaz).DistPtoRil(IdStaz)
-                                ReDim Preserve LibStaz(IndiceStaz).DescrPtoRil(IdStaz)
-                                ReDim Preserve LibStaz(IndiceStaz).CodePtoRil(IdStaz)
+                                ReDim Preserve Libretto.LibStaz(IndiceStaz).NomePtoRil(IdStaz)
+                                ReDim Preserve Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz)
+                                ReDim Preserve Libretto.LibStaz(IndiceStaz).ZenPtoRil(IdStaz)
+                                ReDim Preserve Libretto.LibStaz(IndiceStaz).HPrPtoRil(IdStaz)
+                                ReDim Preserve Libretto.LibStaz(IndiceStaz).DistPtoRil(IdStaz)
+                                ReDim Preserve Libretto.LibStaz(IndiceStaz).DescrPtoRil(IdStaz)
+                                ReDim Preserve Libretto.LibStaz(IndiceStaz).CodePtoRil(IdStaz)
                                 For index = 0 To 19
                                     If StrEstr(index).Length >= 2 Then
                                         Select Case StrEstr(index).Substring(0, 2).ToUpper
                                             Case Is = "IH"
-                                                LibStaz(IndiceStaz).HStaz = Val(StrEstr(index).Replace("IH", ""))
+                                                Libretto.LibStaz(IndiceStaz).HStaz = Val(StrEstr(index).Replace("IH", ""))
                                             Case Is = "PT"
-                                                LibStaz(IndiceStaz).NomePtoRil(IdStaz) = StrEstr(index).Substring(2)
+                                                Libretto.LibStaz(IndiceStaz).NomePtoRil(IdStaz) = StrEstr(index).Substring(2)
                                             Case Is = "HA"
-                                                If LibStaz(IndiceStaz).AzimPtoRil(IdStaz) = 0 Then
-                                                    LibStaz(IndiceStaz).AzimPtoRil(IdStaz) = CSng(Val(StrEstr(index).Replace("HA", "")) * 200 / PI)
+                                                If Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz) = 0 Then
+                                                    Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz) = CSng(Val(StrEstr(index).Replace("HA", "")) * 200 / PI)
                                                 End If
                                             Case Is = "HO"
-                                                LibStaz(IndiceStaz).AzimPtoRil(IdStaz) = CSng(Val(StrEstr(index).Replace("HO", "")) * 200 / PI)
+                                                Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz) = CSng(Val(StrEstr(index).Replace("HO", "")) * 200 / PI)
                                             Case Is = "VA"
-                                                If LibStaz(IndiceStaz).ZenPtoRil(IdStaz) = 0 Then
-                                                    LibStaz(IndiceStaz).ZenPtoRil(IdStaz) = CSng(Val(StrEstr(index).Replace("VA", "")) * 200 / PI)
+                                                If Libretto.LibStaz(IndiceStaz).ZenPtoRil(IdStaz) = 0 Then
+                                                    Libretto.LibStaz(IndiceStaz).ZenPtoRil(IdStaz) = CSng(Val(StrEstr(index).Replace("VA", "")) * 200 / PI)
                                                 End If
                                             Case Is = "VO"
-                                                LibStaz(IndiceStaz).ZenPtoRil(IdStaz) = CSng(Val(StrEstr(index).Replace("VO", "")) * 200 / PI)
+                                                Libretto.LibStaz(IndiceStaz).ZenPtoRil(IdStaz) = CSng(Val(StrEstr(index).Replace("VO", "")) * 200 / PI)
                                             Case Is = "SD"
-                                                LibStaz(IndiceStaz).DistPtoRil(IdStaz) = Val(StrEstr(index).Replace("SD", ""))
+                                                Libretto.LibStaz(IndiceStaz).DistPtoRil(IdStaz) = Val(StrEstr(index).Replace("SD", ""))
                                             Case Is = "TH"
-                                                LibStaz(IndiceStaz).HPrPtoRil(IdStaz) = Val(StrEstr(index).Replace("TH", ""))
+                                                Libretto.LibStaz(IndiceStaz).HPrPtoRil(IdStaz) = Val(StrEstr(index).Replace("TH", ""))
                                             Case Is = "NT"
                                                 If StrEstr(index) = "NT" Then StrEstr(index) = "Nessuna" Else StrEstr(index) = StrEstr(index).Replace("NT", "")
-                                                LibStaz(IndiceStaz).DescrPtoRil(IdStaz) = StrEstr(index)
+                                                Libretto.LibStaz(IndiceStaz).DescrPtoRil(IdStaz) = StrEstr(index)
                                             Case Is = "CD"
                                                 If StrEstr(index) = "CD" Then StrEstr(index) = "NN" Else StrEstr(index) = StrEstr(index).Replace("CD", "")
-                                                LibStaz(IndiceStaz).CodePtoRil(IdStaz) = StrEstr(index)
+                                                Libretto.LibStaz(IndiceStaz).CodePtoRil(IdStaz) = StrEstr(index)
                                         End Select
                                     End If
                                 Next index
@@ -925,34 +925,34 @@ Partial Public Class FrmXPad
                                 IdStaz = IdStaz + 1
                                 ' A plain single observation gets one slot. The last HA, VA and SD
                                 ' seen on the line win.
-                                ReDim Preserve LibStaz(IndiceStaz).NomePtoRil(IdStaz)
-                                ReDim Preserve LibStaz(IndiceStaz).AzimPtoRil(IdStaz)
-                                ReDim Preserve LibStaz(IndiceStaz).ZenPtoRil(IdStaz)
-                                ReDim Preserve LibStaz(IndiceStaz).HPrPtoRil(IdStaz)
-                                ReDim Preserve LibStaz(IndiceStaz).DistPtoRil(IdStaz)
-                                ReDim Preserve LibStaz(IndiceStaz).DescrPtoRil(IdStaz)
-                                ReDim Preserve LibStaz(IndiceStaz).CodePtoRil(IdStaz)
+                                ReDim Preserve Libretto.LibStaz(IndiceStaz).NomePtoRil(IdStaz)
+                                ReDim Preserve Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz)
+                                ReDim Preserve Libretto.LibStaz(IndiceStaz).ZenPtoRil(IdStaz)
+                                ReDim Preserve Libretto.LibStaz(IndiceStaz).HPrPtoRil(IdStaz)
+                                ReDim Preserve Libretto.LibStaz(IndiceStaz).DistPtoRil(IdStaz)
+                                ReDim Preserve Libretto.LibStaz(IndiceStaz).DescrPtoRil(IdStaz)
+                                ReDim Preserve Libretto.LibStaz(IndiceStaz).CodePtoRil(IdStaz)
                                 For index = 0 To 19
                                     If StrEstr(index).Length >= 2 Then
                                         Select Case StrEstr(index).Substring(0, 2).ToUpper
                                             Case Is = "IH"
-                                                LibStaz(IndiceStaz).HStaz = Val(StrEstr(index).Replace("IH", ""))
+                                                Libretto.LibStaz(IndiceStaz).HStaz = Val(StrEstr(index).Replace("IH", ""))
                                             Case Is = "PT"
-                                                LibStaz(IndiceStaz).NomePtoRil(IdStaz) = StrEstr(index).Substring(2)
+                                                Libretto.LibStaz(IndiceStaz).NomePtoRil(IdStaz) = StrEstr(index).Substring(2)
                                             Case Is = "HA"
-                                                LibStaz(IndiceStaz).AzimPtoRil(IdStaz) = CSng(Val(StrEstr(index).Replace("HA", "")) * 200 / PI)
+                                                Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz) = CSng(Val(StrEstr(index).Replace("HA", "")) * 200 / PI)
                                             Case Is = "VA"
-                                                LibStaz(IndiceStaz).ZenPtoRil(IdStaz) = CSng(Val(StrEstr(index).Replace("VA", "")) * 200 / PI)
+                                                Libretto.LibStaz(IndiceStaz).ZenPtoRil(IdStaz) = CSng(Val(StrEstr(index).Replace("VA", "")) * 200 / PI)
                                             Case Is = "SD"
-                                                LibStaz(IndiceStaz).DistPtoRil(IdStaz) = Val(StrEstr(index).Replace("SD", ""))
+                                                Libretto.LibStaz(IndiceStaz).DistPtoRil(IdStaz) = Val(StrEstr(index).Replace("SD", ""))
                                             Case Is = "TH"
-                                                LibStaz(IndiceStaz).HPrPtoRil(IdStaz) = Val(StrEstr(index).Replace("TH", ""))
+                                                Libretto.LibStaz(IndiceStaz).HPrPtoRil(IdStaz) = Val(StrEstr(index).Replace("TH", ""))
                                             Case Is = "NT"
                                                 If StrEstr(index) = "NT" Then StrEstr(index) = "Nessuna" Else StrEstr(index) = StrEstr(index).Replace("NT", "")
-                                                LibStaz(IndiceStaz).DescrPtoRil(IdStaz) = StrEstr(index)
+                                                Libretto.LibStaz(IndiceStaz).DescrPtoRil(IdStaz) = StrEstr(index)
                                             Case Is = "CD"
                                                 If StrEstr(index) = "CD" Then StrEstr(index) = "NN" Else StrEstr(index) = StrEstr(index).Replace("CD", "")
-                                                LibStaz(IndiceStaz).CodePtoRil(IdStaz) = StrEstr(index)
+                                                Libretto.LibStaz(IndiceStaz).CodePtoRil(IdStaz) = StrEstr(index)
                                         End Select
                                     End If
                                 Next index
@@ -1016,71 +1016,71 @@ Partial Public Class FrmXPad
 
 
                             indiceBaseline += 1
-                            ReDim Preserve LibAllin(indiceBaseline)
-                            LibAllin(indiceBaseline).PtoStart = s1fs
-                            LibAllin(indiceBaseline).PtoEnd = d2fs
+                            ReDim Preserve Libretto.LibAllin(indiceBaseline)
+                            Libretto.LibAllin(indiceBaseline).PtoStart = s1fs
+                            Libretto.LibAllin(indiceBaseline).PtoEnd = d2fs
                             ' RH Y sets AngCorr to 50 and N sets it to -50. Without RH the value
                             ' comes from AngCorrInterXpad.
                             If tipo = 0 Then
-                                LibAllin(indiceBaseline).AngCorr = AngCorrInterXpad(s1fs, d2fs, d1fs, CalcoloGPS)
+                                Libretto.LibAllin(indiceBaseline).AngCorr = AngCorrInterXpad(s1fs, d2fs, d1fs, CalcoloGPS)
                             ElseIf tipo = 1 Then
-                                LibAllin(indiceBaseline).AngCorr = 50
+                                Libretto.LibAllin(indiceBaseline).AngCorr = 50
                             ElseIf tipo = 2 Then
-                                LibAllin(indiceBaseline).AngCorr = -50
+                                Libretto.LibAllin(indiceBaseline).AngCorr = -50
                             End If
-                            LibAllin(indiceBaseline).DescrAllin = "*S* Intersezione"
+                            Libretto.LibAllin(indiceBaseline).DescrAllin = "*S* Intersezione"
 
                             IdAllin = 1
-                            ReDim Preserve LibAllin(indiceBaseline).NomePtoRil(IdAllin)
-                            ReDim Preserve LibAllin(indiceBaseline).Distanza(IdAllin)
-                            ReDim Preserve LibAllin(indiceBaseline).Squadro(IdAllin)
-                            ReDim Preserve LibAllin(indiceBaseline).DescrPtoRil(IdAllin)
-                            ReDim Preserve LibAllin(indiceBaseline).CodePtoRil(IdAllin)
-                            LibAllin(indiceBaseline).NomePtoRil(IdAllin) = d1fs
-                            LibAllin(indiceBaseline).Distanza(IdAllin) = v1fs
-                            LibAllin(indiceBaseline).Squadro(IdAllin) = 0
-                            LibAllin(indiceBaseline).DescrPtoRil(IdAllin) = p1fs
-                            LibAllin(indiceBaseline).CodePtoRil(IdAllin) = p1cc
+                            ReDim Preserve Libretto.LibAllin(indiceBaseline).NomePtoRil(IdAllin)
+                            ReDim Preserve Libretto.LibAllin(indiceBaseline).Distanza(IdAllin)
+                            ReDim Preserve Libretto.LibAllin(indiceBaseline).Squadro(IdAllin)
+                            ReDim Preserve Libretto.LibAllin(indiceBaseline).DescrPtoRil(IdAllin)
+                            ReDim Preserve Libretto.LibAllin(indiceBaseline).CodePtoRil(IdAllin)
+                            Libretto.LibAllin(indiceBaseline).NomePtoRil(IdAllin) = d1fs
+                            Libretto.LibAllin(indiceBaseline).Distanza(IdAllin) = v1fs
+                            Libretto.LibAllin(indiceBaseline).Squadro(IdAllin) = 0
+                            Libretto.LibAllin(indiceBaseline).DescrPtoRil(IdAllin) = p1fs
+                            Libretto.LibAllin(indiceBaseline).CodePtoRil(IdAllin) = p1cc
 
                             ' A second alignment pairs R2 with the point and carries D2.
                             indiceBaseline += 1
-                            ReDim Preserve LibAllin(indiceBaseline)
-                            LibAllin(indiceBaseline).PtoStart = d2fs
-                            LibAllin(indiceBaseline).PtoEnd = d1fs
-                            LibAllin(indiceBaseline).AngCorr = 0
-                            LibAllin(indiceBaseline).DescrAllin = "*S* Intersezione"
+                            ReDim Preserve Libretto.LibAllin(indiceBaseline)
+                            Libretto.LibAllin(indiceBaseline).PtoStart = d2fs
+                            Libretto.LibAllin(indiceBaseline).PtoEnd = d1fs
+                            Libretto.LibAllin(indiceBaseline).AngCorr = 0
+                            Libretto.LibAllin(indiceBaseline).DescrAllin = "*S* Intersezione"
 
                             IdAllin = IdAllin + 1
-                            ReDim Preserve LibAllin(indiceBaseline).NomePtoRil(IdAllin)
-                            ReDim Preserve LibAllin(indiceBaseline).Distanza(IdAllin)
-                            ReDim Preserve LibAllin(indiceBaseline).Squadro(IdAllin)
-                            ReDim Preserve LibAllin(indiceBaseline).DescrPtoRil(IdAllin)
-                            ReDim Preserve LibAllin(indiceBaseline).CodePtoRil(IdAllin)
-                            LibAllin(indiceBaseline).NomePtoRil(IdAllin) = d1fs
-                            LibAllin(indiceBaseline).Distanza(IdAllin) = v2fs
-                            LibAllin(indiceBaseline).Squadro(IdAllin) = 0
-                            LibAllin(indiceBaseline).DescrPtoRil(IdAllin) = p1fs
-                            LibAllin(indiceBaseline).CodePtoRil(IdAllin) = p1cc
+                            ReDim Preserve Libretto.LibAllin(indiceBaseline).NomePtoRil(IdAllin)
+                            ReDim Preserve Libretto.LibAllin(indiceBaseline).Distanza(IdAllin)
+                            ReDim Preserve Libretto.LibAllin(indiceBaseline).Squadro(IdAllin)
+                            ReDim Preserve Libretto.LibAllin(indiceBaseline).DescrPtoRil(IdAllin)
+                            ReDim Preserve Libretto.LibAllin(indiceBaseline).CodePtoRil(IdAllin)
+                            Libretto.LibAllin(indiceBaseline).NomePtoRil(IdAllin) = d1fs
+                            Libretto.LibAllin(indiceBaseline).Distanza(IdAllin) = v2fs
+                            Libretto.LibAllin(indiceBaseline).Squadro(IdAllin) = 0
+                            Libretto.LibAllin(indiceBaseline).DescrPtoRil(IdAllin) = p1fs
+                            Libretto.LibAllin(indiceBaseline).CodePtoRil(IdAllin) = p1cc
 
                             ' A height difference becomes a levelling reading with its sign
                             ' inverted, so V1 1.250 gives -1.250 from R1 to PT. A difference of
                             ' exactly 0 is not recorded.
                             If Not dz1fs = 0 Then
                                 indiceLivell += 1
-                                ReDim Preserve LibLivell(indiceLivell)
-                                LibLivell(indiceLivell).NomePtoStaz = s1fs
-                                LibLivell(indiceLivell).HLivello = 0
-                                LibLivell(indiceLivell).NomePtoOss = d1fs
-                                LibLivell(indiceLivell).Lettura = -dz1fs
+                                ReDim Preserve Libretto.LibLivell(indiceLivell)
+                                Libretto.LibLivell(indiceLivell).NomePtoStaz = s1fs
+                                Libretto.LibLivell(indiceLivell).HLivello = 0
+                                Libretto.LibLivell(indiceLivell).NomePtoOss = d1fs
+                                Libretto.LibLivell(indiceLivell).Lettura = -dz1fs
                             End If
 
                             If Not dz2fs = 0 Then
                                 indiceLivell += 1
-                                ReDim Preserve LibLivell(indiceLivell)
-                                LibLivell(indiceLivell).NomePtoStaz = d2fs
-                                LibLivell(indiceLivell).HLivello = 0
-                                LibLivell(indiceLivell).NomePtoOss = d1fs
-                                LibLivell(indiceLivell).Lettura = -dz2fs
+                                ReDim Preserve Libretto.LibLivell(indiceLivell)
+                                Libretto.LibLivell(indiceLivell).NomePtoStaz = d2fs
+                                Libretto.LibLivell(indiceLivell).HLivello = 0
+                                Libretto.LibLivell(indiceLivell).NomePtoOss = d1fs
+                                Libretto.LibLivell(indiceLivell).Lettura = -dz2fs
                             End If
 
                         Case "GPO"
@@ -1097,50 +1097,50 @@ Partial Public Class FrmXPad
                             StrEstr(10) = StrEstr(10).Replace("HD", "")
 
                             indiceBaseline += 1
-                            ReDim Preserve LibAllin(indiceBaseline)
+                            ReDim Preserve Libretto.LibAllin(indiceBaseline)
                             ' RP N keeps R1 to R2, and any other value reverses the alignment. DS
                             ' is the distance along it and OF the offset: R1A, R2B, RPN, DS12.5,
                             ' OF-3.2 give alignment A to B with the point 12.5 along and offset
                             ' -3.2.
                             If StrEstr(7) = "N" Then
-                                LibAllin(indiceBaseline).PtoStart = StrEstr(5)
-                                LibAllin(indiceBaseline).PtoEnd = StrEstr(6)
-                                LibAllin(indiceBaseline).AngCorr = 0
-                                LibAllin(indiceBaseline).DescrAllin = "*S* Allin offset"
+                                Libretto.LibAllin(indiceBaseline).PtoStart = StrEstr(5)
+                                Libretto.LibAllin(indiceBaseline).PtoEnd = StrEstr(6)
+                                Libretto.LibAllin(indiceBaseline).AngCorr = 0
+                                Libretto.LibAllin(indiceBaseline).DescrAllin = "*S* Allin offset"
                             Else
-                                LibAllin(indiceBaseline).PtoStart = StrEstr(6)
-                                LibAllin(indiceBaseline).PtoEnd = StrEstr(5)
-                                LibAllin(indiceBaseline).AngCorr = 0
-                                LibAllin(indiceBaseline).DescrAllin = "*S* Allin offset"
+                                Libretto.LibAllin(indiceBaseline).PtoStart = StrEstr(6)
+                                Libretto.LibAllin(indiceBaseline).PtoEnd = StrEstr(5)
+                                Libretto.LibAllin(indiceBaseline).AngCorr = 0
+                                Libretto.LibAllin(indiceBaseline).DescrAllin = "*S* Allin offset"
                             End If
 
                             IdAllin = 1
-                            ReDim Preserve LibAllin(indiceBaseline).NomePtoRil(IdAllin)
-                            ReDim Preserve LibAllin(indiceBaseline).Distanza(IdAllin)
-                            ReDim Preserve LibAllin(indiceBaseline).Squadro(IdAllin)
-                            ReDim Preserve LibAllin(indiceBaseline).DescrPtoRil(IdAllin)
-                            ReDim Preserve LibAllin(indiceBaseline).CodePtoRil(IdAllin)
-                            LibAllin(indiceBaseline).NomePtoRil(IdAllin) = StrEstr(3)
-                            LibAllin(indiceBaseline).Distanza(IdAllin) = Val(StrEstr(8))
-                            LibAllin(indiceBaseline).Squadro(IdAllin) = Val(StrEstr(9))
-                            LibAllin(indiceBaseline).DescrPtoRil(IdAllin) = StrEstr(11)
-                            LibAllin(indiceBaseline).CodePtoRil(IdAllin) = StrEstr(4)
+                            ReDim Preserve Libretto.LibAllin(indiceBaseline).NomePtoRil(IdAllin)
+                            ReDim Preserve Libretto.LibAllin(indiceBaseline).Distanza(IdAllin)
+                            ReDim Preserve Libretto.LibAllin(indiceBaseline).Squadro(IdAllin)
+                            ReDim Preserve Libretto.LibAllin(indiceBaseline).DescrPtoRil(IdAllin)
+                            ReDim Preserve Libretto.LibAllin(indiceBaseline).CodePtoRil(IdAllin)
+                            Libretto.LibAllin(indiceBaseline).NomePtoRil(IdAllin) = StrEstr(3)
+                            Libretto.LibAllin(indiceBaseline).Distanza(IdAllin) = Val(StrEstr(8))
+                            Libretto.LibAllin(indiceBaseline).Squadro(IdAllin) = Val(StrEstr(9))
+                            Libretto.LibAllin(indiceBaseline).DescrPtoRil(IdAllin) = StrEstr(11)
+                            Libretto.LibAllin(indiceBaseline).CodePtoRil(IdAllin) = StrEstr(4)
 
                             ' HD becomes a levelling reading from the alignment start with its
                             ' sign inverted. Only empty text is skipped, so HD0 is still recorded.
                             If Not Trim(StrEstr(10)) = "" Then
                                 indiceLivell += 1
-                                ReDim Preserve LibLivell(indiceLivell)
+                                ReDim Preserve Libretto.LibLivell(indiceLivell)
                                 If StrEstr(7) = "N" Then
-                                    LibLivell(indiceLivell).NomePtoStaz = StrEstr(5)
-                                    LibLivell(indiceLivell).HLivello = 0
-                                    LibLivell(indiceLivell).NomePtoOss = StrEstr(3)
-                                    LibLivell(indiceLivell).Lettura = -Val(StrEstr(10))
+                                    Libretto.LibLivell(indiceLivell).NomePtoStaz = StrEstr(5)
+                                    Libretto.LibLivell(indiceLivell).HLivello = 0
+                                    Libretto.LibLivell(indiceLivell).NomePtoOss = StrEstr(3)
+                                    Libretto.LibLivell(indiceLivell).Lettura = -Val(StrEstr(10))
                                 Else
-                                    LibLivell(indiceLivell).NomePtoStaz = StrEstr(6)
-                                    LibLivell(indiceLivell).HLivello = 0
-                                    LibLivell(indiceLivell).NomePtoOss = StrEstr(3)
-                                    LibLivell(indiceLivell).Lettura = -Val(StrEstr(10))
+                                    Libretto.LibLivell(indiceLivell).NomePtoStaz = StrEstr(6)
+                                    Libretto.LibLivell(indiceLivell).HLivello = 0
+                                    Libretto.LibLivell(indiceLivell).NomePtoOss = StrEstr(3)
+                                    Libretto.LibLivell(indiceLivell).Lettura = -Val(StrEstr(10))
                                 End If
                             End If
 
@@ -1336,75 +1336,75 @@ Partial Public Class FrmXPad
         If OpSistRif.Checked Then
             Select Case TipoSistema
                 Case 1
-                    TipoTrasfGPS = 0
+                    Libretto.TipoTrasfGPS = 0
                     ' When TipoSistema is 1, the reference name is looked up first among the GPS
                     ' rover points and then in LibLatLong, and every match gets the [VRS] tag.
                     ' Exit For leaves only the inner loop, so matching names under other bases are
                     ' tagged as well.
-                    For index = 1 To LibGPS.GetUpperBound(0)
-                        For indicePto As Integer = 1 To LibGPS(index).NomePtoRil.GetUpperBound(0)
-                            If LibGPS(index).NomePtoRil(indicePto) = idRiferimentoPresenteGPS Then
-                                LibGPS(index).DescrPtoRil(indicePto) = LibGPS(index).DescrPtoRil(indicePto) & "[VRS]"
-                                TipoTrasfGPS = 1
+                    For index = 1 To Libretto.LibGPS.GetUpperBound(0)
+                        For indicePto As Integer = 1 To Libretto.LibGPS(index).NomePtoRil.GetUpperBound(0)
+                            If Libretto.LibGPS(index).NomePtoRil(indicePto) = idRiferimentoPresenteGPS Then
+                                Libretto.LibGPS(index).DescrPtoRil(indicePto) = Libretto.LibGPS(index).DescrPtoRil(indicePto) & "[VRS]"
+                                Libretto.TipoTrasfGPS = 1
                                 Exit For
                             End If
                         Next indicePto
                     Next index
-                    If TipoTrasfGPS = 0 Then
-                        For index = 1 To LibLatLong.GetUpperBound(0)
-                            If LibLatLong(index).NomePtoRil = idRiferimentoPresenteGPS Then
-                                LibLatLong(index).DescrPtoRil = LibLatLong(index).DescrPtoRil & "[VRS]"
-                                TipoTrasfGPS = 1
+                    If Libretto.TipoTrasfGPS = 0 Then
+                        For index = 1 To Libretto.LibLatLong.GetUpperBound(0)
+                            If Libretto.LibLatLong(index).NomePtoRil = idRiferimentoPresenteGPS Then
+                                Libretto.LibLatLong(index).DescrPtoRil = Libretto.LibLatLong(index).DescrPtoRil & "[VRS]"
+                                Libretto.TipoTrasfGPS = 1
                                 Exit For
                             End If
                         Next index
                     End If
                     ' If the name is found nowhere, an origin point is added from the L1P or LMP
                     ' position.
-                    If TipoTrasfGPS = 0 Then
+                    If Libretto.TipoTrasfGPS = 0 Then
                         IndiceRif += 1
-                        ReDim Preserve LibLatLong(IndiceRif)
-                        LibLatLong(IndiceRif).NomePtoRil = idRiferimentoPresenteGPS
-                        LibLatLong(IndiceRif).DescrPtoRil = "Origine sistema[VRS]"
-                        LibLatLong(IndiceRif).CodePtoRil = "VRS"
-                        LibLatLong(IndiceRif).HAnt = 0
-                        LibLatLong(IndiceRif).LatPtoRil = LatPtoRil
-                        LibLatLong(IndiceRif).LongPtoRil = LongPtoRil
-                        LibLatLong(IndiceRif).HEllPtoRil = HEllPtoRil
-                        LibLatLong(IndiceRif).Matrice = "0,0,0,0,0,0"
-                        TipoTrasfGPS = 1
+                        ReDim Preserve Libretto.LibLatLong(IndiceRif)
+                        Libretto.LibLatLong(IndiceRif).NomePtoRil = idRiferimentoPresenteGPS
+                        Libretto.LibLatLong(IndiceRif).DescrPtoRil = "Origine sistema[VRS]"
+                        Libretto.LibLatLong(IndiceRif).CodePtoRil = "VRS"
+                        Libretto.LibLatLong(IndiceRif).HAnt = 0
+                        Libretto.LibLatLong(IndiceRif).LatPtoRil = LatPtoRil
+                        Libretto.LibLatLong(IndiceRif).LongPtoRil = LongPtoRil
+                        Libretto.LibLatLong(IndiceRif).HEllPtoRil = HEllPtoRil
+                        Libretto.LibLatLong(IndiceRif).Matrice = "0,0,0,0,0,0"
+                        Libretto.TipoTrasfGPS = 1
                     End If
                     ' Param1 to Param3 take the reference latitude, longitude and ellipsoid
                     ' height.
-                    Param1 = LatPtoRil
-                    Param2 = LongPtoRil
-                    Param3 = HEllPtoRil
-                    Param4 = 1
-                    FusoUTM = 0
-                    RifGPS = 0
+                    Libretto.Param1 = LatPtoRil
+                    Libretto.Param2 = LongPtoRil
+                    Libretto.Param3 = HEllPtoRil
+                    Libretto.Param4 = 1
+                    Libretto.FusoUTM = 0
+                    Libretto.RifGPS = 0
                 Case 2
                     ' The UTM and TM zones use transformation type 2 with RifGPS set to 1. The
                     ' Gauss-Boaga fuses below use type 3.
-                    TipoTrasfGPS = 2
-                    RifGPS = 1
+                    Libretto.TipoTrasfGPS = 2
+                    Libretto.RifGPS = 1
                 Case 3
-                    TipoTrasfGPS = 3
-                    RifGPS = 0
+                    Libretto.TipoTrasfGPS = 3
+                    Libretto.RifGPS = 0
                 Case Else
-                    TipoTrasfGPS = 0
+                    Libretto.TipoTrasfGPS = 0
             End Select
             ' Only a geoid height type (4) is passed on, and every other value becomes 0.
             Select Case TipoAlti
                 Case 1
-                    TipoAltiGPS = 0
+                    Libretto.TipoAltiGPS = 0
                 Case 4
-                    TipoAltiGPS = 4
+                    Libretto.TipoAltiGPS = 4
                 Case Else
-                    TipoAltiGPS = 0
+                    Libretto.TipoAltiGPS = 0
             End Select
         Else
             ' Without OpSistRif no transformation is set, whatever LOC and LCS contained.
-            TipoTrasfGPS = 0
+            Libretto.TipoTrasfGPS = 0
         End If
 
         Rdr.Close()
@@ -1413,7 +1413,7 @@ Partial Public Class FrmXPad
         'Nessun punto importato
         If Not OpPuntiXPad.Checked Then
             IdCoor = 0
-            ReDim LibXYZ(0)
+            ReDim Libretto.LibXYZ(0)
         End If
 
         ' The import fails only when no station, base, alignment, geographic point or grid point

@@ -266,7 +266,7 @@ Partial Public Class ThImport
                     ErroreScarico() : Exit Sub
                 End If
 
-            Case "Promark3 GPS (Veronesi)"
+            Case "Promark3 GPS (Fabbrini)"
                 If Not Importa_Promark3(FileStrum) Then
                     ErroreScarico() : Exit Sub
                 End If

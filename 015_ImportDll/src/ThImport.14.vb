@@ -55,7 +55,7 @@ Partial Public Class ThImport
         Dim errore As Boolean
 
 
-        Dim CalcGps As New ThImport.CalcGPS
+        Dim CalcGps As New CalcGPS
 
         'Azzeramento variabili
         NumStaz = 0

@@ -36,16 +36,16 @@ Partial Public Class ThImport
         xInq = 0
         ' Each table restarts with only element 0. Counters begin at 0 and are increased before
         ' use, so real entries run from index 1.
-        ReDim LibStaz(0)
-        ReDim LibGPS(0)
-        ReDim LibAllin(0)
-        ReDim LibLatLong(0)
-        ReDim LibLivell(0)
-        ReDim LibXYZ(0)
-        ReDim Inquadramenti(0)
+        ReDim Libretto.LibStaz(0)
+        ReDim Libretto.LibGPS(0)
+        ReDim Libretto.LibAllin(0)
+        ReDim Libretto.LibLatLong(0)
+        ReDim Libretto.LibLivell(0)
+        ReDim Libretto.LibXYZ(0)
+        ReDim Libretto.Inquadramenti(0)
         Dim idMsg As Short = 0
         TitLav = "Trimble formato dc"
-        DataOra = Format(Now, "dd/MM/yyyy HH:mm")
+        Libretto.DataOra = Format(Now, "dd/MM/yyyy HH:mm")
 
 
         Dim objReader As New System.IO.StreamReader(FileStrum, GetFileEncoding(FileStrum))
@@ -77,24 +77,24 @@ Partial Public Class ThImport
                             If OpAgg2.Checked = True Then
 
                                 xXYZ = xXYZ + 1
-                                ReDim Preserve LibXYZ(xXYZ)
+                                ReDim Preserve Libretto.LibXYZ(xXYZ)
                                 ' The field at column 37 goes to x and the field at column 21 to
                                 ' y. The code uses the same 16-character field for both
                                 ' description and code, the code being in upper case.
-                                LibXYZ(xXYZ).PosPtoRil.x = Val(Trim(Mid(riga, 37, 16)))
-                                LibXYZ(xXYZ).PosPtoRil.y = Val(Trim(Mid(riga, 21, 16)))
-                                LibXYZ(xXYZ).PosPtoRil.z = Val(Trim(Mid(riga, 53, 16)))
-                                LibXYZ(xXYZ).NomePtoRil = Trim(Mid(riga, 5, 16))
-                                LibXYZ(xXYZ).DescrPtoRil = Trim(Mid(riga, 69, 16))
-                                LibXYZ(xXYZ).CodePtoRil = Trim(Mid(riga, 69, 16)).ToUpper
+                                Libretto.LibXYZ(xXYZ).PosPtoRil.x = Val(Trim(Mid(riga, 37, 16)))
+                                Libretto.LibXYZ(xXYZ).PosPtoRil.y = Val(Trim(Mid(riga, 21, 16)))
+                                Libretto.LibXYZ(xXYZ).PosPtoRil.z = Val(Trim(Mid(riga, 53, 16)))
+                                Libretto.LibXYZ(xXYZ).NomePtoRil = Trim(Mid(riga, 5, 16))
+                                Libretto.LibXYZ(xXYZ).DescrPtoRil = Trim(Mid(riga, 69, 16))
+                                Libretto.LibXYZ(xXYZ).CodePtoRil = Trim(Mid(riga, 69, 16)).ToUpper
 
                             End If
 
                         Case "E0"
                             x = x + 1
                             y = 0
-                            ReDim Preserve LibStaz(x)
-                            ReDim Preserve LibStaz(x).NomePtoRil(y)
+                            ReDim Preserve Libretto.LibStaz(x)
+                            ReDim Preserve Libretto.LibStaz(x).NomePtoRil(y)
                             campo = Trim(Mid(riga, 5, 16))
                             ' Val reads the leading number and Str drops leading zeros, so "007"
                             ' becomes "7" and "12A" becomes "12". Names with no leading number, or
@@ -106,19 +106,19 @@ Partial Public Class ThImport
                             Else
                                 campo = Trim(Str(ris))
                             End If
-                            LibStaz(x).NomeStaz = campo
-                            LibStaz(x).DescrStaz = "Stazione"
+                            Libretto.LibStaz(x).NomeStaz = campo
+                            Libretto.LibStaz(x).DescrStaz = "Stazione"
                             campo = Mid(riga, 21, 16)
 
                             ' A blank height field counts as 0.
                             If Trim(campo) = "" Then campo = "0.00"
-                            LibStaz(x).HStaz = Val(campo)
+                            Libretto.LibStaz(x).HStaz = Val(campo)
 
                         Case "02"
                             x = x + 1
                             y = 0
-                            ReDim Preserve LibStaz(x)
-                            ReDim Preserve LibStaz(x).NomePtoRil(y)
+                            ReDim Preserve Libretto.LibStaz(x)
+                            ReDim Preserve Libretto.LibStaz(x).NomePtoRil(y)
                             campo = Trim(Mid(riga, 5, 16))
                             ris = Val(campo)
                             If ris = 0 Then
@@ -126,16 +126,16 @@ Partial Public Class ThImport
                             Else
                                 campo = Trim(Str(ris))
                             End If
-                            LibStaz(x).NomeStaz = campo
+                            Libretto.LibStaz(x).NomeStaz = campo
                             ' Unlike E0, this station record has its description at column 85 and
                             ' its height at column 69.
                             campo = Mid(riga, 85, 16).Trim
                             If campo = "" Then campo = "Stazione"
-                            LibStaz(x).DescrStaz = campo
+                            Libretto.LibStaz(x).DescrStaz = campo
                             campo = Mid(riga, 69, 16)
 
                             If Trim(campo) = "" Then campo = "0.00"
-                            LibStaz(x).HStaz = Val(campo)
+                            Libretto.LibStaz(x).HStaz = Val(campo)
 
                         Case "77"
 
@@ -156,13 +156,13 @@ Partial Public Class ThImport
                             ' the same observation.
                             If x > 0 Then
                                 y = y + 1
-                                ReDim Preserve LibStaz(x).NomePtoRil(y)
-                                ReDim Preserve LibStaz(x).AzimPtoRil(y)
-                                ReDim Preserve LibStaz(x).ZenPtoRil(y)
-                                ReDim Preserve LibStaz(x).HPrPtoRil(y)
-                                ReDim Preserve LibStaz(x).DistPtoRil(y)
-                                ReDim Preserve LibStaz(x).DescrPtoRil(y)
-                                ReDim Preserve LibStaz(x).CodePtoRil(y)
+                                ReDim Preserve Libretto.LibStaz(x).NomePtoRil(y)
+                                ReDim Preserve Libretto.LibStaz(x).AzimPtoRil(y)
+                                ReDim Preserve Libretto.LibStaz(x).ZenPtoRil(y)
+                                ReDim Preserve Libretto.LibStaz(x).HPrPtoRil(y)
+                                ReDim Preserve Libretto.LibStaz(x).DistPtoRil(y)
+                                ReDim Preserve Libretto.LibStaz(x).DescrPtoRil(y)
+                                ReDim Preserve Libretto.LibStaz(x).CodePtoRil(y)
                                 campo = Trim(Mid(riga, 21, 16))
                                 ris = Val(campo)
                                 If ris = 0 Then
@@ -170,41 +170,41 @@ Partial Public Class ThImport
                                 Else
                                     campo = Trim(Str(ris))
                                 End If
-                                LibStaz(x).NomePtoRil(y) = campo
+                                Libretto.LibStaz(x).NomePtoRil(y) = campo
                                 campo = Mid(riga, 37, 16)
                                 ' The prism constant from the last 77 record is added to every
                                 ' slope distance. For example, a reading of 100.000 with a
                                 ' constant of -30 gives 99.970.
-                                LibStaz(x).DistPtoRil(y) = Val(campo) + costPrisma
+                                Libretto.LibStaz(x).DistPtoRil(y) = Val(campo) + costPrisma
                                 campo = Mid(riga, 53, 16)
-                                LibStaz(x).ZenPtoRil(y) = Val(campo)
+                                Libretto.LibStaz(x).ZenPtoRil(y) = Val(campo)
                                 ' The angle is converted in place according to the code type from
                                 ' the header record.
-                                TrasformaAngoloCent(LibStaz(x).ZenPtoRil(y), TipoCodice)
+                                TrasformaAngoloCent(Libretto.LibStaz(x).ZenPtoRil(y), TipoCodice)
                                 campo = Mid(riga, 69, 16)
-                                LibStaz(x).AzimPtoRil(y) = Val(campo)
-                                TrasformaAngoloCent(LibStaz(x).AzimPtoRil(y), TipoCodice)
+                                Libretto.LibStaz(x).AzimPtoRil(y) = Val(campo)
+                                TrasformaAngoloCent(Libretto.LibStaz(x).AzimPtoRil(y), TipoCodice)
                                 campo = Mid(riga, 85, 16)
                                 campo = Trim(campo)
                                 ' A blank description becomes "nn" and its code "NN", so no
                                 ' observation is left without a code.
                                 If campo = "" Then campo = "nn"
-                                LibStaz(x).DescrPtoRil(y) = campo
-                                LibStaz(x).CodePtoRil(y) = campo.ToUpper
-                                LibStaz(x).HPrPtoRil(y) = hPrisma
+                                Libretto.LibStaz(x).DescrPtoRil(y) = campo
+                                Libretto.LibStaz(x).CodePtoRil(y) = campo.ToUpper
+                                Libretto.LibStaz(x).HPrPtoRil(y) = hPrisma
                             End If
 
                         Case "79"
 
                             If x > 0 Then
                                 y = y + 1
-                                ReDim Preserve LibStaz(x).NomePtoRil(y)
-                                ReDim Preserve LibStaz(x).AzimPtoRil(y)
-                                ReDim Preserve LibStaz(x).ZenPtoRil(y)
-                                ReDim Preserve LibStaz(x).HPrPtoRil(y)
-                                ReDim Preserve LibStaz(x).DistPtoRil(y)
-                                ReDim Preserve LibStaz(x).DescrPtoRil(y)
-                                ReDim Preserve LibStaz(x).CodePtoRil(y)
+                                ReDim Preserve Libretto.LibStaz(x).NomePtoRil(y)
+                                ReDim Preserve Libretto.LibStaz(x).AzimPtoRil(y)
+                                ReDim Preserve Libretto.LibStaz(x).ZenPtoRil(y)
+                                ReDim Preserve Libretto.LibStaz(x).HPrPtoRil(y)
+                                ReDim Preserve Libretto.LibStaz(x).DistPtoRil(y)
+                                ReDim Preserve Libretto.LibStaz(x).DescrPtoRil(y)
+                                ReDim Preserve Libretto.LibStaz(x).CodePtoRil(y)
                                 campo = Trim(Mid(riga, 21, 16))
                                 ris = Val(campo)
                                 If ris = 0 Then
@@ -212,21 +212,21 @@ Partial Public Class ThImport
                                 Else
                                     campo = Trim(Str(ris))
                                 End If
-                                LibStaz(x).NomePtoRil(y) = campo
+                                Libretto.LibStaz(x).NomePtoRil(y) = campo
                                 campo = Mid(riga, 37, 16)
-                                LibStaz(x).DistPtoRil(y) = Val(campo) + costPrisma
+                                Libretto.LibStaz(x).DistPtoRil(y) = Val(campo) + costPrisma
                                 campo = Mid(riga, 53, 16)
-                                LibStaz(x).ZenPtoRil(y) = Val(campo)
-                                TrasformaAngoloCent(LibStaz(x).ZenPtoRil(y), TipoCodice)
+                                Libretto.LibStaz(x).ZenPtoRil(y) = Val(campo)
+                                TrasformaAngoloCent(Libretto.LibStaz(x).ZenPtoRil(y), TipoCodice)
                                 campo = Mid(riga, 69, 16)
-                                LibStaz(x).AzimPtoRil(y) = Val(campo)
-                                TrasformaAngoloCent(LibStaz(x).AzimPtoRil(y), TipoCodice)
+                                Libretto.LibStaz(x).AzimPtoRil(y) = Val(campo)
+                                TrasformaAngoloCent(Libretto.LibStaz(x).AzimPtoRil(y), TipoCodice)
                                 campo = Mid(riga, 85, 16)
                                 campo = Trim(campo)
                                 If campo = "" Then campo = "nn"
-                                LibStaz(x).DescrPtoRil(y) = campo
-                                LibStaz(x).CodePtoRil(y) = campo.ToUpper
-                                LibStaz(x).HPrPtoRil(y) = hPrisma
+                                Libretto.LibStaz(x).DescrPtoRil(y) = campo
+                                Libretto.LibStaz(x).CodePtoRil(y) = campo.ToUpper
+                                Libretto.LibStaz(x).HPrPtoRil(y) = hPrisma
                             End If
 
 
@@ -239,44 +239,44 @@ Partial Public Class ThImport
                         Case "66"
 
                             xLatLong = xLatLong + 1
-                            ReDim Preserve LibLatLong(xLatLong)
-                            LibLatLong(xLatLong).NomePtoRil = Trim(Mid(riga, 5, 16))
-                            LibLatLong(xLatLong).LatPtoRil = Val(Mid(riga, 21, 16))
-                            LibLatLong(xLatLong).LongPtoRil = Val(Mid(riga, 37, 16))
-                            LibLatLong(xLatLong).HEllPtoRil = Val(Mid(riga, 53, 16))
-                            LibLatLong(xLatLong).HAnt = hant + hant2
-                            LibLatLong(xLatLong).DescrPtoRil = Trim(Mid(riga, 69, 16))
-                            LibLatLong(xLatLong).CodePtoRil = Trim(Mid(riga, 69, 16)).ToUpper
-                            LibLatLong(xLatLong).PDop = 0
-                            LibLatLong(xLatLong).GDop = 0
-                            LibLatLong(xLatLong).HPrec = 0
-                            LibLatLong(xLatLong).VPrec = 0
-                            LibLatLong(xLatLong).Matrice = "0,0,0,0,0,0"
+                            ReDim Preserve Libretto.LibLatLong(xLatLong)
+                            Libretto.LibLatLong(xLatLong).NomePtoRil = Trim(Mid(riga, 5, 16))
+                            Libretto.LibLatLong(xLatLong).LatPtoRil = Val(Mid(riga, 21, 16))
+                            Libretto.LibLatLong(xLatLong).LongPtoRil = Val(Mid(riga, 37, 16))
+                            Libretto.LibLatLong(xLatLong).HEllPtoRil = Val(Mid(riga, 53, 16))
+                            Libretto.LibLatLong(xLatLong).HAnt = hant + hant2
+                            Libretto.LibLatLong(xLatLong).DescrPtoRil = Trim(Mid(riga, 69, 16))
+                            Libretto.LibLatLong(xLatLong).CodePtoRil = Trim(Mid(riga, 69, 16)).ToUpper
+                            Libretto.LibLatLong(xLatLong).PDop = 0
+                            Libretto.LibLatLong(xLatLong).GDop = 0
+                            Libretto.LibLatLong(xLatLong).HPrec = 0
+                            Libretto.LibLatLong(xLatLong).VPrec = 0
+                            Libretto.LibLatLong(xLatLong).Matrice = "0,0,0,0,0,0"
                             ' The file gives latitude and longitude in decimal degrees; they are
                             ' stored in radians, for example 45 becomes 0.7854.
-                            LibLatLong(xLatLong).LatPtoRil = LibLatLong(xLatLong).LatPtoRil * Math.PI / 180
-                            LibLatLong(xLatLong).LongPtoRil = LibLatLong(xLatLong).LongPtoRil * Math.PI / 180
+                            Libretto.LibLatLong(xLatLong).LatPtoRil = Libretto.LibLatLong(xLatLong).LatPtoRil * Math.PI / 180
+                            Libretto.LibLatLong(xLatLong).LongPtoRil = Libretto.LibLatLong(xLatLong).LongPtoRil * Math.PI / 180
 
                             ' The horizontal and vertical precisions are read only when the line
                             ' is long enough to hold them, and otherwise stay 0.
                             If riga.Length > 87 Then
-                                LibLatLong(xLatLong).HPrec = Val(Mid(riga, 87, 16))
-                                LibLatLong(xLatLong).VPrec = Val(Mid(riga, 103))
+                                Libretto.LibLatLong(xLatLong).HPrec = Val(Mid(riga, 87, 16))
+                                Libretto.LibLatLong(xLatLong).VPrec = Val(Mid(riga, 103))
                             End If
                             campo = Mid(riga, 85, 1)
                             ' Quality codes map 1→0, 2→1, 3→5, 4→4 and 8→2; any other code leaves
                             ' Qual unassigned. The same mapping is repeated for baselines.
                             Select Case campo
                                 Case "1"
-                                    LibLatLong(xLatLong).Qual = 0
+                                    Libretto.LibLatLong(xLatLong).Qual = 0
                                 Case "2"
-                                    LibLatLong(xLatLong).Qual = 1
+                                    Libretto.LibLatLong(xLatLong).Qual = 1
                                 Case "3"
-                                    LibLatLong(xLatLong).Qual = 5
+                                    Libretto.LibLatLong(xLatLong).Qual = 5
                                 Case "4"
-                                    LibLatLong(xLatLong).Qual = 4
+                                    Libretto.LibLatLong(xLatLong).Qual = 4
                                 Case "8"
-                                    LibLatLong(xLatLong).Qual = 2
+                                    Libretto.LibLatLong(xLatLong).Qual = 2
                             End Select
 
                             ' Set before the baseline branch, so a 66IX point that also becomes a
@@ -291,47 +291,47 @@ Partial Public Class ThImport
                                 If (xGps > 0) And (riga.Substring(2, 2) = "IX") Then
 
                                     xMis = xMis + 1
-                                    ReDim Preserve LibGPS(xGps).NomePtoRil(xMis)
-                                    ReDim Preserve LibGPS(xGps).BaselinePtoRil(xMis)
-                                    ReDim Preserve LibGPS(xGps).HAntenna(xMis)
-                                    ReDim Preserve LibGPS(xGps).CodePtoRil(xMis)
-                                    ReDim Preserve LibGPS(xGps).DescrPtoRil(xMis)
-                                    ReDim Preserve LibGPS(xGps).Matrice(xMis)
-                                    ReDim Preserve LibGPS(xGps).Pdop(xMis)
-                                    ReDim Preserve LibGPS(xGps).Gdop(xMis)
-                                    ReDim Preserve LibGPS(xGps).Hprec(xMis)
-                                    ReDim Preserve LibGPS(xGps).Vprec(xMis)
-                                    ReDim Preserve LibGPS(xGps).NSat(xMis)
-                                    ReDim Preserve LibGPS(xGps).Qual(xMis)
+                                    ReDim Preserve Libretto.LibGPS(xGps).NomePtoRil(xMis)
+                                    ReDim Preserve Libretto.LibGPS(xGps).BaselinePtoRil(xMis)
+                                    ReDim Preserve Libretto.LibGPS(xGps).HAntenna(xMis)
+                                    ReDim Preserve Libretto.LibGPS(xGps).CodePtoRil(xMis)
+                                    ReDim Preserve Libretto.LibGPS(xGps).DescrPtoRil(xMis)
+                                    ReDim Preserve Libretto.LibGPS(xGps).Matrice(xMis)
+                                    ReDim Preserve Libretto.LibGPS(xGps).Pdop(xMis)
+                                    ReDim Preserve Libretto.LibGPS(xGps).Gdop(xMis)
+                                    ReDim Preserve Libretto.LibGPS(xGps).Hprec(xMis)
+                                    ReDim Preserve Libretto.LibGPS(xGps).Vprec(xMis)
+                                    ReDim Preserve Libretto.LibGPS(xGps).NSat(xMis)
+                                    ReDim Preserve Libretto.LibGPS(xGps).Qual(xMis)
 
-                                    ReDim Preserve LibGPS(xGps).DataRil(xMis)
-                                    ReDim Preserve LibGPS(xGps).OraRil(xMis)
+                                    ReDim Preserve Libretto.LibGPS(xGps).DataRil(xMis)
+                                    ReDim Preserve Libretto.LibGPS(xGps).OraRil(xMis)
                                     campo = Trim(Mid(riga, 5, 16))
-                                    LibGPS(xGps).NomePtoRil(xMis) = LibLatLong(xLatLong).NomePtoRil
-                                    CalcolaGeocentrico.GeograficheToGeocentriche(LibLatLong(xLatLong).LatPtoRil, LibLatLong(xLatLong).LongPtoRil, LibLatLong(xLatLong).HEllPtoRil, 3, R1, r2, r3)
-                                    LibGPS(xGps).BaselinePtoRil(xMis).x = R1 - LibGPS(xGps).Geocentriche.x
-                                    LibGPS(xGps).BaselinePtoRil(xMis).y = r2 - LibGPS(xGps).Geocentriche.y
-                                    LibGPS(xGps).BaselinePtoRil(xMis).z = r3 - LibGPS(xGps).Geocentriche.z
-                                    LibGPS(xGps).HAntenna(xMis) = hant + hant2
-                                    LibGPS(xGps).DescrPtoRil(xMis) = LibLatLong(xLatLong).DescrPtoRil
-                                    LibGPS(xGps).CodePtoRil(xMis) = LibLatLong(xLatLong).CodePtoRil
-                                    LibGPS(xGps).Matrice(xMis) = "0,0,0,0,0,0"
-                                    LibGPS(xGps).Pdop(xMis) = 3
-                                    LibGPS(xGps).Gdop(xMis) = 3
-                                    LibGPS(xGps).Hprec(xMis) = LibLatLong(xLatLong).HPrec
-                                    LibGPS(xGps).Vprec(xMis) = LibLatLong(xLatLong).VPrec
+                                    Libretto.LibGPS(xGps).NomePtoRil(xMis) = Libretto.LibLatLong(xLatLong).NomePtoRil
+                                    CalcolaGeocentrico.GeograficheToGeocentriche(Libretto.LibLatLong(xLatLong).LatPtoRil, Libretto.LibLatLong(xLatLong).LongPtoRil, Libretto.LibLatLong(xLatLong).HEllPtoRil, 3, R1, r2, r3)
+                                    Libretto.LibGPS(xGps).BaselinePtoRil(xMis).x = R1 - Libretto.LibGPS(xGps).Geocentriche.x
+                                    Libretto.LibGPS(xGps).BaselinePtoRil(xMis).y = r2 - Libretto.LibGPS(xGps).Geocentriche.y
+                                    Libretto.LibGPS(xGps).BaselinePtoRil(xMis).z = r3 - Libretto.LibGPS(xGps).Geocentriche.z
+                                    Libretto.LibGPS(xGps).HAntenna(xMis) = hant + hant2
+                                    Libretto.LibGPS(xGps).DescrPtoRil(xMis) = Libretto.LibLatLong(xLatLong).DescrPtoRil
+                                    Libretto.LibGPS(xGps).CodePtoRil(xMis) = Libretto.LibLatLong(xLatLong).CodePtoRil
+                                    Libretto.LibGPS(xGps).Matrice(xMis) = "0,0,0,0,0,0"
+                                    Libretto.LibGPS(xGps).Pdop(xMis) = 3
+                                    Libretto.LibGPS(xGps).Gdop(xMis) = 3
+                                    Libretto.LibGPS(xGps).Hprec(xMis) = Libretto.LibLatLong(xLatLong).HPrec
+                                    Libretto.LibGPS(xGps).Vprec(xMis) = Libretto.LibLatLong(xLatLong).VPrec
                                     campo = Mid(riga, 85, 1)
                                     Select Case campo
                                         Case "1"
-                                            LibGPS(xGps).Qual(xMis) = 0
+                                            Libretto.LibGPS(xGps).Qual(xMis) = 0
                                         Case "2"
-                                            LibGPS(xGps).Qual(xMis) = 1
+                                            Libretto.LibGPS(xGps).Qual(xMis) = 1
                                         Case "3"
-                                            LibGPS(xGps).Qual(xMis) = 5
+                                            Libretto.LibGPS(xGps).Qual(xMis) = 5
                                         Case "4"
-                                            LibGPS(xGps).Qual(xMis) = 4
+                                            Libretto.LibGPS(xGps).Qual(xMis) = 4
                                         Case "8"
-                                            LibGPS(xGps).Qual(xMis) = 2
+                                            Libretto.LibGPS(xGps).Qual(xMis) = 2
                                     End Select
                                 End If
                             End If
@@ -346,17 +346,17 @@ Partial Public Class ThImport
                             xGps = idBaseGps(campo, xMis)
                             ' The base takes the antenna height from the latest 57 record, without
                             ' the E2 addition that rovers get.
-                            LibGPS(xGps).HBase = hant
+                            Libretto.LibGPS(xGps).HBase = hant
 
 
-                            Call CercaGeocentricheBase(campo, CalcolaGeocentrico, LibGPS(xGps).Geocentriche.x, LibGPS(xGps).Geocentriche.y, LibGPS(xGps).Geocentriche.z)
+                            Call CercaGeocentricheBase(campo, CalcolaGeocentrico, Libretto.LibGPS(xGps).Geocentriche.x, Libretto.LibGPS(xGps).Geocentriche.y, Libretto.LibGPS(xGps).Geocentriche.z)
 
                             ' Dates and times are the moment of import, not values read from the
                             ' file.
-                            LibGPS(xGps).DataInizio = Format(Now, "dd/MM/yyyy")
-                            LibGPS(xGps).DataFine = Format(Now, "dd/MM/yyyy")
-                            LibGPS(xGps).OraInizio = Format(Now, "HH:mm")
-                            LibGPS(xGps).OraFine = Format(Now, "HH:mm")
+                            Libretto.LibGPS(xGps).DataInizio = Format(Now, "dd/MM/yyyy")
+                            Libretto.LibGPS(xGps).DataFine = Format(Now, "dd/MM/yyyy")
+                            Libretto.LibGPS(xGps).OraInizio = Format(Now, "HH:mm")
+                            Libretto.LibGPS(xGps).OraFine = Format(Now, "HH:mm")
 
                         Case "57"
                             campo = Trim(Mid(riga, 5))
@@ -369,52 +369,52 @@ Partial Public Class ThImport
                             If xGps > 0 Then
 
                                 xMis = xMis + 1
-                                ReDim Preserve LibGPS(xGps).NomePtoRil(xMis)
-                                ReDim Preserve LibGPS(xGps).BaselinePtoRil(xMis)
-                                ReDim Preserve LibGPS(xGps).HAntenna(xMis)
-                                ReDim Preserve LibGPS(xGps).CodePtoRil(xMis)
-                                ReDim Preserve LibGPS(xGps).DescrPtoRil(xMis)
-                                ReDim Preserve LibGPS(xGps).Matrice(xMis)
-                                ReDim Preserve LibGPS(xGps).Pdop(xMis)
-                                ReDim Preserve LibGPS(xGps).Gdop(xMis)
-                                ReDim Preserve LibGPS(xGps).Hprec(xMis)
-                                ReDim Preserve LibGPS(xGps).Vprec(xMis)
-                                ReDim Preserve LibGPS(xGps).NSat(xMis)
-                                ReDim Preserve LibGPS(xGps).Qual(xMis)
-                                ReDim Preserve LibGPS(xGps).DataRil(xMis)
-                                ReDim Preserve LibGPS(xGps).OraRil(xMis)
+                                ReDim Preserve Libretto.LibGPS(xGps).NomePtoRil(xMis)
+                                ReDim Preserve Libretto.LibGPS(xGps).BaselinePtoRil(xMis)
+                                ReDim Preserve Libretto.LibGPS(xGps).HAntenna(xMis)
+                                ReDim Preserve Libretto.LibGPS(xGps).CodePtoRil(xMis)
+                                ReDim Preserve Libretto.LibGPS(xGps).DescrPtoRil(xMis)
+                                ReDim Preserve Libretto.LibGPS(xGps).Matrice(xMis)
+                                ReDim Preserve Libretto.LibGPS(xGps).Pdop(xMis)
+                                ReDim Preserve Libretto.LibGPS(xGps).Gdop(xMis)
+                                ReDim Preserve Libretto.LibGPS(xGps).Hprec(xMis)
+                                ReDim Preserve Libretto.LibGPS(xGps).Vprec(xMis)
+                                ReDim Preserve Libretto.LibGPS(xGps).NSat(xMis)
+                                ReDim Preserve Libretto.LibGPS(xGps).Qual(xMis)
+                                ReDim Preserve Libretto.LibGPS(xGps).DataRil(xMis)
+                                ReDim Preserve Libretto.LibGPS(xGps).OraRil(xMis)
                                 campo = Trim(Mid(riga, 5, 16))
 
-                                LibGPS(xGps).NomePtoRil(xMis) = campo
-                                LibGPS(xGps).BaselinePtoRil(xMis).x = Val(Mid(riga, 21, 16))
+                                Libretto.LibGPS(xGps).NomePtoRil(xMis) = campo
+                                Libretto.LibGPS(xGps).BaselinePtoRil(xMis).x = Val(Mid(riga, 21, 16))
 
-                                LibGPS(xGps).BaselinePtoRil(xMis).y = Val(Mid(riga, 37, 16))
-                                LibGPS(xGps).BaselinePtoRil(xMis).z = Val(Mid(riga, 53, 16))
-                                LibGPS(xGps).HAntenna(xMis) = hant + hant2
-                                LibGPS(xGps).DescrPtoRil(xMis) = Trim(Mid(riga, 69, 16))
-                                If LibGPS(xGps).DescrPtoRil(xMis) = "" Then LibGPS(xGps).DescrPtoRil(xMis) = "nn"
-                                LibGPS(xGps).CodePtoRil(xMis) = Trim(Mid(riga, 69, 16))
+                                Libretto.LibGPS(xGps).BaselinePtoRil(xMis).y = Val(Mid(riga, 37, 16))
+                                Libretto.LibGPS(xGps).BaselinePtoRil(xMis).z = Val(Mid(riga, 53, 16))
+                                Libretto.LibGPS(xGps).HAntenna(xMis) = hant + hant2
+                                Libretto.LibGPS(xGps).DescrPtoRil(xMis) = Trim(Mid(riga, 69, 16))
+                                If Libretto.LibGPS(xGps).DescrPtoRil(xMis) = "" Then Libretto.LibGPS(xGps).DescrPtoRil(xMis) = "nn"
+                                Libretto.LibGPS(xGps).CodePtoRil(xMis) = Trim(Mid(riga, 69, 16))
 
-                                If LibGPS(xGps).CodePtoRil(xMis) = "" Then LibGPS(xGps).CodePtoRil(xMis) = "NN"
-                                LibGPS(xGps).Matrice(xMis) = "0,0,0,0,0,0"
-                                LibGPS(xGps).Pdop(xMis) = 3
-                                LibGPS(xGps).Gdop(xMis) = 3
+                                If Libretto.LibGPS(xGps).CodePtoRil(xMis) = "" Then Libretto.LibGPS(xGps).CodePtoRil(xMis) = "NN"
+                                Libretto.LibGPS(xGps).Matrice(xMis) = "0,0,0,0,0,0"
+                                Libretto.LibGPS(xGps).Pdop(xMis) = 3
+                                Libretto.LibGPS(xGps).Gdop(xMis) = 3
                                 If riga.Length > 87 Then
-                                    LibGPS(xGps).Hprec(xMis) = Val(Mid(riga, 87, 16))
-                                    LibGPS(xGps).Vprec(xMis) = Val(Mid(riga, 103))
+                                    Libretto.LibGPS(xGps).Hprec(xMis) = Val(Mid(riga, 87, 16))
+                                    Libretto.LibGPS(xGps).Vprec(xMis) = Val(Mid(riga, 103))
                                 End If
                                 campo = Mid(riga, 85, 1)
                                 Select Case campo
                                     Case "1"
-                                        LibGPS(xGps).Qual(xMis) = 0
+                                        Libretto.LibGPS(xGps).Qual(xMis) = 0
                                     Case "2"
-                                        LibGPS(xGps).Qual(xMis) = 1
+                                        Libretto.LibGPS(xGps).Qual(xMis) = 1
                                     Case "3"
-                                        LibGPS(xGps).Qual(xMis) = 5
+                                        Libretto.LibGPS(xGps).Qual(xMis) = 5
                                     Case "4"
-                                        LibGPS(xGps).Qual(xMis) = 4
+                                        Libretto.LibGPS(xGps).Qual(xMis) = 4
                                     Case "8"
-                                        LibGPS(xGps).Qual(xMis) = 2
+                                        Libretto.LibGPS(xGps).Qual(xMis) = 2
                                 End Select
 
 
@@ -433,41 +433,41 @@ Partial Public Class ThImport
                                 ' count is the two characters at zero-based offset 4; a
                                 ' non-numeric count throws, and the Catch ends the whole import
                                 ' with False.
-                                LibGPS(xGps).Matrice(xMis) = Trim(Mid(riga, 23, 16)) + "," + Trim(Mid(riga, 39, 16)) + "," + Trim(Mid(riga, 55, 16)) + "," + Trim(Mid(riga, 71, 16)) + "," + Trim(Mid(riga, 87, 16)) + "," + Trim(Mid(riga, 103))
-                                VerificaMatrice(LibGPS(xGps).Matrice(xMis))
-                                LibGPS(xGps).NSat(xMis) = Convert.ToInt16(riga.Substring(4, 2))
+                                Libretto.LibGPS(xGps).Matrice(xMis) = Trim(Mid(riga, 23, 16)) + "," + Trim(Mid(riga, 39, 16)) + "," + Trim(Mid(riga, 55, 16)) + "," + Trim(Mid(riga, 71, 16)) + "," + Trim(Mid(riga, 87, 16)) + "," + Trim(Mid(riga, 103))
+                                VerificaMatrice(Libretto.LibGPS(xGps).Matrice(xMis))
+                                Libretto.LibGPS(xGps).NSat(xMis) = Convert.ToInt16(riga.Substring(4, 2))
 
 
                             Else
                                 If xLatLong > 0 And idMsg = 2 Then
 
-                                    LibLatLong(xLatLong).Matrice = Trim(Mid(riga, 23, 16)) + "," + Trim(Mid(riga, 39, 16)) + "," + Trim(Mid(riga, 55, 16)) + "," + Trim(Mid(riga, 71, 16)) + "," + Trim(Mid(riga, 87, 16)) + "," + Trim(Mid(riga, 103))
-                                    VerificaMatrice(LibLatLong(xLatLong).Matrice)
-                                    LibLatLong(xLatLong).NSat = Convert.ToInt16(riga.Substring(4, 2))
+                                    Libretto.LibLatLong(xLatLong).Matrice = Trim(Mid(riga, 23, 16)) + "," + Trim(Mid(riga, 39, 16)) + "," + Trim(Mid(riga, 55, 16)) + "," + Trim(Mid(riga, 71, 16)) + "," + Trim(Mid(riga, 87, 16)) + "," + Trim(Mid(riga, 103))
+                                    VerificaMatrice(Libretto.LibLatLong(xLatLong).Matrice)
+                                    Libretto.LibLatLong(xLatLong).NSat = Convert.ToInt16(riga.Substring(4, 2))
                                 End If
                             End If
 
                         Case "62"
 
                             If xGps > 0 And xMis > 0 And idMsg = 1 Then
-                                LibGPS(xGps).Pdop(xMis) = Val((Trim(Mid(riga, 8, 16))))
-                                LibGPS(xGps).Gdop(xMis) = Val((Trim(Mid(riga, 24, 16))))
+                                Libretto.LibGPS(xGps).Pdop(xMis) = Val((Trim(Mid(riga, 8, 16))))
+                                Libretto.LibGPS(xGps).Gdop(xMis) = Val((Trim(Mid(riga, 24, 16))))
                             Else
                                 If xLatLong > 0 And idMsg = 2 Then
-                                    LibLatLong(xLatLong).PDop = Val(riga.Substring(8, 16))
-                                    LibLatLong(xLatLong).GDop = Val(riga.Substring(24, 16))
+                                    Libretto.LibLatLong(xLatLong).PDop = Val(riga.Substring(8, 16))
+                                    Libretto.LibLatLong(xLatLong).GDop = Val(riga.Substring(24, 16))
                                 End If
                             End If
                         Case "C6"
                             If xGps > 0 And xMis > 0 And idMsg = 1 Then
 
-                                LibGPS(xGps).Pdop(xMis) = Val(Trim(Mid(riga, 8, 16)))
-                                LibGPS(xGps).Gdop(xMis) = Val(Trim(Mid(riga, 24, 16)))
+                                Libretto.LibGPS(xGps).Pdop(xMis) = Val(Trim(Mid(riga, 8, 16)))
+                                Libretto.LibGPS(xGps).Gdop(xMis) = Val(Trim(Mid(riga, 24, 16)))
 
                             Else
                                 If xLatLong > 0 And idMsg = 2 Then
-                                    LibLatLong(xLatLong).PDop = Val(riga.Substring(8, 16))
-                                    LibLatLong(xLatLong).GDop = Val(riga.Substring(24, 16))
+                                    Libretto.LibLatLong(xLatLong).PDop = Val(riga.Substring(8, 16))
+                                    Libretto.LibLatLong(xLatLong).GDop = Val(riga.Substring(24, 16))
 
                                 End If
                             End If
@@ -484,16 +484,16 @@ Partial Public Class ThImport
                                 ' point's own name.
                                 campo = riga.Substring(20, 16).Trim.ToUpper
                                 idx = -1
-                                Call TrovaXYZ(LibXYZ, campo, idx)
+                                Call TrovaXYZ(Libretto.LibXYZ, campo, idx)
                                 ' A control point is kept only if its coordinate name was already
                                 ' loaded by a 69 record. Those are read only when OpAgg2 is
                                 ' checked, so the 69 record must precede this one.
                                 If idx > 0 Then
                                     xInq = xInq + 1
-                                    ReDim Preserve Inquadramenti(xInq)
-                                    Inquadramenti(xInq).NomePto = riga.Substring(4, 16).Trim.ToUpper
-                                    Inquadramenti(xInq).PosPto = LibXYZ(idx).PosPtoRil
-                                    Inquadramenti(xInq).DescrPto = LibXYZ(idx).DescrPtoRil
+                                    ReDim Preserve Libretto.Inquadramenti(xInq)
+                                    Libretto.Inquadramenti(xInq).NomePto = riga.Substring(4, 16).Trim.ToUpper
+                                    Libretto.Inquadramenti(xInq).PosPto = Libretto.LibXYZ(idx).PosPtoRil
+                                    Libretto.Inquadramenti(xInq).DescrPto = Libretto.LibXYZ(idx).DescrPtoRil
                                 End If
                             End If
 
@@ -510,10 +510,10 @@ Partial Public Class ThImport
             Riuscita = False
             GoTo Uscita
         End Try
-        Titolo = TitLav
-        Annotazioni = "Importazione Trimble dc"
+        Libretto.Titolo = TitLav
+        Libretto.Annotazioni = "Importazione Trimble dc"
 
-        DataOra = Format(Now, "dd/MM/yyyy HH:mm")
+        Libretto.DataOra = Format(Now, "dd/MM/yyyy HH:mm")
         objReader.Close()
         objReader.Dispose()
         ' The import counts as failed when no station, base, geographic point or coordinate was

@@ -36,8 +36,8 @@ Partial Public Class ThImport
         TipoPuntoInRilievo = 0
         ' Every table restarts with one element. Index 0 is never filled, and real entries start
         ' at 1 because the counters are incremented before use.
-        ReDim LibStaz(0), LibGPS(0), LibAllin(0), LibLatLong(0), LibLivell(0), LibXYZ(0), Inquadramenti(0)
-        DataOra = Format(Now(), "dd/MM/yyyy HH:mm")
+        ReDim Libretto.LibStaz(0), Libretto.LibGPS(0), Libretto.LibAllin(0), Libretto.LibLatLong(0), Libretto.LibLivell(0), Libretto.LibXYZ(0), Libretto.Inquadramenti(0)
+        Libretto.DataOra = Format(Now(), "dd/MM/yyyy HH:mm")
 
 
         DataTempo = Now
@@ -73,16 +73,16 @@ Partial Public Class ThImport
                         Case "BP"
                             NumStaz += 1
                             NumPar = 0
-                            ReDim Preserve LibGPS(NumStaz)
-                            ReDim Preserve LibGPS(NumStaz).NomePtoRil(NumPar)
+                            ReDim Preserve Libretto.LibGPS(NumStaz)
+                            ReDim Preserve Libretto.LibGPS(NumStaz).NomePtoRil(NumPar)
 
                             StrEstr(1) = Replace(StrEstr(1), "PN", "")
-                            LibGPS(NumStaz).NomeStaz = StrEstr(1)
-                            LibGPS(NumStaz).DescrStaz = "Base GPS"
-                            LibGPS(NumStaz).DataInizio = Format(DataJob, "dd/MM/yyyy")
-                            LibGPS(NumStaz).DataFine = Format(Now, "dd/MM/yyyy")
-                            LibGPS(NumStaz).OraInizio = Format(DataJob, "HH:mm")
-                            LibGPS(NumStaz).OraFine = Format(Now, "HH:mm")
+                            Libretto.LibGPS(NumStaz).NomeStaz = StrEstr(1)
+                            Libretto.LibGPS(NumStaz).DescrStaz = "Base GPS"
+                            Libretto.LibGPS(NumStaz).DataInizio = Format(DataJob, "dd/MM/yyyy")
+                            Libretto.LibGPS(NumStaz).DataFine = Format(Now, "dd/MM/yyyy")
+                            Libretto.LibGPS(NumStaz).OraInizio = Format(DataJob, "HH:mm")
+                            Libretto.LibGPS(NumStaz).OraFine = Format(Now, "HH:mm")
                             StrEstr(2) = Replace(StrEstr(2), "LA", "")
                             ' Degrees are converted to radians before the geocentric conversion.
                             ' Base height is used in metres as read.
@@ -93,11 +93,11 @@ Partial Public Class ThImport
                             helBase = Val(StrEstr(4))
                             MioGeo.GeograficheToGeocentriche(latBase, lngBase, helBase, 3, GeoX, GeoY, GeoZ)
 
-                            LibGPS(NumStaz).Geocentriche.x = GeoX
-                            LibGPS(NumStaz).Geocentriche.y = GeoY
-                            LibGPS(NumStaz).Geocentriche.z = GeoZ
+                            Libretto.LibGPS(NumStaz).Geocentriche.x = GeoX
+                            Libretto.LibGPS(NumStaz).Geocentriche.y = GeoY
+                            Libretto.LibGPS(NumStaz).Geocentriche.z = GeoZ
 
-                            LibGPS(NumStaz).HBase = y0
+                            Libretto.LibGPS(NumStaz).HBase = y0
 
                         Case "AH"
                             MatStr = Replace(StrEstr(4), "RA", "")
@@ -119,70 +119,70 @@ Partial Public Class ThImport
                             ' there is no base to attach them to.
                             If NumStaz > 0 Then
                                 NumPar += 1
-                                ReDim Preserve LibGPS(NumStaz).NomePtoRil(NumPar)
-                                ReDim Preserve LibGPS(NumStaz).BaselinePtoRil(NumPar)
-                                ReDim Preserve LibGPS(NumStaz).HAntenna(NumPar)
-                                ReDim Preserve LibGPS(NumStaz).CodePtoRil(NumPar)
-                                ReDim Preserve LibGPS(NumStaz).DescrPtoRil(NumPar)
-                                ReDim Preserve LibGPS(NumStaz).Matrice(NumPar)
-                                ReDim Preserve LibGPS(NumStaz).Pdop(NumPar)
-                                ReDim Preserve LibGPS(NumStaz).Gdop(NumPar)
-                                ReDim Preserve LibGPS(NumStaz).Hprec(NumPar)
-                                ReDim Preserve LibGPS(NumStaz).Vprec(NumPar)
-                                ReDim Preserve LibGPS(NumStaz).NSat(NumPar)
-                                ReDim Preserve LibGPS(NumStaz).Qual(NumPar)
-                                ReDim Preserve LibGPS(NumStaz).DataRil(NumPar)
-                                ReDim Preserve LibGPS(NumStaz).OraRil(NumPar)
+                                ReDim Preserve Libretto.LibGPS(NumStaz).NomePtoRil(NumPar)
+                                ReDim Preserve Libretto.LibGPS(NumStaz).BaselinePtoRil(NumPar)
+                                ReDim Preserve Libretto.LibGPS(NumStaz).HAntenna(NumPar)
+                                ReDim Preserve Libretto.LibGPS(NumStaz).CodePtoRil(NumPar)
+                                ReDim Preserve Libretto.LibGPS(NumStaz).DescrPtoRil(NumPar)
+                                ReDim Preserve Libretto.LibGPS(NumStaz).Matrice(NumPar)
+                                ReDim Preserve Libretto.LibGPS(NumStaz).Pdop(NumPar)
+                                ReDim Preserve Libretto.LibGPS(NumStaz).Gdop(NumPar)
+                                ReDim Preserve Libretto.LibGPS(NumStaz).Hprec(NumPar)
+                                ReDim Preserve Libretto.LibGPS(NumStaz).Vprec(NumPar)
+                                ReDim Preserve Libretto.LibGPS(NumStaz).NSat(NumPar)
+                                ReDim Preserve Libretto.LibGPS(NumStaz).Qual(NumPar)
+                                ReDim Preserve Libretto.LibGPS(NumStaz).DataRil(NumPar)
+                                ReDim Preserve Libretto.LibGPS(NumStaz).OraRil(NumPar)
                                 StrEstr(2) = Replace(StrEstr(2), "PN", "")
-                                LibGPS(NumStaz).NomePtoRil(NumPar) = StrEstr(2)
+                                Libretto.LibGPS(NumStaz).NomePtoRil(NumPar) = StrEstr(2)
                                 ' When OpAgg4 is checked, antenna heights are stored as 0 instead
                                 ' of the last AH/LS value.
                                 If OpAgg4.Checked = True Then
-                                    LibGPS(NumStaz).HAntenna(NumPar) = 0
+                                    Libretto.LibGPS(NumStaz).HAntenna(NumPar) = 0
                                 Else
-                                    LibGPS(NumStaz).HAntenna(NumPar) = AltaAntenna
+                                    Libretto.LibGPS(NumStaz).HAntenna(NumPar) = AltaAntenna
                                 End If
-                                LibGPS(NumStaz).DescrPtoRil(NumPar) = StrEstr(6)
+                                Libretto.LibGPS(NumStaz).DescrPtoRil(NumPar) = StrEstr(6)
 
                                 StrEstr(3) = Replace(StrEstr(3), "DX", "")
                                 StrEstr(4) = Replace(StrEstr(4), "DY", "")
                                 StrEstr(5) = Replace(StrEstr(5), "DZ", "")
 
-                                LibGPS(NumStaz).BaselinePtoRil(NumPar).x = Val(StrEstr(3))
-                                LibGPS(NumStaz).BaselinePtoRil(NumPar).y = Val(StrEstr(4))
-                                LibGPS(NumStaz).BaselinePtoRil(NumPar).z = Val(StrEstr(5))
+                                Libretto.LibGPS(NumStaz).BaselinePtoRil(NumPar).x = Val(StrEstr(3))
+                                Libretto.LibGPS(NumStaz).BaselinePtoRil(NumPar).y = Val(StrEstr(4))
+                                Libretto.LibGPS(NumStaz).BaselinePtoRil(NumPar).z = Val(StrEstr(5))
 
-                                LibGPS(NumStaz).Pdop(NumPar) = Pdop
-                                LibGPS(NumStaz).Gdop(NumPar) = 0
-                                LibGPS(NumStaz).Matrice(NumPar) = "0,0,0,0,0,0"
+                                Libretto.LibGPS(NumStaz).Pdop(NumPar) = Pdop
+                                Libretto.LibGPS(NumStaz).Gdop(NumPar) = 0
+                                Libretto.LibGPS(NumStaz).Matrice(NumPar) = "0,0,0,0,0,0"
 
                                 StrEstr(9) = Replace(StrEstr(9), "HP", "")
                                 StrEstr(10) = Replace(StrEstr(10), "VP", "")
-                                LibGPS(NumStaz).Hprec(NumPar) = Val(StrEstr(9))
-                                LibGPS(NumStaz).Vprec(NumPar) = Val(StrEstr(10))
+                                Libretto.LibGPS(NumStaz).Hprec(NumPar) = Val(StrEstr(9))
+                                Libretto.LibGPS(NumStaz).Vprec(NumPar) = Val(StrEstr(10))
                                 ' This quality mapping is repeated for the GM field of EP records,
                                 ' so both must stay in step.
                                 Select Case StrEstr(7)
                                     Case "GM1"
-                                        LibGPS(NumStaz).Qual(NumPar) = 0
+                                        Libretto.LibGPS(NumStaz).Qual(NumPar) = 0
                                     Case "GM2"
-                                        LibGPS(NumStaz).Qual(NumPar) = 1
+                                        Libretto.LibGPS(NumStaz).Qual(NumPar) = 1
                                     Case "GM3"
-                                        LibGPS(NumStaz).Qual(NumPar) = 5
+                                        Libretto.LibGPS(NumStaz).Qual(NumPar) = 5
                                     Case "GM4"
-                                        LibGPS(NumStaz).Qual(NumPar) = 4
+                                        Libretto.LibGPS(NumStaz).Qual(NumPar) = 4
                                     Case "GM5"
-                                        LibGPS(NumStaz).Qual(NumPar) = 6
+                                        Libretto.LibGPS(NumStaz).Qual(NumPar) = 6
                                     Case "GM6"
-                                        LibGPS(NumStaz).Qual(NumPar) = 2
+                                        Libretto.LibGPS(NumStaz).Qual(NumPar) = 2
                                     Case Else
-                                        LibGPS(NumStaz).Qual(NumPar) = 0
+                                        Libretto.LibGPS(NumStaz).Qual(NumPar) = 0
                                 End Select
 
-                                LibGPS(NumStaz).DataRil(NumPar) = Format(DataJob, "dd/MM/yyyy")
+                                Libretto.LibGPS(NumStaz).DataRil(NumPar) = Format(DataJob, "dd/MM/yyyy")
                                 ' The time is the last TM value read from an EP record, or the
                                 ' import start time if none has been seen.
-                                LibGPS(NumStaz).OraRil(NumPar) = Format(DataTempo, "HH:mm")
+                                Libretto.LibGPS(NumStaz).OraRil(NumPar) = Format(DataTempo, "HH:mm")
                                 TipoPuntoInRilievo = 1
                             End If
                         Case "G2"
@@ -198,10 +198,10 @@ Partial Public Class ThImport
                             Par(6) = Val(StrEstr(3))
                             If TipoPuntoInRilievo = 1 Then
                                 If NumStaz > 0 Or NumPar > 0 Then
-                                    LibGPS(NumStaz).Matrice(NumPar) = MatStr
+                                    Libretto.LibGPS(NumStaz).Matrice(NumPar) = MatStr
                                 End If
                             ElseIf TipoPuntoInRilievo = 2 Then
-                                LibLatLong(NumLatLong).Matrice = MatStr
+                                Libretto.LibLatLong(NumLatLong).Matrice = MatStr
                             End If
                         Case "G3"
                             StrEstr(1) = Replace(StrEstr(1), "XY", "")
@@ -218,10 +218,10 @@ Partial Public Class ThImport
                             & MyOutFormat(Par(5), "0.00000000", 0) & "," & MyOutFormat(Par(6), "0.00000000", 0)
                             If TipoPuntoInRilievo = 1 Then
                                 If (NumStaz > 0 Or NumPar > 0) Then
-                                    LibGPS(NumStaz).Matrice(NumPar) = MatStr
+                                    Libretto.LibGPS(NumStaz).Matrice(NumPar) = MatStr
                                 End If
                             ElseIf TipoPuntoInRilievo = 2 Then
-                                LibLatLong(NumLatLong).Matrice = MatStr
+                                Libretto.LibLatLong(NumLatLong).Matrice = MatStr
                             End If
                         Case "CV"
                             StrEstr(4) = Replace(StrEstr(4), "XX", "")
@@ -247,11 +247,11 @@ Partial Public Class ThImport
                                     ' Only CV matrices pass through VerificaMatrice before they
                                     ' are stored. G2/G3 matrices are stored as they were built.
                                     VerificaMatrice(MatStr)
-                                    LibGPS(NumStaz).Matrice(NumPar) = MatStr
+                                    Libretto.LibGPS(NumStaz).Matrice(NumPar) = MatStr
                                 End If
                             ElseIf TipoPuntoInRilievo = 2 Then
                                 VerificaMatrice(MatStr)
-                                LibLatLong(NumLatLong).Matrice = MatStr
+                                Libretto.LibLatLong(NumLatLong).Matrice = MatStr
                             End If
                         Case "GS", "SP"
                             ' Every N and E character is removed, not just a prefix, so the field
@@ -267,17 +267,17 @@ Partial Public Class ThImport
 
                             If OpAgg2.Checked = True Then
                                 NumXYZ += 1
-                                ReDim Preserve LibXYZ(NumXYZ)
+                                ReDim Preserve Libretto.LibXYZ(NumXYZ)
 
                                 ' X takes field 3 and Y takes field 2, so the two planar fields
                                 ' are swapped with respect to their order in the record.
-                                LibXYZ(NumXYZ).PosPtoRil.x = Val(StrEstr(3))
-                                LibXYZ(NumXYZ).PosPtoRil.y = Val(StrEstr(2))
-                                LibXYZ(NumXYZ).PosPtoRil.z = Val(StrEstr(4))
+                                Libretto.LibXYZ(NumXYZ).PosPtoRil.x = Val(StrEstr(3))
+                                Libretto.LibXYZ(NumXYZ).PosPtoRil.y = Val(StrEstr(2))
+                                Libretto.LibXYZ(NumXYZ).PosPtoRil.z = Val(StrEstr(4))
                                 StrEstr(1) = Replace(StrEstr(1), "PN", "")
-                                LibXYZ(NumXYZ).NomePtoRil = StrEstr(1)
-                                LibXYZ(NumXYZ).DescrPtoRil = StrEstr(5)
-                                LibXYZ(NumXYZ).CodePtoRil = StrEstr(5).ToUpper
+                                Libretto.LibXYZ(NumXYZ).NomePtoRil = StrEstr(1)
+                                Libretto.LibXYZ(NumXYZ).DescrPtoRil = StrEstr(5)
+                                Libretto.LibXYZ(NumXYZ).CodePtoRil = StrEstr(5).ToUpper
                             End If
 
                             ' A GS/SP record only becomes a lat/long point when a preceding EP
@@ -286,30 +286,30 @@ Partial Public Class ThImport
                             ' unset.
                             If (lat <> 0 And lng <> 0) Then
                                 NumLatLong += 1
-                                ReDim Preserve LibLatLong(NumLatLong)
+                                ReDim Preserve Libretto.LibLatLong(NumLatLong)
                                 StrEstr(1) = Replace(StrEstr(1), "PN", "")
-                                LibLatLong(NumLatLong).NomePtoRil = StrEstr(1)
-                                LibLatLong(NumLatLong).LatPtoRil = lat
-                                LibLatLong(NumLatLong).LongPtoRil = lng
-                                LibLatLong(NumLatLong).HEllPtoRil = hel
+                                Libretto.LibLatLong(NumLatLong).NomePtoRil = StrEstr(1)
+                                Libretto.LibLatLong(NumLatLong).LatPtoRil = lat
+                                Libretto.LibLatLong(NumLatLong).LongPtoRil = lng
+                                Libretto.LibLatLong(NumLatLong).HEllPtoRil = hel
                                 If OpAgg4.Checked = True Then
-                                    LibLatLong(NumLatLong).HAnt = 0
+                                    Libretto.LibLatLong(NumLatLong).HAnt = 0
                                 Else
-                                    LibLatLong(NumLatLong).HAnt = AltaAntenna
+                                    Libretto.LibLatLong(NumLatLong).HAnt = AltaAntenna
                                 End If
-                                LibLatLong(NumLatLong).DescrPtoRil = StrEstr(5)
-                                LibLatLong(NumLatLong).CodePtoRil = StrEstr(5).ToUpper
-                                LibLatLong(NumLatLong).PDop = Pdop
-                                LibLatLong(NumLatLong).GDop = 0
+                                Libretto.LibLatLong(NumLatLong).DescrPtoRil = StrEstr(5)
+                                Libretto.LibLatLong(NumLatLong).CodePtoRil = StrEstr(5).ToUpper
+                                Libretto.LibLatLong(NumLatLong).PDop = Pdop
+                                Libretto.LibLatLong(NumLatLong).GDop = 0
                                 ' Horizontal precision combines the north and east components.
                                 ' With RN 0.003 and RE 0.004 the stored value is 0.005. RN, RE and
                                 ' RV come from the last EP record read.
-                                LibLatLong(NumLatLong).HPrec = Math.Sqrt(RN * RN + RE * RE)
-                                LibLatLong(NumLatLong).VPrec = RV
-                                LibLatLong(NumLatLong).Matrice = "0,0,0,0,0,0"
-                                LibLatLong(NumLatLong).Qual = Qualita
-                                LibLatLong(NumLatLong).DataRil = Format(DataJob, "dd/MM/yyyy")
-                                LibLatLong(NumLatLong).OraRil = Format(DataTempo, "HH:mm")
+                                Libretto.LibLatLong(NumLatLong).HPrec = Math.Sqrt(RN * RN + RE * RE)
+                                Libretto.LibLatLong(NumLatLong).VPrec = RV
+                                Libretto.LibLatLong(NumLatLong).Matrice = "0,0,0,0,0,0"
+                                Libretto.LibLatLong(NumLatLong).Qual = Qualita
+                                Libretto.LibLatLong(NumLatLong).DataRil = Format(DataJob, "dd/MM/yyyy")
+                                Libretto.LibLatLong(NumLatLong).OraRil = Format(DataTempo, "HH:mm")
                                 lat = 0
                                 lng = 0
                                 TipoPuntoInRilievo = 2
@@ -379,9 +379,9 @@ Partial Public Class ThImport
                             npag = 0
                             ' Each OC record opens a new setup and resets the observation counter,
                             ' so SS/TR/BR records attach to the latest OC.
-                            ReDim Preserve LibStaz(NumTlb), LibStaz(NumTlb).NomePtoRil(npag)
-                            LibStaz(NumTlb).NomeStaz = Replace(StrEstr(1), "OP", "")
-                            LibStaz(NumTlb).HStaz = z0
+                            ReDim Preserve Libretto.LibStaz(NumTlb), Libretto.LibStaz(NumTlb).NomePtoRil(npag)
+                            Libretto.LibStaz(NumTlb).NomeStaz = Replace(StrEstr(1), "OP", "")
+                            Libretto.LibStaz(NumTlb).HStaz = z0
                             ' A lone "--" means there is no description and is stored as
                             ' "Nessuna". Otherwise the dashes are stripped.
                             If StrEstr(5) = "--" Then
@@ -389,7 +389,7 @@ Partial Public Class ThImport
                             Else
                                 StrEstr(5) = Replace(StrEstr(5), "--", "")
                             End If
-                            LibStaz(NumTlb).DescrStaz = StrEstr(5)
+                            Libretto.LibStaz(NumTlb).DescrStaz = StrEstr(5)
 
                         Case "SS", "TR"
                             ' Observations read before any OC record are ignored.
@@ -400,36 +400,36 @@ Partial Public Class ThImport
                                 ' for the station named in the record.
                                 If CercaStazioneCele(MatStr, NumTlb, npag) Then
                                     npag += 1
-                                    ReDim Preserve LibStaz(NumTlb).NomePtoRil(npag), LibStaz(NumTlb).AzimPtoRil(npag), LibStaz(NumTlb).ZenPtoRil(npag)
-                                    ReDim Preserve LibStaz(NumTlb).HPrPtoRil(npag), LibStaz(NumTlb).DistPtoRil(npag)
-                                    ReDim Preserve LibStaz(NumTlb).DescrPtoRil(npag)
-                                    ReDim Preserve LibStaz(NumTlb).CodePtoRil(npag)
+                                    ReDim Preserve Libretto.LibStaz(NumTlb).NomePtoRil(npag), Libretto.LibStaz(NumTlb).AzimPtoRil(npag), Libretto.LibStaz(NumTlb).ZenPtoRil(npag)
+                                    ReDim Preserve Libretto.LibStaz(NumTlb).HPrPtoRil(npag), Libretto.LibStaz(NumTlb).DistPtoRil(npag)
+                                    ReDim Preserve Libretto.LibStaz(NumTlb).DescrPtoRil(npag)
+                                    ReDim Preserve Libretto.LibStaz(NumTlb).CodePtoRil(npag)
 
-                                    LibStaz(NumTlb).NomePtoRil(npag) = Replace(StrEstr(2), "FP", "")
+                                    Libretto.LibStaz(NumTlb).NomePtoRil(npag) = Replace(StrEstr(2), "FP", "")
                                     If StrEstr(3).StartsWith("AR") = True Then
                                         Asta = Val(StrEstr(3).Replace("AR", ""))
-                                        LibStaz(NumTlb).AzimPtoRil(npag) = AngleRW5(tipomatrice, Asta)
+                                        Libretto.LibStaz(NumTlb).AzimPtoRil(npag) = AngleRW5(tipomatrice, Asta)
                                     ElseIf StrEstr(3).StartsWith("AZ") = True Then
                                         Asta = Val(StrEstr(3).Replace("AZ", ""))
-                                        LibStaz(NumTlb).AzimPtoRil(npag) = AngleRW5(tipomatrice, Asta)
+                                        Libretto.LibStaz(NumTlb).AzimPtoRil(npag) = AngleRW5(tipomatrice, Asta)
                                     ElseIf StrEstr(3).StartsWith("AL") = True Then
                                         Asta = Val(StrEstr(3).Replace("AL", ""))
                                         ' AL is an angle counted the other way. Subtracting it
                                         ' from 400 converts it to the same direction as AR/AZ in a
                                         ' 400-unit full circle.
-                                        LibStaz(NumTlb).AzimPtoRil(npag) = 400 - AngleRW5(tipomatrice, Asta)
+                                        Libretto.LibStaz(NumTlb).AzimPtoRil(npag) = 400 - AngleRW5(tipomatrice, Asta)
                                     End If
                                     If StrEstr(4).StartsWith("ZE") Then
                                         Asta = Val(StrEstr(4).Replace("ZE", ""))
-                                        LibStaz(NumTlb).ZenPtoRil(npag) = AngleRW5(tipomatrice, Asta)
+                                        Libretto.LibStaz(NumTlb).ZenPtoRil(npag) = AngleRW5(tipomatrice, Asta)
                                     ElseIf StrEstr(4).StartsWith("VA") Then
                                         Asta = Val(StrEstr(4).Replace("VA", ""))
                                         ' A VA reading is stored as 200 minus its converted value,
                                         ' not as a zenith read directly.
-                                        LibStaz(NumTlb).ZenPtoRil(npag) = 200 - AngleRW5(tipomatrice, Asta)
+                                        Libretto.LibStaz(NumTlb).ZenPtoRil(npag) = 200 - AngleRW5(tipomatrice, Asta)
                                     End If
                                     If StrEstr(5).StartsWith("SD") Then
-                                        LibStaz(NumTlb).DistPtoRil(npag) = Val(StrEstr(5).Replace("SD", ""))
+                                        Libretto.LibStaz(NumTlb).DistPtoRil(npag) = Val(StrEstr(5).Replace("SD", ""))
                                     ElseIf StrEstr(5).StartsWith("HD") Then
                                         ' Turns a horizontal distance into a slope distance by
                                         ' dividing by the sine of the zenith, which is converted
@@ -437,16 +437,16 @@ Partial Public Class ThImport
                                         ' sin is 1 and 100 is stored; at zenith 50 gon it gives
                                         ' 100 / 0.7071 = 141.42. A zenith of 0 or 200 gon divides
                                         ' by zero.
-                                        LibStaz(NumTlb).DistPtoRil(npag) = Val(StrEstr(5).Replace("HD", "")) / (Math.Sin(LibStaz(NumTlb).ZenPtoRil(npag) * Math.PI / 200))
+                                        Libretto.LibStaz(NumTlb).DistPtoRil(npag) = Val(StrEstr(5).Replace("HD", "")) / (Math.Sin(Libretto.LibStaz(NumTlb).ZenPtoRil(npag) * Math.PI / 200))
                                     End If
-                                    LibStaz(NumTlb).HPrPtoRil(npag) = AltaStaz
+                                    Libretto.LibStaz(NumTlb).HPrPtoRil(npag) = AltaStaz
                                     If StrEstr(6) = "--" Then
                                         StrEstr(6) = "Nessuna"
                                     Else
                                         StrEstr(6) = Replace(StrEstr(6), "--", "")
                                     End If
-                                    LibStaz(NumTlb).DescrPtoRil(npag) = StrEstr(6)
-                                    LibStaz(NumTlb).CodePtoRil(npag) = UCase(StrEstr(6))
+                                    Libretto.LibStaz(NumTlb).DescrPtoRil(npag) = StrEstr(6)
+                                    Libretto.LibStaz(NumTlb).CodePtoRil(npag) = UCase(StrEstr(6))
                                 End If
                             End If
                         Case "BR"
@@ -456,37 +456,37 @@ Partial Public Class ThImport
                                     ' The BP0 backsight is not stored as an orientation reading.
                                     If StrEstr(2).Trim <> "BP0" Then
                                         npag += 1
-                                        ReDim Preserve LibStaz(NumTlb).NomePtoRil(npag), LibStaz(NumTlb).AzimPtoRil(npag), LibStaz(NumTlb).ZenPtoRil(npag)
-                                        ReDim Preserve LibStaz(NumTlb).HPrPtoRil(npag), LibStaz(NumTlb).DistPtoRil(npag)
-                                        ReDim Preserve LibStaz(NumTlb).DescrPtoRil(npag)
-                                        ReDim Preserve LibStaz(NumTlb).CodePtoRil(npag)
+                                        ReDim Preserve Libretto.LibStaz(NumTlb).NomePtoRil(npag), Libretto.LibStaz(NumTlb).AzimPtoRil(npag), Libretto.LibStaz(NumTlb).ZenPtoRil(npag)
+                                        ReDim Preserve Libretto.LibStaz(NumTlb).HPrPtoRil(npag), Libretto.LibStaz(NumTlb).DistPtoRil(npag)
+                                        ReDim Preserve Libretto.LibStaz(NumTlb).DescrPtoRil(npag)
+                                        ReDim Preserve Libretto.LibStaz(NumTlb).CodePtoRil(npag)
 
-                                        LibStaz(NumTlb).NomePtoRil(npag) = Replace(StrEstr(2), "BP", "")
+                                        Libretto.LibStaz(NumTlb).NomePtoRil(npag) = Replace(StrEstr(2), "BP", "")
                                         If StrEstr(3).StartsWith("AR") = True Then
                                             Asta = Val(StrEstr(3).Replace("AR", ""))
-                                            LibStaz(NumTlb).AzimPtoRil(npag) = AngleRW5(tipomatrice, Asta)
+                                            Libretto.LibStaz(NumTlb).AzimPtoRil(npag) = AngleRW5(tipomatrice, Asta)
                                         ElseIf StrEstr(3).StartsWith("AZ") = True Then
                                             Asta = Val(StrEstr(3).Replace("AZ", ""))
-                                            LibStaz(NumTlb).AzimPtoRil(npag) = AngleRW5(tipomatrice, Asta)
+                                            Libretto.LibStaz(NumTlb).AzimPtoRil(npag) = AngleRW5(tipomatrice, Asta)
                                         ElseIf StrEstr(3).StartsWith("AL") = True Then
                                             Asta = Val(StrEstr(3).Replace("AL", ""))
-                                            LibStaz(NumTlb).AzimPtoRil(npag) = 400 - AngleRW5(tipomatrice, Asta)
+                                            Libretto.LibStaz(NumTlb).AzimPtoRil(npag) = 400 - AngleRW5(tipomatrice, Asta)
                                         End If
                                         If StrEstr(4).StartsWith("ZE") Then
                                             Asta = Val(StrEstr(4).Replace("ZE", ""))
-                                            LibStaz(NumTlb).ZenPtoRil(npag) = AngleRW5(tipomatrice, Asta)
+                                            Libretto.LibStaz(NumTlb).ZenPtoRil(npag) = AngleRW5(tipomatrice, Asta)
                                         ElseIf StrEstr(4).StartsWith("VA") Then
                                             Asta = Val(StrEstr(4).Replace("VA", ""))
-                                            LibStaz(NumTlb).ZenPtoRil(npag) = 200 - AngleRW5(tipomatrice, Asta)
+                                            Libretto.LibStaz(NumTlb).ZenPtoRil(npag) = 200 - AngleRW5(tipomatrice, Asta)
                                         End If
                                         If StrEstr(5).StartsWith("SD") Then
-                                            LibStaz(NumTlb).DistPtoRil(npag) = Val(StrEstr(5).Replace("SD", ""))
+                                            Libretto.LibStaz(NumTlb).DistPtoRil(npag) = Val(StrEstr(5).Replace("SD", ""))
                                         ElseIf StrEstr(5).StartsWith("HD") Then
-                                            LibStaz(NumTlb).DistPtoRil(npag) = Val(StrEstr(5).Replace("HD", "")) / (Math.Sin(LibStaz(NumTlb).ZenPtoRil(npag) * Math.PI / 200))
+                                            Libretto.LibStaz(NumTlb).DistPtoRil(npag) = Val(StrEstr(5).Replace("HD", "")) / (Math.Sin(Libretto.LibStaz(NumTlb).ZenPtoRil(npag) * Math.PI / 200))
                                         End If
-                                        LibStaz(NumTlb).HPrPtoRil(npag) = AltaStaz
-                                        LibStaz(NumTlb).DescrPtoRil(npag) = "Orientamento"
-                                        LibStaz(NumTlb).CodePtoRil(npag) = "OR"
+                                        Libretto.LibStaz(NumTlb).HPrPtoRil(npag) = AltaStaz
+                                        Libretto.LibStaz(NumTlb).DescrPtoRil(npag) = "Orientamento"
+                                        Libretto.LibStaz(NumTlb).CodePtoRil(npag) = "OR"
                                     End If
                                 End If
                             End If
@@ -500,7 +500,7 @@ Partial Public Class ThImport
                                         StrEstr(i) = Replace(StrEstr(i), "PDOPMax=", "")
                                         Pdop = Val(StrEstr(i))
                                         If NumStaz > 0 And NumPar > 0 Then
-                                            LibGPS(NumStaz).Pdop(NumPar) = Pdop
+                                            Libretto.LibGPS(NumStaz).Pdop(NumPar) = Pdop
                                         End If
                                     End If
                                 Next
@@ -516,11 +516,11 @@ Partial Public Class ThImport
             MessageBox.Show(TradGlob.Traduci("Errore imprevisto nell'importazione ", striLingua, "TabMsg") & ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Hand)
             Return False
         End Try
-        Titolo = Ambiente
-        Annotazioni = "FieldGenius Controller formato raw"
+        Libretto.Titolo = Ambiente
+        Libretto.Annotazioni = "FieldGenius Controller formato raw"
         ' DataOra is replaced with the job date without a time. If there is no JB record, DataJob
         ' keeps its default Date value.
-        DataOra = Format(DataJob, "dd/MM/yyyy")
+        Libretto.DataOra = Format(DataJob, "dd/MM/yyyy")
         cSr.Close()
         cSr.Dispose()
         MioGeo = Nothing

@@ -411,7 +411,7 @@ FineTrasm:
         op_rts.Checked = CBool(ConfigLib.ConfigManager.GetSetting("OpRTS", "False"))
         op_dtr.Checked = CBool(ConfigLib.ConfigManager.GetSetting("OpDTR", "False"))
         ' The stored value must fit in a Short.
-        FormatoAttivo = CShort(CInt(ConfigLib.ConfigManager.GetSetting("FormAttivo", "1")))
+        FormatoAttivo = CShort(CInt(ConfigLib.ConfigManager.GetSetting("FormatoAttivo", "1")))
         ListEndRiga.Text = ConfigLib.ConfigManager.GetSetting("EndRiga", "CR LF ; 013 ; 010")
         ListEndFile.Text = ConfigLib.ConfigManager.GetSetting("EndFile", "Nothing")
         ListStartFile.Text = ConfigLib.ConfigManager.GetSetting("StartFile", "Nothing")

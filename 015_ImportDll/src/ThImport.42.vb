@@ -105,8 +105,11 @@ Partial Public Class ThImport
                     ' The satellite count is the sum of two columns, for example 8 + 5 = 13. A sum
                     ' above the Short range throws and ends the import.
                     Libretto.LibLatLong(nLatLong).NSat = CShort(Val(StrEstr(13)) + Val(StrEstr(14)))
+                    ' DegToRad splits into StrEstr too: the row's fields are kept for the reads below.
+                    Dim Campi() As String = StrEstr
                     latRad = DegToRad(strLat)
                     longRad = DegToRad(strLong)
+                    StrEstr = Campi
                     Libretto.LibLatLong(nLatLong).LatPtoRil = latRad
                     Libretto.LibLatLong(nLatLong).LongPtoRil = longRad
                     ' Only the fixed solution status, in any letter case, gets quality 4. Every

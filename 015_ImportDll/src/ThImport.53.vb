@@ -69,9 +69,9 @@ Partial Public Class ThImport
                     Dim angleunits As String = If(UnitsNode.SelectSingleNode("tps:AngleUnits", nsMgr)?.InnerText, "Unità di angolo non disponibile")
                     Select Case angleunits
                         Case "dec_deg"
-                            angle_unit = 2
-                        Case "grads"
                             angle_unit = 1
+                        Case "grads"
+                            angle_unit = 2
                         Case "radians"
                             angle_unit = 4
                     End Select

@@ -150,7 +150,7 @@ Partial Public Class ThImport
                         Libretto.LibGPS(NumStaz).Metodo = 0
                         Libretto.LibGPS(NumStaz).HBase = 0
                         Libretto.LibGPS(NumStaz).DescrStaz = PuntiLetti(i).Descr
-                        Ltasf.GeograficheToGeocentriche(PuntiLetti(i).Lat, PuntiLetti(i).Lon, PuntiLetti(i).H_Ell, E_UTM_WGS84, GeoPont.x, GeoPont.y, GeoPont.z)
+                        Ltasf.GeograficheToGeocentriche(PuntiLetti(i).Lat, PuntiLetti(i).Lon, PuntiLetti(i).H_Ell, 3, GeoPont.x, GeoPont.y, GeoPont.z)
                         Libretto.LibGPS(NumStaz).Geocentriche = GeoPont
                         Dim DataT As DateTime
 

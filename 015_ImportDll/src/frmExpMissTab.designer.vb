@@ -151,7 +151,7 @@ Partial Class FrmExpMiss
         '
         'ImageList1
         '
-        Me.ImageList1.ImageStream = CType(resources.GetObject("ImageList1.ImageStream"), System.Windows.Forms.ImageListStreamer)
+        Me.ImageList1.Images.AddRange(New System.Drawing.Image() {My.Resources.tablet, My.Resources.disco, My.Resources.rilievo_t_pad})
         Me.ImageList1.TransparentColor = System.Drawing.Color.Transparent
         Me.ImageList1.Images.SetKeyName(0, "tablet")
         Me.ImageList1.Images.SetKeyName(1, "disco")

@@ -507,7 +507,7 @@ Public Property VerPers As Short
                 Cursor = Cursors.Default
             End Using
         ElseIf Directory.Exists(DirHelp) Then
-            System.Diagnostics.Process.Start("explorer.exe", DirHelp)
+            System.Diagnostics.Process.Start(If(Environment.OSVersion.Platform = PlatformID.Unix, "xdg-open", "explorer.exe"), DirHelp)
         End If
 
     End Sub

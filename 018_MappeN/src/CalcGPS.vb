@@ -549,6 +549,19 @@ Public Class CalcGPS
         End If
         Return 0
     End Function
+    ''' <summary>
+    ''' Radians to sexagesimal text that DegToRad reads back: a leading "-" when negative, whole
+    ''' degrees, minutes and seconds with Prec decimals, e.g. 45°30'15.50" for Prec 2.
+    ''' </summary>
+    Public Function RadToDeg(ByVal AngRad As Double, ByVal Prec As Short) As String
+        Dim Segno As String = If(AngRad < 0, "-", "")
+        Dim Sec As Double = Math.Round(Math.Abs(AngRad) * 180 / Math.PI * 3600, Prec)
+        Dim GG As Long = CLng(Math.Floor(Sec / 3600))
+        Sec -= GG * 3600
+        Dim MM As Long = CLng(Math.Floor(Sec / 60))
+        Sec = Math.Round(Sec - MM * 60, Prec)
+        Return Segno & GG & "°" & MM & "'" & Sec.ToString("F" & Prec, Globalization.CultureInfo.InvariantCulture) & """"
+    End Function
     'Funzione che calcola gli assi di curvatura del mondo rappresentato
     Private Sub AssiCurvatura(ByVal sn As Double,
                             ByVal semi_asse As Double,

@@ -99,12 +99,12 @@ Public Class FrmCoordMappa
     Private Sub BtnConferma_Click(sender As Object, e As EventArgs) Handles BtnConferma.Click
         QtPtoEsp = CSng(Val(TxtQuota.Text.Replace(",", "."))) + Ondulazione
         Annulla = False
-        Hide()
+        Close()
     End Sub
 
     Private Sub BtnAnnulla_Click(sender As Object, e As EventArgs) Handles BtnAnnulla.Click
         Annulla = True
-        Hide()
+        Close()
     End Sub
 
     Private Sub GMapControl_MouseMove(sender As Object, e As MouseEventArgs) Handles GMapControl.MouseMove

@@ -94,12 +94,12 @@ Public Class MappaStatic
         OrigLng = Area.Left
         FileRas = TxtFile.Text
         AnnullaMappa = False
-        Hide()
+        Close()
     End Sub
 
     Private Sub BtnAnnulla_Click(sender As Object, e As EventArgs) Handles BtnAnnulla.Click
         AnnullaMappa = True
-        Hide()
+        Close()
     End Sub
 
 End Class

@@ -118,7 +118,7 @@ Namespace WindowsForms
             End Set
         End Property
 
-        ''' <summary>The zoom level, kept within MinZoom..MaxZoom and whole in Integer scale mode.</summary>
+        ''' <summary>The zoom level, kept within MinZoom..MaxZoom and whole in Integer scale mode; OnMapZoomChanged is raised once the control has its window, not while a form's designer code sets it up.</summary>
         Public Property Zoom As Double
             Get
                 Return _zoom
@@ -129,7 +129,7 @@ Namespace WindowsForms
                 If value = _zoom Then Return
                 _zoom = value
                 Invalidate()
-                RaiseEvent OnMapZoomChanged()
+                If IsHandleCreated Then RaiseEvent OnMapZoomChanged()
             End Set
         End Property
 

@@ -1,0 +1,748 @@
+' Stand-in for TX Text Control's TextControl (commercial Windows word processor control). It wraps
+' a RichTextBox: the text, character and paragraph formatting live in the RichTextBox; tables,
+' images and text frames are objects anchored at text positions that follow every edit; page size
+' and margins, headers and footers are kept here for printing, print preview and PDF export.
+' Only the members called by 010_NorbeRix exist.
+Imports System.IO
+
+Namespace TXTextControl
+
+    Public Class TextControl
+        Inherits Control
+
+        Friend ReadOnly Box As New PictureBox With {.Dock = DockStyle.Fill, .HideSelection = False, .AcceptsTab = True, .WordWrap = True, .DetectUrls = False}
+        Friend ReadOnly Anchors As New List(Of Anchor)
+        Private _lastText As String = ""
+        Private _internal As Integer
+        Private _unit As MeasuringUnit = MeasuringUnit.Twips
+        Friend PageWidthMm As Single = 210, PageHeightMm As Single = 297
+        Friend MarginsMm As Single() = {20, 20, 20, 20}
+        Friend Landscape As Boolean
+        Private _buttonBar As ButtonBar, _rulerBar As RulerBar, _vRulerBar As RulerBar, _statusBar As StatusBar
+
+        Public Event Changed As EventHandler
+        Public Event InputPositionChanged As EventHandler
+        Public Event ImageClicked As EventHandler(Of ImageEventArgs)
+        Public Event ImageDeleted As EventHandler(Of ImageEventArgs)
+        Public Event ImageRightClicked As EventHandler(Of ImageEventArgs)
+        Public Event TextFrameRightClicked As EventHandler(Of TextFrameEventArgs)
+
+        Public ReadOnly Property Selection As Selection
+        Public ReadOnly Property Tables As TableCollection
+        Public ReadOnly Property Images As ImageCollection
+        Public ReadOnly Property TextFrames As TextFrameCollection
+        Public ReadOnly Property Frames As FrameCollection
+        Public ReadOnly Property Sections As SectionCollection
+        Public ReadOnly Property PageSize As PageSize
+        Public ReadOnly Property PageMargins As PageMargins
+        Public ReadOnly Property ParagraphFormat As ParagraphFormat
+        Public ReadOnly Property TextChars As TextCharCollection
+        Public ReadOnly Property Lines As LineCollection
+
+        Public Property AllowUndo As Boolean = True
+        Public Property FormattingPrinter As String = ""
+        Public Property UserNames As String()
+        Public Property InsertionMode As InsertionMode = InsertionMode.Insert
+        Public Property ViewMode As ViewMode = ViewMode.PageView
+        Public Property TextFrameMarkerLines As Boolean
+
+        Public Sub New()
+            Selection = New Selection(Me)
+            Tables = New TableCollection(Me)
+            Images = New ImageCollection(Me)
+            TextFrames = New TextFrameCollection(Me)
+            Frames = New FrameCollection(Me)
+            Sections = New SectionCollection(Me)
+            PageSize = New PageSize(Me)
+            PageMargins = New PageMargins(Me)
+            ParagraphFormat = New ParagraphFormat(Me)
+            TextChars = New TextCharCollection(Me)
+            Lines = New LineCollection(Me)
+            Box.Owner = Me
+            Box.AllowDrop = True
+            Controls.Add(Box)
+            AddHandler Box.TextChanged, AddressOf Box_TextChanged
+            AddHandler Box.SelectionChanged, Sub() OnInputPositionChanged()
+            AddHandler Box.Click, Sub(s, e) OnClick(e)
+            AddHandler Box.MouseUp, AddressOf Box_MouseUp
+            AddHandler Box.GotFocus, Sub(s, e) OnGotFocus(e)
+            AddHandler Box.KeyDown, Sub(s, e) OnKeyDown(e)
+            AddHandler Box.DragEnter, Sub(s, e) OnDragEnter(e)
+            AddHandler Box.DragOver, Sub(s, e) OnDragOver(e)
+            AddHandler Box.DragDrop, Sub(s, e) OnDragDrop(e)
+        End Sub
+
+#Region "Bars"
+        Public Property ButtonBar As ButtonBar
+            Get
+                Return _buttonBar
+            End Get
+            Set(value As ButtonBar)
+                _buttonBar = value
+                If value IsNot Nothing Then value.Attach(Me)
+            End Set
+        End Property
+
+        Public Property RulerBar As RulerBar
+            Get
+                Return _rulerBar
+            End Get
+            Set(value As RulerBar)
+                _rulerBar = value
+                If value IsNot Nothing Then value.Attach(Me)
+            End Set
+        End Property
+
+        Public Property VerticalRulerBar As RulerBar
+            Get
+                Return _vRulerBar
+            End Get
+            Set(value As RulerBar)
+                _vRulerBar = value
+                If value IsNot Nothing Then value.Attach(Me)
+            End Set
+        End Property
+
+        Public Property StatusBar As StatusBar
+            Get
+                Return _statusBar
+            End Get
+            Set(value As StatusBar)
+                _statusBar = value
+                If value IsNot Nothing Then value.Attach(Me)
+            End Set
+        End Property
+#End Region
+
+#Region "Text and edits"
+        ''' <summary>The selection's font, or Nothing when it mixes fonts (the RichTextBox can fail while it lays out).</summary>
+        Friend Function SelectionFont() As Font
+            Try
+                Return Box.SelectionFont
+            Catch ex As NullReferenceException
+                Return Nothing
+            End Try
+        End Function
+
+        Public Overrides Property Text As String
+            Get
+                If Box Is Nothing Then Return ""
+                Return Box.Text
+            End Get
+            Set(value As String)
+                ResetContents()
+                Box.Text = If(value, "").Replace(vbCrLf, vbLf)
+            End Set
+        End Property
+
+        Protected Overrides Sub OnFontChanged(e As EventArgs)
+            MyBase.OnFontChanged(e)
+            Box.Font = Font
+        End Sub
+
+        Protected Overrides Sub OnBackColorChanged(e As EventArgs)
+            MyBase.OnBackColorChanged(e)
+            Box.BackColor = BackColor
+        End Sub
+
+        Protected Overrides Sub OnContextMenuStripChanged(e As EventArgs)
+            MyBase.OnContextMenuStripChanged(e)
+            Box.ContextMenuStrip = ContextMenuStrip
+        End Sub
+
+        ''' <summary>Replaces a range of text by code. Objects anchored after the range move with it; the owner (a table being edited) keeps its start.</summary>
+        Friend Sub ReplaceRange(start As Integer, length As Integer, newText As String, Optional owner As Anchor = Nothing)
+            newText = If(newText, "").Replace(vbCrLf, vbLf).Replace(vbCr, vbLf)
+            _internal += 1
+            Try
+                Box.Select(start, length)
+                Box.SelectedText = newText
+            Finally
+                _internal -= 1
+            End Try
+            Dim delta = newText.Length - length
+            For Each a In Anchors.ToArray()
+                If a Is owner Then Continue For
+                If a.Start >= start + length Then
+                    a.Start += delta
+                ElseIf a.Start >= start AndAlso a.Start < start + length AndAlso length > 0 AndAlso Not TypeOf a Is Table Then
+                    Anchors.Remove(a)
+                End If
+            Next
+            _lastText = Box.Text
+            Box.Select(start + newText.Length, 0)
+            RaiseEvent Changed(Me, EventArgs.Empty)
+        End Sub
+
+        ''' <summary>Edits typed by the user: the changed span is found by comparing with the previous text, and anchors after it move.</summary>
+        Private Sub Box_TextChanged(sender As Object, e As EventArgs)
+            If _internal > 0 Then Return
+            Dim now = Box.Text
+            Dim old = _lastText
+            Dim p = 0
+            Dim n = Math.Min(old.Length, now.Length)
+            While p < n AndAlso old(p) = now(p)
+                p += 1
+            End While
+            Dim s = 0
+            While s < n - p AndAlso old(old.Length - 1 - s) = now(now.Length - 1 - s)
+                s += 1
+            End While
+            Dim oldEnd = old.Length - s
+            Dim delta = now.Length - old.Length
+            For Each a In Anchors.ToArray()
+                If a.Start >= oldEnd Then
+                    a.Start += delta
+                ElseIf a.Start >= p AndAlso Not TypeOf a Is Table Then
+                    Anchors.Remove(a)
+                    If TypeOf a Is Image Then RaiseEvent ImageDeleted(Me, New ImageEventArgs(DirectCast(a, Image)))
+                End If
+            Next
+            _lastText = now
+            RaiseEvent Changed(Me, EventArgs.Empty)
+        End Sub
+
+        Friend Sub SuspendTracking()
+            _internal += 1
+        End Sub
+
+        Friend Sub ResumeTracking()
+            _internal -= 1
+            If _internal = 0 Then _lastText = Box.Text
+        End Sub
+
+        ''' <summary>True while the control changes its own text or selection (no events then).</summary>
+        Friend ReadOnly Property Busy As Boolean
+            Get
+                Return _internal > 0
+            End Get
+        End Property
+
+        Friend Sub NotifyFormatChanged()
+            RaiseEvent Changed(Me, EventArgs.Empty)
+        End Sub
+
+        Private Sub OnInputPositionChanged()
+            If _internal > 0 Then Return
+            RaiseEvent InputPositionChanged(Me, EventArgs.Empty)
+            If _statusBar IsNot Nothing Then _statusBar.Invalidate()
+            If _buttonBar IsNot Nothing Then _buttonBar.UpdateState()
+        End Sub
+
+        Private Sub Box_MouseUp(sender As Object, e As MouseEventArgs)
+            Dim obj = Frames.GetItem()
+            Dim img = TryCast(obj, Image)
+            If img IsNot Nothing Then
+                If e.Button = MouseButtons.Right Then RaiseEvent ImageRightClicked(Me, New ImageEventArgs(img)) Else RaiseEvent ImageClicked(Me, New ImageEventArgs(img))
+            ElseIf TypeOf obj Is TextFrame AndAlso e.Button = MouseButtons.Right Then
+                RaiseEvent TextFrameRightClicked(Me, New TextFrameEventArgs(DirectCast(obj, TextFrame)))
+            End If
+        End Sub
+
+        Public Sub ResetContents()
+            _internal += 1
+            Try
+                Box.Clear()
+            Finally
+                _internal -= 1
+            End Try
+            Anchors.Clear()
+            Sections.GetItem().HeadersAndFooters.Clear()
+            _lastText = ""
+            Box.ClearUndo()
+        End Sub
+
+        ''' <summary>Deletes the selected text.</summary>
+        Public Sub Clear()
+            If Box.SelectionLength > 0 Then ReplaceRange(Box.SelectionStart, Box.SelectionLength, "")
+        End Sub
+
+        Public Sub ClearUndo()
+            Box.ClearUndo()
+        End Sub
+
+        Public Sub Undo()
+            Box.Undo()
+        End Sub
+
+        Public Sub Redo()
+            Box.Redo()
+        End Sub
+
+        Public Sub Cut()
+            Box.Cut()
+        End Sub
+
+        Public Sub Copy()
+            Box.Copy()
+        End Sub
+
+        ''' <summary>Inserts the clipboard text at the input position.</summary>
+        Public Sub Paste()
+            Dim t As String = Nothing
+            Try
+                If Clipboard.ContainsText() Then t = Clipboard.GetText()
+            Catch
+            End Try
+            If t IsNot Nothing Then
+                Selection.Text = t
+            Else
+                Box.Paste()
+            End If
+        End Sub
+
+        Public Sub SelectAll()
+            Box.SelectAll()
+        End Sub
+
+        Public Overloads Sub [Select](start As Integer, length As Integer)
+            Selection.Clear()
+            Box.Select(Math.Max(0, Math.Min(start, Box.TextLength)), Math.Max(0, length))
+        End Sub
+
+        Public ReadOnly Property CanCopy As Boolean
+            Get
+                Return Box.SelectionLength > 0
+            End Get
+        End Property
+
+        Public ReadOnly Property CanPaste As Boolean
+            Get
+                Try
+                    Return Clipboard.ContainsText() OrElse Clipboard.ContainsImage()
+                Catch
+                    Return False
+                End Try
+            End Get
+        End Property
+
+        Public ReadOnly Property CanUndo As Boolean
+            Get
+                Return Box.CanUndo
+            End Get
+        End Property
+
+        Public ReadOnly Property CanRedo As Boolean
+            Get
+                Return Box.CanRedo
+            End Get
+        End Property
+
+        Public ReadOnly Property UndoActionName As String
+            Get
+                Return If(Box.CanUndo, Box.UndoActionName, "")
+            End Get
+        End Property
+
+        Public ReadOnly Property RedoActionName As String
+            Get
+                Return If(Box.CanRedo, Box.RedoActionName, "")
+            End Get
+        End Property
+
+        ''' <summary>Finds text from a start position; selects it and returns its index, or -1.</summary>
+        Public Function Find(text As String, start As Integer, options As FindOptions) As Integer
+            If String.IsNullOrEmpty(text) Then Return -1
+            Dim cmp = If((options And FindOptions.MatchCase) <> 0, StringComparison.Ordinal, StringComparison.OrdinalIgnoreCase)
+            Dim all = Box.Text
+            Dim i As Integer
+            If (options And FindOptions.Reverse) <> 0 Then
+                i = all.LastIndexOf(text, Math.Min(Math.Max(start, 0), Math.Max(all.Length - 1, 0)), cmp)
+            Else
+                i = If(start > all.Length, -1, all.IndexOf(text, Math.Max(0, start), cmp))
+            End If
+            If i >= 0 Then Box.Select(i, text.Length)
+            Return i
+        End Function
+
+        ''' <summary>Shows the find dialog.</summary>
+        Public Function Find() As Boolean
+            Using f As New FindReplaceForm(Me, False)
+                f.ShowDialog(Me)
+            End Using
+            Return True
+        End Function
+
+        ''' <summary>Shows the find and replace dialog.</summary>
+        Public Function Replace() As Boolean
+            Using f As New FindReplaceForm(Me, True)
+                f.ShowDialog(Me)
+            End Using
+            Return True
+        End Function
+#End Region
+
+#Region "Units, view, positions"
+        Public Property PageUnit As MeasuringUnit
+            Get
+                Return _unit
+            End Get
+            Set(value As MeasuringUnit)
+                _unit = value
+            End Set
+        End Property
+
+        Friend Function ToMm(v As Single) As Single
+            Select Case _unit
+                Case MeasuringUnit.Millimeter : Return v
+                Case MeasuringUnit.Centimeter : Return v * 10
+                Case MeasuringUnit.Inch : Return v * 25.4F
+                Case Else : Return v / 1440.0F * 25.4F
+            End Select
+        End Function
+
+        Friend Function FromMm(v As Single) As Single
+            Select Case _unit
+                Case MeasuringUnit.Millimeter : Return v
+                Case MeasuringUnit.Centimeter : Return v / 10
+                Case MeasuringUnit.Inch : Return v / 25.4F
+                Case Else : Return v / 25.4F * 1440.0F
+            End Select
+        End Function
+
+        Public Property ZoomFactor As Integer
+            Get
+                Return CInt(Math.Round(Box.ZoomFactor * 100))
+            End Get
+            Set(value As Integer)
+                Box.ZoomFactor = Math.Max(10, Math.Min(400, value)) / 100.0F
+                If _statusBar IsNot Nothing Then _statusBar.Invalidate()
+            End Set
+        End Property
+
+        ''' <summary>Vertical position of a character from the document's top, in pixels.</summary>
+        Friend Function DocY(index As Integer) As Integer
+            If Box.TextLength = 0 Then Return 0
+            index = Math.Max(0, Math.Min(index, Box.TextLength - 1))
+            Return Box.GetPositionFromCharIndex(index).Y - Box.GetPositionFromCharIndex(0).Y
+        End Function
+
+        ''' <summary>The top-left point of the visible part of the document, in twips.</summary>
+        Public Property ScrollLocation As Point
+            Get
+                If Box.TextLength = 0 Then Return Point.Empty
+                Return New Point(0, -Box.GetPositionFromCharIndex(0).Y * 15)
+            End Get
+            Set(value As Point)
+                If Box.TextLength = 0 Then Return
+                Dim target = Math.Max(0, value.Y \ 15)
+                Dim lo = 0, hi = Box.TextLength - 1
+                While lo < hi
+                    Dim mid = (lo + hi) \ 2
+                    If DocY(mid) < target Then lo = mid + 1 Else hi = mid
+                End While
+                Dim s = Box.SelectionStart, l = Box.SelectionLength
+                _internal += 1
+                Try
+                    Box.Select(Box.TextLength, 0)
+                    Box.ScrollToCaret()
+                    Box.Select(lo, 0)
+                    Box.ScrollToCaret()
+                    Box.Select(s, l)
+                Finally
+                    _internal -= 1
+                End Try
+            End Set
+        End Property
+
+        Public Property InputPosition As InputPosition
+            Get
+                Dim pos = Box.SelectionStart
+                Dim all = Box.Text
+                Dim page = 1
+                For i = 0 To Math.Min(pos, all.Length) - 1
+                    If all(i) = ControlChars.FormFeed Then page += 1
+                Next
+                Dim line = Box.GetLineFromCharIndex(pos)
+                Dim col = pos - Box.GetFirstCharIndexFromLine(line)
+                Dim pt = If(all.Length = 0, Point.Empty, Box.GetPositionFromCharIndex(Math.Min(pos, all.Length - 1)))
+                Return New InputPosition(page, line + 1, col) With {.TextPosition = pos, .Location = New Point(pt.X * 15, DocY(pos) * 15)}
+            End Get
+            Set(value As InputPosition)
+                Dim pos As Integer
+                If value.TextPosition >= 0 Then
+                    pos = value.TextPosition
+                Else
+                    Dim all = Box.Text
+                    Dim p = 1
+                    pos = 0
+                    While p < value.Page AndAlso pos < all.Length
+                        If all(pos) = ControlChars.FormFeed Then p += 1
+                        pos += 1
+                    End While
+                    Dim firstLine = Box.GetLineFromCharIndex(pos)
+                    Dim lineStart = Box.GetFirstCharIndexFromLine(Math.Min(firstLine + Math.Max(0, value.Line - 1), Math.Max(0, Box.Lines.Length - 1)))
+                    If lineStart >= 0 Then pos = lineStart
+                    pos += value.Column
+                End If
+                [Select](pos, 0)
+            End Set
+        End Property
+
+        ''' <summary>Number of pages: one more than the page breaks in the text, or more where the text overflows a page.</summary>
+        Public ReadOnly Property Pages As Integer
+            Get
+                Return Math.Max(1, DocumentPrinter.CountPages(Me))
+            End Get
+        End Property
+
+        Public Function GetPages() As Page()
+            Dim n = Pages
+            Dim arr(n) As Page
+            For i = 1 To n
+                arr(i) = New Page(i)
+            Next
+            Return arr
+        End Function
+#End Region
+
+#Region "Load and save"
+        Private Shared Function FilterFor(types As StreamType, ByRef map As List(Of StreamType)) As String
+            map = New List(Of StreamType)
+            Dim parts As New List(Of String)
+            If (types And StreamType.RichTextFormat) <> 0 Then parts.Add("Rich Text Format (*.rtf)|*.rtf") : map.Add(StreamType.RichTextFormat)
+            If (types And StreamType.HTMLFormat) <> 0 Then parts.Add("HTML (*.htm;*.html)|*.htm;*.html") : map.Add(StreamType.HTMLFormat)
+            If (types And (StreamType.PlainText Or StreamType.PlainAnsiText)) <> 0 Then parts.Add("Testo (*.txt)|*.txt") : map.Add(If((types And StreamType.PlainText) <> 0, StreamType.PlainText, StreamType.PlainAnsiText))
+            If (types And StreamType.AdobePDF) <> 0 Then parts.Add("Adobe PDF (*.pdf)|*.pdf") : map.Add(StreamType.AdobePDF)
+            Return String.Join("|", parts)
+        End Function
+
+        ''' <summary>Asks for a file of one of the given types and loads it; fills the settings (LoadedFile "" on cancel).</summary>
+        Public Overloads Sub Load(types As StreamType, settings As LoadSettings)
+            Dim map As List(Of StreamType) = Nothing
+            Using dlg As New OpenFileDialog With {.Filter = FilterFor(types, map)}
+                settings.LoadedFile = ""
+                If dlg.ShowDialog() <> DialogResult.OK Then Return
+                Load(dlg.FileName, map(Math.Max(0, dlg.FilterIndex - 1)), settings)
+            End Using
+        End Sub
+
+        Public Overloads Sub Load(file As String, type As StreamType)
+            Load(file, type, New LoadSettings)
+        End Sub
+
+        Public Overloads Sub Load(file As String, type As StreamType, settings As LoadSettings)
+            Dim content = ReadDocument(file, type)
+            ResetContents()
+            _internal += 1
+            Try
+                If type = StreamType.RichTextFormat Then Box.Rtf = content Else Box.Text = content
+            Finally
+                _internal -= 1
+            End Try
+            _lastText = Box.Text
+            Box.Select(0, 0)
+            Box.ClearUndo()
+            If settings IsNot Nothing Then
+                settings.LoadedFile = file
+                settings.LoadedStreamType = type
+            End If
+        End Sub
+
+        ''' <summary>Reads a file as RTF source or as text (HTML is reduced to its text).</summary>
+        Friend Shared Function ReadDocument(file As String, type As StreamType) As String
+            Select Case type
+                Case StreamType.AdobePDF
+                    Throw New NotSupportedException("Il formato PDF non può essere caricato.")
+                Case StreamType.RichTextFormat
+                    Return IO.File.ReadAllText(file, System.Text.Encoding.Default)
+                Case StreamType.HTMLFormat
+                    Return HtmlText.ToPlainText(IO.File.ReadAllText(file, System.Text.Encoding.UTF8))
+                Case Else
+                    Return IO.File.ReadAllText(file, System.Text.Encoding.Default).Replace(vbCrLf, vbLf)
+            End Select
+        End Function
+
+        ''' <summary>Asks for a file name and type and saves; fills the settings (SavedFile "" on cancel).</summary>
+        Public Overloads Sub Save(types As StreamType, settings As SaveSettings)
+            Dim map As List(Of StreamType) = Nothing
+            Using dlg As New SaveFileDialog With {.Filter = FilterFor(types, map)}
+                settings.SavedFile = ""
+                If dlg.ShowDialog() <> DialogResult.OK Then Return
+                Save(dlg.FileName, map(Math.Max(0, dlg.FilterIndex - 1)), settings)
+            End Using
+        End Sub
+
+        Public Overloads Sub Save(file As String, type As StreamType)
+            Save(file, type, New SaveSettings)
+        End Sub
+
+        Public Overloads Sub Save(file As String, type As StreamType, settings As SaveSettings)
+            Select Case type
+                Case StreamType.RichTextFormat
+                    IO.File.WriteAllText(file, Box.Rtf, System.Text.Encoding.Default)
+                Case StreamType.HTMLFormat
+                    IO.File.WriteAllText(file, HtmlText.FromControl(Me), System.Text.Encoding.UTF8)
+                Case StreamType.AdobePDF
+                    DocumentPrinter.SavePdf(Me, file)
+                Case StreamType.PlainText
+                    IO.File.WriteAllText(file, Box.Text.Replace(vbLf, vbCrLf), System.Text.Encoding.UTF8)
+                Case Else
+                    IO.File.WriteAllText(file, Box.Text.Replace(vbLf, vbCrLf), System.Text.Encoding.Default)
+            End Select
+            If settings IsNot Nothing Then
+                settings.SavedFile = file
+                settings.SavedStreamType = type
+            End If
+        End Sub
+#End Region
+
+#Region "Printing and dialogs"
+        Public Sub Print(docName As String)
+            Using doc = DocumentPrinter.CreatePrintDocument(Me, docName)
+                Using dlg As New PrintDialog With {.Document = doc, .UseEXDialog = True}
+                    If dlg.ShowDialog() = DialogResult.OK Then doc.Print()
+                End Using
+            End Using
+        End Sub
+
+        Public Sub PrintPreview(docName As String)
+            Using doc = DocumentPrinter.CreatePrintDocument(Me, docName)
+                Using dlg As New PrintPreviewDialog With {.Document = doc, .Width = 800, .Height = 900, .Text = docName}
+                    dlg.ShowDialog()
+                End Using
+            End Using
+        End Sub
+
+        Public Function FontDialog() As DialogResult
+            Using dlg As New System.Windows.Forms.FontDialog With {.ShowColor = True, .Font = If(SelectionFont(), Font), .Color = Box.SelectionColor}
+                Dim r = dlg.ShowDialog()
+                If r = DialogResult.OK Then
+                    Selection.FontName = dlg.Font.Name
+                    Selection.FontSize = CInt(dlg.Font.SizeInPoints * 20)
+                    Selection.Bold = dlg.Font.Bold
+                    Selection.Italic = dlg.Font.Italic
+                    Selection.Underline = If(dlg.Font.Underline, FontUnderlineStyle.Single, FontUnderlineStyle.None)
+                    Selection.ForeColor = dlg.Color
+                End If
+                Return r
+            End Using
+        End Function
+
+        Public Function ParagraphFormatDialog() As DialogResult
+            Dim p As New ParagraphSettings With {.Allineamento = Selection.GetAlignment(), .RientroSinistroMm = Selection.GetIndent() * 25.4F / 96}
+            Dim r = PropertyDialog.Show(Me, "Paragrafo", p)
+            If r = DialogResult.OK Then
+                Selection.SetAlignment(p.Allineamento)
+                Selection.SetIndent(CInt(p.RientroSinistroMm / 25.4F * 96))
+            End If
+            Return r
+        End Function
+
+        Public Function ListFormatDialog() As DialogResult
+            Dim info = Selection.ListInfo()
+            Dim p As New ListSettings With {.Tipo = info.Type, .Numerazione = info.Format, .Livello = Math.Max(1, info.Level)}
+            Dim r = PropertyDialog.Show(Me, "Elenchi puntati e numerati", p)
+            If r = DialogResult.OK Then Selection.ApplyList(p.Tipo, p.Numerazione, Math.Max(1, Math.Min(10, p.Livello)))
+            Return r
+        End Function
+
+        Public Function TabDialog() As DialogResult
+            Dim tabs = If(Box.SelectionTabs, New Integer() {})
+            Dim p As New TabSettings With {.TabulazioniMm = String.Join(";", tabs.Select(Function(t) (t * 25.4 / 96).ToString("0.#", Globalization.CultureInfo.InvariantCulture)))}
+            Dim r = PropertyDialog.Show(Me, "Tabulazioni", p)
+            If r = DialogResult.OK Then
+                Dim vals As New List(Of Integer)
+                For Each part In p.TabulazioniMm.Split(";"c)
+                    Dim v As Double
+                    If Double.TryParse(part.Trim(), Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, v) AndAlso v > 0 Then vals.Add(CInt(v / 25.4 * 96))
+                Next
+                Box.SelectionTabs = vals.ToArray()
+                NotifyFormatChanged()
+            End If
+            Return r
+        End Function
+
+        Public Function FormattingStylesDialog() As DialogResult
+            Dim p As New StyleSettings
+            Dim r = PropertyDialog.Show(Me, "Stili", p)
+            If r = DialogResult.OK Then
+                Select Case p.Stile
+                    Case StyleSettings.NamedStyle.Titolo1 : Selection.FontSize = 16 * 20 : Selection.Bold = True
+                    Case StyleSettings.NamedStyle.Titolo2 : Selection.FontSize = 13 * 20 : Selection.Bold = True
+                    Case StyleSettings.NamedStyle.Titolo3 : Selection.FontSize = 11 * 20 : Selection.Bold = True : Selection.Italic = True
+                    Case Else : Selection.FontSize = CInt(Font.SizeInPoints * 20) : Selection.Bold = False : Selection.Italic = False
+                End Select
+            End If
+            Return r
+        End Function
+
+        Public Function ImageAttributesDialog() As DialogResult
+            Dim img = Images.GetItem()
+            If img Is Nothing Then Return DialogResult.Cancel
+            Dim p As New ImageSettings With {.LarghezzaPixel = img.Bitmap.Width, .AltezzaPixel = img.Bitmap.Height}
+            Dim r = PropertyDialog.Show(Me, "Immagine", p)
+            If r = DialogResult.OK Then img.Resize(Math.Max(1, p.LarghezzaPixel), Math.Max(1, p.AltezzaPixel))
+            Return r
+        End Function
+
+        Public Function TableFormatDialog() As DialogResult
+            Dim t = Tables.GetItem()
+            If t Is Nothing Then Return DialogResult.Cancel
+            Dim cell = t.Cells.GetItem()
+            Dim p As New TableSettings With {.ColoreSfondo = cell.CellFormat.BackColor, .SpessoreBordi = cell.CellFormat.TopBorderWidth}
+            Dim r = PropertyDialog.Show(Me, "Tabella", p)
+            If r = DialogResult.OK Then
+                For Each c In t.SelectedCells(True)
+                    c.CellFormat.BackColor = p.ColoreSfondo
+                    c.CellFormat.TopBorderWidth = p.SpessoreBordi : c.CellFormat.BottomBorderWidth = p.SpessoreBordi
+                    c.CellFormat.LeftBorderWidth = p.SpessoreBordi : c.CellFormat.RightBorderWidth = p.SpessoreBordi
+                Next
+            End If
+            Return r
+        End Function
+
+        Public Function SectionFormatDialog(page As Integer) As DialogResult
+            Dim p As New PageSettingsMm With {.LarghezzaMm = PageWidthMm, .AltezzaMm = PageHeightMm, .MargineSuperioreMm = MarginsMm(0), .MargineInferioreMm = MarginsMm(1), .MargineSinistroMm = MarginsMm(2), .MargineDestroMm = MarginsMm(3), .Orizzontale = Landscape}
+            Dim hf = Sections.GetItem().HeadersAndFooters
+            p.Intestazione = If(hf.GetItem(HeaderFooterType.Header)?.Text, "")
+            p.PieDiPagina = If(hf.GetItem(HeaderFooterType.Footer)?.Text, "")
+            Dim r = PropertyDialog.Show(Me, "Pagina", p)
+            If r = DialogResult.OK Then
+                PageWidthMm = p.LarghezzaMm : PageHeightMm = p.AltezzaMm : Landscape = p.Orizzontale
+                MarginsMm = {p.MargineSuperioreMm, p.MargineInferioreMm, p.MargineSinistroMm, p.MargineDestroMm}
+                If p.Intestazione <> "" Then hf.Add(HeaderFooterType.Header) : hf.GetItem(HeaderFooterType.Header).Text = p.Intestazione
+                If p.PieDiPagina <> "" Then hf.Add(HeaderFooterType.Footer) : hf.GetItem(HeaderFooterType.Footer).Text = p.PieDiPagina
+                NotifyFormatChanged()
+            End If
+            Return r
+        End Function
+#End Region
+
+    End Class
+
+    ''' <summary>The RichTextBox that shows the text; after it paints, the pictures of the anchored images and frames are drawn over their place.</summary>
+    Friend Class PictureBox
+        Inherits RichTextBox
+        Friend Owner As TextControl
+
+        Protected Overrides Sub WndProc(ByRef m As Message)
+            MyBase.WndProc(m)
+            If m.Msg = &HF AndAlso Owner IsNot Nothing AndAlso TextLength > 0 Then
+                Using g = CreateGraphics()
+                    For Each f In Owner.Anchors.OfType(Of FrameBase)().ToArray()
+                        If f.Start >= TextLength Then Continue For
+                        Dim p = GetPositionFromCharIndex(f.Start)
+                        Dim bmp = f.Render()
+                        g.DrawImage(bmp, p.X, p.Y, CInt(bmp.Width * ZoomFactor), CInt(bmp.Height * ZoomFactor))
+                    Next
+                End Using
+            End If
+        End Sub
+    End Class
+
+    ''' <summary>One printed page; every page belongs to the single section 1.</summary>
+    Public Class Page
+        Public ReadOnly Property Number As Integer
+        Public ReadOnly Property Section As Integer = 1
+        Friend Sub New(n As Integer)
+            Number = n
+        End Sub
+    End Class
+
+    ''' <summary>An object anchored at a text position (table, image, text frame).</summary>
+    Public MustInherit Class Anchor
+        Friend Start As Integer
+    End Class
+
+End Namespace
