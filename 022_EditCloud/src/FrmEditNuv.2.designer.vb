@@ -9,7 +9,7 @@ Partial Class FrmEditNuv
     Friend WithEvents ProgBar As ProgressBar
     Friend WithEvents LblNumP As Label
     Friend WithEvents LblCmd As Label
-    Friend WithEvents TabMenu As MappeInternet.MenuTabControl
+    Friend WithEvents TabMenu As TheIA.MenuTabControl
     Friend WithEvents TabFile As TabPage
     Friend WithEvents TabSelezione As TabPage
     Friend WithEvents TbFile As ToolStrip

@@ -70,7 +70,7 @@ Partial Public Class FrmEditNuv
 
         ' 1.0 at 96 dpi, 1.5 at 144 dpi; it is read after InitializeComponent so the form has a
         ' device.
-        dpiScale = DeviceDpi / 96.0F
+        dpiScale = CreateGraphics().DpiX / 96.0F
 
         SuspendLayout()
         ' The order of these items fixes the NTipoColor codes: indices 12 and 13 are the two X-ray

@@ -15,7 +15,7 @@ Partial Class FrmEditNuv
         Me.ProgBar = New System.Windows.Forms.ProgressBar()
         Me.LblNumP = New System.Windows.Forms.Label()
         Me.LblCmd = New System.Windows.Forms.Label()
-        Me.TabMenu = New MappeInternet.MenuTabControl()
+        Me.TabMenu = New TheIA.MenuTabControl()
         Me.TabFile = New System.Windows.Forms.TabPage()
         Me.OpNewCloud = New System.Windows.Forms.RadioButton()
         Me.OpModifCloud = New System.Windows.Forms.RadioButton()

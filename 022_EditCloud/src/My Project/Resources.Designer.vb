@@ -1,0 +1,42 @@
+Namespace My.Resources
+
+    'Strongly typed access to the project's resources (My Project\Resources.resx).
+    <Global.Microsoft.VisualBasic.HideModuleName()>
+    Friend Module Resources
+
+        Private resourceMan As Global.System.Resources.ResourceManager
+
+        Private resourceCulture As Global.System.Globalization.CultureInfo
+
+        Friend ReadOnly Property ResourceManager() As Global.System.Resources.ResourceManager
+            Get
+                If Object.ReferenceEquals(resourceMan, Nothing) Then
+                    resourceMan = New Global.System.Resources.ResourceManager("EditCloud.Resources", GetType(Resources).Assembly)
+                End If
+                Return resourceMan
+            End Get
+        End Property
+
+        Friend Property Culture() As Global.System.Globalization.CultureInfo
+            Get
+                Return resourceCulture
+            End Get
+            Set(value As Global.System.Globalization.CultureInfo)
+                resourceCulture = value
+            End Set
+        End Property
+
+        Friend ReadOnly Property cc_calc() As System.Drawing.Bitmap
+            Get
+                Return CType(ResourceManager.GetObject("cc_calc", resourceCulture), System.Drawing.Bitmap)
+            End Get
+        End Property
+
+        Friend ReadOnly Property orbita() As Byte()
+            Get
+                Return CType(ResourceManager.GetObject("orbita", resourceCulture), Byte())
+            End Get
+        End Property
+
+    End Module
+End Namespace
