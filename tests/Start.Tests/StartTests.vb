@@ -40,6 +40,24 @@ Public Class StartTests
         ConfigLib.ConfigManager.SetSetting("ClrProbe", "10, 20, 30")
         Assert.Equal(Color.FromArgb(10, 20, 30), ConfigLib.ConfigManager.GetSettingColor("ClrProbe", "0, 0, 0"))
     End Sub
+
+    <Fact>
+    Public Sub ToolStripLayoutSavedAndRestored()
+        Using f As New Form(), c As New ToolStripContainer With {.Dock = DockStyle.Fill}
+            Dim ts As New ToolStrip With {.Name = "tsProva"}
+            f.Controls.Add(c)
+            c.TopToolStripPanel.Controls.Add(ts)
+            f.Show()
+            c.TopToolStripPanel.Controls.Remove(ts)
+            c.BottomToolStripPanel.Controls.Add(ts)
+            ConfigLib.ConfigManager.SaveToolStripLayout(c, "Prova")
+            Assert.Contains("tsProva|Bottom", ConfigLib.ConfigManager.GetSetting("Prova_ToolStrips", ""))
+            c.BottomToolStripPanel.Controls.Remove(ts)
+            c.TopToolStripPanel.Controls.Add(ts)
+            ConfigLib.ConfigManager.LoadToolStripLayout(c, "Prova")
+            Assert.Same(c.BottomToolStripPanel, ts.Parent)
+        End Using
+    End Sub
 End Class
 
 Public Class Sample
