@@ -320,9 +320,9 @@ Partial Public Class ThImport
 
         ' legge e trasmette un'eventuale stringa di inizializzazione
         Select Case ListStartFile.Text
-            ' The literal "Nessuno" is the only text that means no start string; any other text is
+            ' The list's "Nothing" entry is the only text that means no start string; any other text is
             ' parsed as character codes.
-            Case "Nessuno"
+            Case "Nothing"
             Case Else
                 Dim ns As Integer, j As Integer
                 ns = Estrai(";", ListStartFile.Text, 0)
@@ -465,7 +465,7 @@ Partial Public Class ThImport
         strfnd = ListEndRiga.Text
 
         Select Case strfnd
-            Case "Nessuno"
+            Case "Nothing"
             Case Else
                 LngStrfnd = Estrai(";", strfnd, 0)
                 For j = 2 To LngStrfnd
@@ -478,7 +478,7 @@ Partial Public Class ThImport
         ' cerca se la stringa di ricezione termina con la stringa EndFile
         strfnd = ListEndFile.Text
         Select Case strfnd
-            Case "Nessuno"
+            Case "Nothing"
             Case Else
                 LngStrfnd = Estrai(";", strfnd, 0)
                 For j = 2 To LngStrfnd
@@ -505,7 +505,7 @@ Partial Public Class ThImport
         strfnd = ListEndFile.Text
 
         Select Case strfnd
-            Case "Nessuno"
+            Case "Nothing"
             Case Else
                 LngStrfnd = Estrai(";", strfnd, 0)
                 For j = 2 To LngStrfnd
@@ -524,7 +524,7 @@ Partial Public Class ThImport
         strfnd = ListEndRiga.Text
 
         Select Case strfnd
-            Case "Nessuno"
+            Case "Nothing"
             Case Else
                 LngStrfnd = Estrai(";", strfnd, 0)
                 For j = 2 To LngStrfnd
@@ -536,7 +536,7 @@ Partial Public Class ThImport
     End Sub
 
     ''' <summary>
-    ''' Appends the configured end-of-line characters to outgoing text, and "Nessuno" leaves the
+    ''' Appends the configured end-of-line characters to outgoing text, and "Nothing" leaves the
     ''' text unchanged.
     ''' </summary>
     Private Sub ProcessaStringaOut(ByRef inp As String)
@@ -546,7 +546,7 @@ Partial Public Class ThImport
         strfnd = ListEndRiga.Text
 
         Select Case strfnd
-            Case "Nessuno"
+            Case "Nothing"
             Case Else
                 LngStrfnd = Estrai(";", strfnd, 0)
                 For j = 2 To LngStrfnd

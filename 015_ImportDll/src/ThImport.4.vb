@@ -94,7 +94,7 @@ Partial Public Class ThImport
                 ' skipped, so k runs from 2 and the codes come from StrEstr(1) up. For example,
                 ' "CR LF ; 13 ; 10" gives three fields and sends Chr(13) & Chr(10).
                 stringa = ListStartFile.Text
-                If stringa <> "Nessuno" Then
+                If stringa <> "Nothing" Then
                     Dim nInd As Short = estrai(";", stringa, 0)
                     stringa = ""
                     For k As Integer = 2 To nInd
@@ -142,7 +142,7 @@ GestBuff:
                 ' The end sequence is built the same way as the start sequence and is sent once,
                 ' after the last line has drained.
                 stringa = ListEndFile.Text
-                If stringa <> "Nessuno" Then
+                If stringa <> "Nothing" Then
                     Dim nInd As Short = estrai(";", stringa, 0)
                     stringa = ""
                     For k As Integer = 2 To nInd

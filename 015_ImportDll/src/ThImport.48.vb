@@ -122,9 +122,8 @@ Partial Public Class ThImport
                 Reader.Close()
 
                 Dim strpath As String
-                ' FileStrum must contain a backslash. Otherwise Substring receives -1 and throws,
-                ' and the catch below shows the message.
-                strpath = FileStrum.Substring(0, FileStrum.LastIndexOf("\"))
+                ' The database's folder, whichever separator the path uses (the platform's file dialog).
+                strpath = Path.GetDirectoryName(FileStrum)
 
                 Dim di As New IO.DirectoryInfo(strpath)
                 ' Points from a .gpt file are appended after the database points. Their fields are

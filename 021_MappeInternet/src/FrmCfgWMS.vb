@@ -397,6 +397,7 @@ Public Class FrmCfgWMS
 
         ' The file has no extension and replaces any earlier file written for the same connection
         ' name.
+        Directory.CreateDirectory(ThpResDir + "\wmsG")
         PathSrv = ThpResDir + "\wmsG\" + NomeServerPulito
         If File.Exists(PathSrv) Then
             File.Delete(PathSrv)
@@ -514,6 +515,7 @@ Public Class FrmCfgWMS
             If Stili.EndsWith(",") Then Stili = Stili.Substring(0, Stili.Length - 1)
         End If
 
+        Directory.CreateDirectory(ThpResDir + "\wmsB")
         PathSrv = ThpResDir + "\wmsB\" + NomeServerPulito
         If File.Exists(PathSrv) Then
             File.Delete(PathSrv)

@@ -266,6 +266,7 @@ NextStep:
         ' The name becomes the file name, so separators and dots are replaced with "_", leaving no
         ' extension.
         Dim NomeServer As String = TxtNomeServer.Text.Trim.Replace(" ", "_").Replace(".", "_").Replace(":", "_").Replace(";", "_").Replace("°", "_").Replace("|", "_").Replace("'", "_")
+        Directory.CreateDirectory(ThpResDir & "\wmsM")
         FileConn = ThpResDir & "\wmsM\" & NomeServer
         If File.Exists(FileConn) Then File.Delete(FileConn)
         CurFile = New StreamWriter(FileConn, False, System.Text.Encoding.Default)

@@ -24,7 +24,7 @@ Partial Class FrmRilMap
     Private Sub InitializeComponent()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(FrmRilMap))
         Me.PosizGoogle = New System.Windows.Forms.Button()
-        Me.TabMappe = New MappeInternet.MenuTabControl()
+        Me.TabMappe = New TheIA.MenuTabControl()
         Me.TabGoogle = New System.Windows.Forms.TabPage()
         Me.ListaWMS_Google = New System.Windows.Forms.ComboBox()
         Me.Label10 = New System.Windows.Forms.Label()
@@ -624,7 +624,7 @@ Partial Class FrmRilMap
     Friend WithEvents BtnReloadBing As System.Windows.Forms.Button
     Friend WithEvents BtnFindLocBing As System.Windows.Forms.Button
     Friend WithEvents TxtLocBing As System.Windows.Forms.TextBox
-    Friend WithEvents TabMappe As MenuTabControl
+    Friend WithEvents TabMappe As TheIA.MenuTabControl
     Friend WithEvents TxtLocGoogle As System.Windows.Forms.TextBox
     Friend WithEvents BtnFinLocGoogle As System.Windows.Forms.Button
     Friend WithEvents BtnReloadGoogle As System.Windows.Forms.Button

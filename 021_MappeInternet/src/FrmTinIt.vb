@@ -1,4 +1,4 @@
-Imports System.Drawing.Drawing2D
+﻿Imports System.Drawing.Drawing2D
 Imports System.IO
 
 Public Class FrmTinIt
@@ -100,17 +100,16 @@ Public Class FrmTinIt
         End If
 
         'Estraggo zip in direcotry
-        Dim nFile As String = LblFileDEM.Text.ToLower
+        Dim nFile As String = LblFileDEM.Text
         Try
-            If nFile.EndsWith(".zip") Then
+            If nFile.ToLower.EndsWith(".zip") Then
                 ' ThpTempDir must be set before the form is shown. Extracting the same zip there a
                 ' second time throws, because the files already exist, and that ends in the Catch
                 ' below.
                 System.IO.Compression.ZipFile.ExtractToDirectory(nFile, ThpTempDir)
-                ' The zip name is already lower case here, so only the ".zip" replace matters. For
-                ' "C:\Dati\Area.zip" this gives "area", and the tif is expected at
-                ' ThpTempDir\area\area.tif.
-                nFile = nFile.Substring(nFile.LastIndexOf("\") + 1).Replace(".zip", "").Replace(".ZIP", "")
+                ' The zip name keeps its casing. For "C:\Dati\Area.zip" this gives "Area", and the
+                ' tif is expected at ThpTempDir\Area\Area.tif.
+                nFile = Path.GetFileNameWithoutExtension(nFile)
                 FileDEM = ThpTempDir & "\" & nFile & "\" & nFile & ".tif"
                 If Not File.Exists(FileDEM) Then
                     MessageBox.Show("Problema nella decompressione del file zip. Estrarre il file tif manualmente e poi selezionarlo", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Warning)

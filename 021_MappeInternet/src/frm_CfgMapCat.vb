@@ -184,7 +184,7 @@ Public Class frm_CfgMapCat
                 Dim CurrFileInfo As System.IO.FileInfo = New IO.FileInfo(ThpTempDir & "\infowms.xml")
                 If CurrFileInfo.Length > 0 Then
                     Using frmNewDoc As ShowEditor = New ShowEditor
-                        frmNewDoc.VisualizzaEditor(ThpTempDir & "\infowms.xml")
+                        frmNewDoc.VisualizzaEditor(ThpTempDir & "\infowms.xml", 4)
                     End Using
 
                     If System.IO.File.Exists(ThpTempDir & "\infowms.xml") Then

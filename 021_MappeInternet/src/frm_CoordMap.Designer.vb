@@ -23,7 +23,7 @@ Partial Class frm_CoordMap
     <System.Diagnostics.DebuggerStepThrough()>
     Private Sub InitializeComponent()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(frm_CoordMap))
-        Me.TabMappe = New MappeInternet.MenuTabControl()
+        Me.TabMappe = New TheIA.MenuTabControl()
         Me.TabGoogle = New System.Windows.Forms.TabPage()
         Me.ListaWMS = New System.Windows.Forms.ComboBox()
         Me.Label10 = New System.Windows.Forms.Label()
@@ -394,7 +394,7 @@ Partial Class frm_CoordMap
     Friend WithEvents BtnEsp As Button
     Friend WithEvents BtnLastPos As Button
     Friend WithEvents LblIstruz As Label
-    Friend WithEvents TabMappe As MenuTabControl
+    Friend WithEvents TabMappe As TheIA.MenuTabControl
     Friend WithEvents TxtLocGoogle As TextBox
     Friend WithEvents BtnFinLocGoogle As Button
     Friend WithEvents BtnReloadGoogle As Button

@@ -1,0 +1,196 @@
+Imports System.IO
+Imports Xunit
+
+''' <summary>
+''' The field-controller forms and the drone-mission sender, run as the start shows them, on a copy of the sample
+''' device folder (Data/Devices; the Obsato TPS memory Data/TPS as the drive-like device "E:") served by the
+''' MediaDevices stand-in.
+''' </summary>
+Public Class DeviceTests
+    Private ReadOnly Root As String
+    Private ReadOnly Tmp As String
+    Private ReadOnly Data As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data")
+
+    Public Sub New()
+        TestHost.Init()
+        Dim d = Path.Combine(Path.GetTempPath(), "ImportDllDevices", Guid.NewGuid().ToString("N"))
+        Root = Path.Combine(d, "root")
+        Tmp = Path.Combine(d, "tmp")
+        Directory.CreateDirectory(Tmp)
+        Copy(Path.Combine(Data, "Devices"), Root)
+        Copy(Path.Combine(Data, "TPS"), Path.Combine(Root, "E:"))
+        Environment.SetEnvironmentVariable("MEDIADEVICES_ROOT", Root)
+    End Sub
+
+    Private Shared Sub Copy(src As String, dst As String)
+        For Each f In Directory.GetFiles(src, "*", SearchOption.AllDirectories)
+            Dim t = Path.Combine(dst, f.Substring(src.Length + 1))
+            Directory.CreateDirectory(Path.GetDirectoryName(t))
+            File.Copy(f, t)
+        Next
+    End Sub
+
+    Private Shared Function Ctl(Of T As Control)(f As Control, name As String) As T
+        Return CType(f.Controls.Find(name, True)(0), T)
+    End Function
+
+    Private Shared Sub Pick(f As Form, list As String, text As String)
+        Dim lv = Ctl(Of ListView)(f, list)
+        lv.Items.Cast(Of ListViewItem)().First(Function(i) i.Text = text).Selected = True
+    End Sub
+
+    Private Shared Sub Click(f As Form, name As String)
+        Ctl(Of Button)(f, name).PerformClick()
+    End Sub
+
+    ''' <summary>Shows the form modally, runs act on it, answers its message boxes with their first button, and
+    ''' closes it if act left it open.</summary>
+    Private Shared Sub Show(frm As Form, act As Action(Of Form))
+        Dim boxes As New Timer With {.Interval = 200}
+        AddHandler boxes.Tick, Sub()
+                                   For Each m In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible AndAlso x.GetType().Name.Contains("MessageBox")).ToList()
+                                       m.Controls.OfType(Of Button)().First().PerformClick()
+                                   Next
+                               End Sub
+        boxes.Start()
+        TestHost.OnNextForm(Sub(f)
+                                act(f)
+                                If f.Visible Then f.Close()
+                            End Sub)
+        frm.ShowDialog()
+        boxes.Stop()
+        frm.Dispose()
+    End Sub
+
+    ''' <summary>Device, memory and job chosen on the wizard's three pages, then Import.</summary>
+    Private Function ImportFrom(frm As Form, job As String, Optional opts As String() = Nothing) As String
+        Dim thr = Path.Combine(Tmp, "out.thr")
+        CallByName(frm, "FileTHR", CallType.Let, thr)
+        CallByName(frm, "ThpTempDir", CallType.Let, Tmp)
+        Dim modo = frm.GetType().GetProperty("Modo", Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.IgnoreCase)
+        If modo IsNot Nothing Then modo.SetValue(frm, 1S)
+        Show(frm, Sub(f)
+                      ' Photos would ask for a folder; automatic processing only tells the caller.
+                      For Each o In {"OpImpImg", "OpElabLib"}
+                          For Each c In f.Controls.Find(o, True).OfType(Of CheckBox)()
+                              c.Checked = False
+                          Next
+                      Next
+                      For Each o In If(opts, {})
+                          Ctl(Of CheckBox)(f, o).Checked = True
+                      Next
+                      Pick(f, "ListaTablet", "Tablet1")
+                      Click(f, "BtnAvanti1")
+                      Pick(f, "ListaMemorie", "Interna")
+                      Click(f, "BtnAvanti2")
+                      Pick(f, "ListaRilievi", job)
+                      Click(f, "BtnImp")
+                  End Sub)
+        Return If(File.Exists(thr), File.ReadAllText(thr).Replace(vbCr, ""), "")
+    End Function
+
+    <Theory>
+    <InlineData("FrmXPad", "Rilievo1.raw", "#titolo#~Cantiere1", "#stazione_gps#~BASE1", "P1|", "#stazione#~S1~1.55")>
+    <InlineData("FrmCube", "Lotto1.pd", "#stazione_gps#~BASE1", "P1|", "P3|")>
+    <InlineData("FrmSurvX", "Strada1.pd", "#stazione_gps#~BASE1", "P2|")>
+    <InlineData("FrmSurvPad", "Strada1.pd", "#stazione_gps#~BASE1", "P2|")>
+    <InlineData("FrmNuva", "Nuwa1.tw", "#stazione_gps#~BASE1", "P1|")>
+    <InlineData("FrmLandStar", "Piazza1.db", "#stazione_gps#~BASE1", "P1|", "#stazione#~S1~1.55")>
+    <InlineData("FrmHiSurvey", "Viale1.db", "#stazione_gps#~BASE1", "P3|")>
+    Public Sub ImportsAJobFromTheController(form As String, job As String, ParamArray expected As String())
+        Dim frm = CType(Activator.CreateInstance(GetType(ImportDll.ThImport).Assembly.GetType("ImportDll." & form)), Form)
+        Dim thr = ImportFrom(frm, job)
+        Assert.StartsWith("#titolo#", thr)
+        For Each block In expected
+            Assert.Contains(block.Replace("~", vbLf), thr)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub ImportsAnObsatoJobFromTheInstrumentDrive()
+        Dim thr = Path.Combine(Tmp, "out.thr")
+        Show(New ImportDll.FrmObsatoTPS With {.FileTHR = thr, .ThpTempDir = Tmp, .Modo = 1},
+             Sub(f)
+                 Ctl(Of ComboBox)(f, "ListStrum").SelectedIndex = 0
+                 Ctl(Of CheckBox)(f, "OpElabLib").Checked = False
+                 Pick(f, "ListaTablet", Path.Combine(Root, "E:") & Path.DirectorySeparatorChar)
+                 Click(f, "BtnAvanti1")
+                 Pick(f, "ListaRilievi", "JOB1.R15")
+                 Click(f, "BtnImp")
+             End Sub)
+        Dim txt = File.ReadAllText(thr).Replace(vbCr, "")
+        Assert.Contains("#stazione#" & vbLf & "S1" & vbLf & "1.55", txt)
+        Assert.Contains("T2|", txt)
+    End Sub
+
+    <Fact>
+    Public Sub FetchesATPadBookWithItsPhotos()
+        Dim frm As New ImportDll.FrmImpTPad With {.ThpTempDir = Tmp, .modo = 1}
+        TestHost.OnNextForm(Sub(f)
+                                Pick(f, "ListaTablet", "Tablet1")
+                                Click(f, "BtnAvanti1")
+                                Pick(f, "ListaMemorie", "Interna")
+                                Click(f, "BtnAvanti2")
+                                Pick(f, "ListaRilievi", "Libretto1")
+                                Click(f, "BtnImp")
+                                If f.Visible Then f.Close()
+                            End Sub)
+        frm.ShowDialog()
+        Assert.Equal("Libretto1", frm.NomeJob)
+        Assert.True(File.Exists(frm.FileImp))
+        Assert.True(File.Exists(Path.Combine(frm.FolderImg, "P1.jpg")))
+        frm.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub ReloadsPointsAsAnXPadJobOnTheTablet()
+        Show(New ImportDll.FrmXPad With {.ThpTempDir = Tmp, .modo = 2, .FileCoord = Path.Combine(Data, "coord.txt"), .FileSR = Path.Combine(Data, "sr.txt")},
+             Sub(f)
+                 Pick(f, "ListaTablet", "Tablet1")
+                 Click(f, "BtnAvanti1")
+                 Pick(f, "ListaMemorie", "Interna")
+                 Click(f, "BtnAvanti2")
+                 Pick(f, "ListCantieri", "Cantiere1.site")
+                 Ctl(Of TextBox)(f, "TxtNomeJob").Text = "Ricarico 1"
+                 Click(f, "BtnRicarica")
+             End Sub)
+        Dim raw = Path.Combine(Root, "Tablet1", "Interna", "X-PAD", "Cantiere1.site", "Ricarico_1.raw")
+        Assert.Contains("NMP2", File.ReadAllText(raw))
+    End Sub
+
+    <Fact>
+    Public Sub ReloadsCoordinatesIntoTheCubeInputFolder()
+        Show(New ImportDll.FrmCube With {.ThpTempDir = Tmp, .Modo = 2, .FileCoord = Path.Combine(Data, "coord.txt"), .FileKML = ""},
+             Sub(f)
+                 Pick(f, "ListaTablet", "Tablet1")
+                 Click(f, "BtnAvanti1")
+                 Pick(f, "ListaMemorie", "Interna")
+                 Click(f, "BtnAvanti2")
+                 Ctl(Of TextBox)(f, "TxtNomeFileRic").Text = "ric1"
+                 Click(f, "BtnRicarica")
+             End Sub)
+        Dim dir = Path.Combine(Root, "Tablet1", "Interna", "ObsatoCube", "Input")
+        Assert.StartsWith("P1,1000.000,2000.000,100.000,CASA", File.ReadAllText(Path.Combine(dir, "ric1_cartesiane.txt")))
+        Assert.True(File.Exists(Path.Combine(dir, "ric1_geocentriche.txt")))
+    End Sub
+
+    <Fact>
+    Public Sub SendsADroneMissionToLitchi()
+        Dim missions = Path.Combine(Root, "Tablet1", "Interna", "Android", "data", "com.aryuthere.visionplus", "files", "missions")
+        Dim send = Sub()
+                       Show(New ImportDll.FrmExpMiss With {.NomeFileMiss = Path.Combine(Data, "missione1.csv").Replace("/", "\"), .TipoApp = 1, .ThpTempDir = Tmp},
+                            Sub(f)
+                                Pick(f, "ListaTablet", "Tablet1")
+                                Click(f, "BtnAvanti1")
+                                Pick(f, "ListaMemorie", "Interna")
+                                Click(f, "BtnCarica")
+                            End Sub)
+                   End Sub
+        send()
+        Assert.Equal(File.ReadAllText(Path.Combine(Data, "missione1.csv")), File.ReadAllText(Path.Combine(missions, "missione1.csv")))
+        ' A mission of the same name already on the tablet is left alone.
+        File.WriteAllText(Path.Combine(missions, "missione1.csv"), "old")
+        send()
+        Assert.Equal("old", File.ReadAllText(Path.Combine(missions, "missione1.csv")))
+    End Sub
+End Class
