@@ -2,7 +2,7 @@ Imports System.Windows.Forms
 
 ''' <summary>
 ''' Modal settings dialog. The caller fills the properties, shows the form, then reads Annulla and
-''' the properties back once it is hidden.
+''' the properties back once it is closed.
 ''' </summary>
 Public Class frm_ConfMis
 
@@ -232,9 +232,9 @@ Public Class frm_ConfMis
 
     Private Sub BtnAnnulla_Click(sender As Object, e As EventArgs) Handles BtnAnnulla.Click
         Annulla = True
-        ' Hide rather than Close ends ShowDialog but keeps the form and its properties readable by
+        ' Close ends ShowDialog without disposing a modal form, so its properties stay readable by
         ' the caller.
-        Me.Hide()
+        Me.Close()
     End Sub
 
     Private Sub BtnConf_Click(sender As Object, e As EventArgs) Handles BtnConf.Click
@@ -262,7 +262,7 @@ Public Class frm_ConfMis
 
             ' Annulla is reset here because the same instance may be shown again after a cancel.
             Annulla = False
-            Me.Hide()
+            Me.Close()
         End If
 
     End Sub

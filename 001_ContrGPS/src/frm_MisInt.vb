@@ -2,7 +2,7 @@ Public Class frm_MisInt
     Public Property idxPA As Integer
     Public Property idxPB As Integer
     ''' <summary>
-    ''' Tells the caller why the form was hidden: 0 cancel, 1/2 select/measure A, 3/4 select/measure
+    ''' Tells the caller why the form was closed: 0 cancel, 1/2 select/measure A, 3/4 select/measure
     ''' B, 5 compute.
     ''' </summary>
     Public Property modo As Int16
@@ -61,7 +61,7 @@ Public Class frm_MisInt
     End Sub
 
     ''' <summary>
-    ''' Runs on every reshow, so labels pick up names set while the form was hidden.
+    ''' Runs on every reshow, so labels pick up names set while the form was closed.
     ''' </summary>
     Private Sub frm_MisInt_Activated(sender As Object, e As EventArgs) Handles Me.Activated
         If NomeA <> "" Then
@@ -88,28 +88,29 @@ Public Class frm_MisInt
 
     Private Sub BtnMisA_Click(sender As Object, e As EventArgs) Handles BtnMisA.Click
         modo = 2
-        ' Hidden rather than closed so the caller can read the properties and show the form again.
-        Me.Hide()
+        ' Closing a modal dialog does not dispose it, so the caller can read the properties and show
+        ' the form again.
+        Me.Close()
     End Sub
 
     Private Sub BtnMisB_Click(sender As Object, e As EventArgs) Handles BtnMisB.Click
         modo = 4
-        Me.Hide()
+        Me.Close()
     End Sub
 
     Private Sub BtnAnnulla_Click(sender As Object, e As EventArgs) Handles BtnAnnulla.Click
         modo = 0
-        Me.Hide()
+        Me.Close()
     End Sub
 
     Private Sub BtnSelA_Click(sender As Object, e As EventArgs) Handles BtnSelA.Click
         modo = 1
-        Me.Hide()
+        Me.Close()
     End Sub
 
     Private Sub BtnSelB_Click(sender As Object, e As EventArgs) Handles BtnSelB.Click
         modo = 3
-        Me.Hide()
+        Me.Close()
     End Sub
 
     Private Sub TxtDistA_Click(sender As Object, e As EventArgs) Handles TxtDistA.Click
@@ -131,7 +132,7 @@ Public Class frm_MisInt
     Private Sub BtnCalc_Click(sender As Object, e As EventArgs) Handles BtnCalc.Click
         If CalcoloPossibile() Then
             modo = 5
-            Me.Hide()
+            Me.Close()
         End If
     End Sub
 End Class

@@ -39,9 +39,9 @@ Public Class frm_NomePto
             SiImg = OpSchizzo.Checked
             My.Settings.LastDescr = ListDescriz.Text
             My.Settings.LastCode = ListCode.Text
-            ' Hiding ends the dialog without disposing it, so the properties set above can still
+            ' Closing ends the dialog without disposing it, so the properties set above can still
             ' be read.
-            Me.Hide()
+            Me.Close()
         End If
     End Sub
 

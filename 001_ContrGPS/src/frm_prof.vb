@@ -629,17 +629,17 @@ Public Class frm_prof
     End Sub
 
     Private Sub BtnAnnulla_Click(sender As Object, e As EventArgs) Handles BtnAnnulla.Click
-        ' Hide instead of Close keeps the instance alive, so AnnullaProf can still be read after
-        ' the dialog returns.
+        ' Closing a modal dialog does not dispose it, so AnnullaProf can still be read after the
+        ' dialog returns.
         AnnullaProf = True
-        Me.Hide()
+        Me.Close()
     End Sub
 
     Private Sub BtnConf_Click(sender As Object, e As EventArgs) Handles BtnConf.Click
         ' When validation fails, the dialog stays open with the user's input intact.
         If CreaProfilo(0) = False Then Exit Sub
         AnnullaProf = False
-        Me.Hide()
+        Me.Close()
     End Sub
 
     ''' <summary>
@@ -649,7 +649,7 @@ Public Class frm_prof
     Private Sub BtnModifProf_Click(sender As Object, e As EventArgs) Handles BtnModifProf.Click
         If CreaProfilo(1) = False Then Exit Sub
         AnnullaProf = False
-        Me.Hide()
+        Me.Close()
     End Sub
 
     Private Sub ListRTK_TextChanged(sender As Object, e As EventArgs) Handles ListRTK.TextChanged

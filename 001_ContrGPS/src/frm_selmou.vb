@@ -1,5 +1,5 @@
 ''' <summary>
-''' Lists the STR lines of the source table file in FileMou. The form is hidden rather than closed,
+''' Lists the STR lines of the source table file in FileMou. Closing the modal form does not dispose it,
 ''' so the caller reads MountPoint and DiffType afterwards. An empty MountPoint means nothing was
 ''' chosen.
 ''' </summary>
@@ -54,13 +54,13 @@ Public Class frm_selmou
             MessageBox.Show("Selezionare un MountPoint dalla lista", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Exit Sub
         End If
-        Me.Hide()
+        Me.Close()
     End Sub
     Private Sub BtnAnnulla_Click(sender As Object, e As EventArgs) Handles BtnAnnulla.Click
         ' Both values are cleared so that the caller treats a cancel as no selection.
         Me.MountPoint = ""
         Me.DiffType = ""
-        Me.Hide()
+        Me.Close()
     End Sub
 
     Private Sub SelezionaMountPoint()
@@ -95,7 +95,7 @@ Public Class frm_selmou
                     If riga.StartsWith("STR") Then
                         estrai(";", riga)
                         Num_mou = Num_mou + 1
-                        Me.ListMount.Items.Add(StrEstr(2))
+                        Me.ListMount.Items.Add(StrEstr(1))
                         Me.ListMount.Items(Num_mou - 1).SubItems.Add(StrEstr(3))
                         Me.ListMount.Items(Num_mou - 1).SubItems.Add(StrEstr(6))
                         If StrEstr(12) = "0" Then

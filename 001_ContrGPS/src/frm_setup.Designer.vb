@@ -99,7 +99,7 @@ Partial Class frm_setup
         Me.Label5 = New System.Windows.Forms.Label()
         Me.Label4 = New System.Windows.Forms.Label()
         Me.Label6 = New System.Windows.Forms.Label()
-        Me.SerialPort = New System.IO.Ports.SerialPort(Me.components)
+        Me.SerialPort = New ContrGPS.SerialPort(Me.components)
         Me.ImageList = New System.Windows.Forms.ImageList(Me.components)
         Me.BtnClose = New System.Windows.Forms.Button()
         Me.LblLog = New System.Windows.Forms.Label()
@@ -902,9 +902,8 @@ Partial Class frm_setup
         '
         'ImageList
         '
-        Me.ImageList.ImageStream = CType(resources.GetObject("ImageList.ImageStream"), System.Windows.Forms.ImageListStreamer)
         Me.ImageList.TransparentColor = System.Drawing.Color.Transparent
-        Me.ImageList.Images.SetKeyName(0, "selezionato")
+        Me.ImageList.Images.Add("selezionato", CType(resources.GetObject("selezionato.Image"), System.Drawing.Image))
         '
         'BtnClose
         '
@@ -994,7 +993,7 @@ Partial Class frm_setup
     Friend WithEvents TxtIPNtrip As TextBox
     Friend WithEvents Label1 As Label
     Friend WithEvents TxtServerNtrip As TextBox
-    Friend WithEvents SerialPort As IO.Ports.SerialPort
+    Friend WithEvents SerialPort As ContrGPS.SerialPort
     Friend WithEvents TabPage1 As TabPage
     Friend WithEvents ListProfili As ListView
     Friend WithEvents Label7 As Label

@@ -244,8 +244,8 @@ Public Class frm_setup
         Dim nomefile As String, riga As String, i As Int16
         For i = 0 To ListProfili.SelectedItems.Count - 1
             nomefile = ListProfili.SelectedItems(i).Text
-            If System.IO.File.Exists(ThpResDir & "\Controller\profili\" & nomefile) Then
-                Using streamfile As New System.IO.StreamReader(ThpResDir & "\Controller\profili\" & nomefile, System.Text.Encoding.Default)
+            If System.IO.File.Exists(ThpResDir & "\Controller\Profili\" & nomefile) Then
+                Using streamfile As New System.IO.StreamReader(ThpResDir & "\Controller\Profili\" & nomefile, System.Text.Encoding.Default)
                     Try
                         ' The first line of a .prf is the antenna type. An empty file gives
                         ' Nothing, which is stored as it is.
@@ -299,8 +299,8 @@ Public Class frm_setup
             ' The name field is locked, so saving the edit keeps the same file name.
             frmprof.TxtProfilo.Text = nomefile.Replace(".prf", "")
             frmprof.TxtProfilo.Enabled = False
-            If System.IO.File.Exists(ThpResDir & "\Controller\profili\" & nomefile) Then
-                Using streamfile As New System.IO.StreamReader(ThpResDir & "\Controller\profili\" & nomefile, System.Text.Encoding.Default)
+            If System.IO.File.Exists(ThpResDir & "\Controller\Profili\" & nomefile) Then
+                Using streamfile As New System.IO.StreamReader(ThpResDir & "\Controller\Profili\" & nomefile, System.Text.Encoding.Default)
                     Try
                         ' Profile layout is: first line antenna type (skipped here), then
                         ' "key|value" lines up to "[start setup]", then the commands sent to the
@@ -363,10 +363,10 @@ Public Class frm_setup
         Dim nomefile As String, i As Int16
         For i = 0 To ListProfili.SelectedItems.Count - 1
             nomefile = ListProfili.SelectedItems(i).Text
-            If System.IO.File.Exists(ThpResDir & "\Controller\profili\" & nomefile) Then
+            If System.IO.File.Exists(ThpResDir & "\Controller\Profili\" & nomefile) Then
                 'CHIEDO CONFERMA DELL'ELIMINAZIONE
                 If MessageBox.Show("Eliminare il profilo selezionato? (l'operazione non potrà essere annullata)", "Elimina profilo", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
-                    System.IO.File.Delete(ThpResDir & "\Controller\profili\" & nomefile)
+                    System.IO.File.Delete(ThpResDir & "\Controller\Profili\" & nomefile)
                     'aggiorno la lista dei profili
                     CaricaProfili()
                 End If

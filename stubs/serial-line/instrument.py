@@ -9,6 +9,9 @@ is canned. One device class per kind of instrument, chosen by the first argument
         target points; it is aimed at one target at a time and measures horizontal angle, zenith
         angle and slope distance to it, replying in the format of the model named by --model.
   file  an instrument's memory: its record key sends a given file, what it receives is stored.
+  gnss  GNSS receiver (001_ContrGPS): answers the @GNSS GET/SET/LOG/UNLOGALL commands from its
+        settings and streams NMEA computed from a given position with a small noise, on the serial
+        line or, with --tcp, to clients of 127.0.0.1:PORT (the receiver's WiFi link).
 
 Another kind (e.g. a GNSS receiver) is added by writing a Device subclass with its own add_args,
 receive and, for a device that talks on its own, tick; and listing it in DEVICES.
@@ -18,6 +21,8 @@ Every command and reply is logged on stderr.
 """
 import argparse
 import math
+import random
+import socket
 import os
 import select
 import signal
@@ -234,7 +239,160 @@ class FileDevice(Device):
             self.send(f.read())
 
 
-DEVICES = {"tps": TotalStation, "file": FileDevice}
+def nmea(body, lead="$"):
+    """Line with its checksum: XOR of the characters between the lead character and '*'."""
+    ck = 0
+    for c in body.encode():
+        ck ^= c
+    return ("%s%s*%02X\r\n" % (lead, body, ck)).encode()
+
+
+class GnssReceiver(Device):
+    """GNSS receiver: its settings, the NMEA messages the program asked for (LOG, or all of them at
+    once for models that take no commands), and a position that wanders by --noise metres around
+    --pos, so that the average of many epochs is the position given."""
+
+    RATES = {"5HZ": 0.2, "1HZ": 1.0, "5S": 5.0}
+
+    @staticmethod
+    def add_args(p):
+        p.add_argument("--model", default="Geomax Zenit 10/20", help="receiver type as in the program's list")
+        p.add_argument("--pos", default="45.5,9.2,150.0", help="lat,lon (degrees) and ellipsoidal height (m)")
+        p.add_argument("--noise", type=float, default=0.01, help="standard deviation of each coordinate (m)")
+        p.add_argument("--geoid", type=float, default=47.3, help="geoid separation sent in GGA (m)")
+        p.add_argument("--fix", type=int, default=4, help="GGA quality (4 = RTK fixed, 0 = no fix)")
+        p.add_argument("--sats", type=int, default=9, help="GPS satellites in view (0 = no signal)")
+        p.add_argument("--base", default="0125,45.49,9.19,140.0", help="base id,lat,lon,h of the corrections")
+        p.add_argument("--serial", default="1234567")
+        p.add_argument("--firmware", default="1.0")
+        p.add_argument("--battery", default="80")
+        p.add_argument("--tcp", type=int, help="stream NMEA to clients of 127.0.0.1:TCP instead of the serial line")
+
+    def __init__(self, args):
+        super().__init__(args)
+        a = args
+        self.lat, self.lon, self.h = (float(v) for v in a.pos.split(","))
+        self.settings = {"DEVICE.INFO.SERIAL": a.serial, "DEVICE.INFO.FIRMWARE_VER": a.firmware,
+                         "DEVICE.POWER_LEVEL": a.battery, "NETWORK.STATUS": "DISCONNECTED",
+                         "GPS.GLONASS": "ENABLE"}
+        commanded = a.model.startswith(("Geomax", "Obsato"))
+        # message -> [period s, next due]; receivers that take no commands stream everything at once
+        self.logs = {} if commanded else {m: [0.2, 0.0] for m in ("GGA", "GST", "GSA", "GSV")}
+        self.hold = 0.0
+        self.server = self.clients = None
+        if a.tcp:
+            self.server = socket.socket()
+            self.server.setsockopt(socket.SOL_SOCKET, socket.SO_REUSEADDR, 1)
+            self.server.bind(("127.0.0.1", a.tcp))
+            self.server.listen(4)
+            self.server.setblocking(False)
+            self.clients = []
+
+    # --- commands -------------------------------------------------------------------------
+    def receive(self, data):
+        self.inbuf += data
+        while b"\r\n" in self.inbuf:
+            line, self.inbuf = self.inbuf.split(b"\r\n", 1)
+            if line.strip():
+                self.command(line.decode("ascii", "replace"))
+
+    def command(self, cmd):
+        log("rx", cmd)
+        f = cmd.split(",")
+        op, key = f[0].strip(), (f[1].strip() if len(f) > 1 else "")
+        value = None
+        if op == "GET" and key in self.settings:
+            value = self.settings[key]
+        elif op == "SET" and key:
+            self.settings[key] = ",".join(f[2:]).strip()
+            if key == "NETWORK.RECONNECT" and self.settings.get("NETWORK.MODE") == "NTRIP":
+                self.settings["NETWORK.STATUS"] = "CONNECTED"
+        elif op == "LOG" and len(f) == 4 and f[2] == "ONTIME" and f[3] in self.RATES:
+            self.logs[key] = [self.RATES[f[3]], 0.0]
+        elif op == "UNLOGALL" and len(f) == 1:
+            self.logs.clear()
+        else:
+            self.reply(cmd + ",ERROR")
+            return
+        self.reply(cmd + ",OK" + ("" if value is None else "," + value))
+
+    def reply(self, body):
+        self.send(nmea("GNSS," + body, "@"), 0.02)
+        self.hold = time.monotonic() + 0.2      # the answer goes out before the next messages
+
+    # --- stream ---------------------------------------------------------------------------
+    def position(self):
+        """Current epoch: the given position plus noise, in degrees and metres."""
+        n = self.args.noise
+        dn, de, du = (random.gauss(0.0, n) for _ in range(3))
+        lat = self.lat + math.degrees(dn / 6378137.0)
+        lon = self.lon + math.degrees(de / (6378137.0 * math.cos(math.radians(self.lat))))
+        return lat, lon, self.h + du
+
+    @staticmethod
+    def ddmm(deg, width):
+        d = int(deg)
+        return "%0*d%010.7f" % (width, d, (deg - d) * 60.0)
+
+    def sentence(self, msg):
+        a = self.args
+        t = time.strftime("%H%M%S.00", time.gmtime())
+        gps = list(range(2, 2 + 2 * a.sats, 2))[:12]
+        glo = list(range(65, 65 + min(4, 12 - len(gps)))) if self.settings["GPS.GLONASS"] == "ENABLE" and a.sats else []
+        if msg == "GGA":
+            if not a.sats:
+                return nmea("GPGGA,%s,,,,,0,00,,,M,,M,," % t)
+            lat, lon, h = self.position()
+            base = a.base.split(",")[0]
+            return nmea("GPGGA,%s,%s,%s,%s,%s,%d,%02d,0.9,%.4f,M,%.4f,M,1.0,%s" % (
+                t, self.ddmm(abs(lat), 2), "N" if lat >= 0 else "S", self.ddmm(abs(lon), 3),
+                "E" if lon >= 0 else "W", a.fix, len(gps) + len(glo), h - a.geoid, a.geoid, base))
+        if msg == "GST":
+            s = a.noise
+            return nmea("GPGST,%s,%.3f,%.3f,%.3f,0.0,%.3f,%.3f,%.3f" % (t, s, s, s, s, s, 1.5 * s))
+        if msg == "GSA":
+            ids = [str(i) for i in gps + glo] + [""] * (12 - len(gps) - len(glo))
+            return nmea("GPGSA,A,%d,%s,1.8,0.9,1.5" % (3 if a.sats else 1, ",".join(ids)))
+        if msg == "GSV":
+            sv = gps + glo
+            out = b""
+            for k in range(0, max(len(sv), 1), 4):
+                part = "".join(",%02d,%02d,%03d,%02d" % (i, 30 + i % 50, (i * 37) % 360, 40) for i in sv[k:k + 4])
+                out += nmea("GPGSV,%d,%d,%02d%s" % ((len(sv) + 3) // 4 or 1, k // 4 + 1, len(sv), part))
+            return out
+        if msg == "GEREF":
+            b = a.base.split(",")
+            return nmea("GEREF,%s,%s,%s" % (b[1], b[2], b[3]))
+        if msg == "GEVCV":
+            v = a.noise ** 2
+            return nmea("GEVCV,%.6f,0.000000,0.000000,0.000000,%.6f,0.000000,0.000000,0.000000,%.6f" % (v, v, 2.25 * v))
+        return b""
+
+    def tick(self, now):
+        if self.server:
+            try:
+                c, _ = self.server.accept()
+                c.setblocking(False)
+                self.clients.append(c)
+            except BlockingIOError:
+                pass
+        if now < self.hold:
+            return
+        for msg, due in sorted(self.logs.items()):
+            if now >= due[1]:
+                due[1] = now + due[0]
+                line = self.sentence(msg)
+                if line and self.clients is None:
+                    self.send(line)
+                for c in list(self.clients or []) if line else []:
+                    try:
+                        c.sendall(line)
+                    except OSError:
+                        self.clients.remove(c)
+                        c.close()
+
+
+DEVICES = {"tps": TotalStation, "file": FileDevice, "gnss": GnssReceiver}
 
 
 def log(what, data):

@@ -26,7 +26,13 @@ Public Module TestHost
                                 Dim f = Application.OpenForms.Cast(Of Form)().LastOrDefault()
                                 If f Is Nothing OrElse Not f.Visible Then Return
                                 tm.Stop()
-                                act(f)
+                                Try
+                                    act(f)
+                                Catch ex As Exception
+                                    ' A failed step must not leave a modal window waiting for a user.
+                                    Console.Error.WriteLine("OnNextForm: " & ex.ToString())
+                                    f.Close()
+                                End Try
                             End Sub
         tm.Start()
     End Sub
