@@ -570,7 +570,7 @@ Namespace TXTextControl
         Public Overloads Sub Save(file As String, type As StreamType, settings As SaveSettings)
             Select Case type
                 Case StreamType.RichTextFormat
-                    IO.File.WriteAllText(file, Box.Rtf, System.Text.Encoding.Default)
+                    IO.File.WriteAllText(file, Box.Rtf, New System.Text.UTF8Encoding(False))
                 Case StreamType.HTMLFormat
                     IO.File.WriteAllText(file, HtmlText.FromControl(Me), System.Text.Encoding.UTF8)
                 Case StreamType.AdobePDF
