@@ -289,11 +289,11 @@ Partial Public Class frmEditor
     End Sub
 
     Private Sub TextControl_ImageRightClicked(ByVal sender As Object, ByVal e As TXTextControl.ImageEventArgs) Handles _textControl.ImageRightClicked
-
+        _contextMenu_Images.Show(Cursor.Position)
     End Sub
 
     Private Sub TextControl_TextFrameRightClicked(ByVal sender As Object, ByVal e As TextFrameEventArgs) Handles _textControl.TextFrameRightClicked
-
+        _contextMenu_TextFrames.Show(Cursor.Position)
     End Sub
 
     Private Sub TextControl_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles _textControl.Click

@@ -1076,21 +1076,21 @@ Partial Public Class frmEditor
 
     End Sub
 
-    Private Sub mnuTable_Delete_Cells_shiftLeft_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub mnuTable_Delete_Cells_shiftLeft_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuTable_Delete_Cells_shiftLeft.Click
 
         ' Remove cell
         _textControl.Tables.GetItem().Cells.Remove()
 
     End Sub
 
-    Private Sub mnuTable_Delete_Cells_entireRow_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub mnuTable_Delete_Cells_entireRow_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuTable_Delete_Cells_entireRow.Click
 
         ' Remove entire row
         _textControl.Tables.GetItem().Rows.Remove()
 
     End Sub
 
-    Private Sub mnuTable_Delete_Cells_entireColumn_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub mnuTable_Delete_Cells_entireColumn_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuTable_Delete_Cells_entireColumn.Click
 
         ' Remove entire column
         _textControl.Tables.GetItem().Columns.Remove()
@@ -1217,7 +1217,7 @@ Partial Public Class frmEditor
 
     End Sub
 
-    Private Sub mnuTable_Select_Column_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub mnuTable_Select_Column_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuTable_Select_Column.Click
 
         ' select column
         _textControl.Tables.GetItem().Columns.GetItem().Select()

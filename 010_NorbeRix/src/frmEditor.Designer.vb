@@ -274,6 +274,7 @@
         Me._textControl.FormattingPrinter = "Standard"
         Me._textControl.Location = New System.Drawing.Point(25, 54)
         Me._textControl.Name = "_textControl"
+        Me._textControl.ContextMenuStrip = Me._contextMenu_Text
         Me._textControl.RulerBar = Me.RulerBar2
         Me._textControl.Size = New System.Drawing.Size(913, 487)
         Me._textControl.StatusBar = Me.StatusBar1
