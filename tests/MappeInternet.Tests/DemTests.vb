@@ -64,4 +64,42 @@ Public Class DemTests
             Assert.Equal("", f.FileHGT)
         End Using
     End Sub
+
+    ''' <summary>J10: an http server of the list, reached through http_proxy (the stand-in), gives the tile; it is unzipped.</summary>
+    <Fact>
+    Public Sub SrtmTileDownloadedThroughProxyAndUnzipped()
+        Dim l As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        l.Start()
+        Dim port = CType(l.LocalEndpoint, Net.IPEndPoint).Port
+        l.Stop()
+        Dim srv As New MapServer.WmsStandIn(port)
+        srv.Start()
+        Dim oldEnv = Environment.GetEnvironmentVariable("http_proxy"), oldProxy = Net.WebRequest.DefaultWebProxy
+        Environment.SetEnvironmentVariable("http_proxy", "http://127.0.0.1:" & port)
+        Net.WebRequest.DefaultWebProxy = Net.WebRequest.GetSystemWebProxy()
+        Try
+            WmsTests.Steps(Sub(f)
+                               WmsTests.Find(Of ComboBox)(f, "ListServer").SelectedIndex = 0
+                               WmsTests.Find(Of TextBox)(f, "TxtNomeDEM").Text = "Prova"
+                               WmsTests.Find(Of Button)(f, "btnDownload").PerformClick()
+                           End Sub)
+            Dim messages As New List(Of String)
+            Using f As New frmSRTM3 With {.LatStri = "45", .LonStri = "9", .DrasanexTempDir = dir}, guard = WmsTests.CloseMessages(messages),
+                  stopper As New Timer With {.Interval = 60000, .Enabled = True}
+                AddHandler stopper.Tick, Sub() f.Close()
+                f.ShowDialog()
+                Assert.Equal("N45E009.hgt", f.FileHGT)
+            End Using
+            Dim hgt = File.ReadAllBytes(Path.Combine(dir, "N45E009.hgt"))
+            Assert.Equal(1201 * 1201 * 2, hgt.Length)
+            ' Row 300, column 300 is 45.75 N 9.25 E: 1000 + 300 sin(2 pi 45.75) + 200 cos(2 pi 9.25) = 700 m, big-endian.
+            Dim i = (300 * 1201 + 300) * 2
+            Assert.Equal(700, hgt(i) * 256 + hgt(i + 1))
+            Assert.False(File.Exists(Path.Combine(dir, "N45E009.hgt.zip")))
+        Finally
+            Environment.SetEnvironmentVariable("http_proxy", oldEnv)
+            Net.WebRequest.DefaultWebProxy = oldProxy
+            srv.Stop()
+        End Try
+    End Sub
 End Class
