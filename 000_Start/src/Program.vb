@@ -5,13 +5,16 @@ Imports System.Reflection
 ''' <summary>
 ''' The suite's start: does the host program's part (settings, translator) and then opens the class of
 ''' any part named on the command line:
-'''   Start.exe Class [constructor arguments] [Name=value ...] [Member [arguments]]
+'''   Start.exe Class [constructor arguments] [Name=value ...] [Member [arguments] [+ Member [arguments] ...]]
 ''' A form with no member named is shown, and its own public fields and properties are printed when it
-''' closes; otherwise the member is called and its result and ByRef arguments are printed.
+''' closes; otherwise each member is called in turn on the same object and its result and ByRef arguments
+''' are printed. A Form argument names the window class the start opens as the caller's window ("Form"
+''' for a plain one); it is closed when the calls end.
 ''' </summary>
 Public Module Program
 
     Public ReadOnly ResDir As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Res")
+    ReadOnly CallerWindows As New List(Of Form)
 
     Function Main(args As String()) As Integer
         Application.EnableVisualStyles()
@@ -91,16 +94,36 @@ Public Module Program
             Return 0
         End If
 
-        Dim method = member.FirstOrDefault(Function(m) Fits(m.GetParameters(), memberArgs.Count))
-        If method Is Nothing Then
-            Console.Error.WriteLine("No form of " & t.FullName & "." & member(0).Name & " takes " & memberArgs.Count & " argument(s)")
-            Return 1
-        End If
-        Dim pars = method.GetParameters(), values = Convert(pars, memberArgs)
-        Dim result = method.Invoke(If(method.IsStatic, Nothing, obj), values)
-        If method.ReturnType IsNot GetType(Void) Then Console.WriteLine("Result: " & Show(result))
-        For i = 0 To pars.Length - 1
-            If pars(i).ParameterType.IsByRef Then Console.WriteLine(pars(i).Name & ": " & Show(values(i)))
+        ' "+" starts the next member called on the same object.
+        Dim calls As New List(Of List(Of String)) From {New List(Of String)}
+        For Each a In memberArgs
+            If a = "+" Then calls.Add(New List(Of String)) Else calls.Last().Add(a)
+        Next
+        For c = 0 To calls.Count - 1
+            If c > 0 Then
+                If calls(c).Count = 0 OrElse Not HasMember(t, calls(c)(0)) Then
+                    Console.Error.WriteLine("Unknown member of " & t.FullName & ": " & calls(c).FirstOrDefault())
+                    Return 1
+                End If
+                member = t.GetMethods(BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.Static).
+                    Where(Function(m) String.Equals(m.Name, calls(c)(0), StringComparison.OrdinalIgnoreCase)).ToArray()
+                calls(c).RemoveAt(0)
+            End If
+            Dim n = calls(c).Count
+            Dim method = member.FirstOrDefault(Function(m) Fits(m.GetParameters(), n))
+            If method Is Nothing Then
+                Console.Error.WriteLine("No form of " & t.FullName & "." & member(0).Name & " takes " & n & " argument(s)")
+                Return 1
+            End If
+            Dim pars = method.GetParameters(), values = Convert(pars, calls(c))
+            Dim result = method.Invoke(If(method.IsStatic, Nothing, obj), values)
+            If method.ReturnType IsNot GetType(Void) Then Console.WriteLine("Result: " & Show(result))
+            For i = 0 To pars.Length - 1
+                If pars(i).ParameterType.IsByRef Then Console.WriteLine(pars(i).Name & ": " & Show(values(i)))
+            Next
+        Next
+        For Each f In CallerWindows
+            f.Close()
         Next
         ' Windows the member opened without waiting for them are kept alive until they close.
         Do While Application.OpenForms.Count > 0
@@ -150,6 +173,12 @@ Public Module Program
         If t.IsEnum Then Return [Enum].Parse(t, value, True)
         If value = "" AndAlso Not t.IsValueType Then Return Nothing
         If GetType(Image).IsAssignableFrom(t) Then Return New Bitmap(value)
+        If GetType(Form).IsAssignableFrom(t) Then
+            Dim f = CType(Activator.CreateInstance(If(value.Equals("Form", StringComparison.OrdinalIgnoreCase), GetType(Form), FindType(value))), Form)
+            f.Show()
+            CallerWindows.Add(f)
+            Return f
+        End If
         If t.IsArray Then
             Dim parts = value.Split(";"c), arr = Array.CreateInstance(t.GetElementType(), parts.Length)
             For i = 0 To parts.Length - 1

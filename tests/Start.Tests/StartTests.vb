@@ -30,6 +30,15 @@ Public Class StartTests
     End Sub
 
     <Fact>
+    Public Sub CallsSeveralMembersOnOneObjectWithACallerWindow()
+        ' 001 J8: StartMeasure + MisuraPunto Form ... on one ReadGPS; the caller's window closes at the end.
+        Assert.Equal(0, Start.Program.Run({"Start.Tests.Sample", "Attach", "Form", "+", "Join", "2", "x"}))
+        Assert.Equal("Form:x|x", Sample.Last)
+        Assert.True(Sample.Window.IsDisposed)
+        Assert.Equal(1, Start.Program.Run({"Start.Tests.Sample", "Join", "1", "x", "+", "NoSuchMember"}))
+    End Sub
+
+    <Fact>
     Public Sub SettingSavedAndReadBack()
         ConfigLib.ConfigManager.SetSettingOnMemory("TestProbe", "42")
         ConfigLib.ConfigManager.SaveFileSetting()
@@ -62,7 +71,12 @@ End Class
 
 Public Class Sample
     Public Shared Last As String
+    Public Shared Window As Form
     Public Prefix As String = ""
+    Public Sub Attach(f As Form)
+        Window = f
+        Prefix = f.GetType().Name & ":"
+    End Sub
     Public Function Join(n As Integer, s As String) As String
         Last = Prefix & String.Join("|", Enumerable.Repeat(s, n))
         Return Last
