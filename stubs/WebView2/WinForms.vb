@@ -2,7 +2,9 @@
 ' under Mono. It loads the page named by Source (a local file or an http address), shows it as
 ' formatted text (title, headings, paragraphs, table rows; scripts and styles left out) and keeps
 ' the page's elements by id, so that ExecuteScriptAsync can answer
-' "document.getElementById('id').innerHTML;" with the JSON-quoted value. Any other script gives "null".
+' "document.getElementById('id').innerHTML;" with the JSON-quoted value. A page holding an element
+' with id "map" is shown as a map instead (MapPage.vb), whose page functions run natively.
+' Any other script gives "null".
 Imports System.ComponentModel
 Imports System.Text.RegularExpressions
 Imports System.Threading.Tasks
@@ -10,7 +12,7 @@ Imports Microsoft.Web.WebView2.Core
 
 Namespace Microsoft.Web.WebView2.WinForms
 
-    Public Class WebView2
+    Partial Public Class WebView2
         Inherits Control
         Implements ISupportInitialize
 
@@ -25,6 +27,7 @@ Namespace Microsoft.Web.WebView2.WinForms
 
         Public Sub New()
             Controls.Add(_view)
+            SetStyle(ControlStyles.OptimizedDoubleBuffer Or ControlStyles.AllPaintingInWmPaint Or ControlStyles.ResizeRedraw, True)
         End Sub
 
         Public Property AllowExternalDrop As Boolean = True
@@ -68,9 +71,11 @@ Namespace Microsoft.Web.WebView2.WinForms
                     End If
                     ShowHtml(html)
                     ok = True
+                    OpenMap(html)
                 Catch ex As Exception
                     _elements.Clear()
                     _view.Text = ex.Message
+                    OpenMap("")
                 End Try
                 Post(Sub() RaiseEvent NavigationCompleted(Me, New CoreWebView2NavigationCompletedEventArgs(ok)))
             End Set
@@ -89,6 +94,7 @@ Namespace Microsoft.Web.WebView2.WinForms
             Dim m = Regex.Match(javaScript, "^\s*document\.getElementById\(\s*['""]([^'""]+)['""]\s*\)\.innerHTML\s*;?\s*$")
             Dim answer As String = "null"
             If m.Success AndAlso _elements.ContainsKey(m.Groups(1).Value) Then answer = JsonQuote(_elements(m.Groups(1).Value))
+            If Not m.Success Then RunPageFunction(javaScript)
             Return Task.FromResult(answer)
         End Function
 
@@ -117,7 +123,7 @@ Namespace Microsoft.Web.WebView2.WinForms
         ''' <summary>Lays the page out as text: title in bold, one line per block element, cells split by tabs.</summary>
         Private Sub ShowHtml(html As String)
             _elements.Clear()
-            For Each m As Match In Regex.Matches(html, "<(\w+)[^>]*\bid\s*=\s*['""]([^'""]+)['""][^>]*>(.*?)</\1>", RegexOptions.Singleline Or RegexOptions.IgnoreCase)
+            For Each m As Match In Regex.Matches(html, "<(\w+)[^>]*\bid\s*=\s*['""]([^'""]+)['""][^>]*>(?=(.*?)</\1>)", RegexOptions.Singleline Or RegexOptions.IgnoreCase)
                 _elements(m.Groups(2).Value) = m.Groups(3).Value
             Next
             Dim title = Regex.Match(html, "<title[^>]*>(.*?)</title>", RegexOptions.Singleline Or RegexOptions.IgnoreCase)
