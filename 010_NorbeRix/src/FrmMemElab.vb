@@ -98,7 +98,7 @@ Public Class FrmMemElab
     End Sub
 
     ''' <summary>
-    ''' In mode 0 the dialog closes and nothing is written. In mode 1 it hides and sets AnnullaSel,
+    ''' In mode 0 the dialog closes and nothing is written. In mode 1 it ends the dialog and sets AnnullaSel,
     ''' so the caller can tell a cancelled edit from a confirmed one.
     ''' </summary>
     Private Sub btn_annulla_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btn_annulla.Click
@@ -107,7 +107,7 @@ Public Class FrmMemElab
                 Me.Close()
             Case 1
                 AnnullaSel = True
-                Me.Hide()
+                Me.DialogResult = DialogResult.Cancel
         End Select
     End Sub
 
@@ -179,11 +179,12 @@ Public Class FrmMemElab
         ' never finds it empty.
         TxtNote.Text = strNote
 
-        ' Hide, not Close, keeps the form alive, so the caller can still read TxtTitolo, TxtNote
-        ' and AnnullaSel after an edit.
+        ' Ending the dialog through DialogResult hides it without disposing it, so the caller can
+        ' still read TxtTitolo, TxtNote and AnnullaSel after an edit (Mono leaves the caller
+        ' disabled after a modal form is only hidden).
         AnnullaSel = False
 
-        Me.Hide()
+        Me.DialogResult = DialogResult.OK
 
     End Sub
 

@@ -1407,9 +1407,7 @@ Partial Public Class frmEditor
     Public Sub UpdateSaveStatus()
         ' Save is only enabled while the document has unsaved changes.
         _toolStrip.Items.Item("toolStripSave").Enabled = _fileHandler.DocumentDirty
-        ' The menu item is picked by position, index 4 of the File menu. Inserting, removing or
-        ' reordering File menu entries changes which item this toggles.
-        mnuFile.DropDownItems(4).Enabled = _fileHandler.DocumentDirty
+        mnuFile.DropDownItems(3).Enabled = _fileHandler.DocumentDirty
     End Sub
 
     ''' <summary>

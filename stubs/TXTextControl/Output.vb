@@ -26,7 +26,7 @@ Namespace TXTextControl
     End Class
 
     Friend Module DocModel
-        ''' <summary>Reads the document as paragraphs of runs of equal font. Finding the runs splits a range in halves until its font is uniform.</summary>
+        ''' <summary>Reads the document as paragraphs of runs of equal font and colour. Finding the runs splits a range in halves until both are uniform.</summary>
         Function Read(tc As TextControl) As List(Of Paragraph)
             Dim res As New List(Of Paragraph)
             Dim all = tc.Box.Text
@@ -77,7 +77,8 @@ Namespace TXTextControl
             If b <= a Then Return
             tc.Box.Select(a, b - a)
             Dim f = tc.SelectionFont()
-            If f IsNot Nothing OrElse b - a = 1 Then
+            ' A mixed range has no single font, and no single colour (an empty one).
+            If (f IsNot Nothing AndAlso Not tc.Box.SelectionColor.IsEmpty) OrElse b - a = 1 Then
                 runs.Add(New Run With {.Text = all.Substring(a, b - a), .Font = If(f, tc.Font), .Color = ColorAt(tc, a)})
             Else
                 Dim m = (a + b) \ 2
@@ -291,7 +292,7 @@ Namespace TXTextControl
                                              End Using
                                          End If
                                          Using b As New SolidBrush(color)
-                                             gr.DrawString(txt, font, b, New RectangleF(rect.X + 2, rect.Y + 2, rect.Width - 4, rect.Height - 4))
+                                             gr.DrawString(txt, font, b, rect.X + 2, rect.Y + 2, StringFormat.GenericTypographic)
                                          End Using
                                      End Sub)
             Next
@@ -303,7 +304,9 @@ Namespace TXTextControl
         End Function
 
         Private Sub DrawPage(g As Graphics, page As PageOps)
-            g.PageUnit = GraphicsUnit.Point
+            ' Points through a scale transform: libgdiplus places text in pixels under PageUnit Point.
+            g.PageUnit = GraphicsUnit.Pixel
+            g.ScaleTransform(g.DpiX / 72.0F, g.DpiY / 72.0F)
             g.TextRenderingHint = Drawing.Text.TextRenderingHint.AntiAlias
             For Each op In page.Ops
                 op(g)
@@ -341,6 +344,29 @@ Namespace TXTextControl
             End Using
             Return bmp
         End Function
+
+        ''' <summary>The preview when no printer is installed (Mono's own preview needs one): the pages as pictures in a scrolling window.</summary>
+        Sub ShowPagesPreview(tc As TextControl, docName As String)
+            Dim size = PageSizePt(tc)
+            Const dpi = 80
+            Using f As New Form With {.Text = docName, .Width = 800, .Height = 900, .StartPosition = FormStartPosition.CenterParent, .ShowInTaskbar = False}
+                Dim panel As New FlowLayoutPanel With {.Dock = DockStyle.Fill, .AutoScroll = True, .FlowDirection = FlowDirection.TopDown, .WrapContents = False, .BackColor = Color.Gray}
+                For Each page In Layout(tc)
+                    Dim bmp As New Bitmap(CInt(size.Width / 72 * dpi), CInt(size.Height / 72 * dpi))
+                    bmp.SetResolution(dpi, dpi)
+                    Using g = Graphics.FromImage(bmp)
+                        g.Clear(Color.White)
+                        DrawPage(g, page)
+                    End Using
+                    panel.Controls.Add(New System.Windows.Forms.PictureBox With {.Image = bmp, .SizeMode = PictureBoxSizeMode.AutoSize, .Margin = New Padding(20)})
+                Next
+                f.Controls.Add(panel)
+                f.ShowDialog()
+                For Each pb As System.Windows.Forms.PictureBox In panel.Controls
+                    pb.Image.Dispose()
+                Next
+            End Using
+        End Sub
 
         ''' <summary>Writes the pages into a PDF file, one page picture each.</summary>
         Sub SavePdf(tc As TextControl, file As String)

@@ -12,6 +12,7 @@ Namespace TXTextControl
 
         Friend Sub New(tc As TextControl)
             _tc = tc
+            ListFormat = New ListFormat(tc)
         End Sub
 
         Public ReadOnly Property ParagraphFormat As ParagraphFormat
@@ -20,7 +21,7 @@ Namespace TXTextControl
             End Get
         End Property
 
-        Public ReadOnly Property ListFormat As New ListFormat(_tc)
+        Public ReadOnly Property ListFormat As ListFormat
 
         Public ReadOnly Property SectionFormat As SectionFormat
             Get

@@ -597,6 +597,10 @@ Namespace TXTextControl
         End Sub
 
         Public Sub PrintPreview(docName As String)
+            If Drawing.Printing.PrinterSettings.InstalledPrinters.Count = 0 Then
+                DocumentPrinter.ShowPagesPreview(Me, docName)
+                Return
+            End If
             Using doc = DocumentPrinter.CreatePrintDocument(Me, docName)
                 Using dlg As New PrintPreviewDialog With {.Document = doc, .Width = 800, .Height = 900, .Text = docName}
                     dlg.ShowDialog()

@@ -21,7 +21,7 @@ Public Class EditorTests
     End Sub
 
     ''' <summary>Message boxes are answered Yes (or closed); their text is kept in Messages.</summary>
-    Private Shared Sub AnswerMessageBoxes(sender As Object, e As EventArgs)
+    Friend Shared Sub AnswerMessageBoxes(sender As Object, e As EventArgs)
         For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.GetType().Name = "MessageBoxForm" AndAlso x.Visible).ToList()
             Messages.Add(String.Join(" ", box.GetType().GetFields(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Where(Function(fi) fi.FieldType Is GetType(String)).Select(Function(fi) CStr(fi.GetValue(box)))))
             Dim yes = box.Controls.OfType(Of Button)().FirstOrDefault(Function(b) b.DialogResult = DialogResult.Yes OrElse b.Text.Replace("&", "") = "Yes")
