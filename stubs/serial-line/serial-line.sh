@@ -18,7 +18,7 @@ run=/tmp/serial-line-$(basename "$port")
 build() {
     if [ ! -f "$so" ] || [ "$here/serialshim.c" -nt "$so" ]; then
         mkdir -p "$here/bin"
-        gcc -shared -fPIC -O2 -o "$so.tmp" "$here/serialshim.c" -ldl && mv -f "$so.tmp" "$so"
+        gcc -shared -fPIC -O2 -o "$so.$$.tmp" "$here/serialshim.c" -ldl && mv -f "$so.$$.tmp" "$so"
     fi
 }
 
