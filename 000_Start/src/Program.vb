@@ -51,8 +51,7 @@ Public Module Program
         Dim member As MethodInfo() = Nothing
         Dim memberArgs As New List(Of String)
         If memberIndex >= 0 Then
-            member = t.GetMethods(BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.Static).
-                Where(Function(m) String.Equals(m.Name, rest(memberIndex), StringComparison.OrdinalIgnoreCase)).ToArray()
+            member = Members(t, rest(memberIndex))
             memberArgs.AddRange(rest.Skip(memberIndex + 1))
             rest.RemoveRange(memberIndex, rest.Count - memberIndex)
         ElseIf rest.Count > 0 AndAlso Not IsAssignment(rest.Last()) AndAlso t.GetConstructor(Type.EmptyTypes) IsNot Nothing Then
@@ -105,8 +104,7 @@ Public Module Program
                     Console.Error.WriteLine("Unknown member of " & t.FullName & ": " & calls(c).FirstOrDefault())
                     Return 1
                 End If
-                member = t.GetMethods(BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.Static).
-                    Where(Function(m) String.Equals(m.Name, calls(c)(0), StringComparison.OrdinalIgnoreCase)).ToArray()
+                member = Members(t, calls(c)(0))
                 calls(c).RemoveAt(0)
             End If
             Dim n = calls(c).Count
@@ -151,8 +149,12 @@ Public Module Program
     End Function
 
     Function HasMember(t As Type, name As String) As Boolean
+        Return Members(t, name).Length > 0
+    End Function
+
+    Function Members(t As Type, name As String) As MethodInfo()
         Return t.GetMethods(BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.Static).
-            Any(Function(m) String.Equals(m.Name, name, StringComparison.OrdinalIgnoreCase))
+            Where(Function(m) String.Equals(m.Name, name, StringComparison.OrdinalIgnoreCase)).ToArray()
     End Function
 
     Function Fits(pars As ParameterInfo(), count As Integer) As Boolean

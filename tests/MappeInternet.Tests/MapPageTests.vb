@@ -2,6 +2,7 @@ Imports System.IO
 Imports System.Net
 Imports System.Net.Sockets
 Imports System.Reflection
+Imports System.Text.RegularExpressions
 Imports Xunit
 Imports MappeInternet
 Imports MapServer
@@ -185,5 +186,36 @@ Public Class MapPageTests
         Assert.InRange(centreLat, Lat - 0.01, Lat)
         ' 30 px at zoom 18 is about 13.2 m at this latitude (0.44 m a pixel).
         Assert.InRange(Double.Parse(circle(1), Globalization.CultureInfo.InvariantCulture), 12.5, 14.0)
+    End Sub
+
+    <Fact>
+    Public Sub CoordinateFromBingMap()
+        ' J6 on the Bing tab: the place search and the heights come from the Bing REST service, the
+        ' program's fixed http host reached through the map-server stand-in as proxy.
+        Dim c As New cls_mappe(TestHost.ResDir, dir, "")
+        c.SetProp(1, 0)
+        TestHost.OnNextForm(Sub(f)
+                                WmsTests.Find(Of TabControl)(f, "TabMappe").SelectedIndex = 1
+                                WmsTests.Find(Of TextBox)(f, "TxtLocBing").Text = "Perugia"
+                                WmsTests.Find(Of Button)(f, "BtnFindLocBing").PerformClick()
+                                Dim map = WmsTests.Find(Of Control)(f, "webViewBing")
+                                MouseAt(map, Centre(map).X, Centre(map).Y)
+                                WmsTests.Find(Of Button)(f, "PosizGoogle").PerformClick()
+                                WmsTests.Find(Of Button)(f, "BtnEsp").PerformClick()
+                            End Sub)
+        Dim la, lo As Double, h As Single
+        Dim messages As New List(Of String)
+        Using WmsTests.CloseMessages(messages)
+            Assert.True(c.CoordinateDaMappa(Path.Combine(TestHost.ResDir, "Grids", "grid_it.e08"), la, lo, h))
+        End Using
+        Assert.Empty(messages)
+        la = la * 180 / Math.PI : lo = lo * 180 / Math.PI
+        ' The map was moved to where the location service puts Perugia, and the centre clicked.
+        Dim found = Regex.Match(New WebClient().DownloadString("http://dev.virtualearth.net/REST/v1/Locations?countryRegion=IT&locality=Perugia&key="),
+                                """coordinates"":\[([-\d.]+),([-\d.]+)\]")
+        Assert.InRange(la - Double.Parse(found.Groups(1).Value, Globalization.CultureInfo.InvariantCulture), -0.0001, 0.0001)
+        Assert.InRange(lo - Double.Parse(found.Groups(2).Value, Globalization.CultureInfo.InvariantCulture), -0.0001, 0.0001)
+        ' The exported height is the service's ellipsoidal elevation (whole metres).
+        Assert.InRange(h - (WmsStandIn.Height(la, lo) + WmsStandIn.Geoid(la, lo)), -0.51, 0.51)
     End Sub
 End Class
