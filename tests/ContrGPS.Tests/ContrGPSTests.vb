@@ -224,9 +224,9 @@ Public Class ContrGPSTests
         Assert.DoesNotContain(msgs, Function(m) m.Contains("configurato con successo"))
     End Sub
 
-    <Fact>
-    Public Sub SourcetableIsDownloadedAndItsMountpointsListed()
-        File.WriteAllLines(Path.Combine(ResDir, "Controller", "Ntrip", "Caster locale.snt"), {"Caster locale", "127.0.0.1", CStr(Caster.Port), "ab", "cd"})
+    ''' <summary>The setup's Ntrip tab downloads the sourcetable of the caster stand-in (user ab, password cd) with the given password; the messages shown are returned.</summary>
+    Private Function DownloadSourcetable(password As String) As List(Of String)
+        File.WriteAllLines(Path.Combine(ResDir, "Controller", "Ntrip", "Caster locale.snt"), {"Caster locale", "127.0.0.1", CStr(Caster.Port), "ab", password})
         Dim msgs As List(Of String) = Nothing
         Using New Caster("ab", "cd")
             RunSetup(Sub(f)
@@ -236,6 +236,12 @@ Public Class ContrGPSTests
                          f.Close()
                      End Sub)
         End Using
+        Return msgs
+    End Function
+
+    <Fact>
+    Public Sub SourcetableIsDownloadedAndItsMountpointsListed()
+        Dim msgs = DownloadSourcetable("cd")
         Assert.Contains(msgs, Function(m) m.Contains("Elenco mountpoints scaricato con successo"))
         Dim mou = Path.Combine(ResDir, "Controller", "Ntrip", "Caster locale.mou")
         Assert.Contains("ENDSOURCETABLE", File.ReadAllText(mou))
@@ -264,16 +270,7 @@ Public Class ContrGPSTests
 
     <Fact>
     Public Sub WrongCredentialsAreReported()
-        File.WriteAllLines(Path.Combine(ResDir, "Controller", "Ntrip", "Caster locale.snt"), {"Caster locale", "127.0.0.1", CStr(Caster.Port), "ab", "xx"})
-        Dim msgs As List(Of String) = Nothing
-        Using New Caster("ab", "cd")
-            RunSetup(Sub(f)
-                         f.TabSetup.SelectedTab = f.TabNtrip
-                         SelectItem(f.ListNTrip, "Caster locale.snt")
-                         msgs = Messages(Sub() f.BtnDownloadNtrip.PerformClick())
-                         f.Close()
-                     End Sub)
-        End Using
+        Dim msgs = DownloadSourcetable("xx")
         Assert.Contains(msgs, Function(m) m.Contains("Username e password non corretti"))
         Assert.False(File.Exists(Path.Combine(ResDir, "Controller", "Ntrip", "Caster locale.mou")))
     End Sub
