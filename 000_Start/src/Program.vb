@@ -7,8 +7,8 @@ Imports System.Reflection
 ''' any part named on the command line:
 '''   Start.exe Class [constructor arguments] [Name=value ...] [Member [arguments] [+ Member [arguments] ...]]
 ''' A form with no member named is shown, and its own public fields and properties are printed when it
-''' closes; otherwise each member is called in turn on the same object and its result and ByRef arguments
-''' are printed. A Form argument names the window class the start opens as the caller's window ("Form"
+''' closes; otherwise each member is called in turn on the same object, with the host's main window open,
+''' and its result and ByRef arguments are printed. A Form argument names the window class the start opens as the caller's window ("Form"
 ''' for a plain one); it is closed when the calls end.
 ''' </summary>
 Public Module Program
@@ -44,7 +44,8 @@ Public Module Program
             Return 1
         End If
         Dim rest As New List(Of String)(args.Skip(1))
-        Dim isModule As Boolean = t.IsAbstract AndAlso t.IsSealed
+        ' A VB Module (and a sealed class with no public constructor) is sealed but not abstract.
+        Dim isModule As Boolean = t.IsSealed AndAlso t.GetConstructors().Length = 0
 
         ' A member named right after the class (or after its constructor arguments) is called.
         Dim memberIndex As Integer = rest.FindIndex(Function(a) Not IsAssignment(a) AndAlso HasMember(t, a))
@@ -54,8 +55,11 @@ Public Module Program
             member = Members(t, rest(memberIndex))
             memberArgs.AddRange(rest.Skip(memberIndex + 1))
             rest.RemoveRange(memberIndex, rest.Count - memberIndex)
-        ElseIf rest.Count > 0 AndAlso Not IsAssignment(rest.Last()) AndAlso t.GetConstructor(Type.EmptyTypes) IsNot Nothing Then
-            Console.Error.WriteLine("Unknown member of " & t.FullName & ": " & rest.Last())
+        ElseIf rest.Count > 0 AndAlso Not IsAssignment(rest.Last()) AndAlso (isModule OrElse t.GetConstructor(Type.EmptyTypes) IsNot Nothing) Then
+            ' The first argument after those that the longest fitting constructor takes names the member.
+            Dim plain = rest.Where(Function(a) Not IsAssignment(a)).ToList()
+            Dim taken = t.GetConstructors().Select(Function(c) c.GetParameters().Length).Where(Function(n) n < plain.Count).DefaultIfEmpty(0).Max()
+            Console.Error.WriteLine("Unknown member of " & t.FullName & ": " & plain(taken))
             Return 1
         End If
         Dim assignments = rest.Where(AddressOf IsAssignment).ToList()
@@ -70,6 +74,13 @@ Public Module Program
                 Return 1
             End If
             obj = ctor.Invoke(Convert(ctor.GetParameters(), ctorArgs))
+        End If
+        ' Mono saves a setting that was never set as empty: each is set to its own value, so Save keeps them.
+        If TypeOf obj Is Configuration.SettingsBase Then
+            Dim settings = CType(obj, Configuration.SettingsBase)
+            For Each sp As Configuration.SettingsProperty In settings.Properties
+                settings(sp.Name) = settings(sp.Name)
+            Next
         End If
         For Each a In assignments
             Dim name = a.Substring(0, a.IndexOf("="c)), value = a.Substring(a.IndexOf("="c) + 1)
@@ -93,6 +104,10 @@ Public Module Program
             Return 0
         End If
 
+        ' The start plays the host program: its main window, titled with the program's name, is open while the members run.
+        Dim host As New Form With {.Text = GetSetting("DrasanexN", "generale", "nomeprg", "Drasanex")}
+        host.Show()
+        CallerWindows.Add(host)
         ' "+" starts the next member called on the same object.
         Dim calls As New List(Of List(Of String)) From {New List(Of String)}
         For Each a In memberArgs
@@ -123,6 +138,7 @@ Public Module Program
         For Each f In CallerWindows
             f.Close()
         Next
+        CallerWindows.Clear()
         ' Windows the member opened without waiting for them are kept alive until they close.
         Do While Application.OpenForms.Count > 0
             Application.DoEvents()

@@ -7,15 +7,14 @@ Module taf_rtaa
         Dim NoPar As Short
         StrParam = ""
         If My.Application.CommandLineArgs.Count > 0 Then
-            ' Only the last argument is used, and it is trimmed and lowercased, so the paths and
-            ' the municipality code arrive in lower case.
-            StrParam = My.Application.CommandLineArgs(My.Application.CommandLineArgs.Count - 1).Trim.ToLower
+            ' Only the last argument is used, and it is trimmed; the municipality code arrives in lower case.
+            StrParam = My.Application.CommandLineArgs(My.Application.CommandLineArgs.Count - 1).Trim
             NoPar = estrai("~", StrParam)
             If NoPar >= 4 Then
                 Select Case StrEstr(0)
                     Case "1"
                         ' If the import returns False, the partly written output file is deleted.
-                        If LeggeTAF_PregeoRTAA(StrEstr(1), StrEstr(2), StrEstr(3)) = False Then
+                        If LeggeTAF_PregeoRTAA(StrEstr(1), StrEstr(2).ToLower, StrEstr(3)) = False Then
                             If File.Exists(StrEstr(3)) Then
                                 File.Delete(StrEstr(3))
                             End If

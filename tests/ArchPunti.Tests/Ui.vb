@@ -38,9 +38,9 @@ Public Module Ui
         Return all(ts.Items).First(Function(i) i.Name = name)
     End Function
 
-    ''' <summary>A fresh copy of Res/ArchPunti and an empty temp folder (lower case: ImpTafRTAA lower-cases its argument).</summary>
+    ''' <summary>A fresh copy of Res/ArchPunti and an empty temp folder.</summary>
     Public Function NewWorkDir(ByRef res As String, ByRef tmp As String) As String
-        Dim work = Path.Combine(Path.GetTempPath(), "archtest" & Guid.NewGuid().ToString("N"))
+        Dim work = Path.Combine(Path.GetTempPath(), "ArchTest" & Guid.NewGuid().ToString("N"))
         res = Path.Combine(work, "res")
         tmp = Path.Combine(work, "tmp")
         Directory.CreateDirectory(tmp)

@@ -3,8 +3,8 @@ Imports Xunit
 
 Public Class TafTests
     Implements IDisposable
-    ' The program lower-cases its whole argument, paths included: work in a lower-case folder.
-    Private ReadOnly work As String = Path.Combine("/tmp", "taftest" & Guid.NewGuid().ToString("N"))
+    ' Paths keep their case (a user's folder, bin/Debug): work in a folder with capitals.
+    Private ReadOnly work As String = Path.Combine("/tmp", "TafTest" & Guid.NewGuid().ToString("N"))
 
     Public Sub New()
         TestHost.Init()
@@ -29,14 +29,14 @@ Public Class TafTests
 
     <Fact>
     Public Sub ExportsTheFiducialPointsOfOneMunicipality()
-        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "taf_sample.db"), Path.Combine(work, "taf.mdb"))
+        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "taf_sample.db"), Path.Combine(work, "TAF.mdb"))
         Dim outFile = Path.Combine(work, "archrtaa.tmp")
         Assert.Equal("", Run("1~" & work & "/TAF.mdb~12~" & outFile).Trim())
         Assert.Equal({"PF07/003/0012;1001;664512.35;5105321.12;212.4;1664530.81;5105340.27;260.95;Spigolo fabbricato;4",
                       "PF15/003/0012;1002;664890.5;5105610.75;218.02;1664909;5105629.9;266.57; Croce su masso;4"},
                      File.ReadAllLines(outFile))
         ' Mono splits a command line as a POSIX shell does: quote a "\" path.
-        Run("' 1~" & work & "\taf.mdb~345~" & outFile & "'")
+        Run("' 1~" & work & "\TAF.mdb~345~" & outFile & "'")
         Assert.Equal({"PF02/0011/0345;1003;671020;5121005.4;540.1;1671038.46;5121024.55;588.64;Cippo;5"}, File.ReadAllLines(outFile))
     End Sub
 

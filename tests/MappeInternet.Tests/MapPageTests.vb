@@ -86,6 +86,28 @@ Public Class MapPageTests
         Near(ground + Geoid(la, lo), h, 0.01)
     End Sub
 
+    ''' <summary>J6 from Google Earth (016's ge_exe, its own process): the point comes back and the host's window gets the focus.</summary>
+    <Fact>
+    Public Sub CoordinateFromGoogleEarth()
+        ' ge_exe's two buttons are pressed through X.
+        Dim press = Sub(b As String) Process.Start("timeout", "60 xdotool search --sync --onlyvisible --name ""^" & b & "$"" mousemove --window %1 5 5 click 1").WaitForExit()
+        Dim buttons = Task.Run(Sub()
+                                   press("Leggi coordinate")
+                                   press("Esporta")
+                               End Sub)
+        Dim out As New StringWriter, old = Console.Out
+        Console.SetOut(out)
+        Try
+            Assert.Equal(0, Start.Program.Run({"MappeInternet.cls_mappe", TestHost.ResDir, dir, "", "SetProp", "1", "1", "+",
+                                               "CoordinateDaMappa", Path.Combine(TestHost.ResDir, "Grids", "grid_it.e08"), "0", "0", "0"}))
+        Finally
+            Console.SetOut(old)
+        End Try
+        buttons.Wait()
+        Assert.Contains("Result: True", out.ToString())
+        Assert.Matches("LatP: 0\.\d+", out.ToString())
+    End Sub
+
     ''' <summary>J7: a point captured on Google (page height + EGM2008) and one on Bing (REST heights), exported 1-based.</summary>
     <Fact>
     Public Sub PointsCapturedOnBothMaps()

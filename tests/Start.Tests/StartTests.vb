@@ -21,6 +21,30 @@ Public Class StartTests
         Assert.Equal(1, Start.Program.Run({"NoSuch.Class"}))
         Assert.Equal(1, Start.Program.Run({"Language.Traduttore", "x.db", "NoSuchMember"}))
         Assert.Equal(1, Start.Program.Run({"Language.Traduttore", "x.db", "Traduci", "a", "b", "c", "d"}))
+        ' A module, a class of shared members and a class with a parameterless constructor name the mistyped member.
+        Dim err As New StringWriter, old = Console.Error
+        Console.SetError(err)
+        Try
+            Assert.Equal(1, Start.Program.Run({"Pregeo212.VarGlobal", "Nonsense"}))
+            Assert.Equal(1, Start.Program.Run({"EvreRia.ThpInputBox", "Frobnicate", "1", "2"}))
+            Assert.Equal(1, Start.Program.Run({"ConfigLib.ConfigManager", "Frobnicate", "a"}))
+        Finally
+            Console.SetError(old)
+        End Try
+        Assert.Contains("Unknown member of Pregeo212.VarGlobal: Nonsense", err.ToString())
+        Assert.Contains("Unknown member of EvreRia.ThpInputBox: Frobnicate", err.ToString())
+        Assert.Contains("Unknown member of ConfigLib.ConfigManager: Frobnicate", err.ToString())
+    End Sub
+
+    <Fact>
+    Public Sub SettingsRouteKeepsTheOtherSettings()
+        Dim t = Start.Program.FindType("ContrTPS.My.MySettings")
+        Dim before = CStr(CType(Activator.CreateInstance(t, True), Configuration.SettingsBase)("TempoAttesa"))
+        Assert.Equal(0, Start.Program.Run({"ContrTPS.My.MySettings", "TempoAttesa=Alto", "Save"}))
+        Dim saved = CType(Activator.CreateInstance(t, True), Configuration.SettingsBase)
+        Assert.Equal("Alto", saved("TempoAttesa"))
+        Assert.Equal("N", saved("Parity"))
+        Assert.Equal(0, Start.Program.Run({"ContrTPS.My.MySettings", "TempoAttesa=" & before, "Save"}))
     End Sub
 
     <Fact>
