@@ -654,8 +654,7 @@ Partial Public Class FrmTheIA
 
     Private Sub AggiungiPuntoTopografico(pos As Point)
         Try
-            'Genera Nome Punto
-            Dim NomeP As String = GeneraNomePunto()
+            Dim NomeP As String
             Dim nomeEsistente As String = ""
 
             'Variabili per gestione punto
@@ -679,10 +678,14 @@ Partial Public Class FrmTheIA
             If posCalc.IsValid Then
                 'Esegue Controllo Iperdeterminazione
                 If PuntoEsistente(posCalc.Latitude, posCalc.Longitude, posCalc.Height, nomeEsistente) Then
-                    ' A point at the position of an existing one takes that point's name instead
-                    ' of the generated one, and the tooltip marks it as hyperdetermined.
+                    ' A point at the position of an existing one takes that point's name, the
+                    ' proposed name stays for the next new point, and the tooltip marks it as
+                    ' hyperdetermined.
                     puntoIperdeterminato = True
                     NomeP = nomeEsistente
+                Else
+                    'Genera Nome Punto
+                    NomeP = GeneraNomePunto()
                 End If
 
                 'Prende Descrizione e codice punto

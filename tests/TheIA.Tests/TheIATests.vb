@@ -119,7 +119,7 @@ Public Class TheIATests
         Measure("IMG_0001.jpg", 100, 400)
         Measure("IMG_0001.jpg", 500, 400)
 
-        Assert.Equal({"P1", "P1", "P3", "a 10", "a 11"}, Points.Select(Function(p) p.Nome).ToArray())
+        Assert.Equal({"P1", "P1", "P2", "a 10", "a 11"}, Points.Select(Function(p) p.Nome).ToArray())
         Assert.Equal("a 12", Ctl(Of TextBox)("TxtNomeP").Text)
         Assert.Equal(5, Ctl(Of ListView)("ListMarker").Items.Count)
     End Sub
@@ -131,13 +131,13 @@ Public Class TheIATests
         Measure("IMG_0002.jpg", 340, 250)
         Measure("IMG_0003.jpg", 386, 250)
         Measure("IMG_0001.jpg", 100, 100)
-        Assert.Equal({"P1", "P1", "P1", "P4"}, Points.Select(Function(p) p.Nome).ToArray())
+        Assert.Equal({"P1", "P1", "P1", "P2"}, Points.Select(Function(p) p.Nome).ToArray())
 
         Ctl(Of ToolStripButton)("BtnAnalisiIperdet").PerformClick()
 
         Dim html = File.ReadAllText(Path.Combine(tempDir, "theiaiperdet.html"))
         Assert.Contains("P1 (3", html)
-        Assert.DoesNotContain("P4", html)
+        Assert.DoesNotContain("P2", html)
         ' The third was taken 6 px east of the other two (after the image shifts): mean and its residual.
         Dim lons = Points.Take(3).Select(Function(p) p.Posizione.Longitude).ToArray()
         Assert.InRange(lons(2) - lons.Average(), 0.00000035, 0.00000045)
