@@ -192,7 +192,9 @@ Partial Public Class FrmEditNuv
                                     NuvOutBG1(nTot).Colore = ColoreL
                                 Case 2
                                     'stesso colore nuvola
-                                    ColIdx = CShort((NMaxZ - Nzs(N)) * 1279 / (NMaxZ - NMinZ))
+                                    ColIdx = CShort((NMaxZ - (Nzs(N) + OrigVista3DZ)) * 1279 / (NMaxZ - NMinZ))
+                                    ' NMinZ/NMaxZ are absolute, so the point's z is taken with the
+                                    ' view origin added.
                                     ' Height maps top to bottom: z = NMaxZ gives ColIdx 0 and
                                     ' Colors(1279), z = NMinZ gives 1279 and Colors(0). The index
                                     ' stays in 0..1279 only if z lies within NMinZ..NMaxZ and
@@ -384,7 +386,7 @@ Partial Public Class FrmEditNuv
                                     NuvOutBG2(nTot).Colore = ColoreL
                                 Case 2
                                     'stesso colore nuvola
-                                    ColIdx = CShort((NMaxZ - Nzs(N)) * 1279 / (NMaxZ - NMinZ))
+                                    ColIdx = CShort((NMaxZ - (Nzs(N) + OrigVista3DZ)) * 1279 / (NMaxZ - NMinZ))
                                     NuvOutBG2(nTot).Colore = Colors(1279 - ColIdx)
                                 Case 3
                                     'Grigi
@@ -592,7 +594,7 @@ Partial Public Class FrmEditNuv
                                 NuvOut(nTot).Colore = ColoreL
                             Case 2
                                 'stesso colore nuvola
-                                ColIdx = CShort((NMaxZ - Nzs(N)) * 1279 / (NMaxZ - NMinZ))
+                                ColIdx = CShort((NMaxZ - (Nzs(N) + OrigVista3DZ)) * 1279 / (NMaxZ - NMinZ))
                                 ' Same height mapping as the workers: NMaxZ gives Colors(1279),
                                 ' NMinZ gives Colors(0).
                                 NuvOut(nTot).Colore = Colors(1279 - ColIdx)

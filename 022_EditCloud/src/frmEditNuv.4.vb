@@ -114,7 +114,7 @@ Partial Public Class FrmEditNuv
                                     ' Maps the height so that NMaxZ gives 0 and NMinZ gives 1279.
                                     ' With NMinZ = 0, NMaxZ = 10 and z = 2.5, Colore = 959 and the
                                     ' table index is 320.
-                                    Colore = Convert.ToInt16((NMaxZ - Nzs(n)) * 1279 / (NMaxZ - NMinZ))
+                                    Colore = Convert.ToInt16((NMaxZ - (Nzs(n) + OrigVista3DZ)) * 1279 / (NMaxZ - NMinZ))
                                     NuvOutBG3(k).Colore = Ecolor(1279 - Colore)
                                 Case Is = 3
                                     ' Converting R to Integer first makes the sum Integer. Adding

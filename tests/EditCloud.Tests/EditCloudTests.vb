@@ -79,8 +79,15 @@ Public Class EditCloudTests
 
     <Fact>
     Public Sub SelectionByPercentDeletedAndConfirmedCompactsTheArraysInPlace()
+        Dim drawn As New HashSet(Of Integer)
         Using f = NewEditor()
             TestHost.OnNextForm(Sub(frm)
+                                    ' Grid on, then "Gradazione altimetrica" with the absolute NMinZ/NMaxZ: redrawn, not thrown.
+                                    Press(frm, "BtnGridOnOff")
+                                    AllControls(frm).OfType(Of ToolStrip)().SelectMany(Function(ts) ts.Items.OfType(Of ToolStripComboBox)()).
+                                        First(Function(c) c.Name = "ListColorNuv").SelectedIndex = 2
+                                    Dim bmp = CType(GetType(FrmEditNuv).GetField("BufferBitmap3D", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(frm), Bitmap)
+                                    drawn.UnionWith(From x In Enumerable.Range(0, bmp.Width) From y In Enumerable.Range(0, bmp.Height) Select bmp.GetPixel(x, y).ToArgb())
                                     Answer(Nothing, "50")
                                     Press(frm, "BtnselPerc")
                                     Press(frm, "BtnCancSel")
@@ -88,6 +95,11 @@ Public Class EditCloudTests
                                     Press(frm, "BtnConferma")
                                 End Sub)
             f.ShowDialog()
+            ' The lowest point (NMinZ) magenta, the highest in view (z 103.9, as the view is framed on the odd points)
+            ' near the red end, and the grey grid.
+            Assert.Contains(Color.FromArgb(255, 33, 0).ToArgb(), drawn)
+            Assert.Contains(Color.Magenta.ToArgb(), drawn)
+            Assert.Contains(Color.Gray.ToArgb(), drawn)
             ' 50 %: every other unselected point from index 25 on (25, 27 ... 39) is selected and deleted.
             Assert.Equal(32, f.NNump)
             Assert.Equal(32, f.Nxs.GetUpperBound(0))
