@@ -280,10 +280,11 @@ Public Class FrmRilMap
 
         ' The loop runs backwards so that removing a row doesn't shift the indices still to be
         ' visited. With CellSelect, a row is removed only when its "nome" cell is among the
-        ' selected cells.
+        ' selected cells, read before any removal (a removal moves the selection to the row above).
+        Dim sel = (From r As DataGridViewRow In GridMisLatLong.Rows Select r.Cells("nome").Selected).ToArray()
         For i = CShort(GridMisLatLong.RowCount - 1) To 0 Step -1
 
-            If GridMisLatLong("nome", i).Selected Then
+            If sel(i) Then
                 Me.GridMisLatLong.Rows.Remove(Me.GridMisLatLong.Rows(i))
             End If
         Next

@@ -108,7 +108,7 @@ Public Class MapPageTests
         Assert.Matches("LatP: 0\.\d+", out.ToString())
     End Sub
 
-    ''' <summary>J7: a point captured on Google (page height + EGM2008) and one on Bing (REST heights), exported 1-based.</summary>
+    ''' <summary>J7: a point captured on Google (page height + EGM2008) and two on Bing (REST heights), the last deleted, exported 1-based.</summary>
     <Fact>
     Public Sub PointsCapturedOnBothMaps()
         Dim log As New List(Of String)
@@ -126,13 +126,22 @@ Public Class MapPageTests
                                 Dim bing = WmsTests.Find(Of Control)(f, "webViewBing")
                                 MouseAt(bing, Centre(bing).X + 40, Centre(bing).Y)
                                 WmsTests.Find(Of Button)(f, "PosizBing").PerformClick()
+                                WmsTests.Find(Of Button)(f, "PosizBing").PerformClick()
                                 WmsTests.Find(Of TabControl)(f, "TabMappe").SelectedIndex = 2
+                                ' Only the last row (P3) clicked, then Cancella punti: that row alone goes.
+                                Dim grid = WmsTests.Find(Of DataGridView)(f, "GridMisLatLong")
+                                grid.CurrentCell = grid("nome", 2)
+                                grid.ClearSelection()
+                                grid("nome", 2).Selected = True
+                                WmsTests.Steps(Sub(m) WmsTests.Press(m, "Yes", "Sì"))
+                                WmsTests.Find(Of Button)(f, "BtnCancRow").PerformClick()
+                                log.Add(grid.RowCount.ToString())
                                 WmsTests.Find(Of Button)(f, "BtnEsp").PerformClick()
                                 If f.Visible Then f.Close()
                             End Sub)
         Using f As New FrmRilMap(TestHost.ResDir, dir, "")
             f.ShowDialog()
-            Assert.Equal({"P2"}, log)
+            Assert.Equal({"P2", "2"}, log)
             Assert.False(f.Annulla)
             Assert.Equal({Nothing, "P1", "P2"}, f.NomiPti)
             Dim la1 = f.LatPti(1) * 180 / Math.PI, lo1 = f.LonPti(1) * 180 / Math.PI
