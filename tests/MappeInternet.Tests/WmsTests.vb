@@ -183,7 +183,8 @@ Public Class WmsTests
         Dim tb = Array.IndexOf(html, "</tbody>")
         Assert.Equal("<tr><th scope=""col"">Particella</th><td>22</td></tr>", html(tb - 3))
         Assert.Equal("<tr><th scope=""col"">Sistema</th><td>EPSG:25833</td></tr>", html(tb - 5))
-        Assert.StartsWith("<tr><th scope=""col"">Consulta rendite</th>", html(tb - 2))
+        Assert.Equal("<tr><th scope=""col"">Consulta rendite</th><td><a href=""https://sister.agenziaentrate.gov.it/CitizenVisure/index.do"" target=""_blank"" >Accedi al servizio</a></td></tr>",
+                     html(tb - 2))
         ' The Google services (https, not reachable here) add their error row last.
         Assert.StartsWith("<tr><th scope=""col"">Servizi Google non attivi</th>", html(tb - 1))
     End Sub

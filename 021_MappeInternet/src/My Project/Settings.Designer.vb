@@ -181,7 +181,7 @@ Namespace My
 
         <Global.System.Configuration.UserScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("")>  _
+         Global.System.Configuration.DefaultSettingValueAttribute("https://sister.agenziaentrate.gov.it/CitizenVisure/index.do")>  _
         Public Property URLrendite() As String
             Get
                 Return CType(Me("URLrendite"), String)
@@ -193,7 +193,7 @@ Namespace My
 
         <Global.System.Configuration.UserScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("")>  _
+         Global.System.Configuration.DefaultSettingValueAttribute("http://tinitaly.pi.ingv.it/")>  _
         Public Property URLtinitaly() As String
             Get
                 Return CType(Me("URLtinitaly"), String)
@@ -205,7 +205,7 @@ Namespace My
 
         <Global.System.Configuration.UserScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("")>  _
+         Global.System.Configuration.DefaultSettingValueAttribute("http://tinitaly.pi.ingv.it/Download_Area1_0.html")>  _
         Public Property URLtinitaly_down10() As String
             Get
                 Return CType(Me("URLtinitaly_down10"), String)
@@ -217,7 +217,7 @@ Namespace My
 
         <Global.System.Configuration.UserScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("")>  _
+         Global.System.Configuration.DefaultSettingValueAttribute("http://tinitaly.pi.ingv.it/Download_Area1_1.html")>  _
         Public Property URLtinitaly_down11() As String
             Get
                 Return CType(Me("URLtinitaly_down11"), String)
