@@ -95,7 +95,7 @@ Public Class DeviceTests
     <InlineData("FrmSurvX", "Strada1.pd", "#stazione_gps#~BASE1", "P2|")>
     <InlineData("FrmSurvPad", "Strada1.pd", "#stazione_gps#~BASE1", "P2|")>
     <InlineData("FrmNuva", "Nuwa1.tw", "#stazione_gps#~BASE1", "P1|")>
-    <InlineData("FrmLandStar", "Piazza1.db", "#stazione_gps#~BASE1", "P1|", "#stazione#~S1~1.55")>
+    <InlineData("FrmLandStar", "Piazza1.db", "#stazione_gps#~BASE1", "P1|", "#stazione#~S1~1.55", "|10:34:00|~#passnoto#~S1|1000|2000|100|")>
     <InlineData("FrmHiSurvey", "Viale1.db", "#stazione_gps#~BASE1", "P3|")>
     Public Sub ImportsAJobFromTheController(form As String, job As String, ParamArray expected As String())
         Dim frm = CType(Activator.CreateInstance(GetType(ImportDll.ThImport).Assembly.GetType("ImportDll." & form)), Form)

@@ -68,8 +68,14 @@ CREATE TABLE Point_Media_Info(ID INTEGER, PicturePaths TEXT);
 CREATE TABLE points_of_line(survey_point_id INTEGER, id TEXT);
 CREATE TABLE linefeatures(cadLayerName TEXT, spointids TEXT);"""
     r = math.radians
-    rows = [("INSERT INTO surveypointbody VALUES(1,0,?,'base','BS',0,0,0,?,?,?,0,'2024-05-14 10:00:00',2)",
-             (BASE[0], r(BASE[1]), r(BASE[2]), BASE[3]))]
+    rows = []
+    if ts:
+        # Rows are read in stored order and each row after a base (role 2) is taken as a GNSS point of that base:
+        # the total-station setup, with no WGS84 position, is stored before the GNSS session.
+        rows.append(("INSERT INTO surveypointbody VALUES(10,0,'S1','stazione','ST',1000,2000,100,0,0,0,0,'2024-05-14 09:00:00',0)", ()))
+        rows.append(("INSERT INTO surveypointbody VALUES(11,0,'T1','spigolo','SP',1010,2010,100,0,0,0,0,'2024-05-14 09:05:00',0)", ()))
+    rows.append(("INSERT INTO surveypointbody VALUES(1,0,?,'base','BS',0,0,0,?,?,?,0,'2024-05-14 10:00:00',2)",
+                 (BASE[0], r(BASE[1]), r(BASE[2]), BASE[3])))
     for i, (n, d, la, lo, h, e, no, q) in enumerate(ROVERS, 2):
         rows.append(("INSERT INTO surveypointbody VALUES(?,0,?,?,?,?,?,?,?,?,?,1.8,'2024-05-14 10:3%d:00',0)" % i,
                      (i, n, d, d.upper(), e, no, q, r(la), r(lo), h)))
@@ -84,8 +90,6 @@ CREATE TABLE TsStationHistoryTable(id INTEGER, station_point_id INTEGER, pt_name
  Orientation REAL);
 CREATE TABLE TsBackSightPointTable(id INTEGER);
 CREATE TABLE TsPointPropertyTable(id INTEGER, HistoryId INTEGER, Orientation REAL, verticalAngle REAL, TargetHeight REAL, SlopeDist REAL);"""
-        rows.append(("INSERT INTO surveypointbody VALUES(10,0,'S1','stazione','ST',1000,2000,100,0,0,0,0,'2024-05-14 11:00:00',0)", ()))
-        rows.append(("INSERT INTO surveypointbody VALUES(11,0,'T1','spigolo','SP',1010,2010,100,0,0,0,0,'2024-05-14 11:05:00',0)", ()))
         rows.append(("INSERT INTO TsStationHistoryTable VALUES(1,10,'S1',1.55,0,0)", ()))
         rows.append(("INSERT INTO TsPointPropertyTable VALUES(11,1,0.785398163,1.570796327,1.8,14.142)", ()))
     db(path, s, rows)
