@@ -150,7 +150,9 @@ Public Class FormJobsTests
         File.Copy(EditorTests.Res(catalogue), Path.Combine(_dir, catalogue))
         Dim temp = Path.Combine(_dir, "tmp")
         Directory.CreateDirectory(temp)
+        Dim shown As T = Nothing
         EditorTests.OnForm(Of T)(Sub(f)
+                                     shown = f
                                      Dim cmd = Ctl(Of TextBox)(f, "RigaComando")
                                      For Each c In commands
                                          cmd.Text = c
@@ -161,6 +163,8 @@ Public Class FormJobsTests
                                      Ctl(Of Button)(f, "BtnClose").PerformClick()
                                  End Sub)
         Assert.Equal(0, Start(GetType(T).FullName, "ThpResDir=" & _dir, "ThpTempDir=" & temp))
+        ' The start disposes the form it showed: left to the finalizer with the message box it owns, it ended the process.
+        Assert.True(shown.IsDisposed)
         Return File.ReadAllText(Path.Combine(_dir, catalogue), Text.Encoding.Default)
     End Function
 
