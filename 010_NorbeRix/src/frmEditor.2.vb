@@ -137,6 +137,11 @@ Partial Public Class frmEditor
 #Region " form handling "
 
     Private Sub frmMain_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        ' Mono's ToolStripPanel gives every toolbar in it a column, hidden or not: the hidden side
+        ' toolbars move onto the form (still hidden), so the shown one takes the first column.
+        For Each ts As ToolStrip In {TbPregeo, TbConfini, TbIndice}
+            If Not ts.Visible Then Me.Controls.Add(ts)
+        Next
         ' With this flag False, Load never asks for a file and only OpenFile below can load one.
         If _bLoadFileOnCreate Then
 
@@ -176,6 +181,13 @@ Partial Public Class frmEditor
             CaricaFile()
         End If
 
+    End Sub
+
+    Private Sub frmEditor_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
+        ' Mono centres the window on a smaller caller without keeping it on the screen, as Windows
+        ' does: the title bar and the menus would lie above and left of the screen.
+        Dim area As Rectangle = Screen.FromControl(Me).WorkingArea
+        Me.Location = New Point(Math.Max(area.Left, Math.Min(Left, area.Right - Width)), Math.Max(area.Top, Math.Min(Top, area.Bottom - Height)))
     End Sub
 
     Private Sub frmEditor_Resize(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Resize

@@ -41,6 +41,9 @@ Public Class frmTxtEditor
     Private Sub frmTxtEditor_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         Cursor.Current = Cursors.WaitCursor
+        ' The automatic scaling to the font resizes the form before its controls, so the controls
+        ' that the Resize handler has placed for the new size get scaled once more: place them again.
+        frmTxtEditor_Resize(Me, EventArgs.Empty)
         Try
             TextBox.SuspendLayout()
             TextBox.Font = New Font("Courier New", 12, FontStyle.Regular)

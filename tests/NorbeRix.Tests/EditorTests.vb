@@ -64,6 +64,12 @@ Public Class EditorTests
         Return Nothing
     End Function
 
+    ''' <summary>True when control c lies wholly inside its window's client area.</summary>
+    Friend Shared Function InsideWindow(c As Control) As Boolean
+        Dim f = c.FindForm()
+        Return f.RectangleToScreen(f.ClientRectangle).Contains(c.RectangleToScreen(c.ClientRectangle))
+    End Function
+
     Private Shared Function ShowEditor(file As String, tipo As Integer) As Integer
         Return Start.Program.Run({"NorbeRix.ShowEditor", "ThpResDir=" & ResNorbeRix, "VisualizzaEditor", file, tipo.ToString()})
     End Function
@@ -76,10 +82,11 @@ Public Class EditorTests
 
     <Fact>
     Public Sub ReportScriptBecomesFormattedDocumentWithIndex()
-        Dim text As String = Nothing, nodes As New List(Of String), problem As Color, cellColor As Color, cellBold As Boolean, cellSize As Integer
+        Dim text As String = Nothing, nodes As New List(Of String), problem As Color, cellColor As Color, cellBold As Boolean, cellSize As Integer, treeShown As Boolean
         OnForm(Of frmEditor)(Sub(f)
                                  Dim tc = FindControl(Of TXTextControl.TextControl)(f)
                                  text = tc.Text
+                                 treeShown = InsideWindow(f.TreeIndice)
                                  For Each n As TreeNode In f.TreeIndice.Nodes
                                      nodes.Add(n.Text)
                                      For Each c As TreeNode In n.Nodes
@@ -104,6 +111,7 @@ Public Class EditorTests
         Assert.DoesNotContain("[FIGURA]", text)
         Assert.Contains(ControlChars.FormFeed & "Elaborazione conclusa", text)
         Assert.Equal({"Dati generali", "Stazioni", "Conclusioni"}, nodes.ToArray())
+        Assert.True(treeShown)
         Assert.Equal(Color.FromArgb(255, 75, 79).ToArgb(), problem.ToArgb())
         Assert.Equal(Color.Red.ToArgb(), cellColor.ToArgb())
         Assert.True(cellBold)
@@ -132,14 +140,17 @@ Public Class EditorTests
     Public Sub BoundaryTemplateGetsFieldAndIsSavedAsRtf()
         Dim tmp = Path.Combine(Path.GetTempPath(), "norberix_rt1_test.rt1")
         File.Copy(Res("Relazioni/Confini/Modello base.rt1"), tmp, True)
+        Dim panelShown As Boolean
         OnForm(Of frmEditor)(Sub(f)
                                  Dim tc = FindControl(Of TXTextControl.TextControl)(f)
+                                 panelShown = InsideWindow(f.BtnInsertCampo) AndAlso InsideWindow(f.BtnConfRelConfini)
                                  f.ListaCampiRel.SelectedItem = "{verifica_tolleranze}"
                                  tc.Selection.Start = tc.Text.Length
                                  tc.Selection.Text = " {verifica_tolleranze}"
                                  f.BtnConfRelConfini.PerformClick()
                              End Sub)
         Assert.Equal(0, ShowEditor(tmp, 8))
+        Assert.True(panelShown)
         Dim rtf = File.ReadAllText(tmp)
         Assert.StartsWith("{\rtf", rtf)
         Assert.Contains("verifica_tolleranze", rtf)
@@ -165,12 +176,15 @@ Public Class EditorTests
     Public Sub PlainTextEditorSavesChanges()
         Dim tmp = Path.Combine(Path.GetTempPath(), "norberix_txt_test.txt")
         File.WriteAllText(tmp, "riga uno" & vbCrLf)
+        Dim buttonsShown As Boolean
         OnForm(Of frmTxtEditor)(Sub(f)
+                                    buttonsShown = InsideWindow(f.BtnSalva) AndAlso InsideWindow(f.btnClose)
                                     f.TextBox.Text = "riga modificata"
                                     ' A double-click on the row counter saves over the file (the message is answered Yes).
                                     GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f.LblRows, {EventArgs.Empty})
                                 End Sub)
         Assert.Equal(0, ShowEditor(tmp, 4))
+        Assert.True(buttonsShown)
         Assert.Contains("riga modificata", File.ReadAllText(tmp))
     End Sub
 

@@ -90,7 +90,7 @@ Public Class FormJobsTests
         Dim conf = Path.Combine(_dir, "Relazioni", "Confini")
         Directory.CreateDirectory(conf)
         File.Copy(EditorTests.Res("Relazioni/Confini/Modello base.rt1"), Path.Combine(conf, "Modello base.rt1"))
-        Dim first As New List(Of String), second As New List(Of String)
+        Dim first As New List(Of String), second As New List(Of String), onScreen As Boolean
         EditorTests.OnForm(Of FrmRelConfini)(
             Sub(f)
                 first.AddRange(f.ListRel1.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text))
@@ -98,6 +98,7 @@ Public Class FormJobsTests
                 f.TxtNameRel2.Text = "Lotto 3"
                 EditorTests.OnForm(Of frmEditor)(Sub(ed)
                                                      Dim tc = EditorTests.FindControl(Of TXTextControl.TextControl)(ed)
+                                                     onScreen = Screen.FromControl(ed).WorkingArea.Contains(ed.Bounds)
                                                      tc.Selection.Text = "Verbale di riconfinamento "
                                                      ed.BtnConfRelConfini.PerformClick()
                                                  End Sub)
@@ -107,6 +108,7 @@ Public Class FormJobsTests
         Assert.Equal(0, Start("NorbeRix.FrmRelConfini", "ResDir=" & _dir))
         Assert.Equal({"Modello base.rt1"}, first.ToArray())
         Assert.Equal({"lotto_3.rt2"}, second.ToArray())
+        Assert.True(onScreen)
         Assert.Contains("Verbale di riconfinamento", File.ReadAllText(Path.Combine(conf, "lotto_3.rt2")))
     End Sub
 
