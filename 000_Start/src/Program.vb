@@ -100,6 +100,7 @@ Public Module Program
             If TypeOf obj Is Form Then
                 CType(obj, Form).ShowDialog()
                 PrintState(t, obj)
+                CType(obj, Form).Dispose()
             End If
             Return 0
         End If
@@ -135,8 +136,9 @@ Public Module Program
                 If pars(i).ParameterType.IsByRef Then Console.WriteLine(pars(i).Name & ": " & Show(values(i)))
             Next
         Next
+        ' Disposed, not closed: under Mono a dialog ended by Hide leaves its owner disabled, and Close then does nothing.
         For Each f In CallerWindows
-            f.Close()
+            f.Dispose()
         Next
         CallerWindows.Clear()
         ' Windows the member opened without waiting for them are kept alive until they close.
