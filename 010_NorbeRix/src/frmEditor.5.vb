@@ -25,7 +25,7 @@ Partial Public Class frmEditor
         Dim imageIdx As Integer
         Dim tabIdx As Integer
 
-        ' Cleared only after a script file has been read to its end without error.
+        ' Cleared once a text or RTF file is loaded, and once a script file has been read to its end without error.
         NoEvents = True
         Me.SuspendLayout()
 
@@ -43,6 +43,7 @@ Partial Public Class frmEditor
                     ' Sets the control's default font before the plain text is loaded.
                     _textControl.Font = New Font("Courier New", 10, FontStyle.Regular)
                     _textControl.Load(OpenFile, StreamType.PlainText)
+                    NoEvents = False
                     Cursor.Current = Cursors.Default
                     Cursor.Show()
                 Catch ex As Exception
@@ -652,6 +653,7 @@ Partial Public Class frmEditor
                 Try
                     _textControl.Font = New Font("Courier New", 10, FontStyle.Regular)
                     _textControl.Load(OpenFile, StreamType.RichTextFormat)
+                    NoEvents = False
                     Cursor.Current = Cursors.Default
                     Cursor.Show()
                 Catch ex As Exception

@@ -263,7 +263,8 @@ Namespace TXTextControl
         ''' <summary>Paragraph start positions covered by the selection.</summary>
         Private Function ParagraphStarts() As List(Of Integer)
             Dim all = _tc.Box.Text
-            Dim s = _tc.Box.SelectionStart, e = s + _tc.Box.SelectionLength
+            ' Mono counts each line end twice in SelectionLength; the selected text has the true length.
+            Dim s = _tc.Box.SelectionStart, e = s + _tc.Box.SelectedText.Length
             Dim p = If(s = 0, 0, all.LastIndexOf(vbLf, Math.Max(0, s - 1)) + 1)
             Dim res As New List(Of Integer) From {p}
             Dim i = all.IndexOf(vbLf, p)
@@ -302,7 +303,7 @@ Namespace TXTextControl
         ''' <summary>Writes (or removes) the list marks of the selected paragraphs and indents them by level.</summary>
         Friend Sub ApplyList(type As ListType, fmt As NumberFormat, level As Integer)
             Dim starts = ParagraphStarts()
-            Dim sel0 = _tc.Box.SelectionStart
+            Dim sel0 = _tc.Box.SelectionStart, end0 = sel0 + _tc.Box.SelectedText.Length
             Dim shift = 0
             For k = 0 To starts.Count - 1
                 Dim p = starts(k) + shift
@@ -321,7 +322,8 @@ Namespace TXTextControl
                 _tc.Box.SelectionIndent = If(type = ListType.None, 0, level * 24)
                 _tc.Box.SelectionHangingIndent = If(type = ListType.None, 0, 18)
             Next
-            _tc.Box.Select(Math.Max(0, sel0 + If(starts.Count > 0, 0, 0)), 0)
+            ' A selection stays on the same paragraphs, so that a second setting (the number format after the type) reaches them all.
+            If end0 > sel0 Then _tc.Box.Select(starts(0), end0 + shift - starts(0)) Else _tc.Box.Select(sel0, 0)
         End Sub
 
         Friend Shared Function NumberText(n As Integer, fmt As NumberFormat) As String
@@ -374,12 +376,34 @@ Namespace TXTextControl
         ''' <summary>Inserts a file's content at the selection.</summary>
         Public Overloads Sub Load(file As String, type As StreamType)
             Dim content = TextControl.ReadDocument(file, type)
-            If type = StreamType.RichTextFormat Then
-                ' The text change is seen by the control, which moves the anchored objects.
-                _tc.Box.SelectedRtf = content
-            Else
+            If type <> StreamType.RichTextFormat Then
                 Text = content
+                Return
             End If
+            ' Mono's RichTextBox fails on rich text inserted before a paragraph end (SelectedRtf), so the file is read by a
+            ' box of its own and its text goes in as plain text, then takes the font and colour of each run
+            ' and the alignment of its centred or right-aligned paragraphs.
+            Using src As New RichTextBox With {.Rtf = content}
+                Dim s = _tc.Box.SelectionStart
+                _tc.ReplaceRange(s, _tc.Box.SelectionLength, src.Text)
+                Dim i = 0
+                While i < src.TextLength
+                    src.Select(i, 1)
+                    Dim f = src.SelectionFont, c = src.SelectionColor, a = src.SelectionAlignment
+                    Dim j = i + 1
+                    Do While j < src.TextLength
+                        src.Select(j, 1)
+                        If Not Equals(src.SelectionFont, f) OrElse src.SelectionColor <> c OrElse src.SelectionAlignment <> a Then Exit Do
+                        j += 1
+                    Loop
+                    _tc.Box.Select(s + i, j - i)
+                    If f IsNot Nothing Then _tc.Box.SelectionFont = f
+                    _tc.Box.SelectionColor = c
+                    If a <> System.Windows.Forms.HorizontalAlignment.Left Then _tc.Box.SelectionAlignment = a
+                    i = j
+                End While
+                _tc.Box.Select(s + src.TextLength, 0)
+            End Using
         End Sub
     End Class
 

@@ -1,7 +1,8 @@
 ' Stand-in for TX Text Control's TextControl (commercial Windows word processor control). It wraps
 ' a RichTextBox: the text, character and paragraph formatting live in the RichTextBox; tables,
 ' images and text frames are objects anchored at text positions that follow every edit; page size
-' and margins, headers and footers are kept here for printing, print preview and PDF export.
+' and margins, headers and footers are kept here for printing, print preview and PDF export; RTF
+' files keep the images and the header and footer.
 ' Only the members called by 010_NorbeRix exist.
 Imports System.IO
 
@@ -148,6 +149,8 @@ Namespace TXTextControl
         Protected Overrides Sub OnContextMenuStripChanged(e As EventArgs)
             MyBase.OnContextMenuStripChanged(e)
             Box.ContextMenuStrip = ContextMenuStrip
+            ' Over an image or a text frame the object's own menu opens (ImageRightClicked, TextFrameRightClicked) instead.
+            If ContextMenuStrip IsNot Nothing Then AddHandler ContextMenuStrip.Opening, Sub(o, ev) ev.Cancel = FrameAt(Box.PointToClient(Cursor.Position)) IsNot Nothing
         End Sub
 
         ''' <summary>Replaces a range of text by code. Objects anchored after the range move with it; the owner (a table being edited) keeps its start.</summary>
@@ -199,6 +202,8 @@ Namespace TXTextControl
                 End If
             Next
             _lastText = now
+            ' Mono measures text typed after a tab wrongly and so repaints too little of it: an edited table is repainted whole.
+            If Tables.All().Any(Function(t) p >= t.Start AndAlso p <= t.Start + t.TextLength) Then Box.Invalidate()
             RaiseEvent Changed(Me, EventArgs.Empty)
         End Sub
 
@@ -229,8 +234,10 @@ Namespace TXTextControl
             If _buttonBar IsNot Nothing Then _buttonBar.UpdateState()
         End Sub
 
+        ''' <summary>A right-click selects the image or text frame under the mouse; other clicks find it at the input position.</summary>
         Private Sub Box_MouseUp(sender As Object, e As MouseEventArgs)
-            Dim obj = Frames.GetItem()
+            Dim obj = If(e.Button = MouseButtons.Right, FrameAt(e.Location), Frames.GetItem())
+            If obj IsNot Nothing AndAlso e.Button = MouseButtons.Right Then Box.Select(obj.Start, obj.Length)
             Dim img = TryCast(obj, Image)
             If img IsNot Nothing Then
                 If e.Button = MouseButtons.Right Then RaiseEvent ImageRightClicked(Me, New ImageEventArgs(img)) Else RaiseEvent ImageClicked(Me, New ImageEventArgs(img))
@@ -238,6 +245,16 @@ Namespace TXTextControl
                 RaiseEvent TextFrameRightClicked(Me, New TextFrameEventArgs(DirectCast(obj, TextFrame)))
             End If
         End Sub
+
+        ''' <summary>The image or text frame drawn at a point of the box, or Nothing.</summary>
+        Friend Function FrameAt(pt As Point) As FrameBase
+            For Each f In Anchors.OfType(Of FrameBase)()
+                If f.Start >= Box.TextLength Then Continue For
+                Dim bmp = f.Render()
+                If New Rectangle(Box.GetPositionFromCharIndex(f.Start), New Size(CInt(bmp.Width * Box.ZoomFactor), CInt(bmp.Height * Box.ZoomFactor))).Contains(pt) Then Return f
+            Next
+            Return Nothing
+        End Function
 
         Public Sub ResetContents()
             _internal += 1
@@ -524,6 +541,8 @@ Namespace TXTextControl
         Public Overloads Sub Load(file As String, type As StreamType, settings As LoadSettings)
             Dim content = ReadDocument(file, type)
             ResetContents()
+            Dim pictures As New List(Of Bitmap)
+            If type = StreamType.RichTextFormat Then content = TakeParts(content, pictures)
             _internal += 1
             Try
                 If type = StreamType.RichTextFormat Then Box.Rtf = content Else Box.Text = content
@@ -531,6 +550,12 @@ Namespace TXTextControl
                 _internal -= 1
             End Try
             _lastText = Box.Text
+            For Each bmp In pictures
+                Dim at = Box.Text.IndexOf(PictureMark)
+                If at < 0 Then Exit For
+                Dim img As New Image(bmp) With {.Tc = Me, .Length = 1}
+                img.Place(at, True)
+            Next
             Box.Select(0, 0)
             Box.ClearUndo()
             If settings IsNot Nothing Then
@@ -570,7 +595,7 @@ Namespace TXTextControl
         Public Overloads Sub Save(file As String, type As StreamType, settings As SaveSettings)
             Select Case type
                 Case StreamType.RichTextFormat
-                    IO.File.WriteAllText(file, Box.Rtf, New System.Text.UTF8Encoding(False))
+                    IO.File.WriteAllText(file, DocumentRtf(), New System.Text.UTF8Encoding(False))
                 Case StreamType.HTMLFormat
                     IO.File.WriteAllText(file, HtmlText.FromControl(Me), System.Text.Encoding.UTF8)
                 Case StreamType.AdobePDF
@@ -585,6 +610,108 @@ Namespace TXTextControl
                 settings.SavedStreamType = type
             End If
         End Sub
+
+        ''' <summary>The character that holds the place of a picture read from RTF until the picture is placed.</summary>
+        Private Const PictureMark As Char = ChrW(&HE000)
+        Private Shared ReadOnly PartStart As New System.Text.RegularExpressions.Regex("\{\\(header|footer|pict)[lrf]?(?![a-z])")
+        Private Shared ReadOnly RtfToken As New System.Text.RegularExpressions.Regex("\\u(-?\d+) ?\??|\\'([0-9a-fA-F]{2})|\\([\\{}])|\\([a-z]+)-?\d* ?|[{}\r\n]")
+
+        ''' <summary>The document as RTF: the box's RTF, where each image is a \pict group with its PNG data in place of the em
+        ''' spaces that hold its place (Mono writes each as \'2003), and the header and footer as {\header}/{\footer} groups.</summary>
+        Private Function DocumentRtf() As String
+            Dim parts = Box.Rtf.Split({"\'2003"}, StringSplitOptions.None)
+            Dim all = Box.Text
+            Dim spots = Enumerable.Range(0, all.Length).Where(Function(i) all(i) = ChrW(&H2003)).ToList()
+            Dim sb As New System.Text.StringBuilder(parts(0))
+            For k = 1 To parts.Length - 1
+                Dim pos = If(k <= spots.Count, spots(k - 1), -1)
+                Dim img = Anchors.OfType(Of Image)().FirstOrDefault(Function(a) a.Start <= pos AndAlso pos < a.Start + a.Length)
+                If img Is Nothing Then
+                    sb.Append("\'2003")
+                ElseIf img.Start = pos Then
+                    Using ms As New MemoryStream
+                        img.Bitmap.Save(ms, Imaging.ImageFormat.Png)
+                        sb.Append($"{{\pict\pngblip\picw{img.Bitmap.Width}\pich{img.Bitmap.Height}\picwgoal{img.Bitmap.Width * 15}\pichgoal{img.Bitmap.Height * 15} ")
+                        sb.Append(BitConverter.ToString(ms.ToArray()).Replace("-", "")).Append("}"c)
+                    End Using
+                End If
+                sb.Append(parts(k))
+            Next
+            Dim groups As New System.Text.StringBuilder
+            For Each t In {HeaderFooterType.Header, HeaderFooterType.Footer}
+                Dim hf = Sections.GetItem().HeadersAndFooters.GetItem(t)
+                If hf Is Nothing OrElse hf.Text = "" Then Continue For
+                groups.Append(If(t = HeaderFooterType.Header, "{\header", "{\footer")).Append("\pard\plain\uc1 ")
+                For Each ch In hf.Text
+                    Dim n = AscW(ch)
+                    If ch = vbLf Then
+                        groups.Append("\par ")
+                    ElseIf ch = "\"c OrElse ch = "{"c OrElse ch = "}"c Then
+                        groups.Append("\"c).Append(ch)
+                    ElseIf n < 128 Then
+                        groups.Append(ch)
+                    Else
+                        groups.Append("\u").Append(If(n > 32767, n - 65536, n)).Append("?"c)
+                    End If
+                Next
+                groups.Append("\par}")
+            Next
+            Dim rtf = sb.ToString()
+            Dim at = rtf.IndexOf("\pard")
+            Return rtf.Insert(If(at < 0, rtf.LastIndexOf("}"c), at), groups.ToString())
+        End Function
+
+        ''' <summary>Takes the header, footer and picture groups out of RTF source: the header and footer texts go to the section,
+        ''' the pictures that can be read to the list, each leaving a PictureMark in the text.</summary>
+        Private Function TakeParts(rtf As String, pictures As List(Of Bitmap)) As String
+            Dim sb As New System.Text.StringBuilder
+            Dim i = 0
+            Dim m = PartStart.Match(rtf)
+            While m.Success
+                Dim depth = 0, e = m.Index
+                Do While e < rtf.Length
+                    Select Case rtf(e)
+                        Case "\"c : e += 1
+                        Case "{"c : depth += 1
+                        Case "}"c : depth -= 1
+                    End Select
+                    e += 1
+                    If depth = 0 Then Exit Do
+                Loop
+                sb.Append(rtf, i, m.Index - i)
+                Dim group = rtf.Substring(m.Index, e - m.Index)
+                If m.Groups(1).Value = "pict" Then
+                    Dim bmp = ReadPicture(group)
+                    If bmp IsNot Nothing Then pictures.Add(bmp) : sb.Append("\uc1\u-8192?")
+                Else
+                    Dim t = If(m.Groups(1).Value = "header", HeaderFooterType.Header, HeaderFooterType.Footer)
+                    Dim hf = Sections.GetItem().HeadersAndFooters
+                    hf.Add(t)
+                    hf.GetItem(t).Text = RtfToken.Replace(group, Function(x) If(x.Groups(1).Success, ChrW(CInt(x.Groups(1).Value) And &HFFFF),
+                        If(x.Groups(2).Success, ChrW(Convert.ToInt32(x.Groups(2).Value, 16)), If(x.Groups(3).Success, x.Groups(3).Value,
+                        If(x.Groups(4).Value = "par" OrElse x.Groups(4).Value = "line", vbLf, ""))))).TrimEnd(ControlChars.Lf)
+                End If
+                i = e
+                m = PartStart.Match(rtf, e)
+            End While
+            Return sb.Append(rtf, i, rtf.Length - i).ToString()
+        End Function
+
+        ''' <summary>The picture of a \pict group with hex data (PNG, JPEG, BMP, GIF) at its goal size, or Nothing.</summary>
+        Private Shared Function ReadPicture(group As String) As Bitmap
+            Dim m = System.Text.RegularExpressions.Regex.Match(group, "^\{\\pict(?:\\[a-z]+-?\d* ?)*([0-9a-fA-F\s]+)\}$")
+            If Not m.Success Then Return Nothing
+            Dim hex = System.Text.RegularExpressions.Regex.Replace(m.Groups(1).Value, "\s", "")
+            Dim bytes = Enumerable.Range(0, hex.Length \ 2).Select(Function(k) Convert.ToByte(hex.Substring(2 * k, 2), 16)).ToArray()
+            Dim w = System.Text.RegularExpressions.Regex.Match(group, "\\picwgoal(\d+)"), h = System.Text.RegularExpressions.Regex.Match(group, "\\pichgoal(\d+)")
+            Try
+                Using ms As New MemoryStream(bytes), img = System.Drawing.Image.FromStream(ms)
+                    Return New Bitmap(img, If(w.Success, Math.Max(1, CInt(w.Groups(1).Value) \ 15), img.Width), If(h.Success, Math.Max(1, CInt(h.Groups(1).Value) \ 15), img.Height))
+                End Using
+            Catch ex As ArgumentException
+                Return Nothing
+            End Try
+        End Function
 #End Region
 
 #Region "Printing and dialogs"

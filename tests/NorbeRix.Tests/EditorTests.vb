@@ -82,7 +82,7 @@ Public Class EditorTests
 
     <Fact>
     Public Sub ReportScriptBecomesFormattedDocumentWithIndex()
-        Dim text As String = Nothing, nodes As New List(Of String), problem As Color, cellColor As Color, cellBold As Boolean, cellSize As Integer, treeShown As Boolean
+        Dim text As String = Nothing, nodes As New List(Of String), problem As Color, cellColor As Color, cellBold As Boolean, cellSize As Integer, treeShown As Boolean, inserted As Color
         OnForm(Of frmEditor)(Sub(f)
                                  Dim tc = FindControl(Of TXTextControl.TextControl)(f)
                                  text = tc.Text
@@ -102,6 +102,8 @@ Public Class EditorTests
                                  cellColor = tc.Selection.ForeColor
                                  cellBold = tc.Selection.Bold
                                  cellSize = tc.Selection.FontSize
+                                 tc.Select(tc.Text.IndexOf("345"), 3)
+                                 inserted = tc.Selection.ForeColor
                                  NotDirty(f)
                              End Sub)
         Assert.Equal(0, ShowEditor(Res("rapporto.rep"), 10))
@@ -109,7 +111,9 @@ Public Class EditorTests
         Assert.Contains("RAPPORTO DI ELABORAZIONE" & vbLf, text)
         Assert.Contains("Stazione" & vbTab & "Punti" & vbTab & "Esito" & vbLf & "100" & vbTab & "12" & vbTab & "OK", text)
         Assert.DoesNotContain("[FIGURA]", text)
-        Assert.Contains(ControlChars.FormFeed & "Elaborazione conclusa", text)
+        ' After the page break, the rich text of INSERTRTF (red "345"), then the rest of the script.
+        Assert.Contains(ControlChars.FormFeed & "Estratto di mappa" & vbLf & "Foglio 12 particella 345" & vbLf & "Elaborazione conclusa", text)
+        Assert.Equal(Color.FromArgb(200, 0, 0).ToArgb(), inserted.ToArgb())
         Assert.Equal({"Dati generali", "Stazioni", "Conclusioni"}, nodes.ToArray())
         Assert.True(treeShown)
         Assert.Equal(Color.FromArgb(255, 75, 79).ToArgb(), problem.ToArgb())

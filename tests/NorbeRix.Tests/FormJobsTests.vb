@@ -39,12 +39,21 @@ Public Class FormJobsTests
 
     <Fact>
     Public Sub EditorMenusInsertTableReplaceTextSavePdfAndPreview()
-        Dim doc = Path.Combine(_dir, "estratto.rtf"), pdf = Path.Combine(_dir, "estratto.pdf")
+        Dim doc = Path.Combine(_dir, "estratto.rtf"), pdf = Path.Combine(_dir, "estratto.pdf"), saved = Path.Combine(_dir, "salvato.rtf")
         File.Copy(EditorTests.Res("estratto.rtf"), doc)
         Dim text As String = Nothing, rows = 0, preview As Form = Nothing, pages = 0, saveAsOpen As Boolean
+        Dim listed As String = Nothing, title As String = Nothing, saveOpen As Boolean, menus As String = Nothing
         EditorTests.OnForm(Of frmEditor)(
             Sub(f)
                 Dim tc = EditorTests.FindControl(Of TXTextControl.TextControl)(f)
+                tc.Select(0, tc.Text.Length)
+                f.mnuFormat_BulletsAndNumbering_RomanNumbers.PerformClick()
+                listed = tc.Text
+                ' The edit marks the document changed: "*" in the title and Salva enabled.
+                title = f.Text
+                f.mnuFile.ShowDropDown()
+                saveOpen = f.mnuFile_Save.Enabled
+                f.mnuFile.HideDropDown()
                 tc.Select(tc.Text.Length, 0)
                 TestHost.OnNextForm(Sub(d)
                                         With CType(d, frmInsertTable)
@@ -71,10 +80,46 @@ Public Class FormJobsTests
                 f.mnuFile.ShowDropDown()
                 saveAsOpen = f.mnuFile_SaveAs.Enabled
                 f.mnuFile.HideDropDown()
+                ' An image, a right-click on it (the input position elsewhere), a header, then Salva.
+                TestHost.OnNextForm(Sub(d) ChooseFile(d, EditorTests.Res("logo.png")))
+                f.mnuInsert_imgAsChar.PerformClick()
+                Dim box = EditorTests.FindControl(Of RichTextBox)(tc)
+                Dim at = box.GetPositionFromCharIndex(tc.Text.IndexOf(ChrW(&H2003))) + New Size(4, 4)
+                tc.Select(0, 0)
+                Raise(box, "OnMouseUp", New MouseEventArgs(MouseButtons.Right, 1, at.X, at.Y, 0))
+                Cursor.Position = box.PointToScreen(at)
+                f._contextMenu_Text.Show(box, at)
+                menus = f._contextMenu_Images.Visible & " " & f._contextMenu_Text.Visible
+                f._contextMenu_Images.Close()
+                f._contextMenu_Text.Close()
+                TestHost.OnNextForm(Sub(d)
+                                        d.Controls.OfType(Of TextBox)().First().Text = "Studio tecnico Rossi"
+                                        d.Controls.OfType(Of Button)().First().PerformClick()
+                                    End Sub)
+                f.mnuInsert_intestazione.PerformClick()
                 text = tc.Text
-                GetType(frmEditor).GetField("_fileHandler", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f).DocumentDirty = False
+                TestHost.OnNextForm(Sub(d) ChooseFile(d, saved))
+                f.mnuFile_Save.PerformClick()
             End Sub)
         Assert.Equal(0, Start("NorbeRix.ShowEditor", "ThpResDir=" & EditorTests.ResNorbeRix, "VisualizzaEditor", doc, "6"))
+        Assert.Equal("I." & vbTab & "Estratto di mappa" & vbLf & "II." & vbTab & "Foglio 12 particella 345" & vbLf, listed)
+        Assert.EndsWith("*", title)
+        Assert.True(saveOpen)
+        Assert.Equal("True False", menus)
+        Dim rtf = File.ReadAllText(saved)
+        Assert.Contains("{\header\pard\plain\uc1 Studio tecnico Rossi\par}", rtf)
+        Assert.Contains("{\pict\pngblip\picw120\pich80\picwgoal1800\pichgoal1200 89504E47", rtf)
+        ' Reopened, the image and the header are back.
+        Dim image As TXTextControl.Image = Nothing, header As TXTextControl.HeaderFooter = Nothing
+        EditorTests.OnForm(Of frmEditor)(Sub(f)
+                                             Dim tc = EditorTests.FindControl(Of TXTextControl.TextControl)(f)
+                                             tc.Select(tc.Text.IndexOf(ChrW(&H2003)), 0)
+                                             image = tc.Images.GetItem()
+                                             header = tc.Sections.GetItem().HeadersAndFooters.GetItem(TXTextControl.HeaderFooterType.Header)
+                                         End Sub)
+        Assert.Equal(0, Start("NorbeRix.ShowEditor", "ThpResDir=" & EditorTests.ResNorbeRix, "VisualizzaEditor", saved, "6"))
+        Assert.NotNull(image)
+        Assert.NotNull(header)
         Assert.Equal(2, rows)
         Assert.Contains("particella 346", text)
         Assert.DoesNotContain("345", text)
