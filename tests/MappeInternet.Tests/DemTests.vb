@@ -68,12 +68,8 @@ Public Class DemTests
     ''' <summary>J10: an http server of the list, reached through http_proxy (the stand-in), gives the tile; it is unzipped.</summary>
     <Fact>
     Public Sub SrtmTileDownloadedThroughProxyAndUnzipped()
-        Dim l As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        l.Start()
-        Dim port = CType(l.LocalEndpoint, Net.IPEndPoint).Port
-        l.Stop()
-        Dim srv As New MapServer.WmsStandIn(port)
-        srv.Start()
+        Dim port As Integer
+        Dim srv = WmsTests.StartStandIn(port)
         Dim oldEnv = Environment.GetEnvironmentVariable("http_proxy"), oldProxy = Net.WebRequest.DefaultWebProxy
         Environment.SetEnvironmentVariable("http_proxy", "http://127.0.0.1:" & port)
         Net.WebRequest.DefaultWebProxy = Net.WebRequest.GetSystemWebProxy()

@@ -1,6 +1,5 @@
 Imports System.IO
 Imports System.Net
-Imports System.Net.Sockets
 Imports System.Reflection
 Imports System.Text.RegularExpressions
 Imports Xunit
@@ -27,12 +26,8 @@ Public Class MapPageTests
             Directory.CreateDirectory(common)
             Process.Start("ln", "-s """ & Path.Combine(TestHost.ResDir, "DrasanexN", "Maps") & """ """ & Path.Combine(common, "Maps") & """").WaitForExit()
         End If
-        Dim l As New TcpListener(IPAddress.Loopback, 0)
-        l.Start()
-        Dim port = CType(l.LocalEndpoint, IPEndPoint).Port
-        l.Stop()
-        srv = New WmsStandIn(port)
-        srv.Start()
+        Dim port As Integer
+        srv = WmsTests.StartStandIn(port)
         WebRequest.DefaultWebProxy = New WebProxy("http://127.0.0.1:" & port & "/")
     End Sub
 

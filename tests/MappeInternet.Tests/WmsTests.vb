@@ -14,15 +14,22 @@ Public Class WmsTests
     Public Sub New()
         TestHost.Init()
         Directory.CreateDirectory(dir)
-        Dim l As New TcpListener(IPAddress.Loopback, 0)
-        l.Start()
-        Dim port = CType(l.LocalEndpoint, IPEndPoint).Port
-        l.Stop()
-        srv = New WmsStandIn(port)
-        srv.Start()
+        Dim port As Integer
+        srv = StartStandIn(port)
         ' The dialogs' internet check opens the page this setting names: the stand-in here.
         SaveSetting("DrasanexN", "generale", "verifinternet", "http://127.0.0.1:" & port & "/")
     End Sub
+
+    ''' <summary>The map-server stand-in, started on a free loopback port.</summary>
+    Friend Shared Function StartStandIn(ByRef port As Integer) As WmsStandIn
+        Dim l As New TcpListener(IPAddress.Loopback, 0)
+        l.Start()
+        port = CType(l.LocalEndpoint, IPEndPoint).Port
+        l.Stop()
+        Dim srv As New WmsStandIn(port)
+        srv.Start()
+        Return srv
+    End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
         srv.Stop()
