@@ -55,12 +55,14 @@ Public Module Program
             member = Members(t, rest(memberIndex))
             memberArgs.AddRange(rest.Skip(memberIndex + 1))
             rest.RemoveRange(memberIndex, rest.Count - memberIndex)
-        ElseIf rest.Count > 0 AndAlso Not IsAssignment(rest.Last()) AndAlso (isModule OrElse t.GetConstructor(Type.EmptyTypes) IsNot Nothing) Then
-            ' The first argument after those that the longest fitting constructor takes names the member.
+        ElseIf rest.Count > 0 AndAlso Not IsAssignment(rest.Last()) Then
+            ' Where no constructor takes all the arguments, the first one after those that a constructor can take names the member.
             Dim plain = rest.Where(Function(a) Not IsAssignment(a)).ToList()
-            Dim taken = t.GetConstructors().Select(Function(c) c.GetParameters().Length).Where(Function(n) n < plain.Count).DefaultIfEmpty(0).Max()
-            Console.Error.WriteLine("Unknown member of " & t.FullName & ": " & plain(taken))
-            Return 1
+            Dim taken = If(isModule, 0, Enumerable.Range(0, plain.Count + 1).Where(Function(n) t.GetConstructors().Any(Function(c) Fits(c.GetParameters(), n))).DefaultIfEmpty(-1).Max())
+            If taken >= 0 AndAlso taken < plain.Count Then
+                Console.Error.WriteLine("Unknown member of " & t.FullName & ": " & plain(taken))
+                Return 1
+            End If
         End If
         Dim assignments = rest.Where(AddressOf IsAssignment).ToList()
         Dim ctorArgs = rest.Where(Function(a) Not IsAssignment(a)).ToList()
@@ -146,6 +148,8 @@ Public Module Program
             Application.DoEvents()
             Threading.Thread.Sleep(20)
         Loop
+        ' The start created the form, so it disposes it (an undisposed form that owned a message box crashes Mono's finalizer).
+        If TypeOf obj Is Form Then CType(obj, Form).Dispose()
         Return 0
     End Function
 

@@ -361,5 +361,12 @@ Public Class ContrGPSTests
         Assert.Equal(5017, Cfg.IpPorta)
         ' A search timeout outside 5..600 s falls back to 30.
         Assert.Equal(30S, Cfg.WiFiTimeout)
+        ' Settings never saved before: a save that did not read the receiver type keeps its default (Mono wrote it as empty).
+        For Each f In Directory.GetFiles(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "user.config", SearchOption.AllDirectories)
+            File.Delete(f)
+        Next
+        Dim fresh As New Global.ContrGPS.My.MySettings With {.Baud = 4800}
+        fresh.Save()
+        Assert.Equal("Nessuno", New Global.ContrGPS.My.MySettings().AntennaType)
     End Sub
 End Class

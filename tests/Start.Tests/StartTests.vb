@@ -21,19 +21,21 @@ Public Class StartTests
         Assert.Equal(1, Start.Program.Run({"NoSuch.Class"}))
         Assert.Equal(1, Start.Program.Run({"Language.Traduttore", "x.db", "NoSuchMember"}))
         Assert.Equal(1, Start.Program.Run({"Language.Traduttore", "x.db", "Traduci", "a", "b", "c", "d"}))
-        ' A module, a class of shared members and a class with a parameterless constructor name the mistyped member.
+        ' A module, a class of shared members and a class with a parameterless constructor or one taking arguments name the mistyped member.
         Dim err As New StringWriter, old = Console.Error
         Console.SetError(err)
         Try
             Assert.Equal(1, Start.Program.Run({"Pregeo212.VarGlobal", "Nonsense"}))
             Assert.Equal(1, Start.Program.Run({"EvreRia.ThpInputBox", "Frobnicate", "1", "2"}))
             Assert.Equal(1, Start.Program.Run({"ConfigLib.ConfigManager", "Frobnicate", "a"}))
+            Assert.Equal(1, Start.Program.Run({"ContrGPS.ReadGPS", "/tmp", "Frobnicate"}))
         Finally
             Console.SetError(old)
         End Try
         Assert.Contains("Unknown member of Pregeo212.VarGlobal: Nonsense", err.ToString())
         Assert.Contains("Unknown member of EvreRia.ThpInputBox: Frobnicate", err.ToString())
         Assert.Contains("Unknown member of ConfigLib.ConfigManager: Frobnicate", err.ToString())
+        Assert.Contains("Unknown member of ContrGPS.ReadGPS: Frobnicate", err.ToString())
     End Sub
 
     <Fact>
@@ -59,6 +61,9 @@ Public Class StartTests
         Assert.Equal(0, Start.Program.Run({"Start.Tests.Sample", "Attach", "Form", "+", "Join", "2", "x"}))
         Assert.Equal("Form:x|x", Sample.Last)
         Assert.True(Sample.Window.IsDisposed)
+        ' A form whose member was called is disposed by the start that made it.
+        Assert.Equal(0, Start.Program.Run({"Start.Tests.SampleForm", "Hide"}))
+        Assert.True(SampleForm.Made.IsDisposed)
         Assert.Equal(1, Start.Program.Run({"Start.Tests.Sample", "Join", "1", "x", "+", "NoSuchMember"}))
     End Sub
 
@@ -105,4 +110,12 @@ Public Class Sample
         Last = Prefix & String.Join("|", Enumerable.Repeat(s, n))
         Return Last
     End Function
+End Class
+
+Public Class SampleForm
+    Inherits Form
+    Public Shared Made As Form
+    Public Sub New()
+        Made = Me
+    End Sub
 End Class
