@@ -645,6 +645,7 @@ Partial Public Class frmEditor
                 Catch ex As Exception
                     ' Any exception stops reading the script. Content inserted up to that point
                     ' stays in the control.
+                    Prog.Close()
                     MessageBox.Show(TradGlob.Traduci("Errore inaspettato ", striLingua, "TabMsg") & ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Exit Select
                 End Try

@@ -12,6 +12,7 @@ Namespace TXTextControl
         Public Text As String
         Public Font As Font
         Public Color As Color
+        Public BackColor As Color
         Public Image As Image
     End Class
 
@@ -77,9 +78,12 @@ Namespace TXTextControl
             If b <= a Then Return
             tc.Box.Select(a, b - a)
             Dim f = tc.SelectionFont()
-            ' A mixed range has no single font, and no single colour (an empty one).
-            If (f IsNot Nothing AndAlso Not tc.Box.SelectionColor.IsEmpty) OrElse b - a = 1 Then
-                runs.Add(New Run With {.Text = all.Substring(a, b - a), .Font = If(f, tc.Font), .Color = ColorAt(tc, a)})
+            Dim back = tc.ShadeAt(a)
+            ' A mixed range has no single font, and no single colour (an empty one); Mono's RichTextBox tells them only within one of
+            ' its lines. The background colours are the control's own.
+            If (f IsNot Nothing AndAlso Not tc.Box.SelectionColor.IsEmpty AndAlso tc.Box.GetLineFromCharIndex(a) = tc.Box.GetLineFromCharIndex(b - 1) AndAlso
+                Enumerable.Range(a, b - a).All(Function(k) tc.ShadeAt(k) = back)) OrElse b - a = 1 Then
+                runs.Add(New Run With {.Text = all.Substring(a, b - a), .Font = If(f, tc.Font), .Color = ColorAt(tc, a), .BackColor = back})
             Else
                 Dim m = (a + b) \ 2
                 AddRuns(tc, all, a, m, runs)

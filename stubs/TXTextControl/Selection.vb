@@ -107,7 +107,7 @@ Namespace TXTextControl
                 ApplyFont(st, ln, _pendName, _pendSize, _pendBold, _pendItalic, _pendUnder)
             End If
             If _pendFore.HasValue Then _tc.Box.Select(st, ln) : _tc.Box.SelectionColor = _pendFore.Value
-            If _pendBack.HasValue Then _tc.Box.Select(st, ln) : _tc.Box.SelectionBackColor = _pendBack.Value
+            If _pendBack.HasValue Then _tc.Shade(st, ln, _pendBack.Value)
             If _pendAlign.HasValue Then AlignRange(st, ln, _pendAlign.Value)
         End Sub
 
@@ -210,13 +210,10 @@ Namespace TXTextControl
 
         Public Property TextBackColor As Color
             Get
-                Return If(_pendBack, _tc.Box.SelectionBackColor)
+                Return If(_pendBack, _tc.ShadeAt(Start))
             End Get
             Set(value As Color)
-                ForEachRange(Sub(s, l)
-                                 _tc.Box.Select(s, l)
-                                 _tc.Box.SelectionBackColor = value
-                             End Sub, Sub() _pendBack = value)
+                ForEachRange(Sub(s, l) _tc.Shade(s, l, value), Sub() _pendBack = value)
             End Set
         End Property
 

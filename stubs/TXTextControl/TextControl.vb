@@ -2,7 +2,8 @@
 ' a RichTextBox: the text, character and paragraph formatting live in the RichTextBox; tables,
 ' images and text frames are objects anchored at text positions that follow every edit; page size
 ' and margins, headers and footers are kept here for printing, print preview and PDF export; RTF
-' files keep the images and the header and footer.
+' files keep the images and the header and footer. Mono's RichTextBox keeps no text background
+' colour, so each character's is kept here and drawn under the (transparent) box.
 ' Only the members called by 010_NorbeRix exist.
 Imports System.IO
 
@@ -13,6 +14,8 @@ Namespace TXTextControl
 
         Friend ReadOnly Box As New PictureBox With {.Dock = DockStyle.Fill, .HideSelection = False, .AcceptsTab = True, .WordWrap = True, .DetectUrls = False}
         Friend ReadOnly Anchors As New List(Of Anchor)
+        ''' <summary>The background colour of each character of the box's text (Color.Empty: none).</summary>
+        Private ReadOnly _shades As New List(Of Color)
         Private _lastText As String = ""
         Private _internal As Integer
         Private _unit As MeasuringUnit = MeasuringUnit.Twips
@@ -59,6 +62,7 @@ Namespace TXTextControl
             ParagraphFormat = New ParagraphFormat(Me)
             TextChars = New TextCharCollection(Me)
             Lines = New LineCollection(Me)
+            BackColor = SystemColors.Window
             Box.Owner = Me
             Box.AllowDrop = True
             Controls.Add(Box)
@@ -143,7 +147,54 @@ Namespace TXTextControl
 
         Protected Overrides Sub OnBackColorChanged(e As EventArgs)
             MyBase.OnBackColorChanged(e)
-            Box.BackColor = BackColor
+            Box.Invalidate()
+        End Sub
+
+        ''' <summary>Paints the page under the transparent box: its colour, then the text background colours, one rectangle for each
+        ''' run of a colour on a line of the box.</summary>
+        Protected Overrides Sub OnPaintBackground(e As PaintEventArgs)
+            MyBase.OnPaintBackground(e)
+            Dim all = Box.Text
+            Dim last = Math.Min(_shades.Count, Box.GetCharIndexFromPosition(New Point(Box.ClientSize.Width, Box.ClientSize.Height)) + 1)
+            Dim i = Box.GetCharIndexFromPosition(Point.Empty)
+            While i < last
+                Dim c = _shades(i), lineEnd = Box.GetFirstCharIndexFromLine(Box.GetLineFromCharIndex(i) + 1)
+                If lineEnd <= i Then lineEnd = all.Length
+                Dim j = i + 1
+                While j < Math.Min(last, lineEnd) AndAlso _shades(j) = c
+                    j += 1
+                End While
+                If Not c.IsEmpty Then
+                    Dim p = Box.GetPositionFromCharIndex(i)
+                    Dim x = If(j < lineEnd, Box.GetPositionFromCharIndex(j).X, Box.GetPositionFromCharIndex(j - 1).X + If(all(j - 1) = vbLf, 0, TextRenderer.MeasureText(all(j - 1), Box.Font).Width))
+                    Dim y = If(lineEnd < all.Length, Box.GetPositionFromCharIndex(lineEnd).Y, p.Y + Box.Font.Height)
+                    Using b As New SolidBrush(c)
+                        e.Graphics.FillRectangle(b, p.X, p.Y, x - p.X, y - p.Y)
+                    End Using
+                End If
+                i = j
+            End While
+        End Sub
+
+        ''' <summary>The background colour of the character at a text position (Color.Empty: none).</summary>
+        Friend Function ShadeAt(i As Integer) As Color
+            Return If(i >= 0 AndAlso i < _shades.Count, _shades(i), Color.Empty)
+        End Function
+
+        ''' <summary>Gives a range of text a background colour (a transparent one removes it).</summary>
+        Friend Sub Shade(start As Integer, length As Integer, c As Color)
+            For i = Math.Max(0, start) To Math.Min(start + length, _shades.Count) - 1
+                _shades(i) = If(c.A = 0, Color.Empty, c)
+            Next
+            Box.Invalidate()
+        End Sub
+
+        ''' <summary>Keeps the background colours in step with an edit at p: the replaced characters' colours go, the new characters take
+        ''' the colour of the one before them.</summary>
+        Private Sub MoveShades(p As Integer, oldLength As Integer, newLength As Integer)
+            p = Math.Min(p, _shades.Count)
+            _shades.RemoveRange(p, Math.Min(oldLength, _shades.Count - p))
+            _shades.InsertRange(p, Enumerable.Repeat(If(p > 0, _shades(p - 1), Color.Empty), newLength))
         End Sub
 
         Protected Overrides Sub OnContextMenuStripChanged(e As EventArgs)
@@ -164,6 +215,7 @@ Namespace TXTextControl
                 _internal -= 1
             End Try
             Dim delta = newText.Length - length
+            MoveShades(start, length, newText.Length)
             For Each a In Anchors.ToArray()
                 If a Is owner Then Continue For
                 If a.Start >= start + length Then
@@ -193,6 +245,7 @@ Namespace TXTextControl
             End While
             Dim oldEnd = old.Length - s
             Dim delta = now.Length - old.Length
+            MoveShades(p, oldEnd - p, now.Length - s - p)
             For Each a In Anchors.ToArray()
                 If a.Start >= oldEnd Then
                     a.Start += delta
@@ -264,6 +317,7 @@ Namespace TXTextControl
                 _internal -= 1
             End Try
             Anchors.Clear()
+            _shades.Clear()
             Sections.GetItem().HeadersAndFooters.Clear()
             _lastText = ""
             Box.ClearUndo()
@@ -541,11 +595,12 @@ Namespace TXTextControl
         Public Overloads Sub Load(file As String, type As StreamType, settings As LoadSettings)
             Dim content = ReadDocument(file, type)
             ResetContents()
-            Dim pictures As New List(Of Bitmap)
-            If type = StreamType.RichTextFormat Then content = TakeParts(content, pictures)
+            Dim pictures As New List(Of Bitmap), colors As New List(Of Color)
+            If type = StreamType.RichTextFormat Then content = MarkShading(TakeParts(content, pictures), colors)
             _internal += 1
             Try
                 If type = StreamType.RichTextFormat Then Box.Rtf = content Else Box.Text = content
+                TakeShades(colors)
             Finally
                 _internal -= 1
             End Try
@@ -613,53 +668,119 @@ Namespace TXTextControl
 
         ''' <summary>The character that holds the place of a picture read from RTF until the picture is placed.</summary>
         Private Const PictureMark As Char = ChrW(&HE000)
+        ''' <summary>The character (plus a colour table index) that marks where the text background changes in RTF read by the box.</summary>
+        Private Const ShadeMark As Char = ChrW(&HE100)
         Private Shared ReadOnly PartStart As New System.Text.RegularExpressions.Regex("\{\\(header|footer|pict)[lrf]?(?![a-z])")
         Private Shared ReadOnly RtfToken As New System.Text.RegularExpressions.Regex("\\u(-?\d+) ?\??|\\'([0-9a-fA-F]{2})|\\([\\{}])|\\([a-z]+)-?\d* ?|[{}\r\n]")
+        ''' <summary>An RTF control word (groups 1 and 2), text (group 3), another control symbol, a brace or a line end.</summary>
+        Private Shared ReadOnly RtfPiece As New System.Text.RegularExpressions.Regex("\\([a-z]+)(-?\d+)? ?|(\\'[0-9a-fA-F]{2}|\\[\\{}]|[^\\{}\r\n]+)|\\[\s\S]|[{}\r\n]")
 
-        ''' <summary>The document as RTF: the box's RTF, where each image is a \pict group with its PNG data in place of the em
-        ''' spaces that hold its place (Mono writes each as \'2003), and the header and footer as {\header}/{\footer} groups.</summary>
+        ''' <summary>The document as RTF, written from the box's paragraphs and runs (Mono's RichTextBox.Rtf leaves some braces of the
+        ''' text unescaped and writes neither the paragraphs' alignment nor the text background colours): each image as a \pict group
+        ''' with its PNG data, the header and footer as {\header}/{\footer} groups.</summary>
         Private Function DocumentRtf() As String
-            Dim parts = Box.Rtf.Split({"\'2003"}, StringSplitOptions.None)
-            Dim all = Box.Text
-            Dim spots = Enumerable.Range(0, all.Length).Where(Function(i) all(i) = ChrW(&H2003)).ToList()
-            Dim sb As New System.Text.StringBuilder(parts(0))
-            For k = 1 To parts.Length - 1
-                Dim pos = If(k <= spots.Count, spots(k - 1), -1)
-                Dim img = Anchors.OfType(Of Image)().FirstOrDefault(Function(a) a.Start <= pos AndAlso pos < a.Start + a.Length)
-                If img Is Nothing Then
-                    sb.Append("\'2003")
-                ElseIf img.Start = pos Then
-                    Using ms As New MemoryStream
-                        img.Bitmap.Save(ms, Imaging.ImageFormat.Png)
-                        sb.Append($"{{\pict\pngblip\picw{img.Bitmap.Width}\pich{img.Bitmap.Height}\picwgoal{img.Bitmap.Width * 15}\pichgoal{img.Bitmap.Height * 15} ")
-                        sb.Append(BitConverter.ToString(ms.ToArray()).Replace("-", "")).Append("}"c)
-                    End Using
-                End If
-                sb.Append(parts(k))
+            Dim fonts As New List(Of String) From {Font.Name}, colors As New List(Of Integer)
+            Dim body As New System.Text.StringBuilder, last = "", paras = DocModel.Read(Me)
+            For Each p In paras
+                body.Append("\pard").Append(If(p.Align = HorizontalAlignment.Center, "\qc ", If(p.Align = HorizontalAlignment.Right, "\qr ", " ")))
+                For Each r In p.Runs
+                    If r.Image IsNot Nothing Then
+                        Dim bmp = r.Image.Bitmap
+                        Using ms As New MemoryStream
+                            bmp.Save(ms, Imaging.ImageFormat.Png)
+                            body.Append($"{{\pict\pngblip\picw{bmp.Width}\pich{bmp.Height}\picwgoal{bmp.Width * 15}\pichgoal{bmp.Height * 15} ")
+                            body.Append(BitConverter.ToString(ms.ToArray()).Replace("-", "")).Append("}"c)
+                        End Using
+                        Continue For
+                    End If
+                    If Not fonts.Contains(r.Font.Name) Then fonts.Add(r.Font.Name)
+                    For Each c In {r.Color, r.BackColor}.Where(Function(x) Not x.IsEmpty AndAlso Not colors.Contains(x.ToArgb()))
+                        colors.Add(c.ToArgb())
+                    Next
+                    Dim props = $"\f{fonts.IndexOf(r.Font.Name)}\fs{CInt(r.Font.SizeInPoints * 2)}{If(r.Font.Bold, "\b", "\b0")}{If(r.Font.Italic, "\i", "\i0")}" &
+                        $"{If(r.Font.Underline, "\ul", "\ul0")}{If(r.Font.Strikeout, "\strike", "\strike0")}\cf{colors.IndexOf(r.Color.ToArgb()) + 1}" &
+                        $"\highlight{If(r.BackColor.IsEmpty, 0, colors.IndexOf(r.BackColor.ToArgb()) + 1)} "
+                    If props <> last Then body.Append(props) : last = props
+                    AppendText(body, r.Text)
+                Next
+                If p IsNot paras.Last() Then body.Append(If(p.PageBreakAfter, ControlChars.FormFeed, "\par")).AppendLine()
             Next
-            Dim groups As New System.Text.StringBuilder
+            Dim sb As New System.Text.StringBuilder("{\rtf1\ansi\deff0\uc1{\fonttbl")
+            For k = 0 To fonts.Count - 1
+                sb.Append($"{{\f{k}\fnil {fonts(k)};}}")
+            Next
+            sb.Append("}{\colortbl;").Append(String.Concat(colors.Select(Function(c) $"\red{c >> 16 And 255}\green{c >> 8 And 255}\blue{c And 255};"))).AppendLine("}")
             For Each t In {HeaderFooterType.Header, HeaderFooterType.Footer}
                 Dim hf = Sections.GetItem().HeadersAndFooters.GetItem(t)
                 If hf Is Nothing OrElse hf.Text = "" Then Continue For
-                groups.Append(If(t = HeaderFooterType.Header, "{\header", "{\footer")).Append("\pard\plain\uc1 ")
-                For Each ch In hf.Text
-                    Dim n = AscW(ch)
-                    If ch = vbLf Then
-                        groups.Append("\par ")
-                    ElseIf ch = "\"c OrElse ch = "{"c OrElse ch = "}"c Then
-                        groups.Append("\"c).Append(ch)
-                    ElseIf n < 128 Then
-                        groups.Append(ch)
-                    Else
-                        groups.Append("\u").Append(If(n > 32767, n - 65536, n)).Append("?"c)
-                    End If
-                Next
-                groups.Append("\par}")
+                sb.Append(If(t = HeaderFooterType.Header, "{\header", "{\footer")).Append("\pard\plain\uc1 ")
+                AppendText(sb, hf.Text)
+                sb.Append("\par}")
             Next
-            Dim rtf = sb.ToString()
-            Dim at = rtf.IndexOf("\pard")
-            Return rtf.Insert(If(at < 0, rtf.LastIndexOf("}"c), at), groups.ToString())
+            Return sb.Append(body).Append("}"c).ToString()
         End Function
+
+        ''' <summary>Appends text to RTF: \, { and } escaped, paragraph ends as \par, characters past ASCII as \uN.</summary>
+        Private Shared Sub AppendText(sb As System.Text.StringBuilder, text As String)
+            For Each ch In text
+                Dim n = AscW(ch)
+                If ch = vbLf Then
+                    sb.Append("\par ")
+                ElseIf ch = "\"c OrElse ch = "{"c OrElse ch = "}"c Then
+                    sb.Append("\"c).Append(ch)
+                ElseIf n < 128 Then
+                    sb.Append(ch)
+                Else
+                    sb.Append("\u").Append(If(n > 32767, n - 65536, n)).Append("?"c)
+                End If
+            Next
+        End Sub
+
+        ''' <summary>Reads the colour table of RTF source into colors and marks where the text background changes (\highlightN or \cbN,
+        ''' which Mono's RTF reader skips) with a ShadeMark character plus the colour's index. Justified paragraphs (\qj, which Mono's
+        ''' reader takes as centred) are read as left-aligned, as the box has no justification.</summary>
+        Private Shared Function MarkShading(rtf As String, colors As List(Of Color)) As String
+            For Each entry In System.Text.RegularExpressions.Regex.Match(rtf, "\{\\colortbl([^}]*)\}").Groups(1).Value.Split(";"c).Reverse().Skip(1).Reverse()
+                Dim m = System.Text.RegularExpressions.Regex.Match(entry, "\\red(\d+)\\green(\d+)\\blue(\d+)")
+                colors.Add(If(m.Success, Color.FromArgb(CInt(m.Groups(1).Value), CInt(m.Groups(2).Value), CInt(m.Groups(3).Value)), Color.Empty))
+            Next
+            Dim sb As New System.Text.StringBuilder, outer As New Stack(Of Integer), cur = 0, shown = 0, skip = 0
+            For Each t As System.Text.RegularExpressions.Match In RtfPiece.Matches(rtf)
+                Select Case If(t.Groups(1).Success, "\" & t.Groups(1).Value, t.Value)
+                    Case "{" : outer.Push(cur)
+                    Case "}"
+                        If outer.Count = skip Then skip = 0
+                        If outer.Count > 0 Then cur = outer.Pop()
+                    Case "\*" : If skip = 0 Then skip = outer.Count
+                    Case "\highlight", "\cb" : cur = If(t.Groups(2).Success AndAlso CInt(t.Groups(2).Value) < colors.Count, CInt(t.Groups(2).Value), 0)
+                    Case "\plain" : cur = 0
+                    Case "\qj" : sb.Append("\ql") : Continue For
+                End Select
+                If cur <> shown AndAlso skip = 0 AndAlso (t.Groups(3).Success OrElse t.Groups(1).Value = "u") Then
+                    sb.Append("\uc1\u").Append(AscW(ShadeMark) + cur - 65536).Append("?"c)
+                    shown = cur
+                End If
+                sb.Append(t.Value)
+            Next
+            Return sb.ToString()
+        End Function
+
+        ''' <summary>Takes the ShadeMark characters out of the box's text; the text after each has the background colour of its colour
+        ''' table entry (none for entry 0).</summary>
+        Private Sub TakeShades(colors As List(Of Color))
+            Dim c = Color.Empty
+            _shades.Clear()
+            For Each ch In Box.Text
+                Dim k = AscW(ch) - AscW(ShadeMark)
+                If k >= 0 AndAlso k < colors.Count Then
+                    c = If(k > 0, colors(k), Color.Empty)
+                    Box.Select(_shades.Count, 1)
+                    Box.SelectedText = ""
+                Else
+                    _shades.Add(c)
+                End If
+            Next
+        End Sub
 
         ''' <summary>Takes the header, footer and picture groups out of RTF source: the header and footer texts go to the section,
         ''' the pictures that can be read to the list, each leaving a PictureMark in the text.</summary>
@@ -842,10 +963,16 @@ Namespace TXTextControl
 
     End Class
 
-    ''' <summary>The RichTextBox that shows the text; after it paints, the pictures of the anchored images and frames are drawn over their place.</summary>
+    ''' <summary>The RichTextBox that shows the text over its owner's page (it is transparent); after it paints, the pictures of the
+    ''' anchored images and frames are drawn over their place.</summary>
     Friend Class PictureBox
         Inherits RichTextBox
         Friend Owner As TextControl
+
+        Public Sub New()
+            SetStyle(ControlStyles.SupportsTransparentBackColor, True)
+            BackColor = Color.Transparent
+        End Sub
 
         Protected Overrides Sub WndProc(ByRef m As Message)
             MyBase.WndProc(m)

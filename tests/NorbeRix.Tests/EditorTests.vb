@@ -143,22 +143,52 @@ Public Class EditorTests
     <Fact>
     Public Sub BoundaryTemplateGetsFieldAndIsSavedAsRtf()
         Dim tmp = Path.Combine(Path.GetTempPath(), "norberix_rt1_test.rt1")
-        File.Copy(Res("Relazioni/Confini/Modello base.rt1"), tmp, True)
-        Dim panelShown As Boolean
+        File.WriteAllText(tmp, "{\rtf1\ansi\deff0{\fonttbl{\f0 Arial;}}{\colortbl;\red255\green255\blue0;}\f0\fs24 Relazione di riconfinamento\par" &
+                          "\pard\qc Calcolo: \{calcolo_georef1\}\par\pard\qr {\highlight1 Mappa}: \{mappa_georef1\}\par}")
+        Dim panelShown As Boolean, text As String = Nothing, aligned As New List(Of TXTextControl.HorizontalAlignment), back As Color
         OnForm(Of frmEditor)(Sub(f)
                                  Dim tc = FindControl(Of TXTextControl.TextControl)(f)
                                  panelShown = InsideWindow(f.BtnInsertCampo) AndAlso InsideWindow(f.BtnConfRelConfini)
                                  f.ListaCampiRel.SelectedItem = "{verifica_tolleranze}"
                                  tc.Selection.Start = tc.Text.Length
-                                 tc.Selection.Text = " {verifica_tolleranze}"
+                                 f.BtnInsertCampo.PerformClick()
                                  f.BtnConfRelConfini.PerformClick()
                              End Sub)
         Assert.Equal(0, ShowEditor(tmp, 8))
         Assert.True(panelShown)
-        Dim rtf = File.ReadAllText(tmp)
-        Assert.StartsWith("{\rtf", rtf)
-        Assert.Contains("verifica_tolleranze", rtf)
-        Assert.Contains("\{calcolo_georef1\}", rtf)
+        Assert.StartsWith("{\rtf", File.ReadAllText(tmp))
+        ' Opened again, the new red field and the old ones are whole, the paragraphs keep their alignment and "Mappa" its background.
+        OnForm(Of frmEditor)(Sub(f)
+                                 Dim tc = FindControl(Of TXTextControl.TextControl)(f)
+                                 text = tc.Text
+                                 For Each w In {"Relazione", "Calcolo", "Mappa"}
+                                     tc.Select(text.IndexOf(w), 1)
+                                     aligned.Add(tc.Selection.ParagraphFormat.Alignment)
+                                 Next
+                                 back = tc.Selection.TextBackColor
+                                 NotDirty(f)
+                             End Sub)
+        Assert.Equal(0, ShowEditor(tmp, 8))
+        Assert.Contains("Calcolo: {calcolo_georef1}", text)
+        Assert.EndsWith("{verifica_tolleranze}", text)
+        Assert.Equal({TXTextControl.HorizontalAlignment.Left, TXTextControl.HorizontalAlignment.Center, TXTextControl.HorizontalAlignment.Right}, aligned.ToArray())
+        Assert.Equal(Color.Yellow.ToArgb(), back.ToArgb())
+    End Sub
+
+    <Fact>
+    Public Sub ReportScriptErrorClosesProgressWindow()
+        Dim script = Path.Combine(Path.GetTempPath(), "norberix_err_test.rep")
+        File.WriteAllText(script, "INSERTRTF" & vbCrLf & Path.Combine(Path.GetTempPath(), "norberix_missing.rtf") & vbCrLf)
+        Dim progOpen As Boolean = True
+        OnForm(Of frmEditor)(Sub(f)
+                                 Dim progs = Application.OpenForms.OfType(Of frm_prog)().ToList()
+                                 progOpen = progs.Any()
+                                 progs.ForEach(Sub(p) p.Close()) ' left open, it would keep the start from returning
+                                 NotDirty(f)
+                             End Sub)
+        Assert.Equal(0, ShowEditor(script, 2))
+        Assert.Contains(Messages, Function(m) m.Contains("Could not find file"))
+        Assert.False(progOpen)
     End Sub
 
     <Fact>
