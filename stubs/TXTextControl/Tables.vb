@@ -196,11 +196,7 @@ Namespace TXTextControl
             Dim clean = If(value, "").Replace(vbCrLf, " ").Replace(vbLf, " ").Replace(vbCr, " ").Replace(vbTab, " ")
             Tc.ReplaceRange(sp(0), sp(1), clean, Me)
             Dim back = Formats(row - 1)(col - 1).BackColor
-            If clean.Length > 0 AndAlso back <> Color.White AndAlso back.A > 0 Then
-                Tc.Box.Select(sp(0), clean.Length)
-                Tc.Box.SelectionBackColor = back
-                Tc.Box.Select(sp(0) + clean.Length, 0)
-            End If
+            If clean.Length > 0 AndAlso back <> Color.White AndAlso back.A > 0 Then Tc.Shade(sp(0), clean.Length, back)
         End Sub
 
         Public ReadOnly Property CanMergeCells As Boolean
@@ -420,10 +416,7 @@ Namespace TXTextControl
         Friend Sub ShowBackColor()
             Dim sp = _t.CellSpan(Row, Column)
             If sp(1) = 0 Then Return
-            Dim s = _t.Tc.Box.SelectionStart, l = _t.Tc.Box.SelectionLength
-            _t.Tc.Box.Select(sp(0), sp(1))
-            _t.Tc.Box.SelectionBackColor = CellFormat.BackColor
-            _t.Tc.Box.Select(s, l)
+            _t.Tc.Shade(sp(0), sp(1), CellFormat.BackColor)
             _t.Tc.NotifyFormatChanged()
         End Sub
 
