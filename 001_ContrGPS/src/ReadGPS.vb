@@ -134,7 +134,7 @@ Public Class ReadGPS
         ConnActive = True
 
         'ripete la sequenza di identificazione fino alla fine del buffer
-        If Posiz > 0 Then
+        If Posiz >= 0 Then
             Try
                 Do
                     'trova la stringa utile
@@ -158,7 +158,7 @@ Public Class ReadGPS
                     End Select
                     Posiz = InData.IndexOf(vbCrLf)
                     'continua il loop fino all'esaurimento delle stringhe utili all'interno del buffer
-                Loop While Posiz > 0
+                Loop While Posiz >= 0
 
             Catch ex As Exception
                 ' Any parsing exception discards the whole buffer, partial line included. It also
@@ -176,7 +176,7 @@ Public Class ReadGPS
         'si è venficato un errore di comunicazione
         ErrCom = True
         ' Gives the same state as a parse failure. ErrCom also makes every later waited
-        ' InviaComando fail.
+        ' InviaComando fail until the port is reopened.
         Fix = 6
         LatRad = 0 : LonRad = 0 : QtEll = 0
     End Sub
@@ -283,11 +283,13 @@ Public Class ReadGPS
             ' Bytes queued before the open are dropped so the first parse starts on fresh data.
             PortCOM.DiscardInBuffer()
             PortCOM.DiscardOutBuffer()
+            ErrCom = False
         Catch ex As Exception
             MessageBox.Show("Errore nella comunicazione" + vbCrLf + ex.Message, "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             PortCOM.Close()
             COM_Open = False
             If ErrLog = False Then FileLogGPS.Close()
+            ErrLog = True
             Return False
             Exit Function
         End Try
@@ -402,14 +404,14 @@ Public Class ReadGPS
     End Function
 
     ''' <summary>
-    ''' Opens the link, then checks that Geomax or Obsato receivers answer two GET commands. Those
+    ''' Opens the serial link, then checks that Geomax or Obsato receivers answer two GET commands. Those
     ''' receivers are handled only over serial, and any other TipoConn returns False. Each failed
     ''' query closes the port so the next call starts with a fresh open.
     ''' </summary>
     Private Function FindAntenna() As Boolean
         Dim Cmd As String
         'apre la comunicazione
-        If OpenComunication() = False Then
+        If My.Settings.TipoConn = 0 AndAlso OpenComunication() = False Then
             Return False
         End If
         'trova l'antenna a seconda di quella configurata
@@ -604,8 +606,8 @@ Public Class ReadGPS
         'connette al dispositivo indicato e avvia l'ascolto a tempo sulla porta Tcp indicata
         Try
             ' Connect blocks this worker thread, not the UI. Any failure here or later falls into
-            ' the empty catch and ends the worker. ConnActive then drops at the next TimerVerConn
-            ' tick.
+            ' the catch, which warns the user unless a stop was requested, and ends the worker.
+            ' ConnActive then drops at the next TimerVerConn tick.
             Socket.Connect(IpAntPub, PortaPub)
             Socket.ReceiveBufferSize = 4096
             'ascolta sulla porta impostata ed estrae le stringhe NMEA
@@ -617,7 +619,7 @@ Public Class ReadGPS
                 DatiRicevuti1 &= System.Text.Encoding.ASCII.GetString(buffer, 0, bytesRec)
                 If bytesRec > 0 Then
                     NmeaLine = DatiRicevuti1.Split(SepLine, StringSplitOptions.None)
-                    For i = 1 To NmeaLine.GetUpperBound(0)
+                    For i = 0 To NmeaLine.GetUpperBound(0) - 1
                         ConnActive = True
                         If LogON = True And ErrLog = False Then FileLogGPS.WriteLine(Format(Now, "hh:mm:ss") & "] " & NmeaLine(i))
                         Select Case My.Settings.AntennaType
@@ -627,6 +629,7 @@ Public Class ReadGPS
                                 RiceviNMEAGenerico(NmeaLine(i))
                         End Select
                     Next
+                    DatiRicevuti1 = NmeaLine(NmeaLine.GetUpperBound(0))
                 End If
                 If NMEA_Async.CancellationPending = True Then
                     'interrompe l'ascolto cancellando prima la connessione
@@ -638,7 +641,7 @@ Public Class ReadGPS
                     ' quietly; otherwise the user is warned. The Poll timeout of 1000 is in
                     ' microseconds, i.e. 1 ms.
                     If IpAntPub <> "" Then
-                        If Socket.Poll(1000, SelectMode.SelectRead) = True Then Continue Do
+                        If Socket.Poll(1000, SelectMode.SelectRead) = True AndAlso Socket.Available > 0 Then Continue Do
                         MessageBox.Show("La connessione si è disattivata. Ricollegare l'antenna e verificare l'ultimo punto rilevato.", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                         NMEA_Async.CancelAsync()
                         Socket.Close() : Socket.Dispose()
@@ -647,6 +650,9 @@ Public Class ReadGPS
                 End If
             Loop
         Catch ex As Exception
+            If IpAntPub <> "" Then MessageBox.Show("Errore nella comunicazione" + vbCrLf + ex.Message, "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+        Finally
+            Socket.Close()
         End Try
     End Sub
 
@@ -1669,15 +1675,21 @@ Public Class ReadGPS
     Protected Overridable Sub Dispose(disposing As Boolean)
         If Not disposedValue Then
             Try
+                ' The network reader is told to stop quietly before the log it writes is closed.
+                IpAntPub = ""
+                NMEA_Async.CancelAsync()
                 ' Handlers are detached first so no further DataReceived or Tick call runs during
                 ' teardown.
                 RemoveHandler PortCOM.DataReceived, AddressOf PortCOM_DataReceived
                 RemoveHandler PortCOM.ErrorReceived, AddressOf PortCOM_ErrorReceived
                 RemoveHandler TimerStatus.Tick, AddressOf TimerStatus_Tick
+                RemoveHandler TimerVerConn.Tick, AddressOf TimerVerConn_Tick
                 RemoveHandler NMEA_Async.DoWork, AddressOf NMEA_Async_DoWork
                 PortCOM.Dispose()
                 TimerStatus.Enabled = False
                 TimerStatus.Dispose()
+                TimerVerConn.Enabled = False
+                TimerVerConn.Dispose()
                 If ErrLog = False Then
                     ' Close on a writer already closed when the log was saved does nothing.
                     FileLogGPS.Close()
