@@ -209,7 +209,10 @@ Public Class frm_ConfMis
         If (OpContrPrec.Checked = True And ((Val(TxtPrecXY.Text.Replace(",", ".")) <= 0) Or (Val(TxtPrecZ.Text.Replace(",", ".")) <= 0))) Then
             MessageBox.Show("Precisione impostata non corretta", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Return False
-        ElseIf CInt(Val(TxtSecMis.Text)) <= 0 Then
+        ElseIf Val(TxtSecMis.Text) > Short.MaxValue Then
+            MessageBox.Show("Il numero di secondi della misura deve essere al massimo " & Short.MaxValue.ToString, "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            Return False
+        ElseIf Val(TxtSecMis.Text) <= 0 OrElse CInt(Val(TxtSecMis.Text)) <= 0 Then
             MessageBox.Show("Il numero di secondi della misura deve essere maggiore di zero", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Return False
         ElseIf (Val(TxtPrecTraccH.Text.Replace(",", ".")) <= 0 Or Val(TxtPrecTraccV.Text.Replace(",", ".")) <= 0) Then
@@ -320,7 +323,8 @@ Public Class frm_ConfMis
     Private Sub MostraTastiera()
         Try
             killOnScreenKeyboard()
-            Process.Start("TabTip.exe")
+            Using tastiera As Process = Process.Start("TabTip.exe")
+            End Using
         Catch ex As Exception
             MessageBox.Show("Errore imprevisto nella tastiera " & ex.Message, "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End Try
@@ -329,9 +333,16 @@ Public Class frm_ConfMis
     ' Check if the keyboard is running and terminate it.
     Private Sub killOnScreenKeyboard()
         ' Only the first process found is ended.
-        If Process.GetProcessesByName("TabTip").Count > 0 Then
-            Process.GetProcessesByName("TabTip").First().Kill()
-        End If
+        Dim tabTips As Process() = Process.GetProcessesByName("TabTip")
+        Try
+            If tabTips.Count > 0 Then
+                tabTips.First().Kill()
+            End If
+        Finally
+            For Each p As Process In tabTips
+                p.Dispose()
+            Next
+        End Try
     End Sub
 
 End Class
