@@ -11,11 +11,18 @@ Public Class frm_NomePto
 
     'Componenti per procedura
     Dim StrEstr() As String
+    Dim Inizializzato As Boolean
 
     Private Sub frm_NomePto_Activated(sender As Object, e As EventArgs) Handles Me.Activated
+        If Inizializzato Then Return
+        Inizializzato = True
         TxtNomePto.Text = NomePto
         ListDescriz.Text = My.Settings.LastDescr
         ListCode.Text = My.Settings.LastCode
+    End Sub
+
+    Private Sub frm_NomePto_VisibleChanged(sender As Object, e As EventArgs) Handles Me.VisibleChanged
+        If Not Visible Then Inizializzato = False
     End Sub
 
     Private Sub frm_NomePto_Load(sender As Object, e As EventArgs) Handles MyBase.Load
