@@ -163,6 +163,11 @@ Public Class frm_prof
 
         NomeProf = ThpResDir & "\Controller\Profili\" & NomeProf
 
+        If ListGPS.Text = "Nessuno" Then
+            MessageBox.Show("Selezionare un ricevitore GPS", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            Return False
+        End If
+
         If modo = 0 Then
             If File.Exists(NomeProf) Then
                 MessageBox.Show("Profilo già esistente, cambiare nome!", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
