@@ -7,6 +7,7 @@ Public Class frm_setup
     ''' Filled by SerialPort_DataReceived and consumed one line at a time by ReadAnswer.
     ''' </summary>
     Private InData As String    'stringa ricevuta via seriale
+    Private ReadOnly InDataLock As New Object
     ''' <summary>
     ''' Set by SerialPort_ErrorReceived and reset only at the start of ProgrammaAntenna.
     ''' </summary>
@@ -104,31 +105,34 @@ Public Class frm_setup
 
     ''' <summary>
     ''' Runs on every Deactivate, which includes opening a MessageBox or a child dialog, and after
-    ''' each programming run. Empty or non-numeric baud, timeout or IP port text makes the Convert
-    ''' calls throw.
+    ''' each programming run. Settings are not saved while a numeric field is empty or invalid.
     ''' </summary>
     Private Sub SalvaImpostazioni()
-        'Controllo COM
-        My.Settings.COM_Name = lst_porta.Text
-        My.Settings.Baud = Convert.ToInt32(lst_baud.Text)
-        My.Settings.DataBits = Convert.ToInt16(lst_dati.Text)
-        My.Settings.Parity = lst_par.Text
-        My.Settings.StopBits = lst_stop.Text
-        My.Settings.COMTimeout = Convert.ToInt16(TxtTimeout.Text)
-        My.Settings.OpXon = op_xon.Checked
-        My.Settings.OpRTS = op_rts.Checked
-        My.Settings.OpDTR = op_dtr.Checked
-        'WiFi
-        My.Settings.MacAdAntenna = TxtMacAd.Text.Trim
-        My.Settings.IpPorta = Convert.ToInt32(TxtPortaIp.Text)
-        My.Settings.HostKey = TxtHostKey.Text.Trim
-        ' A WiFi timeout outside 5 to 600 seconds falls back to 30, so 2 becomes 30.
-        If Convert.ToInt16(TxtWiFiTimeout.Text) < 5 Or Convert.ToInt16(TxtWiFiTimeout.Text) > 600 Then TxtWiFiTimeout.Text = 30
-        My.Settings.WiFiTimeout = Convert.ToInt16(TxtWiFiTimeout.Text)
-        ' TipoConn 0 means Bluetooth/serial and 1 means WiFi. CaricaImpostazioni treats any
-        ' non-zero value as WiFi.
-        If OpBlue.Checked Then My.Settings.TipoConn = 0 Else My.Settings.TipoConn = 1
-        My.Settings.Save()
+        Try
+            'Controllo COM
+            My.Settings.COM_Name = lst_porta.Text
+            My.Settings.Baud = Convert.ToInt32(lst_baud.Text)
+            My.Settings.DataBits = Convert.ToInt16(lst_dati.Text)
+            My.Settings.Parity = lst_par.Text
+            My.Settings.StopBits = lst_stop.Text
+            My.Settings.COMTimeout = Convert.ToInt16(TxtTimeout.Text)
+            My.Settings.OpXon = op_xon.Checked
+            My.Settings.OpRTS = op_rts.Checked
+            My.Settings.OpDTR = op_dtr.Checked
+            'WiFi
+            My.Settings.MacAdAntenna = TxtMacAd.Text.Trim
+            My.Settings.IpPorta = Convert.ToInt32(TxtPortaIp.Text)
+            My.Settings.HostKey = TxtHostKey.Text.Trim
+            ' A WiFi timeout outside 5 to 600 seconds falls back to 30, so 2 becomes 30.
+            If Convert.ToInt16(TxtWiFiTimeout.Text) < 5 Or Convert.ToInt16(TxtWiFiTimeout.Text) > 600 Then TxtWiFiTimeout.Text = 30
+            My.Settings.WiFiTimeout = Convert.ToInt16(TxtWiFiTimeout.Text)
+            ' TipoConn 0 means Bluetooth/serial and 1 means WiFi. CaricaImpostazioni treats any
+            ' non-zero value as WiFi.
+            If OpBlue.Checked Then My.Settings.TipoConn = 0 Else My.Settings.TipoConn = 1
+            My.Settings.Save()
+        Catch ex As FormatException
+        Catch ex As OverflowException
+        End Try
     End Sub
 
     Private Sub VerificaIP(ByRef StriIP)
@@ -679,6 +683,10 @@ Public Class frm_setup
             Cursor.Current = Cursors.Default
             MessageBox.Show("Username e password non corretti", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Error)
             socket.Dispose()
+        Else
+            Cursor.Current = Cursors.Default
+            MessageBox.Show("Risposta del server non prevista", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            socket.Dispose()
         End If
     End Sub
 
@@ -822,7 +830,7 @@ Public Class frm_setup
         'CONFIGURA IL RICEVITORE CARICANDO IL FILE PER RIGHE E INVIANDOLE SEQUENZIALMENTE
         Using strconf As New System.IO.StreamReader(percprofilo, System.Text.Encoding.Default)
             Try
-                Do Until strconf.EndOfStream
+                Do Until strconf.EndOfStream AndAlso rx510
                     If FlagStart = True Then
                         ' While rx510 is False no profile line is consumed, so the loop keeps
                         ' waiting for the acknowledgement of the pending command. Each extra wait
@@ -922,12 +930,14 @@ Public Class frm_setup
         ' CRLF-terminated line is there. Only the first line is returned; the rest stays in InData
         ' for the next call.
         Do
-            i = InData.IndexOf(vbCrLf)
-            If i >= 0 Then
-                Answer = InData.Substring(0, i)
-                InData = InData.Substring(i + 2)
-                Exit Sub
-            End If
+            SyncLock InDataLock
+                i = InData.IndexOf(vbCrLf)
+                If i >= 0 Then
+                    Answer = InData.Substring(0, i)
+                    InData = InData.Substring(i + 2)
+                    Exit Sub
+                End If
+            End SyncLock
             ' On a serial error Answer is left as passed in, and the caller stops through its
             ' ErrCom check.
             If ErrCom Then Exit Sub
@@ -975,7 +985,10 @@ Public Class frm_setup
     ''' complete lines.
     ''' </summary>
     Private Sub SerialPort_DataReceived(sender As Object, e As IO.Ports.SerialDataReceivedEventArgs) Handles SerialPort.DataReceived
-        InData &= SerialPort.ReadExisting()
+        Dim ricevuti As String = SerialPort.ReadExisting()
+        SyncLock InDataLock
+            InData &= ricevuti
+        End SyncLock
     End Sub
 
     Private Sub SerialPort_ErrorReceived(sender As Object, e As IO.Ports.SerialErrorReceivedEventArgs) Handles SerialPort.ErrorReceived
