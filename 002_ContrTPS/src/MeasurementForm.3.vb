@@ -80,8 +80,8 @@ Partial Public Class MeasurementForm
             Me.PortCOM.PortName = Me.lst_porta.Text
             Me.PortCOM.ReadBufferSize = 8192
             Me.PortCOM.WriteBufferSize = 4096
-            ' -1 is InfiniteTimeout, so Write and ReadLine block with no limit. The only time
-            ' limit is the Secondi check in the loop.
+            ' -1 is InfiniteTimeout, so Write blocks with no limit. ReadTimeout is set again
+            ' before the read loop, whose overall limit is the Secondi check.
             Me.PortCOM.WriteTimeout = -1
             Me.PortCOM.ReadTimeout = -1
             ' Val of empty or non-numeric text gives 0. SerialPort rejects that for DataBits and
@@ -146,6 +146,7 @@ Partial Public Class MeasurementForm
             Me.PortCOM.DtrEnable = False
         End If
 
+        Try
         '//-----------   Invio stringa di Interrogazione   -----------
         '//--------  a Seconda del tipo di comando scelto   ----------
         Select Case Tipo_Stringa_Invio
@@ -207,6 +208,7 @@ Partial Public Class MeasurementForm
         StrRisposta = ""                                                                '//Inizializza la stringa di interrogazione
         ' One tick per 1000 ms.
         Me.Timer.Interval = 1000                                                 '//Inizializza la temporizzazione Timer
+        Me.PortCOM.ReadTimeout = Me.Timer.Interval
         Secondi = 0
         TimeOut = CInt(Val(Me.TxtTimeOut.Text))
         Me.Timer.Enabled = True
@@ -264,7 +266,11 @@ Partial Public Class MeasurementForm
                         Call Attesa(Inv_Koa)
                         ' ReadLine drops the NewLine sequence, so the line break is added back
                         ' below to keep lines separate in StrRisposta.
-                        StrRisposta1 = PortCOM.ReadLine()  '//Lettura Temporanea della sting
+                        Try
+                            StrRisposta1 = PortCOM.ReadLine()  '//Lettura Temporanea della sting
+                        Catch EXT As System.TimeoutException
+                            Continue Do
+                        End Try
 
                         StrRisposta = StrRisposta & StrRisposta1 & vbCrLf
                         Me.TxtDebug.Text = Me.TxtDebug.Text & Now.Second.ToString & ") Rx-" & StrRisposta1 + vbCrLf
@@ -309,6 +315,14 @@ Partial Public Class MeasurementForm
                 Call Attesa(1)
             End If
         End If
+
+        Catch EX As Exception
+            MessageBox.Show("Errore inaspettato " & EX.Message, "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            PortCOM.Close()
+            Me.Timer.Enabled = False
+            Me.LabMis.Visible = False
+            Exit Sub
+        End Try
 
         ' Both the interrupted and the successful path close the port, stop the timer and hide the
         ' label.
