@@ -332,6 +332,7 @@ Partial Public Class MeasurementForm
             For i = 1 To Ubound ' "0" non lo prendo
                 ListStaz.Items.Add(ListaNomiStaz(i))
             Next
+            If ListStaz.Items.Count = 0 Then ListStaz.Items.Add("Nessuna stazione")
         Catch ex As Exception
             ListStaz.Items.Add("Nessuna stazione")
         End Try
@@ -368,8 +369,8 @@ Partial Public Class MeasurementForm
 
 
         My.Settings.StrumCfg = ListStrum.SelectedIndex
-        My.Settings.LastHpri = Val(TxtHpr.Text)
-        My.Settings.LastH_Staz = Val(TxtHstaz.Text)
+        My.Settings.LastHpri = Val(TxtHpr.Text.Replace(",", "."))
+        My.Settings.LastH_Staz = Val(TxtHstaz.Text.Replace(",", "."))
 
         ' The placeholder is never stored as the last station.
         If ListStaz.Text <> "Nessuna stazione" Then
@@ -441,6 +442,12 @@ Partial Public Class MeasurementForm
         MinInt = MinInt / 60.0#
         SecInt = (Angdec - DegInt) * 100.0#
         Angdec = (SecInt - Int(SecInt)) * 100.0#
+        ' Seconds are below 60: a value held just under a whole minute (45.3 as 45.29999...)
+        ' gives 29' 99.99", so the minute is carried.
+        If Angdec > 99.0# Then
+            Angdec = Angdec - 100.0#
+            MinInt = MinInt + 1.0# / 60.0#
+        End If
         SecInt = Angdec / 3600.0#
 
         DegToGrad = (DegInt + MinInt + SecInt) * 200.0# / 180.0#
@@ -480,7 +487,7 @@ Partial Public Class MeasurementForm
     ''' </summary>
     Public Function DEG_to_gon_South(ByVal sessagesimali As String) As Double
 
-        If (sessagesimali.Length < 6) Then
+        If (sessagesimali.Length < 7) Then
             Return 0.0#
         End If
 
