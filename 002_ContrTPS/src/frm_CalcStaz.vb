@@ -322,7 +322,7 @@ Public Class frm_CalcStaz
         Next
 
         Me.OutNomeStaz = Me.TxtNomeStaz.Text.ToUpper.Trim
-        Me.OutHStaz = CType(Val(Me.TxtH_Staz.Text), Single)
+        Me.OutHStaz = CType(Val(Me.TxtH_Staz.Text.Trim.Replace(",", ".")), Single)
         Me.OutDescrStaz = Me.ListDescriz.Text
 
         ' This is set to False only after every output has been filled.
