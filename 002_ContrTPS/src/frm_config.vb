@@ -48,6 +48,7 @@ Public Class frm_config
             ' and does not propagate.
             oskProcess = _
               System.Diagnostics.Process.Start("C:\Windows\System32\osk.exe")
+            If oskProcess IsNot Nothing Then oskProcess.Dispose()
         Catch eT As Exception
             MessageBox.Show("Errore imprevisto nella tastiera " & eT.Message, _
                               "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Warning)
