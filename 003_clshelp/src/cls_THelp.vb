@@ -37,6 +37,23 @@ Public Class cls_THelp
 
 	End Function
 
+	Private Function estraiCampiCsv(cr As Char, riga As String) As String()
+		' divide la riga su <cr> ignorando quelli racchiusi tra virgolette
+		Dim campi As New System.Collections.Generic.List(Of String)
+		Dim inizio As Integer = 0
+		Dim traVirgolette As Boolean = False
+		For k As Integer = 0 To riga.Length - 1
+			If riga(k) = """"c Then
+				traVirgolette = Not traVirgolette
+			ElseIf riga(k) = cr AndAlso Not traVirgolette Then
+				campi.Add(riga.Substring(inizio, k - inizio))
+				inizio = k + 1
+			End If
+		Next
+		campi.Add(riga.Substring(inizio))
+		Return campi.ToArray()
+	End Function
+
 	Private Function GetDatabaseParam(ByRef StringaConn As String, FileDbHelp As String) As Boolean
 		GetDatabaseParam = True
 		If (Not System.IO.File.Exists(FileDbHelp)) Then
@@ -90,7 +107,9 @@ Public Class cls_THelp
 		Dim pData As Byte() = CType(blob, Byte())
 		mStream.Write(pData, 0, Convert.ToInt32(pData.Length))
 
-		Dim bm As New Bitmap(mStream, False)
+		Dim bmStream As New Bitmap(mStream, False)
+		Dim bm As New Bitmap(bmStream)
+		bmStream.Dispose()
 		mStream.Dispose()
 		Return bm
 	End Function
@@ -157,10 +176,10 @@ Public Class cls_THelp
 				While Not srcsv.EndOfStream()
 					stringa = srcsv.ReadLine
 
-					' Splits on every semicolon. The field count returned by estrai is not used;
-					' the nine fields are taken from StrEstr after ReDim pads or trims the row to
+					' Splits on every semicolon outside quoted fields. The nine fields are taken
+					' from StrEstr after ReDim pads or trims the row to
 					' indices 0-8.
-					estrai(";", stringa)
+					StrEstr = estraiCampiCsv(";"c, stringa)
 					'
 					ReDim Preserve StrEstr(8)
 					'
@@ -205,6 +224,7 @@ Public Class cls_THelp
 						Try
 							SQLInserisci = "INSERT INTO comandi(CMD,OPZIONI,MENU,DESCRSHORT,DESCRLONG,CAP,IMAGE,NOTE,VIDEO) " & _
 									   "values(@cmd1, @opzioni1, @menu1, @descrshort1, @descrlong1, @cap1, @image1, @note1, @video1)"
+							cmd.Dispose()
 							cmd = New SQLiteCommand(SQLInserisci, objConn)
 							cmd.CommandType = CommandType.Text
 							cmd.Parameters.AddWithValue("@cmd1", StrEstr(1))
@@ -229,6 +249,7 @@ Public Class cls_THelp
 						Catch ex As Exception
 							MessageBox.Show(ex.Message + vbCrLf + "Controllare i dati inseriti e in particolare il comando che non può essere duplicato", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Warning)
 							objConn.Close()
+							Exit While
 						End Try
 
 					End If
