@@ -21,15 +21,15 @@ Public Class frm_infoCMD
                 ' A tall image is scaled to Height-20. With Height 550 and ratio 0.5 it is drawn
                 ' 265x530, and the form width becomes 450+12+265+10=737.
                 Me.Width = BtnClose.Left + BtnClose.Width + 12 + (Me.Height - 20) * dimbmp + 10
-                Me.CreateGraphics.DrawImage(ImgCMD, LblDescr.Left + LblDescr.Width + 10, 10, (Me.Height - 20) * dimbmp, Me.Height - 20)
+                e.Graphics.DrawImage(ImgCMD, LblDescr.Left + LblDescr.Width + 10, 10, (Me.Height - 20) * dimbmp, Me.Height - 20)
             Else
                 Me.Width = BtnClose.Left + BtnClose.Width + 12 + ImgCMD.Width + 10
-                Me.CreateGraphics.DrawImage(ImgCMD, LblDescr.Left + LblDescr.Width + 10, 10, ImgCMD.Width, ImgCMD.Height)
+                e.Graphics.DrawImage(ImgCMD, LblDescr.Left + LblDescr.Width + 10, 10, ImgCMD.Width, ImgCMD.Height)
             End If
         End If
 
         'Crea rettengolo che separa la form dal restante della pagina
-        Me.CreateGraphics.DrawRectangle(Pens.Black, 0, 0, Me.Width - 1, Me.Height - 1)
+        e.Graphics.DrawRectangle(Pens.Black, 0, 0, Me.Width - 1, Me.Height - 1)
     End Sub
 
 
@@ -41,7 +41,7 @@ Public Class frm_infoCMD
         Try
             Process.Start(Link)
         Catch ex As Exception
-
+            MsgBox(ex.Message)
         End Try
     End Sub
 End Class
