@@ -185,9 +185,10 @@ Partial Public Class FrmTheIA
         Try
             ' Carica immagine per il cursore Trash
             Dim trashImagePath As String = Path.Combine(Application.StartupPath, "cursors", "trash.png")
-            Dim trashBitmap As New Bitmap(trashImagePath)
-            ' The hotspot (12,12) is the point of the bitmap that acts as the click position.
-            CursorTrash = CursorHelper.CreateCursorFromBitmap(trashBitmap, New Point(12, 12))
+            Using trashBitmap As New Bitmap(trashImagePath)
+                ' The hotspot (12,12) is the point of the bitmap that acts as the click position.
+                CursorTrash = CursorHelper.CreateCursorFromBitmap(trashBitmap, New Point(12, 12))
+            End Using
 
         Catch ex As Exception
             ' Fallback per cursori standard di Windows
@@ -314,7 +315,7 @@ Public Class SnapshotViewerForm
         If Me.picSnapshot.Image IsNot Nothing Then
             Try
 
-                Dim saveDialog As New SaveFileDialog()
+                Using saveDialog As New SaveFileDialog()
                 saveDialog.Filter = "PNG Format|*.png|JPEG Format|*.jpg|BMP Format|*.bmp"
                 saveDialog.Title = "Salva Snapshot"
                 ' Builds the default file name from the label, e.g. "📍 P1 - Pozzo | Cod: A7" gives
@@ -342,6 +343,7 @@ Public Class SnapshotViewerForm
 
                     Me.picSnapshot.Image.Save(saveDialog.FileName, imageFormat)
                 End If
+                End Using
 
             Catch ex As Exception
 
@@ -524,6 +526,7 @@ Public Class MenuTabControl
         unselectedBrush.Dispose()
         borderPen.Dispose()
         hoverBorderPen.Dispose()
+        sf.Dispose()
     End Sub
 
     ' Imposta le tabs come Hover
