@@ -95,13 +95,17 @@ Partial Public Class FrmTheIA
         OverlayPunti = New GMapOverlay("punti")
 
         '** Buffer di disegno per disegnare immagini e raster
-        BufferBitmapImg = New Bitmap(PicCad.Size.Width, PicCad.Size.Height, PicCad.CreateGraphics)
+        Using GrPic As Graphics = PicCad.CreateGraphics
+            BufferBitmapImg = New Bitmap(PicCad.Size.Width, PicCad.Size.Height, GrPic)
+        End Using
         BufferGraphicImg = Graphics.FromImage(BufferBitmapImg)
         SetGDIPerformance(BufferGraphicImg, 1)
         BufferGraphicImg.Clear(Color.Transparent)
 
         '** Buffer di disegno temporaneo
-        BufferBmpTmp = New Bitmap(PicCad.Size.Width, PicCad.Size.Height, PicCad.CreateGraphics)
+        Using GrPic As Graphics = PicCad.CreateGraphics
+            BufferBmpTmp = New Bitmap(PicCad.Size.Width, PicCad.Size.Height, GrPic)
+        End Using
         BufferGrTmp = Graphics.FromImage(BufferBmpTmp)
         SetGDIPerformance(BufferGrTmp, 1)
         BufferGrTmp.Clear(PicCad.BackColor)
