@@ -297,14 +297,16 @@ Partial Public Class FrmTheIA
         AddHandler thumb.Click, AddressOf thumb_Click
 
         Dim ms As New MemoryStream
-        Dim bmpT As New Bitmap(thumb.Size.Width, thumb.Size.Height, thumb.CreateGraphics())
+        Dim bmpT As Bitmap = Nothing
         Dim g2 As Graphics
         Dim ss As SizeF
 
         Try
             ' Nothing or undecodable data throws here, which is caught, and a transparent 126x126
             ' bitmap is used instead.
-            bmpT = Image.FromStream(New MemoryStream(binary)).GetThumbnailImage(thumb.Width - 2, thumb.Height - 2, Nothing, Nothing)
+            Using imgFull As Image = Image.FromStream(New MemoryStream(binary))
+                bmpT = imgFull.GetThumbnailImage(thumb.Width - 2, thumb.Height - 2, Nothing, Nothing)
+            End Using
         Catch ex As Exception
             bmpT = New Bitmap(thumb.Width - 2, thumb.Height - 2, Imaging.PixelFormat.Format32bppArgb)
         End Try
@@ -349,7 +351,9 @@ Partial Public Class FrmTheIA
 
         If idx = IndexSel Then
             ' The 32x32 check mark goes 4 px from the left and bottom edges: 128 - 32 - 4 = 92.
-            CType(PanelImg.Controls(idx), Label).CreateGraphics().DrawImage(My.Resources.conferma_32, 4, (128 - 32 - 4), 32, 32)
+            Using imgOk As Image = My.Resources.conferma_32
+                e.Graphics.DrawImage(imgOk, 4, (128 - 32 - 4), 32, 32)
+            End Using
         End If
 
     End Sub
@@ -427,7 +431,9 @@ Partial Public Class FrmTheIA
 
         Application.DoEvents()
         If ind = IndexSel Then
-            CType(PanelImg.Controls(ind), Label).CreateGraphics().DrawImage(My.Resources.conferma_32, 4, (128 - 32 - 4), 32, 32)
+            Using gT As Graphics = CType(PanelImg.Controls(ind), Label).CreateGraphics, imgOk As Image = My.Resources.conferma_32
+                gT.DrawImage(imgOk, 4, (128 - 32 - 4), 32, 32)
+            End Using
         End If
 
     End Sub
@@ -437,8 +443,10 @@ Partial Public Class FrmTheIA
         rect.Inflate(-2, -2)
         ' A red outline plus a bump border inset by 2 px; both are erased on MouseLeave by the
         ' invalidate.
-        ControlPaint.DrawBorder(CType(sender, Label).CreateGraphics, CType(sender, Label).ClientRectangle, Color.Red, ButtonBorderStyle.Solid)
-        ControlPaint.DrawBorder3D(CType(sender, Label).CreateGraphics, rect, Border3DStyle.Bump)
+        Using gT As Graphics = CType(sender, Label).CreateGraphics
+            ControlPaint.DrawBorder(gT, CType(sender, Label).ClientRectangle, Color.Red, ButtonBorderStyle.Solid)
+            ControlPaint.DrawBorder3D(gT, rect, Border3DStyle.Bump)
+        End Using
 
     End Sub
 
@@ -510,9 +518,11 @@ Partial Public Class FrmTheIA
         Dim NomeImg As String, ss As SizeF
         NomeImg = ImageListRil(IdxImg).NomeImg
 
-        Dim bmpT As New Bitmap(thumb.Size.Width, thumb.Size.Height, thumb.CreateGraphics())
+        Dim bmpT As Bitmap = Nothing
 
-        bmpT = Image.FromStream(New MemoryStream(ImageListRil(IdxImg).BByte)).GetThumbnailImage(thumb.Width - 2, thumb.Height - 2, Nothing, Nothing)
+        Using imgFull As Image = Image.FromStream(New MemoryStream(ImageListRil(IdxImg).BByte))
+            bmpT = imgFull.GetThumbnailImage(thumb.Width - 2, thumb.Height - 2, Nothing, Nothing)
+        End Using
 
         Dim g2 As Graphics = Graphics.FromImage(bmpT)
 
@@ -539,7 +549,9 @@ Partial Public Class FrmTheIA
             End Using
         End Using
 
+        Dim imgOld As Image = thumb.Image
         thumb.Image = bmpT.Clone()
+        If imgOld IsNot Nothing Then imgOld.Dispose()
 
         If IdxImg = IndexSel Then
             ' Lets the label repaint with its new image before the check mark is drawn on top.
@@ -563,9 +575,11 @@ Partial Public Class FrmTheIA
         Dim NomeImg As String, ss As SizeF
         NomeImg = ImageListRil(IdxImg).NomeImg
 
-        Dim bmpT As New Bitmap(thumb.Size.Width, thumb.Size.Height, thumb.CreateGraphics())
+        Dim bmpT As Bitmap = Nothing
 
-        bmpT = Image.FromStream(New MemoryStream(ImageListRil(IdxImg).BByte)).GetThumbnailImage(thumb.Width - 2, thumb.Height - 2, Nothing, Nothing)
+        Using imgFull As Image = Image.FromStream(New MemoryStream(ImageListRil(IdxImg).BByte))
+            bmpT = imgFull.GetThumbnailImage(thumb.Width - 2, thumb.Height - 2, Nothing, Nothing)
+        End Using
 
         Dim g2 As Graphics = Graphics.FromImage(bmpT)
 
@@ -580,7 +594,9 @@ Partial Public Class FrmTheIA
             End Using
         End Using
 
+        Dim imgOld As Image = thumb.Image
         thumb.Image = bmpT.Clone()
+        If imgOld IsNot Nothing Then imgOld.Dispose()
         If IdxImg = IndexSel Then
             Application.DoEvents()
             CType(thumb, Label).CreateGraphics().DrawImage(My.Resources.conferma_32, 4, (128 - 32 - 4), 32, 32)
@@ -602,6 +618,7 @@ Partial Public Class FrmTheIA
         For i = 0 To ImageListRil.Count - 1
             ' Points are counted by file path; a positive count shows the number and icon, and
             ' zero or less shows the name only.
+            If ImageListRil(i).BByte Is Nothing Then Continue For
             NumPTmp = PuntiSuImmagine(ImageListRil(i).FileImg)
             If NumPTmp > 0 Then ModificaMiniatura(i, NumPTmp.ToString.Trim, ImgP) Else EliminaTestoMiniatura(i)
         Next i
@@ -648,18 +665,25 @@ Partial Public Class FrmTheIA
 
         Try
 
-            BufferBitmapImg = New Bitmap(PicCad.Size.Width, PicCad.Size.Height, PicCad.CreateGraphics())
-            BufferBmpTmp = New Bitmap(PicCad.Size.Width, PicCad.Size.Height, PicCad.CreateGraphics())
+            If BufferGraphicImg IsNot Nothing Then BufferGraphicImg.Dispose()
+            If BufferGrTmp IsNot Nothing Then BufferGrTmp.Dispose()
+            If BufferBitmapImg IsNot Nothing Then BufferBitmapImg.Dispose()
+            If BufferBmpTmp IsNot Nothing Then BufferBmpTmp.Dispose()
+
+            Using gPic As Graphics = PicCad.CreateGraphics()
+                BufferBitmapImg = New Bitmap(PicCad.Size.Width, PicCad.Size.Height, gPic)
+                BufferBmpTmp = New Bitmap(PicCad.Size.Width, PicCad.Size.Height, gPic)
 
 
-            BufferGraphicImg = Graphics.FromImage(BufferBitmapImg)
-            SetGDIPerformance(BufferGraphicImg, 1)
+                BufferGraphicImg = Graphics.FromImage(BufferBitmapImg)
+                SetGDIPerformance(BufferGraphicImg, 1)
 
-            PicCad.CreateGraphics().InterpolationMode = InterpolationMode.NearestNeighbor
-            PicCad.CreateGraphics().SmoothingMode = SmoothingMode.HighSpeed
-            PicCad.CreateGraphics().CompositingQuality = CompositingQuality.HighSpeed
-            PicCad.CreateGraphics().CompositingMode = CompositingMode.SourceCopy
-            PicCad.CreateGraphics().PixelOffsetMode = PixelOffsetMode.HighSpeed
+                gPic.InterpolationMode = InterpolationMode.NearestNeighbor
+                gPic.SmoothingMode = SmoothingMode.HighSpeed
+                gPic.CompositingQuality = CompositingQuality.HighSpeed
+                gPic.CompositingMode = CompositingMode.SourceCopy
+                gPic.PixelOffsetMode = PixelOffsetMode.HighSpeed
+            End Using
 
             If IndexSel >= 0 Then
                 DisegnaGrafica(IndexSel)
@@ -765,7 +789,9 @@ Partial Public Class FrmTheIA
                 DisegnaGrafica(IndexSel)
                 If RefreshScreen() = True Then
                     If IsNothing(BufferBmpTmp) = False Then
-                        PicCad.CreateGraphics().DrawImage(BufferBmpTmp, 0, 0)
+                        Using gPic As Graphics = PicCad.CreateGraphics()
+                            gPic.DrawImage(BufferBmpTmp, 0, 0)
+                        End Using
                     End If
                 End If
             End If
@@ -781,7 +807,9 @@ Partial Public Class FrmTheIA
             ' Cursor position in real coordinates, one decimal each, separated by " ; ".
             LblCoord.Text = MyOutFormat(ScreenToRealX(e.X), "0.0", 0) & " ; " & MyOutFormat(ScreenToRealY(e.Y), "0.0", 0)
             If IsNothing(BufferBmpTmp) = False Then
-                PicCad.CreateGraphics().DrawImage(BufferBmpTmp, 0, 0)
+                Using gPic As Graphics = PicCad.CreateGraphics()
+                    gPic.DrawImage(BufferBmpTmp, 0, 0)
+                End Using
             End If
 
         End If
