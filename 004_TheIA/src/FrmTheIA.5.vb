@@ -478,7 +478,7 @@ Partial Public Class FrmTheIA
             ' Date and time use the current culture's short date and long time patterns, not the
             ' fixed patterns of the HTML reports. An empty description or code shows "-", but
             ' whitespace-only text is kept, unlike the HTML export which tests IsNullOrWhiteSpace.
-            Dim descText As String = $"<![CDATA[" &
+            Dim descText As String =
                 $"<b>Punto:</b> {PointListRil(i).Nome}<br/>" &
                 $"<b>Coordinate:</b><br/>" &
                 $"Lat: {PointListRil(i).Posizione.Latitude.ToString().Replace(",", ".")}°<br/>" &
@@ -491,10 +491,9 @@ Partial Public Class FrmTheIA
                 $"Data: {PointListRil(i).Posizione.ComputationTime.ToShortDateString()}<br/>" &
                 $"Ora: {PointListRil(i).Posizione.ComputationTime.ToLongTimeString()}<br/>" &
                 $"<b>Descrizione:</b> {If(String.IsNullOrEmpty(PointListRil(i).Descrizione), "-", PointListRil(i).Descrizione)}<br/>" &
-                $"<b>Codice:</b> {If(String.IsNullOrEmpty(PointListRil(i).Codice), "-", PointListRil(i).Codice)}" &
-                $"]]>"
+                $"<b>Codice:</b> {If(String.IsNullOrEmpty(PointListRil(i).Codice), "-", PointListRil(i).Codice)}"
 
-            placemarkDescElement.InnerText = descText
+            placemarkDescElement.AppendChild(doc.CreateCDataSection(descText))
             placemarkElement.AppendChild(placemarkDescElement)
 
             ' Stile
