@@ -33,7 +33,7 @@ Partial Public Class FrmTheIA
                 Dim immagine = punto.Immagini(i)
                 If immagine.SnapShot IsNot Nothing Then
                     ' Images with no snapshot, or whose save fails, get no file and the loop goes
-                    ' on. CreaFileHTML still writes an img for every entry.
+                    ' on. CreaFileHTML writes an img only for files that exist.
                     Try
                         ' Nome file sicuro con estensione corretta
                         Dim nomePulito As String = String.Format("{0}_{1}_{2}.png", punto.Nome, i, immagine.IndiceOriginale)
@@ -53,7 +53,10 @@ Partial Public Class FrmTheIA
                         punto.Immagini(i) = infoAggiornata
 
                     Catch ex As Exception
-                        ' Ignora errori nel salvataggio delle singole immagini
+                        ' Segnala errori nel salvataggio delle singole immagini
+                        MessageBox.Show(TradGlob.Traduci("Errore inaspettato : ", StriLingua, "TabMsg") & ex.Message,
+                                        TradGlob.Traduci("Attenzione", StriLingua, "TabMsg"),
+                                        MessageBoxButtons.OK, MessageBoxIcon.Error)
                     End Try
                 End If
             Next
@@ -255,7 +258,9 @@ Partial Public Class FrmTheIA
                     nomePulito = String.Join("_", nomePulito.Split(Path.GetInvalidFileNameChars()))
 
                     htmlBuilder.AppendLine("                <div class=""immagine-item"">")
-                    htmlBuilder.AppendLine($"                    <img src=""PointImages/{nomePulito}"" alt=""Snapshot {immagine.NomeFile}"">")
+                    If immagine.SnapShot IsNot Nothing AndAlso File.Exists(Path.Combine(Path.GetDirectoryName(htmlPath), "PointImages", nomePulito)) Then
+                        htmlBuilder.AppendLine($"                    <img src=""PointImages/{Uri.EscapeDataString(nomePulito)}"" alt=""Snapshot {immagine.NomeFile}"">")
+                    End If
                     htmlBuilder.AppendLine("                    <div class=""immagine-info"">")
                     htmlBuilder.AppendLine($"                        <div class=""nome-file"">{System.Web.HttpUtility.HtmlEncode(immagine.NomeFile)}</div>")
                     htmlBuilder.AppendLine($"                        <div class=""indice-originale"">Indice: {immagine.IndiceOriginale}</div>")
