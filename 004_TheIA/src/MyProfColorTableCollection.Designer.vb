@@ -33,6 +33,8 @@ Public Class MyProfColorTableCollection
                     ClrTema = Color.FromArgb(231, 66, 53)
                     ClrTemaScuro = Color.FromArgb(172, 30, 20)
                 Case 2
+                    ClrTema = Color.FromArgb(67, 151, 29)
+                    ClrTemaScuro = Color.FromArgb(49, 111, 21)
                 Case Else
                     ClrTema = Color.FromArgb(67, 151, 29)
                     ClrTemaScuro = Color.FromArgb(49, 111, 21)
@@ -802,6 +804,8 @@ Public Class MyProfColorTableCollection
                     ClrTema = Color.FromArgb(231, 66, 53)
                     ClrTemaScuro = Color.FromArgb(172, 30, 20)
                 Case 2
+                    ClrTema = Color.FromArgb(67, 151, 29)
+                    ClrTemaScuro = Color.FromArgb(49, 111, 21)
                 Case Else
                     ClrTema = Color.FromArgb(67, 151, 29)
                     ClrTemaScuro = Color.FromArgb(49, 111, 21)
