@@ -36,7 +36,7 @@ Public Class MyToolStripProfRenderer
             ScaleValue(5, dpiScale),
             ScaleValue(3, dpiScale),
             ScaleValue(16, dpiScale),
-            ScaleValue(itemHeight - 2 - 4, dpiScale)
+            itemHeight - ScaleValue(2 + 4, dpiScale)
         )
         ' This starts one pixel above and left of the box and is one pixel larger, so the outline
         ' wraps the fill.
@@ -44,7 +44,7 @@ Public Class MyToolStripProfRenderer
             ScaleValue(4, dpiScale),
             ScaleValue(2, dpiScale),
             ScaleValue(17, dpiScale),
-            ScaleValue(itemHeight - 2 - 3, dpiScale)
+            itemHeight - ScaleValue(2 + 3, dpiScale)
         )
 
         ' Centres the image vertically in the box, then moves it down 4 scaled pixels; a 16-pixel
@@ -211,13 +211,13 @@ Public Class MyToolStripProfRenderer
             DrawRoundBorder(e.Graphics, borderRect, ColorTable.ButtonPressedGradientMiddle)
         End If
 
-        ' At 96 DPI, a button whose right edge is at 100 gets an 8 by 8 arrow starting at x = 88.
+        ' At 96 DPI, a button 100 pixels wide gets an 8 by 8 arrow starting at x = 88.
         Dim arrowWidth As Integer = ScaleValue(8, dpiScale)
         Dim arrowHeight As Integer = ScaleValue(8, dpiScale)
         Dim scaledArrowRightMargin As Integer = ScaleValue(4, dpiScale)
 
-        Dim arrowX As Integer = tsddb.Bounds.Right - arrowWidth - scaledArrowRightMargin
-        Dim arrowY As Integer = tsddb.Bounds.Top + (tsddb.Bounds.Height - arrowHeight) \ 2
+        Dim arrowX As Integer = tsddb.Bounds.Width - arrowWidth - scaledArrowRightMargin
+        Dim arrowY As Integer = (tsddb.Bounds.Height - arrowHeight) \ 2
         Dim arrowRect As New Rectangle(arrowX, arrowY, arrowWidth, arrowHeight)
 
         Dim ce As New ToolStripArrowRenderEventArgs(e.Graphics, tsddb, arrowRect, Color.Black, ArrowDirection.Down)
@@ -244,7 +244,9 @@ Public Class MyToolStripProfRenderer
             If tsi.Selected Then
                 FillBlendGradientRectangle(e.Graphics, rect, ColorTable.ButtonSelectedGradientBegin, ColorTable.ButtonSelectedGradientMiddle, ColorTable.ButtonSelectedGradientEnd)
                 DrawRoundBorder(e.Graphics, borderRect, ColorTable.ButtonPressedGradientMiddle)
-                e.Graphics.DrawLine(New Pen(ColorTable.ButtonPressedGradientMiddle), splitterX, borderRect.Y, splitterX, borderRect.Bottom)
+                Using splitterPen As New Pen(ColorTable.ButtonPressedGradientMiddle)
+                    e.Graphics.DrawLine(splitterPen, splitterX, borderRect.Y, splitterX, borderRect.Bottom)
+                End Using
             End If
             If tsi.ButtonPressed Then
                 ' Only the main button part, up to the splitter, gets the pressed fill.
@@ -275,7 +277,7 @@ Public Class MyToolStripProfRenderer
 
     Private Function GetItemRect(itemBounds As Rectangle, dpiScale As Single) As Rectangle
         ' This is item-relative. A 100 by 22 item at 96 DPI gives (1, 1, 98, 20).
-        Dim itemRect As Rectangle = New Rectangle(New Point(ScaleValue(1, dpiScale), ScaleValue(1, dpiScale)), New Size(ScaleValue(itemBounds.Width() - 2, dpiScale), ScaleValue(itemBounds.Height() - 2, dpiScale)))
+        Dim itemRect As Rectangle = New Rectangle(New Point(ScaleValue(1, dpiScale), ScaleValue(1, dpiScale)), New Size(itemBounds.Width() - ScaleValue(2, dpiScale), itemBounds.Height() - ScaleValue(2, dpiScale)))
         Return itemRect
     End Function
 
