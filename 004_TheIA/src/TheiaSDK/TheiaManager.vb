@@ -108,7 +108,7 @@ Namespace TheiaSDK
         ''' <param name="logFilePath">Percorso opzionale per il file di log</param>
         Public Sub Initialize(Optional logFilePath As String = Nothing)
             SyncLock _disposeLock
-                If _isDisposing Then
+                If _isDisposing OrElse disposedValue Then
                     Throw New ObjectDisposedException("TheiaManager")
                 End If
 
