@@ -110,6 +110,7 @@ Public Class TheiaWrapper
     ' === Gestione dinamica DLL ===
     Private Shared _dllHandle As IntPtr = IntPtr.Zero
     Private Shared _dllLoadCount As Integer = 0
+    Private Shared _dllOwned As Boolean = False
     Private Shared _lockObject As New Object()
 
     ''' <summary>
@@ -129,6 +130,7 @@ Public Class TheiaWrapper
                         ' GetModuleHandle adds no reference, so LoadLibrary is called only when
                         ' the module is not yet mapped.
                         _dllHandle = LoadLibrary(DLL_NAME)
+                        _dllOwned = _dllHandle <> IntPtr.Zero
                     End If
 
                     If _dllHandle = IntPtr.Zero Then
@@ -171,16 +173,13 @@ Public Class TheiaWrapper
                             ' Ignora errori durante cleanup
                         End Try
 
-                        ' Forza lo scarico completo
-                        For i As Integer = 0 To MAX_IMAGES
-                            ' Releases the handle until FreeLibrary fails, at most MAX_IMAGES + 1
-                            ' = 11 times, so references the process holds beyond this class's own
-                            ' count are dropped as well.
-                            If Not FreeLibrary(_dllHandle) Then
-                                Exit For
-                            End If
-                        Next
+                        ' Releases only the reference this class took with LoadLibrary; other
+                        ' references held by the process are left in place.
+                        If _dllOwned Then
+                            FreeLibrary(_dllHandle)
+                        End If
 
+                        _dllOwned = False
                         _dllHandle = IntPtr.Zero
 
                         ' Forza garbage collection per liberare completamente
@@ -197,6 +196,7 @@ Public Class TheiaWrapper
                 ' skipped the handle reset above.
                 If _dllLoadCount <= 0 Then
                     _dllHandle = IntPtr.Zero
+                    _dllOwned = False
                     _dllLoadCount = 0
                 End If
             End Try
@@ -241,8 +241,10 @@ Public Class TheiaWrapper
     ''' </summary>
     Public Shared Function QCoreVersionSafe(buffer As StringBuilder, bufferSize As Integer) As Boolean
         Try
-            EnsureDllLoaded()
-            QCoreVersion(buffer, bufferSize)
+            SyncLock _lockObject
+                EnsureDllLoaded()
+                QCoreVersion(buffer, bufferSize)
+            End SyncLock
             Return True
         Catch
             ' Any failure, whether the library is not loaded or the native call throws, becomes
@@ -256,8 +258,10 @@ Public Class TheiaWrapper
     ''' </summary>
     Public Shared Function QCoreSetLogFileSafe(file As String) As Boolean
         Try
-            EnsureDllLoaded()
-            QCoreSetLogFile(file)
+            SyncLock _lockObject
+                EnsureDllLoaded()
+                QCoreSetLogFile(file)
+            End SyncLock
             Return True
         Catch
             Return False
@@ -271,9 +275,11 @@ Public Class TheiaWrapper
         Try
             ' When the library is not loaded there is nothing to shut down, and the method still
             ' returns True.
-            If IsDllLoaded() Then
-                QCoreExit()
-            End If
+            SyncLock _lockObject
+                If IsDllLoaded() Then
+                    QCoreExit()
+                End If
+            End SyncLock
             Return True
         Catch
             Return False
