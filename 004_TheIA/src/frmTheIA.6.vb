@@ -135,6 +135,8 @@ Partial Public Class FrmTheIA
             If GridPunti.Rows(e.RowIndex).Cells("idp").Value IsNot Nothing AndAlso Integer.TryParse(GridPunti.Rows(e.RowIndex).Cells("idp").Value.ToString(), idPunto) AndAlso idPunto >= 0 AndAlso idPunto < PointListRil.Count Then
                 Select Case nomeColonna
                     Case "nome"
+                        NomePuntoValido(nuovoValore)
+                        GridPunti.Rows(e.RowIndex).Cells(e.ColumnIndex).Value = nuovoValore
                         AggiornaNomePunto(idPunto, nuovoValore, e.RowIndex)
                     Case "descr"
                         AggiornaDescrizionePunto(idPunto, nuovoValore)
@@ -243,10 +245,16 @@ Partial Public Class FrmTheIA
         End Try
     End Sub
 
+    Private ReadOnly coloriOriginaliRighe As New Dictionary(Of Integer, Color)
+
     Private Sub EvidenziaRigaModificata(riga As Integer)
         Try
             ' The current colour is captured before highlighting so the timer can restore it.
-            Dim coloreOriginale As Color = GridPunti.Rows(riga).DefaultCellStyle.BackColor
+            Dim coloreOriginale As Color
+            If Not coloriOriginaliRighe.TryGetValue(riga, coloreOriginale) Then
+                coloreOriginale = GridPunti.Rows(riga).DefaultCellStyle.BackColor
+                coloriOriginaliRighe(riga) = coloreOriginale
+            End If
             GridPunti.Rows(riga).DefaultCellStyle.BackColor = Color.LightYellow
 
             Dim timerEvidenzia As New System.Windows.Forms.Timer()
@@ -256,6 +264,7 @@ Partial Public Class FrmTheIA
                                                 ' disposes itself on the first tick.
                                                 timerEvidenzia.Stop()
                                                 timerEvidenzia.Dispose()
+                                                coloriOriginaliRighe.Remove(riga)
                                                 ' The grid may have been rebuilt with fewer rows
                                                 ' during the 2 seconds, so the row index is checked
                                                 ' again before use.
