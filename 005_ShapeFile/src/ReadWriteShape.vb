@@ -20,6 +20,7 @@ Public Class ReadWriteShape
 
                 ' Apri il file shapefile utilizzando DotSpatial
                 Dim inputFeatureSet As IFeatureSet = FeatureSet.Open(shapefilePath)
+                Try
 
                 ' Leggi il codice EPSG dal file PRJ
                 Dim projection As ProjectionInfo = inputFeatureSet.Projection
@@ -74,9 +75,11 @@ Public Class ReadWriteShape
                     End Select
                 Next
 
+                Finally
                 ' Chiudi il file shapefile e rilascia le risorse
                 inputFeatureSet.Close()
                 inputFeatureSet.Dispose()
+                End Try
 
             End Using
 
@@ -214,6 +217,10 @@ Public Class ReadWriteShape
 
     Private Sub WriteAttributes(ByRef StreamW As StreamWriter, ByVal attributes As DataRow, ByVal cs As String)
         ' Aggiungi gli attributi alle linee
+        If attributes Is Nothing Then
+            StreamW.WriteLine("0")
+            Return
+        End If
         StreamW.WriteLine(attributes.Table.Columns.Count.ToString.Trim())
         For Each column As DataColumn In attributes.Table.Columns
             ' One line per column: name, ChrW(1), value. The comma replace runs on every value,
@@ -667,9 +674,9 @@ Public Class ReadWriteShape
                 Next
             Next
 
-            ' Only 0 skips the projection. Any other value, including -1, is passed to
-            ' FromEpsgCode.
-            If epsgCode <> 0 Then
+            ' Zero or a negative value such as -1 skips the projection. Any other value is passed
+            ' to FromEpsgCode.
+            If epsgCode > 0 Then
                 ' Assegna il codice EPSG al nuovo file shapefile
                 newFeatureSet.Projection = ProjectionInfo.FromEpsgCode(epsgCode)
             End If
@@ -722,7 +729,7 @@ Public Class ReadWriteShape
                 Next
             Next
 
-            If epsgCode <> 0 Then
+            If epsgCode > 0 Then
                 ' Assegna il codice EPSG al nuovo file shapefile
                 LinesFeatureSet.Projection = ProjectionInfo.FromEpsgCode(epsgCode)
             End If
@@ -777,7 +784,7 @@ Public Class ReadWriteShape
                 Next
             Next
 
-            If epsgCode <> 0 Then
+            If epsgCode > 0 Then
                 ' Assegna il codice EPSG al nuovo file shapefile
                 PolyFeetureSet.Projection = ProjectionInfo.FromEpsgCode(epsgCode)
             End If
@@ -829,7 +836,7 @@ Public Class ReadWriteShape
                 Next
             Next
 
-            If epsgCode <> 0 Then
+            If epsgCode > 0 Then
                 ' Assegna il codice EPSG al nuovo file shapefile
                 PolyFeetureSet.Projection = ProjectionInfo.FromEpsgCode(epsgCode)
             End If
