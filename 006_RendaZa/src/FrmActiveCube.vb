@@ -37,12 +37,12 @@ Public Class FrmActiveCube
         ' the top in BackColor to theme colour 2 at the bottom.
         Dim RectLinearGradient As New Rectangle(0, BtnCont.Top - 6, Me.ClientRectangle.Width, Me.ClientRectangle.Height - BtnCont.Top + 6)
         Using br As New System.Drawing.Drawing2D.LinearGradientBrush(RectLinearGradient, Me.BackColor, GetColorTheme(2), 90.0F, False)
-            Me.CreateGraphics.FillRectangle(br, RectLinearGradient)
+            e.Graphics.FillRectangle(br, RectLinearGradient)
         End Using
 
 
         Using p As Pen = New Pen(Drawing.Color.DarkGray, 1)
-            Me.CreateGraphics.DrawLine(p, 0, 0, Me.ClientRectangle.Width, 0)
+            e.Graphics.DrawLine(p, 0, 0, Me.ClientRectangle.Width, 0)
         End Using
 
     End Sub
