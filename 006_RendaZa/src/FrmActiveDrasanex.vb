@@ -208,12 +208,12 @@ Public Class FrmActiveDrasanex
         ' An angle of 90 runs the gradient from the form background at the top of the band to
         ' theme colour 2 at the bottom.
         Using linGradBrush As New Drawing2D.LinearGradientBrush(rectangolo, Me.BackColor, GetColorTheme(2), 90.0!, False)
-            Me.CreateGraphics().FillRectangle(linGradBrush, rectangolo)
+            e.Graphics.FillRectangle(linGradBrush, rectangolo)
         End Using
 
         Using MyPen As New Pen(Color.DarkGray, 1)
             ' This draws a one-pixel separator along the top edge of the client area.
-            Me.CreateGraphics.DrawLine(MyPen, 0, 0, Me.ClientRectangle.Width, 0)
+            e.Graphics.DrawLine(MyPen, 0, 0, Me.ClientRectangle.Width, 0)
         End Using
     End Sub
 
