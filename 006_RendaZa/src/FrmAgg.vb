@@ -22,8 +22,8 @@ Public Class FrmAgg
     End Sub
     Private Sub FrmAgg_Paint(sender As Object, e As PaintEventArgs) Handles Me.Paint
         Dim mysb As New SolidBrush(Color.White)
-        Me.CreateGraphics().FillRectangle(mysb, CInt(0), CInt(0), Me.ClientRectangle.Width, 60)
-        Me.CreateGraphics.DrawImage(My.Resources.update_48, 10, 8)
+        e.Graphics.FillRectangle(mysb, CInt(0), CInt(0), Me.ClientRectangle.Width, 60)
+        e.Graphics.DrawImage(My.Resources.update_48, 10, 8)
         lbl_istruz.BackColor = mysb.Color
         LblVer.BackColor = mysb.Color
         mysb.Dispose()
@@ -79,7 +79,7 @@ Public Class FrmAgg
     End Sub
 
     Private Sub PrgComplete(ByVal sender As Object, ByVal e As System.ComponentModel.AsyncCompletedEventArgs) Handles TCP.DownloadFileCompleted
-        If e.Cancelled Then
+        If e.Cancelled OrElse e.Error IsNot Nothing Then
             MessageBox.Show(Lingue.ModGlobalTranslate.TradGlob.Traduci("Errore! Il download non è stato completato!", striLingua, "TabMsg"), Lingue.ModGlobalTranslate.TradGlob.Traduci("Errore!", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Error)
         Else
             MessageBox.Show(Lingue.ModGlobalTranslate.TradGlob.Traduci("Il Download è stato completato con successo!", striLingua, "TabMsg"), Lingue.ModGlobalTranslate.TradGlob.Traduci("Download Completo", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Information)
