@@ -26,8 +26,8 @@ Public Class FrmAggCube
     Private Sub FrmAggCube_Paint(sender As Object, e As PaintEventArgs) Handles Me.Paint
 
         Dim mypen As New SolidBrush(Color.White)
-        Me.CreateGraphics.FillRectangle(mypen, 0, 0, Me.ClientRectangle.Width, 60)
-        Me.CreateGraphics.DrawImage(My.Resources.update_48, 10, 8)
+        e.Graphics.FillRectangle(mypen, 0, 0, Me.ClientRectangle.Width, 60)
+        e.Graphics.DrawImage(My.Resources.update_48, 10, 8)
         lbl_istruz.BackColor = mypen.Color
         LblVer.BackColor = mypen.Color
         mypen.Dispose()
