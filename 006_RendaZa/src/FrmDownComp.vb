@@ -20,8 +20,8 @@ Public Class FrmDownComp
 
     Private Sub FrmDownComp_Paint(sender As Object, e As PaintEventArgs) Handles Me.Paint
         Dim MyBrush As New SolidBrush(Color.White)
-        CreateGraphics().FillRectangle(MyBrush, 0, 0, ClientRectangle.Width, 60)
-        CreateGraphics().DrawImage(My.Resources.componenti_48, 10, 8)
+        e.Graphics.FillRectangle(MyBrush, 0, 0, ClientRectangle.Width, 60)
+        e.Graphics.DrawImage(My.Resources.componenti_48, 10, 8)
         'aggiornare lo sfondo delle label per evitare riquadri bianchi
         lbl_istruz.BackColor = MyBrush.Color
         MyBrush.Dispose()
@@ -41,6 +41,7 @@ Public Class FrmDownComp
             BtnClose.Enabled = False
             If IO.File.Exists(DownDir & "\compagg.exe") Then IO.File.Delete(DownDir & "\compagg.exe")
             Try
+                IO.Directory.CreateDirectory(DownDir)
                 TCP.DownloadFileAsync(New Uri(CompURL), DownDir & "\compagg.exe")
                 BtnDownload.Text = TradGlob.Traduci("Interrompi download", striLingua, "TabMsg")
             Catch ex As Exception
