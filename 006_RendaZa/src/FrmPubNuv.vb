@@ -79,20 +79,20 @@ Public Class FrmPubNuv
             Using SbrushHead As New SolidBrush(GetColorTheme(2))
                 ' The 60 px header band sits behind lbl_istruz, so the label takes the same back
                 ' colour.
-                CreateGraphics.FillRectangle(SbrushHead, 0, 0, ClientRectangle.Width, 60)
+                e.Graphics.FillRectangle(SbrushHead, 0, 0, ClientRectangle.Width, 60)
                 lbl_istruz.BackColor = SbrushHead.Color
                 lbl_istruz.ForeColor = GetColorTheme(4)
-                CreateGraphics.DrawImage(My.Resources.share_nuv_48, 10, 4, 48, 48)
+                e.Graphics.DrawImage(My.Resources.share_nuv_48, 10, 4, 48, 48)
             End Using
 
             BRect = New Rectangle(0, BtnClose.Top - 6, ClientRectangle.Width, ClientRectangle.Height - BtnClose.Top + 6)
             Using BrushForm As LinearGradientBrush = New LinearGradientBrush(BRect, BackColor, GetColorTheme(2), LinearGradientMode.Vertical)
-                CreateGraphics.FillRectangle(BrushForm, BRect)
+                e.Graphics.FillRectangle(BrushForm, BRect)
             End Using
 
             'crea linea sepaz tra i 2 rettangoli:
             Using PenHLine As Pen = New Pen(Color.DarkGray, 1)
-                CreateGraphics.DrawLine(PenHLine, 0, 0, ClientRectangle.Width, 0) 'da sx-alto verso dx-alto
+                e.Graphics.DrawLine(PenHLine, 0, 0, ClientRectangle.Width, 0) 'da sx-alto verso dx-alto
             End Using
 
 
@@ -231,15 +231,16 @@ Public Class FrmPubNuv
 
             'Trasferisce tutti i  file sotto la directory selezionata :
             UploadAllFolderFiles(DirPathtoUpload, BaseDirectory)
+            If Interrompi Then Return
 
             'Per l'albero delle sottodirectory, riapplicare sempre questo ciclo 'For ..Each
             For Each subDirectory In Directory.GetDirectories(DirPathtoUpload, "*", SearchOption.AllDirectories)
 
-                ' The remote path starts at the first occurrence of BaseDirectory in the local
-                ' path, e.g. "C:\out\nuvola\img" gives "nuvola\img". Any folder not answered with
+                ' The remote path starts at BaseDirectory, the last segment of the upload path,
+                ' e.g. "C:\out\nuvola\img" gives "nuvola\img". Any folder not answered with
                 ' PathnameCreated stops the whole upload.
-                If CreateDir(subDirectory.Substring(subDirectory.IndexOf(BaseDirectory), subDirectory.Length - subDirectory.IndexOf(BaseDirectory))) = True Then
-                    ListFileUpload.Items.Add(subDirectory.Substring(subDirectory.IndexOf(BaseDirectory), subDirectory.Length - subDirectory.IndexOf(BaseDirectory)))
+                If CreateDir(subDirectory.Substring(DirPathtoUpload.TrimEnd("\"c, "/"c).Length - BaseDirectory.Length)) = True Then
+                    ListFileUpload.Items.Add(subDirectory.Substring(DirPathtoUpload.TrimEnd("\"c, "/"c).Length - BaseDirectory.Length))
                     ListFileUpload.SelectedIndex = ListFileUpload.Items.Count - 1
                     ' The upload runs on the UI thread, so DoEvents is what lets a BtnInter click
                     ' set Interrompi between folders.
@@ -254,7 +255,8 @@ Public Class FrmPubNuv
                             Interrompi = False
                         End If
                     End If
-                    UploadAllFolderFiles(subDirectory, subDirectory.Substring(subDirectory.IndexOf(BaseDirectory), subDirectory.Length - subDirectory.IndexOf(BaseDirectory)))
+                    UploadAllFolderFiles(subDirectory, subDirectory.Substring(DirPathtoUpload.TrimEnd("\"c, "/"c).Length - BaseDirectory.Length))
+                    If Interrompi Then Return
 
                 Else
                     MessageBox.Show("Errore nella creazione delle cartelle", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Warning)
@@ -302,6 +304,7 @@ Public Class FrmPubNuv
             filename = remotepath & "\" & Path.GetFileName(dirs)
             Dim fullname As String = Path.GetFullPath(dirs)
             Upload(fullname, filename)
+            If Interrompi Then Exit For
         Next
     End Sub
 
@@ -341,8 +344,10 @@ Public Class FrmPubNuv
             If Interrompi Then
                 If MessageBox.Show("Interrompere il trasferimento dei file", "Interrompi", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
                     BtnInter.Visible = False
-                    ' Answering Yes here skips only this file. Interrompi stays True, so the loop
-                    ' in UploadAllFolderFiles asks again on the next file.
+                    LblInfoPub.Visible = False
+                    BtnTransfer.Enabled = True
+                    ' Answering Yes here skips this file. Interrompi stays True, so the callers
+                    ' end the whole upload without asking again.
                     Return
                 Else
                     Interrompi = False
