@@ -149,25 +149,25 @@ Public Class FrmRegCube
         Try
             ''----------- BARRA STRUMENTI DEI BOTTONI
             Using SolidBrushFondoTitolo As SolidBrush = New SolidBrush(GetColorTheme(2))
-                Dim WDpi As Short = CShort(Me.CreateGraphics().DpiX / 96 * 100)
+                Dim WDpi As Short = CShort(e.Graphics.DpiX / 96 * 100)
                 ' The 60 px header band covers lbl_istruz (top 17, height 35) and the 48 px icon
                 ' drawn at y 4.
-                Me.CreateGraphics().FillRectangle(SolidBrushFondoTitolo, 0, 0, Me.ClientRectangle.Width, 60)
+                e.Graphics.FillRectangle(SolidBrushFondoTitolo, 0, 0, Me.ClientRectangle.Width, 60)
                 ' The label is given the band colour so it blends with the band.
                 lbl_istruz.BackColor = SolidBrushFondoTitolo.Color
                 lbl_istruz.ForeColor = GetColorTheme(4)
-                Me.CreateGraphics().DrawImage(My.Resources.chiave_piu_48, 10, 4, 48, 48)
+                e.Graphics.DrawImage(My.Resources.chiave_piu_48, 10, 4, 48, 48)
             End Using
             '----- sfumatura dietro i bottoni
             Dim Rett As Rectangle = New Rectangle(0, BtnAnnulla.Top - 6, Me.ClientRectangle.Width, Me.ClientRectangle.Height - BtnAnnulla.Top + 6)
             ' An angle of 90 makes the blend vertical, from the form background at the top to the
             ' theme colour at the bottom.
             Using LinearGradientBrush As LinearGradientBrush = New LinearGradientBrush(Rett, BackColor, GetColorTheme(2), 90.0, False)
-                Me.CreateGraphics().FillRectangle(LinearGradientBrush, Rett)
+                e.Graphics.FillRectangle(LinearGradientBrush, Rett)
             End Using
             '------------
             Using Pen = New Pen(Color.DarkGray, 1)
-                Me.CreateGraphics().DrawLine(Pen, 0, 0, Me.ClientRectangle.Width, 0)
+                e.Graphics.DrawLine(Pen, 0, 0, Me.ClientRectangle.Width, 0)
             End Using
         Catch ex As Exception
         End Try
