@@ -29,10 +29,10 @@ Public Class FrmRegDrasanex
         Dim myRectControl As New Rectangle(0, BtnCont.Top - 6, Me.ClientRectangle.Width, Me.ClientRectangle.Height - BtnCont.Top + 6)
         ' At 90 degrees the gradient runs top to bottom, from the window colour to theme colour 2.
         Using customBrush As Brush = New LinearGradientBrush(myRectControl, Me.BackColor, GetColorTheme(2), 90.0F, False)
-            Me.CreateGraphics().FillRectangle(customBrush, myRectControl)
+            e.Graphics.FillRectangle(customBrush, myRectControl)
         End Using
         Using aPen As New Pen(Drawing.Color.DarkGray, 1)
-            Me.CreateGraphics.DrawLine(aPen, 0, 0, Me.ClientRectangle.Width, 0)
+            e.Graphics.DrawLine(aPen, 0, 0, Me.ClientRectangle.Width, 0)
         End Using
     End Sub
     Private Sub btn_annulla_Click(sender As Object, e As EventArgs) Handles btn_annulla.Click
