@@ -20,6 +20,7 @@ Public Class frmRasIn
     ''' </summary>
     Private HandleLayer As Integer       'Handle (numero d'ordine) del raster aperto
     Private MyImage As New MapWinGIS.Image       'raster di partenza
+    Private Importato As Boolean       'True quando ImportaRaster chiude il form
 
     '*****************************************************************************************************
     Private Sub ApriImmagine()
@@ -32,6 +33,7 @@ Public Class frmRasIn
                                 MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then
 
                 Map.RemoveLayer(HandleLayer)
+                HandleLayer = -1
                 Map.SendMouseMove = False
                 LabelTit.Text = "Anteprima dell'immagine da importare"
                 LblFile.Text = ""
@@ -116,15 +118,14 @@ Public Class frmRasIn
         ' open.
         If MyImage.dY = 0 Or MyImage.dX = 0 Then Exit Sub
         Windows.Forms.Cursor.Current = Cursors.WaitCursor
-        ' The caller reads FileRas after the form closes: it is cleared on failure, and the form
-        ' stays open so the user can change zoom or export.
+        ' The caller reads FileRas after the form closes: it is cleared if nothing is imported, and
+        ' on failure the form stays open so the user can change zoom or export.
         If MyImage.Save(FileRas, True, MapWinGIS.ImageType.USE_FILE_EXTENSION, Nothing) = False Then
             Windows.Forms.Cursor.Current = Cursors.Default
             MessageBox.Show("Errore nell'importazione del file. Cambiare livello di zoom o esportare su file", _
                              "Attenzione", _
                              MessageBoxButtons.OK, _
                              MessageBoxIcon.Warning)
-            FileRas = ""
             Exit Sub
         End If
         ' Second check: the file must exist on disk. If not, FileRas is cleared, but the form
@@ -138,6 +139,7 @@ Public Class frmRasIn
             FileRas = ""
         End If
         Windows.Forms.Cursor.Current = Cursors.Default
+        Importato = True
         Me.Close()
     End Sub
 
@@ -205,7 +207,13 @@ Public Class frmRasIn
 
                         End Select
                         Try
-                            MyImage.Save(ImgFile, True, MapWinGIS.ImageType.USE_FILE_EXTENSION, Nothing)
+                            If MyImage.Save(ImgFile, True, MapWinGIS.ImageType.USE_FILE_EXTENSION, Nothing) = False Then
+                                Windows.Forms.Cursor.Current = Cursors.Default
+                                MessageBox.Show("Errore nel salvataggio dell'immagine.", _
+                                                "Attenzione", _
+                                                MessageBoxButtons.OK, _
+                                                MessageBoxIcon.Warning)
+                            End If
                         Catch ex As Exception
                             Windows.Forms.Cursor.Current = Cursors.Default
                             MessageBox.Show("Errore inaspettato nel salvataggio dell'immagine." & Chr(13) & Chr(10) & ex.Message, _
@@ -224,7 +232,14 @@ Public Class frmRasIn
             ' extension of FileEsp picks the format.
             Windows.Forms.Cursor.Current = Cursors.WaitCursor
             Try
-                MyImage.Save(FileEsp, True, MapWinGIS.ImageType.USE_FILE_EXTENSION, Nothing)
+                If MyImage.Save(FileEsp, True, MapWinGIS.ImageType.USE_FILE_EXTENSION, Nothing) = False Then
+                    Windows.Forms.Cursor.Current = Cursors.Default
+                    MessageBox.Show("Errore nel salvataggio dell'immagine.", _
+                                    "Attenzione", _
+                                    MessageBoxButtons.OK, _
+                                    MessageBoxIcon.Warning)
+                    Exit Sub
+                End If
             Catch ex As Exception
                 Windows.Forms.Cursor.Current = Cursors.Default
                 MessageBox.Show("Errore inaspettato nel salvataggio dell'immagine." & Chr(13) & Chr(10) & ex.Message, _
@@ -294,6 +309,9 @@ Public Class frmRasIn
         ' MyImage is released here, so the form cannot be reopened and reused after closing.
         MyImage.Close()
         MyImage = Nothing
+        If Not Importato Then
+            FileRas = ""
+        End If
     End Sub
 
     '*******************************************************************************
@@ -396,7 +414,7 @@ Public Class frmRasIn
     End Sub
 
     Private Sub BtnExit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnExit.Click
-        ' Only this button clears FileRas; closing from the title bar leaves it as it was.
+        ' This button clears FileRas; closing from the title bar clears it on FormClosed.
         FileRas = ""
         Me.Close()
     End Sub
