@@ -20,7 +20,8 @@ Public Class frmSimpleTest
         ' Embedded name of the project's resource file, "<assembly name>.Resources.resources".
         Dim ResoruceName As String = String.Concat(Assembly.GetExecutingAssembly().GetName().Name, ".Resources.resources")
         Dim strm As IO.Stream = Assembly.GetExecutingAssembly().GetManifestResourceStream(ResoruceName)
-        Dim ResourcesImages = From xItem As DictionaryEntry In New ResourceReader(strm)
+        Dim rdr As New ResourceReader(strm)
+        Dim ResourcesImages = From xItem As DictionaryEntry In rdr
                               Order By xItem.Key Ascending
                               Where TypeOf xItem.Value Is Image
         ' Max throws on an empty sequence, so the resource file needs at least one image.
@@ -38,6 +39,7 @@ Public Class frmSimpleTest
         ' The label column plus 15 cells: the original and fourteen filters, 15 * 64 = 960 pixels.
         Dim NeedClientWidth As Integer = MaxWidth + 15 * IconSize
         ClientSize = New Size(NeedClientWidth, NeedClientHeight)
+        rdr.Close()
         MyBase.ShowDialog(owner)
     End Sub
 
@@ -51,6 +53,7 @@ Public Class frmSimpleTest
                          Order By xItem.Key
                          Where TypeOf xItem.Value Is Image
                          Order By xItem.Key).ToList()
+        ResourcesImages.Close()
         Dim MaxWidth As Integer = (From xItem In ImageList
                                    Select TextRenderer.MeasureText(xItem.Key.ToString.Replace("_", " "), SystemFonts.DefaultFont).Width).Max()
         ' Disegna lo sfondo per rendere visibili le immagini con canale alpha
