@@ -111,8 +111,8 @@ Public Class frmTest
         If TypeFilter = 0 Then
             MessageBox.Show("Nessun filtro applicato", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         Else
-            ' BitmapPass is rewritten here through the ByRef argument. From now on it and OpenFile
-            ' share one Bitmap, and OpenFile's Dispose disposes that Bitmap.
+            ' BitmapPass is rewritten here through the ByRef argument with a copy of OpenFile's
+            ' Bitmap, so later filters, Undo and Dispose leave the caller's image alone.
             OpenFile.PassBitmpaFiltered(BitmapPass)
             ' Hidden, not closed, so the caller can still read BitmapPass and TypeFilter.
             Me.Hide()
@@ -369,6 +369,7 @@ Public Class frmTest
         Dim BestFit As RectangleF = DrawingFunctions.GetBestFitRect(New RectangleF(Point.Empty, tsiAlphaMaskPreview.Size), New RectangleF(Point.Empty, OpenFile.bitmap.Size), DrawingFunctions.BestFitStyle.Stretch)
         Dim BT As Bitmap = OpenFile.bitmap.Clone(BestFit.Width, BestFit.Height)
         BT.Filters.AlphaMask(tsiAlphaMaskAlphaColor.SelectedColor, tsiAlphaMaskSolidColor.SelectedColor)
+        If Not tsiAlphaMaskPreview.Image Is Nothing Then tsiAlphaMaskPreview.Image.Dispose()
         tsiAlphaMaskPreview.Image = BT
     End Sub
     Private Sub tsiAlphaMaskAlphaColor_ColorChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles tsiAlphaMaskAlphaColor.ColorChanged
@@ -389,6 +390,7 @@ Public Class frmTest
         Dim BestFit As RectangleF = DrawingFunctions.GetBestFitRect(New RectangleF(Point.Empty, tsiGausianBlurPreview.Size), New RectangleF(Point.Empty, OpenFile.bitmap.Size), DrawingFunctions.BestFitStyle.Stretch)
         Dim BT As Bitmap = OpenFile.bitmap.Clone(BestFit.Width, BestFit.Height)
         BT.Filters.GausianBlur(tsiGausianBlurAmount.Value)
+        If Not tsiGausianBlurPreview.Image Is Nothing Then tsiGausianBlurPreview.Image.Dispose()
         tsiGausianBlurPreview.Image = BT
     End Sub
     Private Sub tsiGausianBlurGo_Click(sender As Object, e As EventArgs) Handles tsiGausianBlurGo.Click
@@ -417,6 +419,7 @@ Public Class frmTest
         ' Maps the percentage to a byte alpha: 50 gives 127.5, which CByte rounds to even, giving
         ' 128.
         BT.Filters.Alpha(CByte((tsiAlphaAmount.Value / 100) * 255))
+        If Not tsiAlphaPreview.Image Is Nothing Then tsiAlphaPreview.Image.Dispose()
         tsiAlphaPreview.Image = BT
     End Sub
 
@@ -447,6 +450,7 @@ Public Class frmTest
         ' The brightness slider starts at -100 and is scaled to a fraction: -50 gives -0.5, the
         ' value used for the menu icon.
         BT.Filters.Brightness(tsiBrightnessAmount.Value / 100)
+        If Not tsiBrightnessPreview.Image Is Nothing Then tsiBrightnessPreview.Image.Dispose()
         tsiBrightnessPreview.Image = BT
     End Sub
 
@@ -474,6 +478,7 @@ Public Class frmTest
         Dim BestFit As RectangleF = DrawingFunctions.GetBestFitRect(New RectangleF(Point.Empty, tsiStaticPreview.Size), New RectangleF(Point.Empty, OpenFile.bitmap.Size), DrawingFunctions.BestFitStyle.Stretch)
         Dim BT As Bitmap = OpenFile.bitmap.Clone(BestFit.Width, BestFit.Height)
         BT.Filters.Static(tsiStaticAmount.Value)
+        If Not tsiStaticPreview.Image Is Nothing Then tsiStaticPreview.Image.Dispose()
         tsiStaticPreview.Image = BT
     End Sub
     Private Sub tsiStaticGo_Click(sender As Object, e As EventArgs) Handles tsiStaticGo.Click
@@ -504,6 +509,7 @@ Public Class frmTest
         ' RGB: 50 gives CInt(127.5) = 128. Depth is used for both offsets, so 4 shifts the shadow
         ' 4 right and 4 down.
         BT.Filters.DropShadow(Color.FromArgb(CInt((tsiDropShadowTrans.Value / 100) * 255), tsiDropShadowColor.SelectedColor), New Point(tsiDropShadowDepth.Value, tsiDropShadowDepth.Value), tsiDropShadowBlur.Value)
+        If Not tsiDropShadowPreview.Image Is Nothing Then tsiDropShadowPreview.Image.Dispose()
         tsiDropShadowPreview.Image = BT
     End Sub
 
@@ -543,6 +549,7 @@ Public Class frmTest
         ' Hue is passed in degrees, -180 to 180. Saturation and luminance, -100 to 100, become -1
         ' to 1, so 25 gives 0.25.
         BT.Filters.HSL(tsiHSLHue.Value, tsiHSLSaturation.Value / 100, tsiHSLLuminance.Value / 100)
+        If Not tsiHSLPreview.Image Is Nothing Then tsiHSLPreview.Image.Dispose()
         tsiHSLPreview.Image = BT
     End Sub
     Private Sub tsiHSL_DropDownOpening(ByVal sender As Object, ByVal e As System.EventArgs) Handles tsiHSL.DropDownOpening
@@ -576,6 +583,7 @@ Public Class frmTest
         Dim BestFit As RectangleF = DrawingFunctions.GetBestFitRect(New RectangleF(Point.Empty, tsiOilPaintingPreview.Size), New RectangleF(Point.Empty, OpenFile.bitmap.Size), DrawingFunctions.BestFitStyle.Stretch)
         Dim BT As Bitmap = OpenFile.bitmap.Clone(BestFit.Width, BestFit.Height)
         BT.Filters.OilPainting(tsiOilPaintingAmount.Value, False)
+        If Not tsiOilPaintingPreview.Image Is Nothing Then tsiOilPaintingPreview.Image.Dispose()
         tsiOilPaintingPreview.Image = BT
     End Sub
 
@@ -606,6 +614,7 @@ Public Class frmTest
         Dim BestFit As RectangleF = DrawingFunctions.GetBestFitRect(New RectangleF(Point.Empty, tsiTwoTonePreview.Size), New RectangleF(Point.Empty, OpenFile.bitmap.Size), DrawingFunctions.BestFitStyle.Stretch)
         Dim BT As Bitmap = OpenFile.bitmap.Clone(BestFit.Width, BestFit.Height)
         BT.Filters.TwoTone(tsiTwoToneAmount.Value)
+        If Not tsiTwoTonePreview.Image Is Nothing Then tsiTwoTonePreview.Image.Dispose()
         tsiTwoTonePreview.Image = BT
     End Sub
 
@@ -670,6 +679,7 @@ Public Class frmTest
         Using fnt As New Font(tsiFontifyFontFace.Text, tsiFontifyFontSize.Value, Style)
             BT.Filters.Fontify(fnt, tsiFontifyColorCount.Value, tsiFontifyColorize.Checked)
         End Using
+        If Not tsiFontifyPreview.Image Is Nothing Then tsiFontifyPreview.Image.Dispose()
         tsiFontifyPreview.Image = BT
     End Sub
     Private Sub tsiFontifyGo_Click(sender As Object, e As EventArgs) Handles tsiFontifyGo.Click
@@ -892,9 +902,9 @@ Public Class frmTest
         End Class
 
         Sub New(ByVal bitmap As Bitmap)
-            ' The passed Bitmap is stored as it is, so filters work on the caller's instance and
-            ' Dispose later disposes it.
-            Me.bitmap = bitmap
+            ' A copy of the passed Bitmap is stored, so filters and Dispose leave the caller's
+            ' instance untouched.
+            Me.bitmap = DirectCast(bitmap.Clone(), Bitmap)
 
             ' Se il formato dell'immagine corrente non supporta LockBits...
             If Not ImageFilter.SupportsLockBits(Me.bitmap) Then
@@ -942,8 +952,10 @@ Public Class frmTest
             ' setter. The entry is removed only after it is read, so Last still refers to it. With
             ' an empty list Last throws, which is why the undo button is disabled when the list is
             ' empty.
+            Dim Replaced As Bitmap = bitmap
             bitmap = UndoStates.Last.Image
             UndoStates.Remove(UndoStates.Last)
+            If Not Replaced Is Nothing Then Replaced.Dispose()
             Saved = False
             RaiseEvent UndoChanged(Me, EventArgs.Empty)
             RaiseEvent ImageChanged(Me, EventArgs.Empty)
@@ -978,11 +990,11 @@ Public Class frmTest
 
         ''' <summary>
         ''' Because the argument is ByRef, passing a property such as BitmapPass makes VB write the
-        ''' value back through its setter. The caller's property ends up holding this object's
-        ''' current Bitmap instance, not a copy.
+        ''' value back through its setter. The caller's property ends up holding a copy of this
+        ''' object's current Bitmap.
         ''' </summary>
         Public Sub PassBitmpaFiltered(ByRef bitmap As Bitmap)
-            bitmap = Me.bitmap
+            bitmap = DirectCast(Me.bitmap.Clone(), Bitmap)
         End Sub
 
         Public Sub ConvertTo2bitBitmap()
