@@ -212,7 +212,9 @@ Public Class FrmEdSimb
         Wht.Dispose()
 
         If BufferBitmapTemp IsNot Nothing Then
-            PicCAD.CreateGraphics.DrawImage(BufferBitmapTemp, 0, 0)
+            Using GrPic As Graphics = PicCAD.CreateGraphics
+                GrPic.DrawImage(BufferBitmapTemp, 0, 0)
+            End Using
         End If
 
     End Sub
@@ -280,17 +282,19 @@ Public Class FrmEdSimb
     End Sub
 
     Private Sub FrmEdit_Paint(sender As Object, e As PaintEventArgs) Handles MyBase.Paint
-        'Cornice dell'area di disegno
-        Me.CreateGraphics.FillRectangle(Brushes.Black, PicCAD.Left - 3, PicCAD.Top - 3, PicCAD.Width + 6, PicCAD.Height + 6)
+        Using GrForm As Graphics = Me.CreateGraphics
+            'Cornice dell'area di disegno
+            GrForm.FillRectangle(Brushes.Black, PicCAD.Left - 3, PicCAD.Top - 3, PicCAD.Width + 6, PicCAD.Height + 6)
 
-        'Disegna barra superiore e laterale
-        Me.CreateGraphics.DrawImage(My.Resources.barra_sup, PicCAD.Left, 0, PicCAD.Width, PicCAD.Top)
-        Me.CreateGraphics.DrawImage(My.Resources.barra_lat, PicCAD.Left - 20, PicCAD.Top, 20, PicCAD.Height)
+            'Disegna barra superiore e laterale
+            GrForm.DrawImage(My.Resources.barra_sup, PicCAD.Left, 0, PicCAD.Width, PicCAD.Top)
+            GrForm.DrawImage(My.Resources.barra_lat, PicCAD.Left - 20, PicCAD.Top, 20, PicCAD.Height)
 
-        Me.CreateGraphics.DrawImage(My.Resources.edit_simb_64, BtnClose.Left - 34, BtnImpDXF.Top + BtnImpDXF.Height + 45, 64, 64)
+            GrForm.DrawImage(My.Resources.edit_simb_64, BtnClose.Left - 34, BtnImpDXF.Top + BtnImpDXF.Height + 45, 64, 64)
 
-        Using myPen As System.Drawing.Pen = New System.Drawing.Pen(Drawing.Color.DarkGray, 1)
-            Me.CreateGraphics.DrawLine(myPen, 0, 0, Me.ClientRectangle.Width, 0)
+            Using myPen As System.Drawing.Pen = New System.Drawing.Pen(Drawing.Color.DarkGray, 1)
+                GrForm.DrawLine(myPen, 0, 0, Me.ClientRectangle.Width, 0)
+            End Using
         End Using
 
     End Sub
@@ -470,7 +474,9 @@ Public Class FrmEdSimb
         Whi.Dispose()
 
         If BufferBitmapPic IsNot Nothing Then
-            PicCAD.CreateGraphics.DrawImage(BufferBitmapPic, 0, 0)
+            Using GrPic As Graphics = PicCAD.CreateGraphics
+                GrPic.DrawImage(BufferBitmapPic, 0, 0)
+            End Using
         End If
     End Sub
 
@@ -478,6 +484,7 @@ Public Class FrmEdSimb
         Dim Err As Exception
 
         Try
+            If BufferGraphicTemp IsNot Nothing Then BufferGraphicTemp.Dispose()
             BufferGraphicTemp = Graphics.FromImage(BufferBitmapTemp)
             Call SetGDIPerformance(BufferGraphicTemp, 1)
             BufferGraphicTemp.DrawImage(BufferBitmapPic, 0, 0)
@@ -727,9 +734,13 @@ Public Class FrmEdSimb
     Private Function EstraiCordinate(StriCmd As String, ByRef CoordImp As PointF, ByRef ValTipoSnap As Short) As Boolean
         Dim ValSnap As Short
 
-        ' StriCmd must contain a comma. Text without one makes IndexOf return -1 and Substring
-        ' throw. Val reads only a leading number with a period decimal, so "0.1,0.2" gives (0.1,
+        ' StriCmd must contain a comma. Text without one is refused as an unknown command. Val
+        ' reads only a leading number with a period decimal, so "0.1,0.2" gives (0.1,
         ' 0.2).
+        If StriCmd.IndexOf(",") < 0 Then
+            MessageBox.Show(TradGlob.Traduci("Comando non conosciuto", striLingua, "TabMsg"), TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            Return False
+        End If
         CoordImp.X = Val(StriCmd.Substring(0, StriCmd.IndexOf(",")))
         CoordImp.Y = Val(StriCmd.Substring(StriCmd.IndexOf(",") + 1))
 
@@ -1161,6 +1172,7 @@ Public Class FrmEdSimb
         End Select
 
         FontBox.Dispose()
+        SnapSmb.Dispose()
 
     End Sub
 
@@ -1856,6 +1868,7 @@ Prossimo:
         Dim StriElemV As String
 
         'ID simbolo attivo da visualizzare
+        If ListSimboli.SelectedItem Is Nothing Then Exit Sub
         NomeSimb = ListSimboli.SelectedItem.ToString
         idx = IdxSimboloByNome(NomeSimb)
         If idx = -1 Then Exit Sub
@@ -1958,6 +1971,7 @@ Prossimo:
         VettVert(0).Y = 0
         VettVert(0).Z = 0
 
+        StreamRead.Dispose()
         StreamRead = New StreamReader(FileDXF, System.Text.Encoding.Default)
 
         Try
@@ -2413,26 +2427,13 @@ Prossimo:
 
             If memDXF(i).tipo = 5 Then          'Cerchi
                 If memDXF(i).Nvrt >= 0 Then
-                    Index += 1
-                    ne_agg += 1
-                    If ne_agg = MaxArr + 1 Then
-                        ne_agg = 1
-                        Array.Resize(EntDis, Index + MaxArr)
-                    End If
-                    EntDis(Index).Tipo = 1
                     Call CerchioToLine(i, Index, ne_agg, MaxArr)         ' disegna i cerchi
                 End If
             End If
 
             If memDXF(i).tipo = 8 Then          'Archi
                 If memDXF(i).Nvrt >= 0 Then
-                    Index += 1
-                    ne_agg += 1
-                    If ne_agg = MaxArr + 1 Then
-                        ne_agg = 1
-                        Array.Resize(EntDis, Index + MaxArr)
-                    End If
-                    EntDis(Index).Tipo = 1
+                    Call ArcoToLine(i, Index, ne_agg, MaxArr)            ' disegna gli archi
                 End If
             End If
 
@@ -2503,6 +2504,43 @@ Prossimo:
             EntDis(ne).a.X = memDXF(idxE).Vert(0).X + memDXF(idxE).TextHeight * Math.Sin(Angolo)
             EntDis(ne).a.Y = memDXF(idxE).Vert(0).Y + memDXF(idxE).TextHeight * Math.Cos(Angolo)
 
+        Next i
+
+    End Sub
+
+    ''' <summary>
+    ''' Splits a DXF arc into segments like CerchioToLine, with the count in proportion to the
+    ''' opening. angle and ang2 hold 2π minus the DXF angles, so the arc runs from angle down to
+    ''' ang2.
+    ''' </summary>
+    Private Sub ArcoToLine(ByVal idxE As Integer, ByRef ne As Integer, ByRef ne_agg As Integer, ByRef ne_sup As Integer)
+        Dim NumSegm, i As Integer
+        Dim Angolo, Apertura, Raggio As Double
+        Raggio = memDXF(idxE).TextHeight
+        Apertura = memDXF(idxE).angle - memDXF(idxE).ang2
+        Do While Apertura <= 0
+            Apertura = Apertura + 2 * Math.PI
+        Loop
+        Do While Apertura > 2 * Math.PI
+            Apertura = Apertura - 2 * Math.PI
+        Loop
+        NumSegm = CType(Math.Sqrt(Raggio) * 50 / 0.5 * Apertura / (2 * Math.PI), Integer)
+        If NumSegm < 1 Then NumSegm = 1
+        Angolo = memDXF(idxE).angle
+
+        For i = 1 To NumSegm
+            ne += 1
+            ne_agg += 1
+            If ne_agg = ne_sup + 1 Then
+                ne_agg = 1
+                Array.Resize(EntDis, ne + ne_sup)
+            End If
+            EntDis(ne).Tipo = 1
+            EntDis(ne).p.X = memDXF(idxE).Vert(0).X + Raggio * Math.Cos(Angolo)
+            EntDis(ne).p.Y = memDXF(idxE).Vert(0).Y - Raggio * Math.Sin(Angolo)
+            Angolo = Angolo - Apertura / NumSegm
+            EntDis(ne).a.X = memDXF(idxE).Vert(0).X + Raggio * Math.Cos(Angolo)
+            EntDis(ne).a.Y = memDXF(idxE).Vert(0).Y - Raggio * Math.Sin(Angolo)
         Next i
 
     End Sub
