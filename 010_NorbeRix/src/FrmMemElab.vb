@@ -69,7 +69,7 @@ Public Class FrmMemElab
         Using mypenBr As SolidBrush = New SolidBrush(GetColorTheme(2))
             ' A 60 px band fills the top of the form behind the icon and the instruction label.
             ' The label takes the same colour so it blends into the band.
-            Me.CreateGraphics.FillRectangle(mypenBr, 0, 0, Me.ClientRectangle.Width, 60)
+            e.Graphics.FillRectangle(mypenBr, 0, 0, Me.ClientRectangle.Width, 60)
             lbl_istruz.BackColor = mypenBr.Color
             lbl_istruz.ForeColor = GetColorTheme(4)
         End Using
@@ -78,13 +78,15 @@ Public Class FrmMemElab
         ' The gradient runs from 6 px above the buttons down to the bottom of the client area.
         R = New Drawing.Rectangle(0, BtnModif.Top - 6, Me.ClientRectangle.Width, Me.ClientRectangle.Height - BtnModif.Top + 6)
         Using myPen As LinearGradientBrush = New LinearGradientBrush(R, Me.BackColor, GetColorTheme(2), 90, False)
-            Me.CreateGraphics.FillRectangle(myPen, R)
+            e.Graphics.FillRectangle(myPen, R)
         End Using
-        Me.CreateGraphics.DrawImage(My.Resources.save_elab_48, 10, 4, 48, 48)
+        Using imgSave As Bitmap = My.Resources.save_elab_48
+            e.Graphics.DrawImage(imgSave, 10, 4, 48, 48)
+        End Using
 
         Using disPen As Pen = New Pen(Color.DarkGray, 1)
 
-            Me.CreateGraphics.DrawLine(disPen, 0, 0, Me.ClientRectangle.Width, 0)
+            e.Graphics.DrawLine(disPen, 0, 0, Me.ClientRectangle.Width, 0)
         End Using
 
     End Sub
@@ -129,35 +131,37 @@ Public Class FrmMemElab
         End If
 
         Dim myStreamW As StreamWriter
-        ' An existing archive file is appended to, so earlier records are kept and the new one
-        ' goes at the end.
-        If File.Exists(ThpTempDir & "\memelab.tdl") = True Then
-            myStreamW = New StreamWriter(ThpTempDir & "\memelab.tdl", True)
-        Else
-            myStreamW = New StreamWriter(ThpTempDir & "\memelab.tdl", False)
-        End If
-
-        Dim strElBase As String = ""
-        ' The header record is one line: title, category, date as dd/MM/yyyy, time as HH:mm and
-        ' notes, each followed by Chr(1), so the line ends with a separator.
-        strElBase = strTitolo & Chr(1) & Me.Categoria & Chr(1) & Format(Now, "dd/MM/yyyy") & Chr(1) & Format(Now, "HH:mm") & Chr(1) & strNote & Chr(1)
-        myStreamW.WriteLine(strElBase)
-
-        'Scrivo il body del file...
         Using sR As StreamReader = New StreamReader(FileCalc)
-            ' The calculation file is copied line by line, unchanged, between the header and the
-            ' closing line.
-            While Not sR.EndOfStream
-                myStreamW.WriteLine(sR.ReadLine)
-            End While
+            ' An existing archive file is appended to, so earlier records are kept and the new one
+            ' goes at the end.
+            If File.Exists(ThpTempDir & "\memelab.tdl") = True Then
+                myStreamW = New StreamWriter(ThpTempDir & "\memelab.tdl", True)
+            Else
+                myStreamW = New StreamWriter(ThpTempDir & "\memelab.tdl", False)
+            End If
+
+            Try
+                Dim strElBase As String = ""
+                ' The header record is one line: title, category, date as dd/MM/yyyy, time as HH:mm and
+                ' notes, each followed by Chr(1), so the line ends with a separator.
+                strElBase = strTitolo & Chr(1) & Me.Categoria & Chr(1) & Format(Now, "dd/MM/yyyy") & Chr(1) & Format(Now, "HH:mm") & Chr(1) & strNote & Chr(1)
+                myStreamW.WriteLine(strElBase)
+
+                'Scrivo il body del file...
+                ' The calculation file is copied line by line, unchanged, between the header and the
+                ' closing line.
+                While Not sR.EndOfStream
+                    myStreamW.WriteLine(sR.ReadLine)
+                End While
+
+                ' A line holding only Chr(1) closes the record, after the header and the copied body
+                ' lines.
+                myStreamW.WriteLine(Chr(1))
+            Finally
+                myStreamW.Close()
+                myStreamW.Dispose()
+            End Try
         End Using
-
-        ' A line holding only Chr(1) closes the record, after the header and the copied body
-        ' lines.
-        myStreamW.WriteLine(Chr(1))
-
-        myStreamW.Close()
-        myStreamW.Dispose()
 
         Me.Close()
 
