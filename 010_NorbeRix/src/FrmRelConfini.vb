@@ -82,7 +82,7 @@ Public Class FrmRelConfini
     Private Sub FrmRelConfini_Paint(sender As Object, e As PaintEventArgs) Handles MyBase.Paint
         Using pen1 As New Pen(Color.DarkGray, 1)
             ' A dark gray line is drawn along the top edge of the client area on each repaint.
-            CreateGraphics().DrawLine(pen1, 0, 0, ClientRectangle.Width, 0)
+            e.Graphics.DrawLine(pen1, 0, 0, ClientRectangle.Width, 0)
         End Using
     End Sub
 
