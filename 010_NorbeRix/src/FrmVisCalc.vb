@@ -65,9 +65,12 @@ Public Class FrmVisCalc
     End Sub
 
     Private Sub btnAnnulla_Click(sender As Object, e As EventArgs) Handles btnAnnulla.Click
+        Close()
+    End Sub
+
+    Private Sub FrmVisCalc_FormClosing(sender As Object, e As FormClosingEventArgs) Handles MyBase.FormClosing
         ' Deletions and edits exist only in BlockElab until this save runs.
         SalvaFileElaborazioni()
-        Close()
     End Sub
 
     Private Sub BtnElimElab_Click(sender As Object, e As EventArgs) Handles BtnElimElab.Click
@@ -83,6 +86,12 @@ Public Class FrmVisCalc
             Exit Sub
         End Try
         ' Entry 4 holds the notes of the clicked record.
+        LblNote.Text = BlockElab((idxC * 6) + 4)
+    End Sub
+
+    Private Sub ListElab_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ListElab.SelectedIndexChanged
+        If ListElab.SelectedIndices.Count = 0 Then Exit Sub
+        idxC = ListElab.SelectedIndices(0)
         LblNote.Text = BlockElab((idxC * 6) + 4)
     End Sub
 
