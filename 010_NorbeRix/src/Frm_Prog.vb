@@ -24,7 +24,7 @@ Public Class frm_prog
     Private Sub frm_prog_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
         Using penBevel As Pen = New Pen(Color.DarkGray, 1)
             'Disegna linea superiore grigia
-            Me.CreateGraphics().DrawLine(penBevel, 0, 0, Me.ClientRectangle.Width, 0)
+            e.Graphics.DrawLine(penBevel, 0, 0, Me.ClientRectangle.Width, 0)
         End Using
     End Sub
     Private Sub frm_prog_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
