@@ -3,6 +3,9 @@ Imports TXTextControl
 
 Public Class PageSetup
 
+    ' millimetres in one hundredth of an inch, the unit of System.Drawing.Printing
+    Private Const MmPerHundredthInch As Double = 0.254
+
     ''' <summary>
     ''' Fills the dialog from the section at the current selection. Margins, paper size and
     ''' orientation are written back only on OK. Cancel leaves the section unchanged, though
@@ -24,10 +27,10 @@ Public Class PageSetup
         Dim tcMargins As PageMargins = tc.Selection.SectionFormat.PageMargins
         ' CInt rounds to the nearest whole number, with halves going to even: 12.5 gives 12 and
         ' 13.5 gives 14.
-        dialogMargins.Top = CInt(tcMargins.Top)
-        dialogMargins.Right = CInt(tcMargins.Right)
-        dialogMargins.Bottom = CInt(tcMargins.Bottom)
-        dialogMargins.Left = CInt(tcMargins.Left)
+        dialogMargins.Top = CInt(tcMargins.Top / MmPerHundredthInch)
+        dialogMargins.Right = CInt(tcMargins.Right / MmPerHundredthInch)
+        dialogMargins.Bottom = CInt(tcMargins.Bottom / MmPerHundredthInch)
+        dialogMargins.Left = CInt(tcMargins.Left / MmPerHundredthInch)
 
         ' Set the current landscape status
         pageSetupDialog.PageSettings.Landscape = tc.Selection.SectionFormat.Landscape
@@ -38,17 +41,17 @@ Public Class PageSetup
 
             ' get the current margin values from the PageSetupDialog
             dialogMargins = pageSetupDialog.PageSettings.Margins
-            tcMargins.Top = dialogMargins.Top
-            tcMargins.Right = dialogMargins.Right
-            tcMargins.Bottom = dialogMargins.Bottom
-            tcMargins.Left = dialogMargins.Left
+            tcMargins.Top = dialogMargins.Top * MmPerHundredthInch
+            tcMargins.Right = dialogMargins.Right * MmPerHundredthInch
+            tcMargins.Bottom = dialogMargins.Bottom * MmPerHundredthInch
+            tcMargins.Left = dialogMargins.Left * MmPerHundredthInch
 
             ' set the landscape value
             tc.Selection.SectionFormat.Landscape = False
 
             ' set the paper option
-            tc.Selection.SectionFormat.PageSize.Height = pageSetupDialog.PageSettings.PaperSize.Height
-            tc.Selection.SectionFormat.PageSize.Width = pageSetupDialog.PageSettings.PaperSize.Width
+            tc.Selection.SectionFormat.PageSize.Height = pageSetupDialog.PageSettings.PaperSize.Height * MmPerHundredthInch
+            tc.Selection.SectionFormat.PageSize.Width = pageSetupDialog.PageSettings.PaperSize.Width * MmPerHundredthInch
 
             ' set the landscape value
             tc.Selection.SectionFormat.Landscape = pageSetupDialog.PageSettings.Landscape
@@ -57,7 +60,8 @@ Public Class PageSetup
     End Sub 'pageSetup_Click
 
     ''' <summary>
-    ''' Returns the first printer paper size within 1 unit of the rounded page size, or Nothing when
+    ''' Returns the first printer paper size within 1 hundredth of an inch of the page size (given in
+    ''' millimetres, converted and rounded), or Nothing when
     ''' none matches. In landscape the sides are swapped first, so a page 297 wide and 210 high is
     ''' matched as 210 x 297.
     ''' </summary>
@@ -70,7 +74,7 @@ Public Class PageSetup
         End If
 
         For Each paperSize As PaperSize In pd.PrinterSettings.PaperSizes
-            If Math.Abs(paperSize.Height - Math.Round(pageSize.Height)) <= 1 AndAlso Math.Abs(paperSize.Width - Math.Round(pageSize.Width)) <= 1 Then
+            If Math.Abs(paperSize.Height - Math.Round(pageSize.Height / MmPerHundredthInch)) <= 1 AndAlso Math.Abs(paperSize.Width - Math.Round(pageSize.Width / MmPerHundredthInch)) <= 1 Then
                 Return paperSize
             End If
         Next
