@@ -180,7 +180,9 @@ Public Class frmEdCampit
             PenLine.Dispose()
 
             If Not BufferBitmapTemp Is Nothing Then
-                PicCAD.CreateGraphics.DrawImage(BufferBitmapTemp, 0, 0)
+                Using gPic As Graphics = PicCAD.CreateGraphics
+                    gPic.DrawImage(BufferBitmapTemp, 0, 0)
+                End Using
             End If
 
         End If
@@ -232,13 +234,15 @@ Public Class frmEdCampit
     End Sub
 
     Private Sub FrmEdCampit_Paint(sender As Object, e As PaintEventArgs) Handles Me.Paint
-        CreateGraphics.FillRectangle(Brushes.Black, PicCAD.Left - 3, PicCAD.Top - 3, PicCAD.Width + 6, PicCAD.Height + 6)
-        CreateGraphics.DrawImage(My.Resources.barra_sup_c, PicCAD.Left, 0, PicCAD.Width, PicCAD.Top)
-        CreateGraphics.DrawImage(My.Resources.barra_lat_c, PicCAD.Left - 20, PicCAD.Top, 20, PicCAD.Height)
-        CreateGraphics.DrawImage(My.Resources.edit_campit_64, BtnClose.Left - 34, BtnImpDXF.Top + BtnImpDXF.Height + 45, 64, 64)
+        Using g As Graphics = CreateGraphics()
+            g.FillRectangle(Brushes.Black, PicCAD.Left - 3, PicCAD.Top - 3, PicCAD.Width + 6, PicCAD.Height + 6)
+            g.DrawImage(My.Resources.barra_sup_c, PicCAD.Left, 0, PicCAD.Width, PicCAD.Top)
+            g.DrawImage(My.Resources.barra_lat_c, PicCAD.Left - 20, PicCAD.Top, 20, PicCAD.Height)
+            g.DrawImage(My.Resources.edit_campit_64, BtnClose.Left - 34, BtnImpDXF.Top + BtnImpDXF.Height + 45, 64, 64)
 
-        Using p As New Pen(Color.DarkGray, 1)
-            CreateGraphics.DrawLine(p, 0, 0, ClientRectangle.Width, 0)
+            Using p As New Pen(Color.DarkGray, 1)
+                g.DrawLine(p, 0, 0, ClientRectangle.Width, 0)
+            End Using
         End Using
     End Sub
 
@@ -293,6 +297,7 @@ Public Class frmEdCampit
     Private Sub ListSimboli_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ListSimboli.SelectedIndexChanged
         Dim StriSel As String
         ' Loads the selected pattern into the drawing, replacing what was there.
+        If ListSimboli.SelectedItem Is Nothing Then Exit Sub
         StriSel = ListSimboli.SelectedItem.ToString
         LeggiSimbolo(IdxSimboloByNome(StriSel))
     End Sub
@@ -391,6 +396,7 @@ Public Class frmEdCampit
         Try
             ' Rebuilds the overlay from the persistent buffer. Returns False when the Graphics
             ' cannot be created, and then the mouse move draws nothing.
+            If BufferGraphicTemp IsNot Nothing Then BufferGraphicTemp.Dispose()
             BufferGraphicTemp = Graphics.FromImage(BufferBitmapTemp)
             SetGDIPerformance(BufferGraphicTemp, 1)
             BufferGraphicTemp.DrawImage(BufferBitmapPic, 0, 0)
@@ -488,11 +494,6 @@ Public Class frmEdCampit
             ElseIf VarCmdS = 2 Then
                 If (Math.Abs(P1Click.X - CoordImp.X) < Teta) And (Math.Abs(P1Click.Y - CoordImp.Y) < Teta) Then Exit Sub
 
-                'leggi file
-                ReindirFileUndo()
-                MemUndo.Write(Convert.ToInt16(1))
-                MemEntDis()
-
                 Dim raggio As Single
                 Dim idx, ii, fi As Int16
                 raggio = Math.Sqrt((P1Click.X - CoordImp.X) ^ 2 + (P1Click.Y - CoordImp.Y) ^ 2)
@@ -503,6 +504,11 @@ Public Class frmEdCampit
                     MessageBox.Show(TradGlob.Traduci("Raggio troppo elevato. Selezionare un altro punto", striLingua, "TabMsg"), TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     Exit Sub
                 End If
+
+                'leggi file
+                ReindirFileUndo()
+                MemUndo.Write(Convert.ToInt16(1))
+                MemEntDis()
 
                 ' Segment count grows with the square root of the radius, rounded to Int16: radius
                 ' 0.25 gives 50 segments, radius 0.04 gives 20.
@@ -1076,6 +1082,7 @@ osnap4:         'os4
 
         End Select
         Font.Dispose()
+        PenSnap.Dispose()
     End Sub
 
     Private Sub ImpostaOsnap()
@@ -2137,13 +2144,6 @@ osnap4:         'os4
                     End If
                 Case 5
                     If memDXF(i).Nvrt >= 0 Then
-                        Upmdxf = Upmdxf + 1
-                        CountEntis = CountEntis + 1
-                        If CountEntis = AddProtect + 1 Then
-                            CountEntis = 1
-                            ReDim Preserve EntDis(Upmdxf + AddProtect - 1)
-                        End If
-                        EntDis(Upmdxf).Tipo = 1
                         CerchioToLine(i, Upmdxf, CountEntis, AddProtect)
                     End If
                 Case 8
