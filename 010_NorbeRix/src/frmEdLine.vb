@@ -206,7 +206,9 @@ Public Class frmEdLine
         End Select
         Pen_tmp.Dispose()
         If Not BufferBitmapTemp Is Nothing Then
-            Me.PicCAD.CreateGraphics.DrawImage(BufferBitmapTemp, 0, 0)
+            Using gPic As Graphics = Me.PicCAD.CreateGraphics
+                gPic.DrawImage(BufferBitmapTemp, 0, 0)
+            End Using
         End If
     End Sub
 
@@ -247,19 +249,21 @@ Public Class frmEdLine
     End Sub
 
     Private Sub FrmEdLIne_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
-        'Schermo nero
-        Me.CreateGraphics.FillRectangle(Brushes.Black, PicCAD.Left - 3, PicCAD.Top - 3, PicCAD.Width + 6, PicCAD.Height + 6)
-        'Barra superiore
-        Me.CreateGraphics.DrawImage(My.Resources.barra_sup_c, PicCAD.Left, 0, PicCAD.Width, PicCAD.Top)
-        'Barra laterale
-        Me.CreateGraphics.DrawImage(My.Resources.barra_lat, PicCAD.Left - 20, PicCAD.Top, 20, PicCAD.Height)
-        '---------------------------------------------------------------------------------------
-        'Disegno dell'immagine ed intestazione
-        Me.CreateGraphics.DrawImage(My.Resources.edit_line_64, BtnClose.Left - 34, BtnImpTHP.Top + BtnImpTHP.Height + 60, 64, 64)
-        '---------------------------------------------------------------------------------------
-        'Disegno della linea
-        Using MyPen As Pen = New Pen(Color.DarkGray, 1.0F)
-            Me.CreateGraphics.DrawLine(MyPen, 0, 0, Me.ClientRectangle.Width, 0)
+        Using gFrm As Graphics = Me.CreateGraphics
+            'Schermo nero
+            gFrm.FillRectangle(Brushes.Black, PicCAD.Left - 3, PicCAD.Top - 3, PicCAD.Width + 6, PicCAD.Height + 6)
+            'Barra superiore
+            gFrm.DrawImage(My.Resources.barra_sup_c, PicCAD.Left, 0, PicCAD.Width, PicCAD.Top)
+            'Barra laterale
+            gFrm.DrawImage(My.Resources.barra_lat, PicCAD.Left - 20, PicCAD.Top, 20, PicCAD.Height)
+            '---------------------------------------------------------------------------------------
+            'Disegno dell'immagine ed intestazione
+            gFrm.DrawImage(My.Resources.edit_line_64, BtnClose.Left - 34, BtnImpTHP.Top + BtnImpTHP.Height + 60, 64, 64)
+            '---------------------------------------------------------------------------------------
+            'Disegno della linea
+            Using MyPen As Pen = New Pen(Color.DarkGray, 1.0F)
+                gFrm.DrawLine(MyPen, 0, 0, Me.ClientRectangle.Width, 0)
+            End Using
         End Using
     End Sub
 
@@ -405,12 +409,15 @@ Public Class frmEdLine
         pn.Dispose()
         'Disegna, se presente, il contenuto della ScreenNormal
         If Not BufferBitmapPic Is Nothing Then
-            Me.PicCAD.CreateGraphics.DrawImage(BufferBitmapPic, 0, 0)
+            Using gPic As Graphics = Me.PicCAD.CreateGraphics
+                gPic.DrawImage(BufferBitmapPic, 0, 0)
+            End Using
         End If
     End Sub
 
     Private Function RefreshScreen() As Boolean
         Try
+            If Not BufferGraphicTemp Is Nothing Then BufferGraphicTemp.Dispose()
             BufferGraphicTemp = Graphics.FromImage(BufferBitmapTemp)
             SetGDIPerformance(BufferGraphicTemp, 1)
             BufferGraphicTemp.DrawImage(BufferBitmapPic, 0, 0)
@@ -508,10 +515,6 @@ Public Class frmEdLine
             ElseIf VarCmdS = 2 Then
                 'Effettua il comando di disegno cerchio
                 If Math.Abs(P1Click.X - PointInp.X) < Teta And Math.Abs(P1Click.Y - PointInp.Y) < Teta Then Exit Sub
-                'Memorizza in ReadUndo.tml
-                ReindirFileUndo()
-                MemUndo.Write(CShort(1))
-                Call MemEntDis()
                 'Disegna l'entità cerchio definita da Cerchio, Raggio e NSeg
                 Dim i, j, NSeg As Short
                 Dim fir As Single
@@ -523,6 +526,10 @@ Public Class frmEdLine
                     MessageBox.Show(TradGlob.Traduci("Raggio troppo elevato. Selezionare un altro punto", striLingua, "TabMsg"), TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     Exit Sub
                 End If
+                'Memorizza in ReadUndo.tml
+                ReindirFileUndo()
+                MemUndo.Write(CShort(1))
+                Call MemEntDis()
                 ' The number of chords grows with the square root of the radius: r 0.25 gives 50,
                 ' r 0.04 gives 20, and the largest allowed r 0.5 gives 71.
                 NSeg = CShort(System.Math.Sqrt(rcer) * 50 / 0.5)
@@ -1011,6 +1018,7 @@ Public Class frmEdLine
                 BufferGr.DrawString("Perpendicolare", font1, Brushes.Gray, RealToScreenX(CurPosX) + 12, RealToScreenY(CurPosY) - 18)
         End Select
         font1.Dispose()
+        pn.Dispose()
     End Sub
     Private Sub ImpostaOsnap()
         If BtnSnap1.Checked = True Then
@@ -1408,6 +1416,8 @@ Public Class frmEdLine
     ''' </summary>
     Private Function NomeValido(ByRef Nome As String, ByVal idSimb As Short) As Boolean
         Dim l As Short
+        ' An empty name marks a deleted entry, so it is refused.
+        If Nome = "" Then Return False
         If Nome.Length > 20 Then
             MessageBox.Show(TradGlob.Traduci("Il nome può essere lungo al massimo 20 caratteri", striLingua, "TabMsg"), TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Return False
@@ -1564,9 +1574,9 @@ EndProvaID:
                                                     tstr = sw.ReadLine
                                                     tmpEnt.a.Y = Val(tstr)
                                                     tstr = sw.ReadLine     'yfine1
-                                                    ' Only segments with all four coordinates in 0..1
+                                                    ' Only segments with X in 0..1 and Y in -0.5..0.5
                                                     ' are kept. Others are dropped without a message.
-                                                    If tmpEnt.p.X >= 0 And tmpEnt.p.X <= 1 And (tmpEnt.p.Y >= 0 And tmpEnt.p.Y <= 1) And (tmpEnt.a.X >= 0 And tmpEnt.a.X <= 1) And (tmpEnt.a.Y >= 0 And tmpEnt.a.Y <= 1) Then
+                                                    If tmpEnt.p.X >= 0 And tmpEnt.p.X <= 1 And (tmpEnt.p.Y >= -0.5 And tmpEnt.p.Y <= 0.5) And (tmpEnt.a.X >= 0 And tmpEnt.a.X <= 1) And (tmpEnt.a.Y >= -0.5 And tmpEnt.a.Y <= 0.5) Then
                                                         itm += 1
                                                         EntDis(itm) = tmpEnt
                                                     End If
@@ -1576,12 +1586,14 @@ EndProvaID:
                                             MessageBox.Show(TradGlob.Traduci("File corrotto o modificato", striLingua, "TabMsg"), TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Error)
                                             sw.Close()
                                             sw.Dispose()
+                                            Call DisegnaGrafica(BufferGraphicPic)
                                             Exit Sub
                                         End If
                                     Catch ex As Exception
                                         MessageBox.Show(TradGlob.Traduci("File corrotto o modificato", striLingua, "TabMsg"), TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Error)
                                         sw.Close()
                                         sw.Dispose()
+                                        Call DisegnaGrafica(BufferGraphicPic)
                                         Exit Sub
                                     End Try
                                 Else
