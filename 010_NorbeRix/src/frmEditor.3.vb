@@ -512,7 +512,10 @@ Partial Public Class frmEditor
             Handles pageBreakToolStripMenuItem.Click
 
         ' twips per pixel
-        Dim twipsPerPixel As Int32 = CInt(1440.0F / _textControl.CreateGraphics().DpiX)
+        Dim twipsPerPixel As Int32
+        Using g As System.Drawing.Graphics = _textControl.CreateGraphics()
+            twipsPerPixel = CInt(1440.0F / g.DpiX)
+        End Using
 
         ' insert page break
         _textControl.Selection.Text = Char.ConvertFromUtf32(12)
