@@ -269,7 +269,7 @@ Partial Public Class frmEditor
         Dim menuItem = TryCast(mnuItem, ToolStripMenuItem)
         ' A non-menu sender is ignored. An item that is already checked means that mode is in
         ' effect, so nothing is reapplied.
-        If menuItem Is Nothing OrElse menuItem.Checked Then
+        If menuItem Is Nothing OrElse menuItem.Checked OrElse _objSel Is Nothing Then
             Exit Sub
         End If
 
