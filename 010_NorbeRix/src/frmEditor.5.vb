@@ -15,7 +15,7 @@ Partial Public Class frmEditor
         Dim colonna As Integer
         Dim numriga As Integer
         Dim righetot As Integer
-        Dim fstream As System.IO.StreamReader
+        Dim fstream As System.IO.StreamReader = Nothing
         Dim p1 As Integer
         Dim sTxt As String
         Dim pp As InputPosition
@@ -58,7 +58,9 @@ Partial Public Class frmEditor
                 ' Twips per screen pixel, used at PAGEBREAK to turn the top margin into a scroll
                 ' offset. At 96 DPI this is 1440 / 96 = 15; at 120 DPI it is 12. The result is
                 ' rounded to an Integer.
-                mult = 1440 / _textControl.CreateGraphics().DpiX
+                Using g As Graphics = _textControl.CreateGraphics()
+                    mult = 1440 / g.DpiX
+                End Using
                 Call CalcolaRigheTot(righetot)
 
                 'definizione barra progresso
@@ -301,25 +303,25 @@ Partial Public Class frmEditor
                                 riga = Val(st)
                                 st = fstream.ReadLine
                                 numriga += 1
-                                _textControl.Tables.Item(tabIdx).Columns.Item(colonna).CellFormat.BackColor = Color.FromArgb(st)
+                                _textControl.Tables.Item(tabIdx).Rows.Item(riga).CellFormat.BackColor = Color.FromArgb(st)
                                 st = fstream.ReadLine
                                 numriga += 1
-                                _textControl.Tables.Item(tabIdx).Columns.Item(colonna).CellFormat.TopBorderWidth = Val(st)
+                                _textControl.Tables.Item(tabIdx).Rows.Item(riga).CellFormat.TopBorderWidth = Val(st)
                                 st = fstream.ReadLine
                                 numriga += 1
-                                _textControl.Tables.Item(tabIdx).Columns.Item(colonna).CellFormat.BottomBorderWidth = Val(st)
+                                _textControl.Tables.Item(tabIdx).Rows.Item(riga).CellFormat.BottomBorderWidth = Val(st)
                                 st = fstream.ReadLine
                                 numriga += 1
-                                _textControl.Tables.Item(tabIdx).Columns.Item(colonna).CellFormat.RightBorderWidth = Val(st)
+                                _textControl.Tables.Item(tabIdx).Rows.Item(riga).CellFormat.RightBorderWidth = Val(st)
                                 st = fstream.ReadLine
                                 numriga += 1
-                                _textControl.Tables.Item(tabIdx).Columns.Item(colonna).CellFormat.LeftBorderWidth = Val(st)
+                                _textControl.Tables.Item(tabIdx).Rows.Item(riga).CellFormat.LeftBorderWidth = Val(st)
                                 st = fstream.ReadLine
                                 numriga += 1
-                                _textControl.Tables.Item(tabIdx).Columns.Item(colonna).CellFormat.TopTextDistance = Val(st)
+                                _textControl.Tables.Item(tabIdx).Rows.Item(riga).CellFormat.TopTextDistance = Val(st)
                                 st = fstream.ReadLine
                                 numriga += 1
-                                _textControl.Tables.Item(tabIdx).Columns.Item(colonna).CellFormat.BottomTextDistance = Val(st)
+                                _textControl.Tables.Item(tabIdx).Rows.Item(riga).CellFormat.BottomTextDistance = Val(st)
 
                             Case "CELLASPECT"
 
@@ -522,10 +524,12 @@ Partial Public Class frmEditor
                                 st = fstream.ReadLine
                                 ' attenzione: conviene posizionarsi prima sul testo giusto
                                 imageIdx = _textControl.Find(st, 0, FindOptions.MatchCase) ' singolo valore
-                                _textControl.Selection.Start = imageIdx
-                                _textControl.Selection.Length = st.Length
-                                _textControl.Selection.Text = ""
-                                _textControl.Selection.Length = 0
+                                If imageIdx >= 0 Then
+                                    _textControl.Selection.Start = imageIdx
+                                    _textControl.Selection.Length = st.Length
+                                    _textControl.Selection.Text = ""
+                                    _textControl.Selection.Length = 0
+                                End If
                                 st = fstream.ReadLine
                                 Dim imm As TXTextControl.Image = Nothing
                                 If imageIdx >= 0 Then
@@ -633,9 +637,6 @@ Partial Public Class frmEditor
                         CostruisciIndice()
                     End If
                     NoEvents = False
-                    Me.ResumeLayout()
-                    _textControl.ResumeLayout()
-                    _textControl.AllowUndo = True
 
                     Cursor.Current = Cursors.Default
 
@@ -648,6 +649,9 @@ Partial Public Class frmEditor
                     Prog.Close()
                     MessageBox.Show(TradGlob.Traduci("Errore inaspettato ", striLingua, "TabMsg") & ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Exit Select
+                Finally
+                    If fstream IsNot Nothing Then fstream.Dispose()
+                    Prog.Dispose()
                 End Try
 
             Case 6 ' rtf
@@ -662,5 +666,8 @@ Partial Public Class frmEditor
                     Exit Select
                 End Try
         End Select
+        Me.ResumeLayout()
+        _textControl.ResumeLayout()
+        _textControl.AllowUndo = True
     End Sub
 End Class

@@ -478,6 +478,13 @@ Namespace TXTextControl
             Row = r
         End Sub
 
+        ''' <summary>The format of all the row's cells: reading gives the first cell's, setting changes every cell.</summary>
+        Public ReadOnly Property CellFormat As TableCellFormat
+            Get
+                Return New TableCellFormat(Enumerable.Range(1, _t.ColCount).Select(Function(c) _t.Cells(Row, c).CellFormat).ToList())
+            End Get
+        End Property
+
         ''' <summary>Selects the row with its paragraph end.</summary>
         Public Sub [Select]()
             Dim sp = _t.RowSpans()(Row - 1)
