@@ -130,7 +130,8 @@ Public Class frmWebCam
         BtnSave.Enabled = False
         BtnInfo.Enabled = False
         PicCapture.SizeMode = PictureBoxSizeMode.StretchImage
-        Annulla = False
+        ' Only Save clears it, so closing the window without a still counts as a cancel.
+        Annulla = True
     End Sub
 
     Private Sub LoadDeviceList()
