@@ -21,14 +21,14 @@ Public Class frm_html
 
     End Sub
 
-    Private Sub InitializeWebView()
+    Private Async Sub InitializeWebView()
         Dim TempPathFolder As String = System.IO.Path.GetTempPath + "thptmpedge"
-        Dim strParam As String = "–incognito "
+        Dim strParam As String = "--incognito "
         Dim cweboption As CoreWebView2EnvironmentOptions
         cweboption = New CoreWebView2EnvironmentOptions(strParam)
 
-        Dim envtask As CoreWebView2Environment = CoreWebView2Environment.CreateAsync(Nothing, TempPathFolder, cweboption).Result
-        WebView2.EnsureCoreWebView2Async(envtask)
+        Dim envtask As CoreWebView2Environment = Await CoreWebView2Environment.CreateAsync(Nothing, TempPathFolder, cweboption)
+        Await WebView2.EnsureCoreWebView2Async(envtask)
     End Sub
 
     Private Sub frm_html_Closing(sender As Object, e As CancelEventArgs) Handles Me.Closing
@@ -66,6 +66,6 @@ Public Class frm_html
     End Sub
 
     Private Sub WebView2_CoreWebView2InitializationCompleted(sender As Object, e As EventArgs) Handles WebView2.CoreWebView2InitializationCompleted
-        WebViewReady = True
+        If DirectCast(e, CoreWebView2InitializationCompletedEventArgs).IsSuccess Then WebViewReady = True
     End Sub
 End Class
