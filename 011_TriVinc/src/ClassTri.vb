@@ -137,6 +137,7 @@ Public Class ClassTri
             System.IO.File.Delete(FileLog)
         End If
         MyStream = New System.IO.StreamWriter(FileLog, False)
+        Try
         MyStream.WriteLine("ERRORI NELLA FORMAZIONE DEI TRIANGOLI")
         MyStream.WriteLine("=====================================")
         ' Slot 4 repeats slot 1 so the area loop can read point i + 1 when i = 3.
@@ -487,6 +488,7 @@ Public Class ClassTri
             ' Up to six passes (iteraz 0 to 5), since each pass can expose a new border row. The
             ' loop stops early once a pass removes nothing.
             Do
+                If ntri_i = 0 Then Exit Do
                 'elimina triangoli con ipotenusa troppo esterna al dtm
                 EliminaTriangoliLunghiStretti(XTri, YTri, ZTri, RappLati, siEliminatoTri)
                 k = 0
@@ -521,6 +523,9 @@ Public Class ClassTri
 
         Return True
 
+        Finally
+            MyStream.Dispose()
+        End Try
 
     End Function
 
