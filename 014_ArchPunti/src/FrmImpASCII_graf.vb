@@ -502,18 +502,18 @@ Public Class FrmImpASCII_graf
     Private Sub frm_imp_ascii_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         Using BrushTitle As New SolidBrush(GetColorTheme(2))
             ' Header band 60 px high, behind the icon and the instruction label.
-            Me.CreateGraphics.FillRectangle(BrushTitle, 0, 0, Me.ClientRectangle.Width, 60)
+            e.Graphics.FillRectangle(BrushTitle, 0, 0, Me.ClientRectangle.Width, 60)
             lbl_istruz.BackColor = BrushTitle.Color
             lbl_istruz.ForeColor = GetColorTheme(4)
-            Me.CreateGraphics.DrawImage(My.Resources.imp_ascii_48, 10, 4, 48, 48)
+            e.Graphics.DrawImage(My.Resources.imp_ascii_48, 10, 4, 48, 48)
         End Using
         ' The gradient band starts 6 px above the buttons and runs to the bottom edge.
         Dim tb As New Rectangle(0, btnAnnulla.Top - 6, Me.ClientRectangle.Width, Me.ClientRectangle.Height - btnAnnulla.Top + 6)
         Using BrushToolB As New Drawing2D.LinearGradientBrush(tb, Me.BackColor, GetColorTheme(2), 90.0F, False)
-            Me.CreateGraphics.FillRectangle(BrushToolB, tb)
+            e.Graphics.FillRectangle(BrushToolB, tb)
         End Using
         Using PenLine As New Pen(Color.DarkGray, 1)
-            Me.CreateGraphics.DrawLine(PenLine, 0, 0, Me.ClientRectangle.Width, 0)
+            e.Graphics.DrawLine(PenLine, 0, 0, Me.ClientRectangle.Width, 0)
         End Using
     End Sub
 
