@@ -223,9 +223,9 @@ Public Class FrmImpASCII_sez
                     Case "4"      ' Descrizione
 
                         If ix = 0 Then
-                            ListDefi.Items(iy).SubItems(3).Text = ListDati.Items(iy).Text.Replace(",", ".")
+                            ListDefi.Items(iy).SubItems(3).Text = ListDati.Items(iy).Text
                         Else
-                            ListDefi.Items(iy).SubItems(3).Text = ListDati.Items(iy).SubItems(ix).Text.Replace(",", ".")
+                            ListDefi.Items(iy).SubItems(3).Text = ListDati.Items(iy).SubItems(ix).Text
                         End If
                 End Select
             Next ix
@@ -268,8 +268,10 @@ Public Class FrmImpASCII_sez
 
         ' carica dati
         Dim rigaStart As Integer = CInt(Val(txt_riga.Text))
+        If rigaStart < 1 Then rigaStart = 1
         ' The file is opened a second time, with the encoding found by GetFileEncoding.
         RdSt = New StreamReader(txt_file.Text, GetFileEncoding(txt_file.Text))
+        Try
         ch = 0
 
         Do While Not RdSt.EndOfStream
@@ -330,9 +332,11 @@ Public Class FrmImpASCII_sez
             End If
         Loop
 
+        Finally
         'chiude stream di lettura file
         RdSt.Close()
         RdSt.Dispose()
+        End Try
 
     End Sub
 
@@ -521,10 +525,10 @@ Public Class FrmImpASCII_sez
 
             ' The top 60 pixels form a band in theme colour 2 behind the icon and lbl_istruz. The
             ' label gets the same colour so it blends with the band.
-            CreateGraphics.FillRectangle(SolidBrush, 0, 0, ClientRectangle.Width, 60)
+            e.Graphics.FillRectangle(SolidBrush, 0, 0, ClientRectangle.Width, 60)
             lbl_istruz.BackColor = SolidBrush.Color
             lbl_istruz.ForeColor = GetColorTheme(4)
-            CreateGraphics.DrawImage(My.Resources.imp_ascii_48, 10, 4, 48, 48)
+            e.Graphics.DrawImage(My.Resources.imp_ascii_48, 10, 4, 48, 48)
 
         End Using
 
@@ -533,11 +537,11 @@ Public Class FrmImpASCII_sez
         Dim drb As New Rectangle(0, btnAnnulla.Top - 6, ClientRectangle.Width, ClientRectangle.Height - btnAnnulla.Top + 6)
 
         Using LinearGradientBrush As New System.Drawing.Drawing2D.LinearGradientBrush(drb, BackColor, GetColorTheme(2), 90.0F, False)
-            CreateGraphics.FillRectangle(LinearGradientBrush, drb)
+            e.Graphics.FillRectangle(LinearGradientBrush, drb)
         End Using
 
         Using PenLine As New Pen(Color.DarkGray, 1)
-            CreateGraphics.DrawLine(PenLine, 0, 0, ClientRectangle.Width, 0)
+            e.Graphics.DrawLine(PenLine, 0, 0, ClientRectangle.Width, 0)
         End Using
 
     End Sub
