@@ -58,11 +58,11 @@ Public Class FrmSelComune
 
         Using myBrush As New Drawing.Drawing2D.LinearGradientBrush _
          (GradientRec, Me.BackColor, GetColorTheme(2), 90.0F, False)
-            Me.CreateGraphics().FillRectangle(myBrush, GradientRec)
+            e.Graphics.FillRectangle(myBrush, GradientRec)
         End Using
 
         Using myPen As New Pen(Color.DarkGray, 1)
-            Me.CreateGraphics().DrawLine(myPen, 0, 0, Me.ClientRectangle.Width, 0)
+            e.Graphics.DrawLine(myPen, 0, 0, Me.ClientRectangle.Width, 0)
         End Using
 
     End Sub
