@@ -164,6 +164,7 @@ Public Class MenuTabControl
         unselectedBrush.Dispose()
         borderPen.Dispose()
         hoverPen.Dispose()
+        stringF.Dispose()
     End Sub
 
     Private Sub TabControl_MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs)
