@@ -83,6 +83,7 @@ Public Class frmInPunti
                 ListTabelle.Items.Add(dtbData.Rows(intI).Item(2).ToString)
             Next
         Catch ex As Exception
+            objconn.Close()
             MessageBox.Show(TradGlob.Traduci("Errore inaspettato nella ricerca degli archivi", striLingua, "TabMsg") + vbCrLf + ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Return False
         End Try
@@ -129,6 +130,7 @@ Public Class frmInPunti
         Dim strsql As String = ""
         Dim objcmd As New SQLiteCommand(strsql, objconn)
 
+        Dim objTrans As SQLiteTransaction = objconn.BeginTransaction()
         ' The text is read with the system ANSI code page, so the points file must be written with
         ' the same one. CalcolaPunti uses the same encoding, which keeps the line counts equal.
         Using Src1 As New StreamReader(FilePunti, System.Text.Encoding.Default)
@@ -143,12 +145,11 @@ Public Class frmInPunti
                 strRecord = Src1.ReadLine
                 estrai(Chr(1), strRecord)
                 Try
-                    ' Each row is written as soon as it executes, with no transaction around the
-                    ' loop. If a later line fails, the rows before it stay in the table and
-                    ' FilePunti is not deleted, so running again inserts those points a second
-                    ' time.
+                    ' All rows are written inside one transaction around the loop. If a later
+                    ' line fails, the transaction is rolled back and FilePunti is not deleted,
+                    ' so running again does not insert any point a second time.
                     strsql = "INSERT INTO [" + strCommand.Replace("]", "]]") + "] (nome, cx, cy, cz, lat, longi, qt, datum, descr, nota, prec) values (@nome1, @cx1, @cy1, @cz1, @lat1, @longi1, @qt1, @datum1, @descr1, @nota1, @prec1)"
-                    Using objcmdRiga As New SQLiteCommand(strsql, objconn)
+                    Using objcmdRiga As New SQLiteCommand(strsql, objconn, objTrans)
                         objcmdRiga.CommandType = CommandType.Text
 
                         ' The positions 0 to 10 in StrEstr must follow the column order of the
@@ -169,12 +170,16 @@ Public Class frmInPunti
                     End Using
                 Catch ex As Exception
                     MessageBox.Show(TradGlob.Traduci("Errore inaspettato nell'aggiunta del punto", striLingua, "TabMsg") + vbCrLf + ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                    objTrans.Rollback()
+                    objcmd.Dispose()
+                    objconn.Close()
                     LabelAtt.Visible = False
                     ProgBar.Visible = False
                     LabelAtt.Refresh()
                     Exit Sub
                 End Try
             Loop
+            objTrans.Commit()
             objconn.Close()
             objcmd.Dispose()
         End Using
@@ -275,6 +280,8 @@ Public Class frmInPunti
 
                 Catch ex As Exception
                     MessageBox.Show(TradGlob.Traduci("Errore inaspettato nell'aggiornamento del punto", striLingua, "TabMsg") + vbCrLf + ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                    objcmd.Dispose()
+                    objconn.Close()
                     LabelAtt.Visible = False
                     ProgBar.Visible = False
                     LabelAtt.Refresh()
@@ -313,7 +320,7 @@ Public Class frmInPunti
         ' Draws a 1 px dark gray line across the top edge of the client area.
         Using p As New Pen(Color.DarkGray, 1)
             ' Draw line to screen.
-            Me.CreateGraphics.DrawLine(p, 0, 0, Me.ClientRectangle.Width, 0)
+            e.Graphics.DrawLine(p, 0, 0, Me.ClientRectangle.Width, 0)
         End Using
     End Sub
     ''' <summary>
