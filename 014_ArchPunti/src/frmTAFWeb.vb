@@ -322,10 +322,10 @@ Public Class frmTAFWeb
         ' The gradient band runs from 6 px above btnClose to the bottom of the client area.
         Rct = New Rectangle(0, btnClose.Top - 6, Me.ClientRectangle.Width, Me.ClientRectangle.Height - btnClose.Top + 6)
         Using BGradient As New Drawing2D.LinearGradientBrush(Rct, Me.BackColor, GetColorTheme(2), 90S, False)
-            Me.CreateGraphics.FillRectangle(BGradient, Rct)
+            e.Graphics.FillRectangle(BGradient, Rct)
         End Using
         Using PnLn As New Pen(Drawing.Color.DarkGray, 1S)
-            Me.CreateGraphics.DrawLine(PnLn, 0, 0, Me.ClientRectangle.Width, 0)
+            e.Graphics.DrawLine(PnLn, 0, 0, Me.ClientRectangle.Width, 0)
         End Using
     End Sub
     Private Sub SelezioneComuneDaImportare()
@@ -386,10 +386,10 @@ Public Class frmTAFWeb
                     StrLeg = ReadA.ReadLine
                     ' In comuni.dat the code is in characters 56–65 and the name in characters
                     ' 7–51. Codes not found there keep "Non trovato".
-                    CdC = StrLeg.Substring(55, 10).Trim().ToUpper
+                    CdC = Trim(Mid(StrLeg, 56, 10)).ToUpper
                     For i = 1 To nd
                         If MatCod(i) = CdC Then
-                            MatDescr(i) = StrLeg.Substring(6, 45).Trim()
+                            MatDescr(i) = Trim(Mid(StrLeg, 7, 45))
                         End If
                     Next i
                 End While
