@@ -153,14 +153,13 @@ Partial Public Class frm_arch
 
         PreparaTabellaPunti()
 
-        objconn.Open()
-
-
         Dim selDB As String = "SELECT * FROM [" & Tabella & "]"
         Dim dbComm As New SQLiteCommand(selDB, objconn)
-        Dim myReader As SQLiteDataReader = dbComm.ExecuteReader
+        Dim myReader As SQLiteDataReader = Nothing
 
         Try
+            objconn.Open()
+            myReader = dbComm.ExecuteReader
             Dim i As Integer = 0
             While myReader.Read
 
@@ -193,12 +192,12 @@ Partial Public Class frm_arch
                             MessageBoxButtons.OK,
                             MessageBoxIcon.Warning)
 
-            myReader.Close()
+            If myReader IsNot Nothing Then myReader.Close()
             objconn.Close()
         End Try
 
 
-        myReader.Close()
+        If myReader IsNot Nothing Then myReader.Close()
         objconn.Close()
         dbComm.Dispose()
         GridPunti.ResumeLayout()
@@ -515,6 +514,7 @@ DataGridViewColumnSortMode.Automatic
                                 striLingua, "TabMsg"),
                                 MessageBoxButtons.OK,
                                 MessageBoxIcon.Warning)
+                objconn.Close()
                 Return False
             End Try
 
