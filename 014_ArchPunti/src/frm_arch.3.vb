@@ -25,12 +25,12 @@ Partial Public Class frm_arch
 
         ' If the table cannot be created, nothing is read and the list is not changed.
         If CreaNuovoArchivio(NomeArch) = False Then Exit Sub
-        objconn.Open()
         Dim strsql As String = ""
         Dim objCmd As New SQLite.SQLiteCommand(strsql, objconn)
         Dim tr As SQLite.SQLiteTransaction
         Dim Fp1 As System.IO.StreamReader = New System.IO.StreamReader(FileTAF, System.Text.Encoding.Default)
         Try
+            objconn.Open()
             tr = objconn.BeginTransaction
             Do Until Fp1.EndOfStream
                 Riga = Fp1.ReadLine()
@@ -155,6 +155,7 @@ Partial Public Class frm_arch
             objconn.Close()
             objCmd.Dispose()
         Finally
+            objconn.Close()
             If Not Fp1 Is Nothing Then CType(Fp1, IDisposable).Dispose()
         End Try
 
@@ -404,6 +405,7 @@ Partial Public Class frm_arch
             ' One quoted argument, so spaces and the "\" of the paths reach the program unchanged.
             psi.StartInfo.Arguments = """ 1" & "~" & FileTAF_RTAA & "~" & CodeCom & "~" & ThpTempDir & "\archrtaa.tmp"""
             psi.StartInfo.WindowStyle = ProcessWindowStyle.Normal
+            If System.IO.File.Exists(ThpTempDir & "\archrtaa.tmp") Then System.IO.File.Delete(ThpTempDir & "\archrtaa.tmp")
             psi.Start()
             psi.WaitForExit()
             psi.Dispose()
@@ -550,6 +552,21 @@ Partial Public Class frm_arch
                                     End If
                                     If strMap.StartsWith("12") Then
                                         strMap = "C" & Mid(strMap, 3) & strDigits
+                                    End If
+                                    If strMap.StartsWith("13") Then
+                                        strMap = "D" & Mid(strMap, 3) & strDigits
+                                    End If
+                                    If strMap.StartsWith("14") Then
+                                        strMap = "E" & Mid(strMap, 3) & strDigits
+                                    End If
+                                    If strMap.StartsWith("15") Then
+                                        strMap = "F" & Mid(strMap, 3) & strDigits
+                                    End If
+                                    If strMap.StartsWith("16") Then
+                                        strMap = "G" & Mid(strMap, 3) & strDigits
+                                    End If
+                                    If strMap.StartsWith("17") Then
+                                        strMap = "H" & Mid(strMap, 3) & strDigits
                                     End If
                                 End If
 
