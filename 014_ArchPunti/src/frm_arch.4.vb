@@ -92,7 +92,7 @@ Partial Public Class frm_arch
         ' The file name is fixed, so each export overwrites the previous one in the temp folder.
         Fkml = ThpTempDir & "\elencopf.kml"
 
-        Using scrittore As New StreamWriter(Fkml, False, System.Text.Encoding.Default)
+        Using scrittore As New StreamWriter(Fkml, False, New System.Text.UTF8Encoding(False))
             scrittore.WriteLine("<?xml version=""1.0"" encoding=""UTF-8""?>")
             scrittore.WriteLine("<kml xmlns=""http://www.opengis.net/kml/2.2"">")
             scrittore.WriteLine("<Document>")
@@ -169,7 +169,7 @@ Partial Public Class frm_arch
                     ' the KML.
                     If Lat <> 0.0# And Longi <> 0.0# Then
                         Writer.WriteLine("  <Placemark>")
-                        Writer.WriteLine("    <name>" & GridPunti("nome", CurRow - 1).Value.ToString() & "</name>")
+                        Writer.WriteLine("    <name>" & System.Security.SecurityElement.Escape(GridPunti("nome", CurRow - 1).Value.ToString()) & "</name>")
                         ' A row is drawn with the icona_pf style when its nome, lat, longi or qt
                         ' cell is selected. All other rows use icona_punto.
                         If GridPunti("nome", CurRow - 1).Selected Or GridPunti("lat", CurRow - 1).Selected Or GridPunti("longi", CurRow - 1).Selected Or GridPunti("qt", CurRow - 1).Selected Then
@@ -334,7 +334,7 @@ Partial Public Class frm_arch
         ' The gradient band runs from 6 px above the button row to the bottom of the tab.
         GraphArea = New Rectangle(0, BtnClose.Top - 6, TabArch.ClientRectangle.Width, TabArch.ClientRectangle.Height - BtnClose.Top + 6)
         Using myBrush As New LinearGradientBrush(GraphArea, Me.BackColor, GetColorTheme(2), 90.0, False)
-            TabArch.CreateGraphics().FillRectangle(myBrush, GraphArea)
+            e.Graphics.FillRectangle(myBrush, GraphArea)
         End Using
 
     End Sub
@@ -487,7 +487,7 @@ Partial Public Class frm_arch
             Val1 = MyAng.Remove(Pos)
             ' True when the dot is the last character, for example "45.", which is shown as whole
             ' degrees.
-            If (Pos + 1) > MyAng.Length Then
+            If (Pos + 1) >= MyAng.Length Then
                 MyAng = MyAng.Replace(".", "")
                 InputToDisp = MyAng & "°" & "00" & "'" & "00.0000"""
             Else
