@@ -578,11 +578,12 @@ Partial Public Class frm_arch
 
             ' Timer per rimuovere il marker dopo 30 secondi
             Dim tmrRimozione As New Timer()
+            Dim markerDaRimuovere As GMarkerGoogle = MarkerLocalitaCorrente
             tmrRimozione.Interval = 30000 ' 30 secondi
             AddHandler tmrRimozione.Tick, Sub()
                                               Try
                                                   If OverlayLocalita IsNot Nothing Then
-                                                      OverlayLocalita.Markers.Clear()
+                                                      OverlayLocalita.Markers.Remove(markerDaRimuovere)
                                                   End If
                                                   ' The timer stops and disposes itself after its
                                                   ' first tick, so it fires only once.
