@@ -83,7 +83,7 @@ Partial Class FrmCfgDir
         'TxtCubeDirProj
         '
         Me.TxtCubeDirProj.Location = New System.Drawing.Point(210, 32)
-        Me.TxtCubeDirProj.MaxLength = 20
+        Me.TxtCubeDirProj.MaxLength = 0
         Me.TxtCubeDirProj.Name = "TxtCubeDirProj"
         Me.TxtCubeDirProj.Size = New System.Drawing.Size(300, 20)
         Me.TxtCubeDirProj.TabIndex = 78
@@ -111,7 +111,7 @@ Partial Class FrmCfgDir
         'TxtObsatoTpsDirProj
         '
         Me.TxtObsatoTpsDirProj.Location = New System.Drawing.Point(210, 84)
-        Me.TxtObsatoTpsDirProj.MaxLength = 20
+        Me.TxtObsatoTpsDirProj.MaxLength = 0
         Me.TxtObsatoTpsDirProj.Name = "TxtObsatoTpsDirProj"
         Me.TxtObsatoTpsDirProj.Size = New System.Drawing.Size(300, 20)
         Me.TxtObsatoTpsDirProj.TabIndex = 92
@@ -130,7 +130,7 @@ Partial Class FrmCfgDir
         'TxtCubeInput
         '
         Me.TxtCubeInput.Location = New System.Drawing.Point(210, 58)
-        Me.TxtCubeInput.MaxLength = 20
+        Me.TxtCubeInput.MaxLength = 0
         Me.TxtCubeInput.Name = "TxtCubeInput"
         Me.TxtCubeInput.Size = New System.Drawing.Size(300, 20)
         Me.TxtCubeInput.TabIndex = 95
