@@ -36,11 +36,11 @@ Public Class FrmCfgDir
         ' The gradient runs vertically from the themed window colour set in Load to the toolbar
         ' colour.
         Using shade As LinearGradientBrush = New LinearGradientBrush(rect, BackColor, GetColorTheme(EnumClrTema.Sfondotb), 90.0F, False)
-            Me.CreateGraphics.FillRectangle(shade, rect)
+            e.Graphics.FillRectangle(shade, rect)
         End Using
         'disegna linea sopra
         Using pen As New Pen(Color.DarkGray, 1.0F)
-            Me.CreateGraphics.DrawLine(pen, 0, 0, Me.ClientRectangle.Width, 0)
+            e.Graphics.DrawLine(pen, 0, 0, Me.ClientRectangle.Width, 0)
         End Using
     End Sub
 
