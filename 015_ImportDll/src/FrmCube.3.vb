@@ -85,11 +85,13 @@ Partial Public Class FrmCube
                     Return False
                 End If
 
-                ' The old temp copy is removed before connecting. A download that fails then
+                ' The old temp copy and its companion files are removed before connecting. A download that fails then
                 ' cannot leave the previous project behind under the same name.
-                If System.IO.File.Exists(ThpTempDir & "\cube_project.pd") Then
-                    System.IO.File.Delete(ThpTempDir & "\cube_project.pd")
-                End If
+                For Each suf As String In {"", "-journal", "-shm", "-wal"}
+                    If System.IO.File.Exists(ThpTempDir & "\cube_project.pd" & suf) Then
+                        System.IO.File.Delete(ThpTempDir & "\cube_project.pd" & suf)
+                    End If
+                Next
                 Con.Connect()
 
                 Using m1 As MemoryStream = New MemoryStream
@@ -145,7 +147,7 @@ Partial Public Class FrmCube
                             JobImgFolder = ""
                             If lav.Count > 0 Then
                                 Dim nomeFile As String
-                                Dim f As New FolderBrowserDialog
+                                Using f As New FolderBrowserDialog
                                 f.Description = TradGlob.Traduci("Seleziona la cartella dove archiviare le immagini", striLingua, "TabMsg")
                                 If f.ShowDialog = Windows.Forms.DialogResult.OK Then
                                     JobImgFolder = f.SelectedPath
@@ -191,7 +193,7 @@ Partial Public Class FrmCube
                                 End If
                                 ' Reached only when photos were found, because the dialog is
                                 ' created only in that branch.
-                                f.Dispose()
+                                End Using
                             End If
                         End If
 
