@@ -47,6 +47,7 @@ Partial Public Class FrmCube
         Dim ConGeoidApprox As Boolean = False
         Dim ConAltimTraped As Boolean = False
         Dim conGPS_XY As Boolean = False
+        Dim XYZConTrasf As Boolean = False
 
         ' Every array is filled from index 1, and slot 0 is left unused.
         IdStazRel = 0 : idLibGPS = 0 : idLibAllin = 0 : idLibLatLong = 0 : idLibXYZ = 0 : idLibLivell = 0 : TotLibStaz = 0
@@ -175,7 +176,7 @@ Partial Public Class FrmCube
                                 If IsNothing(PtsCube1(idPM).Code) Then PtsCube1(idPM).Code = ""
 
                                 ' If the description is empty it takes the code. If both are empty
-                                ' it becomes "nn".
+                                ' it becomes "nn". An empty code takes the upper-case description.
                                 If PtsCube1(idPM).Descr.Trim = "" And PtsCube1(idPM).Code <> "" Then
                                     PtsCube1(idPM).Descr = PtsCube1(idPM).Code
                                 End If
@@ -183,7 +184,7 @@ Partial Public Class FrmCube
                                     PtsCube1(idPM).Descr = "nn"
                                 End If
                                 If PtsCube1(idPM).Code.Trim = "" Then
-                                    PtsCube1(idPM).Descr.ToUpper()
+                                    PtsCube1(idPM).Code = PtsCube1(idPM).Descr.ToUpper()
                                 End If
                             End If
                         End While
@@ -1008,7 +1009,7 @@ Partial Public Class FrmCube
                         For i As Integer = 1 To Libretto.LibXYZ.GetUpperBound(0)
                             ' For these two angle values only the height offset is applied. The
                             ' planar formulas divide by Cos(rotation), which is zero at PI/2.
-                            If Libretto.Rotazione = PI / 2 Or Libretto.Rotazione = PI / 1.5 Then
+                            If Libretto.Rotazione = PI / 2 Or Libretto.Rotazione = PI * 1.5 Then
                                 Libretto.LibXYZ(i).PosPtoRil.z = Libretto.LibXYZ(i).PosPtoRil.z - Libretto.Traslazione.z
                             Else
                                 AppFloat = (Libretto.LibXYZ(i).PosPtoRil.y - Libretto.Traslazione.y + Libretto.LibXYZ(i).PosPtoRil.x * Tan(Libretto.Rotazione) - Libretto.Traslazione.x * Tan(Libretto.Rotazione)) / ((Tan(Libretto.Rotazione) * Sin(Libretto.Rotazione) + Cos(Libretto.Rotazione)) * Libretto.FattScala)
@@ -1018,6 +1019,7 @@ Partial Public Class FrmCube
                                 Libretto.LibXYZ(i).PosPtoRil.z = Libretto.LibXYZ(i).PosPtoRil.z - Libretto.Traslazione.z
                             End If
                         Next
+                        XYZConTrasf = True
                     Else
                         Libretto.FattScala = 0
                     End If
@@ -1109,6 +1111,7 @@ Partial Public Class FrmCube
                     End If
                 Next idPmp
             Next l
+            idLibGPS = CShort(Libretto.LibGPS.GetUpperBound(0))
             idLibLatLong = 0
 
             'scrive dati punto baseGPS o posizione di partenza
@@ -1163,6 +1166,7 @@ Partial Public Class FrmCube
                         Libretto.LibXYZ(idLibXYZ).PosPtoRil = PtsCube1(ip).PosLoc
                         Libretto.LibXYZ(idLibXYZ).DescrPtoRil = PtsCube1(ip).Descr
                         Libretto.LibXYZ(idLibXYZ).CodePtoRil = PtsCube1(ip).Code
+                        If XYZConTrasf Then TrasformaPosXYZ(Libretto.LibXYZ(idLibXYZ).PosPtoRil)
 
                     End If
                 Next
@@ -1197,5 +1201,20 @@ Partial Public Class FrmCube
         End If
 
     End Function
+
+    ''' <summary>
+    ''' Applies to one XYZ position the same conversion used for the CAD auxiliary vertices.
+    ''' </summary>
+    Private Sub TrasformaPosXYZ(ByRef Pos As Co3D)
+        If Libretto.Rotazione = PI / 2 Or Libretto.Rotazione = PI * 1.5 Then
+            Pos.z = Pos.z - Libretto.Traslazione.z
+        Else
+            Dim AppFloat As Double = (Pos.y - Libretto.Traslazione.y + Pos.x * Tan(Libretto.Rotazione) - Libretto.Traslazione.x * Tan(Libretto.Rotazione)) / ((Tan(Libretto.Rotazione) * Sin(Libretto.Rotazione) + Cos(Libretto.Rotazione)) * Libretto.FattScala)
+            Dim AppFloatX As Double = Pos.x / (Cos(Libretto.Rotazione) * Libretto.FattScala) - Libretto.Traslazione.x / (Cos(Libretto.Rotazione) * Libretto.FattScala) - AppFloat * Tan(Libretto.Rotazione)
+            Pos.x = AppFloatX
+            Pos.y = AppFloat
+            Pos.z = Pos.z - Libretto.Traslazione.z
+        End If
+    End Sub
 
 End Class
