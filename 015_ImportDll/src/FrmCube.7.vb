@@ -10,7 +10,7 @@ Partial Public Class FrmCube
 #Region "Conversione"
 
     Private Sub MemorizzaFileCAD(ByVal FileCAD As String)
-        Dim i As Short
+        Dim i As Integer
         Dim j As Short
         Dim k As Short
         Dim MaxCad As Int32
@@ -189,7 +189,7 @@ Partial Public Class FrmCube
 
         ' The valid count is written before the entities, so it is computed in a separate
         ' pass. Type 0 marks an entity as discarded.
-        Dim NumeroCadValidi As Short = 0
+        Dim NumeroCadValidi As Integer = 0
         For i = 1 To EntCAD.GetUpperBound(0)
             If EntCAD(i).Tipo <> 0 Then NumeroCadValidi = NumeroCadValidi + 1
         Next
