@@ -379,10 +379,11 @@ Partial Public Class FrmCube
                     Dim DirInCart As String = "\" & ListaMemorie.SelectedItems.Item(0).Text & ConfigManager.GetSetting("CubeInput", "\ObsatoCube\Input") & "\" & TxtNomeFileRic.Text.Trim & "_cartesiane.txt"
                     'Azzeramento file se gia esistente 
                     If device.FileExists(DirInCart) Then device.DeleteFile(DirInCart)
-                    Dim fs = New FileStream(DirOutCart, FileMode.Open)
-                    device.UploadFile(fs, DirInCart)
-                    fs.Close()
-                    fs.Dispose()
+                    Using fs = New FileStream(DirOutCart, FileMode.Open)
+                        device.UploadFile(fs, DirInCart)
+                        fs.Close()
+                        fs.Dispose()
+                    End Using
 
                 End If
                 'Ricarico file geocentriche
@@ -392,10 +393,11 @@ Partial Public Class FrmCube
                         Dim DirInGeo As String = "\" & ListaMemorie.SelectedItems.Item(0).Text & ConfigManager.GetSetting("CubeInput", "\ObsatoCube\Input") & "\" & TxtNomeFileRic.Text.Trim & "_geocentriche.txt"
                         'Azzeramento file se gia esistente 
                         If device.FileExists(DirInGeo) Then device.DeleteFile(DirInGeo)
-                        Dim fs = New FileStream(DirOutGeo, FileMode.Open)
-                        device.UploadFile(fs, DirInGeo)
-                        fs.Close()
-                        fs.Dispose()
+                        Using fs = New FileStream(DirOutGeo, FileMode.Open)
+                            device.UploadFile(fs, DirInGeo)
+                            fs.Close()
+                            fs.Dispose()
+                        End Using
 
                     End If
                     'Ricarico KML con punti inquadramento allineamenti
@@ -403,10 +405,11 @@ Partial Public Class FrmCube
                         Dim DirInGeo As String = "\" & ListaMemorie.SelectedItems.Item(0).Text & ConfigManager.GetSetting("CubeInput", "\ObsatoCube\Input") & "\" & TxtNomeFileRic.Text.Trim & ".kml"
                         'Azzeramento file se gia esistente 
                         If device.FileExists(DirInGeo) Then device.DeleteFile(DirInGeo)
-                        Dim fs = New FileStream(FileKML, FileMode.Open)
-                        device.UploadFile(fs, DirInGeo)
-                        fs.Close()
-                        fs.Dispose()
+                        Using fs = New FileStream(FileKML, FileMode.Open)
+                            device.UploadFile(fs, DirInGeo)
+                            fs.Close()
+                            fs.Dispose()
+                        End Using
                     End If
                 End If
 
