@@ -54,7 +54,7 @@ Public Class FrmExpMiss
         Using oBrush As New SolidBrush(GetColorTheme(2))
             ' Paints the 60 px header band behind the icon and lbl_istruz. The label takes the
             ' same color so it blends in.
-            Me.CreateGraphics().FillRectangle(oBrush, 0, 0, Me.ClientRectangle.Width, 60)
+            e.Graphics.FillRectangle(oBrush, 0, 0, Me.ClientRectangle.Width, 60)
             'coloro anche la label
             Me.lbl_istruz.BackColor = oBrush.Color
             Me.lbl_istruz.ForeColor = GetColorTheme(4)
@@ -62,13 +62,13 @@ Public Class FrmExpMiss
         ' The gradient starts 6 px above BtnClose and fills to the bottom of the client area.
         Dim rect As New Rectangle(0, Me.BtnClose.Top - 6, Me.ClientRectangle.Width, Me.ClientRectangle.Height - Me.BtnClose.Top + 6)
         Using oBrush As New LinearGradientBrush(rect, Me.BackColor, GetColorTheme(2), 90)
-            Me.CreateGraphics().FillRectangle(oBrush, rect)
+            e.Graphics.FillRectangle(oBrush, rect)
         End Using
         ' The 48 px icon sits inside the 60 px header, left of lbl_istruz (which starts at x=65).
-        Me.CreateGraphics().DrawImage(My.Resources.drone_48, 10, 4, 48, 48)
+        e.Graphics.DrawImage(My.Resources.drone_48, 10, 4, 48, 48)
         'disegno linea superiore
         Using oPen As New Pen(Color.DarkGray, 1)
-            CreateGraphics.DrawLine(oPen, 0, 0, Me.ClientRectangle.Width, 0)
+            e.Graphics.DrawLine(oPen, 0, 0, Me.ClientRectangle.Width, 0)
         End Using
     End Sub
 
@@ -147,6 +147,7 @@ Public Class FrmExpMiss
                 ' Image index 0 is the "tablet" icon in ImageList1. Items hold only the
                 ' FriendlyName, which later lookups match against.
                 ListaTablet.Items.Add(device.FriendlyName, 0)
+                device.Dispose()
             Next
         Catch ex As Exception
             MessageBox.Show(Language.Lingue.ModGlobalTranslate.TradGlob.Traduci("Errore nel caricamento dei dispositivi. Verificare che il tablet sia collegato e di aver attivato il tasferimento dei file via USB. (", Me.striLingua, "TabMsg") & ex.Message & ")", Language.Lingue.ModGlobalTranslate.TradGlob.Traduci("Attenzione", Me.striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -288,9 +289,9 @@ Public Class FrmExpMiss
                     ' The device path is "\" + volume label + configured mission folder + "\" +
                     ' file name, so the volume label must match what the device reports in
                     ' GetDrives.
-                    TargetFile = "\" & ListaMemorie.SelectedItems(0).Text & ConfigLib.ConfigManager.GetSetting("LitchiDirMiss", "\Android\data\com.aryuthere.visionplus\files\missions") & "\" & pathMemoria
+                    TargetFile = "\" & ListaMemorie.SelectedItems(0).Text & ConfigLib.ConfigManager.GetSetting("LitchiDirMiss", "\Android\data\com.aryuthere.visionplus\files\missions") & pathMemoria
                 ElseIf TipoApp = 2 Then
-                    TargetFile = "\" & ListaMemorie.SelectedItems(0).Text & ConfigLib.ConfigManager.GetSetting("AutelDirMiss", "\Android\data\com.autelrobotics.explorer\files") & "\" & pathMemoria
+                    TargetFile = "\" & ListaMemorie.SelectedItems(0).Text & ConfigLib.ConfigManager.GetSetting("AutelDirMiss", "\Android\data\com.autelrobotics.explorer\files") & pathMemoria
                 Else
                     'In caso di attvita non gestita
                     TargetFile = "\" & ListaMemorie.SelectedItems(0).Text & "no_dir_set"
@@ -307,10 +308,9 @@ Public Class FrmExpMiss
                     Return result
                 End If
                 'carico file
-                Dim fs As New IO.FileStream(sourceFile, IO.FileMode.Open)
-                device.UploadFile(fs, TargetFile)
-                fs.Close()
-                fs.Dispose()
+                Using fs As New IO.FileStream(sourceFile, IO.FileMode.Open)
+                    device.UploadFile(fs, TargetFile)
+                End Using
                 device.Disconnect()
             End Using
             Cursor.Current = Cursors.Default
