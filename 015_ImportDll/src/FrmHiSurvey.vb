@@ -296,18 +296,18 @@ Public Class FrmHiSurvey
     Private Sub FrmLandStar_Paint(sender As Object, e As PaintEventArgs) Handles MyBase.Paint
         Using DisegnoFondoTestata As New SolidBrush(GetColorTheme(2))
             ' The header band is 60 pixels tall; the panels start at 66, just below it.
-            Me.CreateGraphics.FillRectangle(DisegnoFondoTestata, 0, 0, Me.ClientRectangle.Width, 60)
+            e.Graphics.FillRectangle(DisegnoFondoTestata, 0, 0, Me.ClientRectangle.Width, 60)
 
             'Colore etichette istruzioni
             lbl_istruz.BackColor = DisegnoFondoTestata.Color
             lbl_istruz.ForeColor = GetColorTheme(4)
         End Using
         'Disegno icona
-        Me.CreateGraphics.DrawImage(My.Resources.landstar_48, 10, 4, 48, 48)
+        e.Graphics.DrawImage(My.Resources.landstar_48, 10, 4, 48, 48)
 
         'Disegno il bordo
         Using PennaBordo As New Pen(Color.DarkGray, 1)
-            Me.CreateGraphics.DrawLine(PennaBordo, 0, 0, Me.ClientRectangle.Width, 0)
+            e.Graphics.DrawLine(PennaBordo, 0, 0, Me.ClientRectangle.Width, 0)
         End Using
     End Sub
     Private Sub FrmImpTpad_Shown(sender As Object, e As EventArgs) Handles MyBase.Shown
@@ -368,7 +368,8 @@ Public Class FrmHiSurvey
         DialogFile.FilterIndex = 0
 
         If DialogFile.ShowDialog = DialogResult.OK Then
-            Dim NomeLib As String = DialogFile.FileName.Substring(DialogFile.FileName.LastIndexOf("\") + 1).Replace(".db", "").Replace(".DB", "")
+            Dim NomeLib As String = Path.GetFileNameWithoutExtension(DialogFile.FileName)
+            JobImgFolder = ""
             If Importa_HiSurveyDatabase(DialogFile.FileName, NomeLib) = False Then Exit Sub
 
             VerificaDescrizCode()
@@ -534,6 +535,7 @@ Public Class FrmHiSurvey
                 End If
                 Dim FileLoc = New FileStream(ThpTempDir & "\landstar_project.db", FileMode.Create, FileAccess.Write)
                 Ricezione.WriteTo(FileLoc)
+                FileLoc.Close()
                 NomeFilePD = ThpTempDir & "\landstar_project.db"
                 ' Removes ".db" and ".DB" from the device file name, so Rilievo1.db gives
                 ' Rilievo1. The result becomes the title of the output.
@@ -624,8 +626,8 @@ Public Class FrmHiSurvey
                 End If
 
 
-                ' The local database stream is flushed and closed only here, after the pictures
-                ' are copied. The copy is complete only once this method returns True.
+                ' The device connection and the download buffer are released here, after the
+                ' pictures are copied. The copy is complete only once this method returns True.
                 Devie.Disconnect()
                 Ricezione.Close()
                 Ricezione.Dispose()
@@ -886,7 +888,7 @@ Public Class FrmHiSurvey
         Catch ex As Exception
             MessageBox.Show(TradGlob.Traduci("Errore imprevisto", striLingua, "TabMsg") & vbCrLf & ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             ' On a read error, the points gathered so far are kept and the import goes on.
-            ReadData.Close()
+            If ReadData IsNot Nothing Then ReadData.Close()
         End Try
         ' Picture names are read only when images were requested and a target folder was chosen.
         ' ImportaFile clears JobImgFolder before asking for that folder.
@@ -918,11 +920,11 @@ Public Class FrmHiSurvey
                 If ex.Message.ToLower.IndexOf("no such table") < 0 Then
                     MessageBox.Show(TradGlob.Traduci("Errore imprevisto", striLingua, "TabMsg") & vbCrLf & ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 End If
-                ReadData.Close()
+                If ReadData IsNot Nothing Then ReadData.Close()
             End Try
-            ReadData.Close()
+            If ReadData IsNot Nothing Then ReadData.Close()
         End If
-        ReadData.Close()
+        If ReadData IsNot Nothing Then ReadData.Close()
         ConHSur.Close()
         ComHSur.Dispose()
         ConHSur.Dispose()
@@ -1032,8 +1034,8 @@ Public Class FrmHiSurvey
         End If
         'Memorizzo il titolo che utilizzero per nominare il file
         Libretto.Titolo = TmpStrCamp
-        'Se punt1=0 non c'e nessun rilievo importato
-        If Punt1 = 0 And Punt2 = 0 And Punt3 = 0 And Punt4 = 0 And Punt5 = 0 Then
+        'Se non ho stazioni ne punti non c'e nessun rilievo importato
+        If Punt2 = 0 And Punt3 = 0 And Punt4 = 0 And Punt5 = 0 Then
             MessageBox.Show(TradGlob.Traduci("File non valido, importazione fallita.", striLingua, "TabMsg"), TradGlob.Traduci("Importazione file strumentale", striLingua, "TabMsg"),
                                 MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Return False
@@ -2114,7 +2116,7 @@ Public Class FrmHiSurvey
                 If IsNothing(Libretto.LibGPS(Punt1).DescrStaz) Then Libretto.LibGPS(Punt1).DescrStaz = "Stazione"
                 Libretto.LibGPS(Punt1).DescrStaz = Libretto.LibGPS(Punt1).DescrStaz.Replace(vbCrLf, "_").Replace(vbCr, "_").Replace(vbLf, "_").Replace("|", "_")
                 For Punt2 = 1 To Libretto.LibGPS(Punt1).NomePtoRil.GetUpperBound(0)
-                    If Not Libretto.LibGPS(Punt1).NomePtoRil(Punt2) = "_" Then
+                    If Not Libretto.LibGPS(Punt1).NomePtoRil(Punt2) = "" Then
                         If IsNothing(Libretto.LibGPS(Punt1).DescrPtoRil(Punt2)) Then Libretto.LibGPS(Punt1).DescrPtoRil(Punt2) = "_"
                         Libretto.LibGPS(Punt1).DescrPtoRil(Punt2) = Libretto.LibGPS(Punt1).DescrPtoRil(Punt2).Replace(vbCrLf, "_").Replace(vbCr, "_").Replace(vbLf, "_").Replace("|", "_")
                         If IsNothing(Libretto.LibGPS(Punt1).CodePtoRil(Punt2)) Then Libretto.LibGPS(Punt1).CodePtoRil(Punt2) = "_"
