@@ -90,7 +90,7 @@ Public Class FrmImpTPad
 
                 ' The top band is 60 px high, just above the panels at y = 66. The instruction
                 ' label takes the band colour so it does not show as a separate block.
-                Me.CreateGraphics.FillRectangle(Pb, 0, 0, Me.ClientRectangle.Width, 60)
+                e.Graphics.FillRectangle(Pb, 0, 0, Me.ClientRectangle.Width, 60)
                 lbl_istruz.BackColor = Pb.Color
                 lbl_istruz.ForeColor = GetColorTheme(4)
 
@@ -105,17 +105,17 @@ Public Class FrmImpTPad
 
         'Disegno rettangolo Inferiore
         Using LinearBrush As New System.Drawing.Drawing2D.LinearGradientBrush(pntRect, Me.BackColor, GetColorTheme(2), 90, False)
-            Me.CreateGraphics.FillRectangle(LinearBrush, pntRect)
+            e.Graphics.FillRectangle(LinearBrush, pntRect)
 
         End Using
 
-        Me.CreateGraphics.DrawImage(My.Resources.tpad_48, 10, 4, 48, 48)
+        e.Graphics.DrawImage(My.Resources.tpad_48, 10, 4, 48, 48)
 
         'Linea Separo
 
         Using Pn As New Pen(Color.DarkGray, 1)
 
-            Me.CreateGraphics.DrawLine(Pn, 0, 0, Me.ClientRectangle.Width, 0)
+            e.Graphics.DrawLine(Pn, 0, 0, Me.ClientRectangle.Width, 0)
 
         End Using
 
@@ -474,6 +474,12 @@ Public Class FrmImpTPad
 
                     End If
 
+                Else
+
+                    DevTab.Disconnect()
+                    Cursor.Current = Cursors.Default
+                    BtnIndietro3.Enabled = True
+                    BtnClose.Enabled = True
 
                 End If
 
@@ -801,9 +807,12 @@ Public Class FrmImpTPad
                 ' False.
                 FileToRC = New FileStream(NomeJob, FileMode.Open)
 
-                DevTab.UploadFile(FileToRC, CartellaRicaricaTpad)
-                FileToRC.Close()
-                FileToRC.Dispose()
+                Try
+                    DevTab.UploadFile(FileToRC, CartellaRicaricaTpad)
+                Finally
+                    FileToRC.Close()
+                    FileToRC.Dispose()
+                End Try
 
 
                 ' Uploads start at index 1, so FileRaster(0) is never sent and a single-element
