@@ -158,15 +158,15 @@ Partial Public Class FrmLandStar
         Using ssBrush As New SolidBrush(GetColorTheme(2))
             ' The top 60 px band holds the 48 px icon at y=4. The label takes the band color so it
             ' blends in.
-            Me.CreateGraphics.FillRectangle(ssBrush, 0, 0, Me.ClientRectangle.Width, 60)
+            e.Graphics.FillRectangle(ssBrush, 0, 0, Me.ClientRectangle.Width, 60)
             lbl_istruz.BackColor = ssBrush.Color
             lbl_istruz.ForeColor = GetColorTheme(4)
         End Using
 
-        Me.CreateGraphics.DrawImage(My.Resources.landstar_48, 10, 4, 48, 48)
+        e.Graphics.DrawImage(My.Resources.landstar_48, 10, 4, 48, 48)
 
         Using ssPen As New Pen(Color.DarkGray, 1)
-            Me.CreateGraphics.DrawLine(ssPen, 0, 0, Me.ClientRectangle.Width, 0)
+            e.Graphics.DrawLine(ssPen, 0, 0, Me.ClientRectangle.Width, 0)
         End Using
     End Sub
 
