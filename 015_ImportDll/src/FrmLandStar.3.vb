@@ -177,10 +177,10 @@ Partial Public Class FrmLandStar
                 ' deleted first.
                 If File.Exists(ThpTempDir & "\landstar_project.db") Then File.Delete(ThpTempDir & "\landstar_project.db")
 
-                ' strm stays open until after the images are handled and is closed near the end of
-                ' the Using block.
+                ' strm is closed as soon as the .db has been written.
                 Dim strm As FileStream = New FileStream(ThpTempDir & "\landstar_project.db", FileMode.Create, FileAccess.Write)
                 ms.WriteTo(strm)
+                strm.Close()
                 NomeFilePD = ThpTempDir & "\landstar_project.db"
                 ' Example: "Site1.db" gives "Site1". Only the exact ".db" and ".DB" spellings are
                 ' removed.
@@ -432,9 +432,12 @@ Partial Public Class FrmLandStar
                         device.DeleteFile(NewFile)
                     End If
                     FileS = New FileStream(FileTempCart, FileMode.Open)
-                    device.UploadFile(FileS, NewFile)
-                    FileS.Close()
-                    FileS.Dispose()
+                    Try
+                        device.UploadFile(FileS, NewFile)
+                    Finally
+                        FileS.Close()
+                        FileS.Dispose()
+                    End Try
                 End If
 
                 'KML
@@ -444,9 +447,12 @@ Partial Public Class FrmLandStar
                         device.DeleteFile(NewFile)
                     End If
                     FileS = New FileStream(FileKML, FileMode.Open)
-                    device.UploadFile(FileS, NewFile)
-                    FileS.Close()
-                    FileS.Dispose()
+                    Try
+                        device.UploadFile(FileS, NewFile)
+                    Finally
+                        FileS.Close()
+                        FileS.Dispose()
+                    End Try
                 End If
 
                 device.Disconnect()
