@@ -383,7 +383,9 @@ Partial Public Class FrmLandStar
                 ' After an error here the import still continues, with whatever points and
                 ' properties were read before it.
                 MessageBox.Show(TradGlob.Traduci("Errore imprevisto", striLingua, "TabMsg") & vbCrLf & ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Warning)
-                dataReader.Close()
+                If IsNothing(dataReader) = False Then
+                    dataReader.Close()
+                End If
             End Try
 
             ' The total-station tables are read only when they exist in the job, so GNSS-only jobs
@@ -646,7 +648,9 @@ Partial Public Class FrmLandStar
                 End If
             End Try
 
-            dataReader.Close()
+            If IsNothing(dataReader) = False Then
+                dataReader.Close()
+            End If
             connSQL.Close()
 
             command.Dispose()
@@ -782,7 +786,7 @@ Partial Public Class FrmLandStar
 
             Libretto.Titolo = Titolo
 
-            If x = 0 And z = 0 And ao = 0 And ap = 0 And aq = 0 Then
+            If x = 0 And Libretto.LibGPS.GetUpperBound(0) = 0 And ao = 0 And ap = 0 And aq = 0 Then
                 MessageBox.Show(TradGlob.Traduci("File non valido, importazione fallita.", striLingua, "TabMsg"), TradGlob.Traduci("Importazione file strumentale", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 Importa_LandStardatabase = False
                 Exit Function
