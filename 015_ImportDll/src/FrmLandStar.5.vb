@@ -14,10 +14,11 @@ Partial Public Class FrmLandStar
         If Not IO.File.Exists(FileDb) = True Then Return False
         StringaConn = "Data Source=" & FileDb & ";Version=3;"
         Try
-            Dim myConn As New System.Data.SQLite.SQLiteConnection(StringaConn)
-            myConn.Open()
-            myConn.Close()
-            myConn.Dispose()
+            Using myConn As New System.Data.SQLite.SQLiteConnection(StringaConn)
+                myConn.Open()
+                myConn.Close()
+                myConn.Dispose()
+            End Using
         Catch ex As Exception
             Call MessageBox.Show(Language.Lingue.ModGlobalTranslate.TradGlob.Traduci("Errore accesso al database ", striLingua, "TabMsg") & ex.Message, Language.Lingue.ModGlobalTranslate.TradGlob.Traduci("Apertura file", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Return False
