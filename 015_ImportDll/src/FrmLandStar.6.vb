@@ -110,6 +110,7 @@ Partial Public Class FrmLandStar
                 FrmSelBase.Dispose()
                 Exit Sub
             End If
+            FrmSelBase.Dispose()
         End If
         'se non sono presenti punti lat long importo le coordinate della prima stazione GPS
         For J = 1 To Libretto.LibGPS.GetUpperBound(0)
