@@ -323,7 +323,7 @@ Partial Public Class FrmLandStar
                     End If
                     .LibGPS(Nst).DescrStaz = .LibGPS(Nst).DescrStaz.Replace(vbCrLf, "_").Replace(vbCr, "_").Replace(vbLf, "_").Replace("|", "_")
                     For i = 1 To .LibGPS(Nst).NomePtoRil.GetUpperBound(0)
-                        If .LibGPS(Nst).NomePtoRil(i) <> "_" Then
+                        If .LibGPS(Nst).NomePtoRil(i) <> "" Then
                             If IsNothing(.LibGPS(Nst).DescrPtoRil(i)) Then
                                 .LibGPS(Nst).DescrPtoRil(i) = "_"
                             End If
@@ -472,12 +472,12 @@ Partial Public Class FrmLandStar
         ' Test if a table exists 
 
         Dim sql As String = "SELECT name FROM sqlite_master WHERE type='table' AND name=@table_name;"
-        Dim command As New SQLiteCommand(sql, openConnection)
+        Using command As New SQLiteCommand(sql, openConnection)
         command.Parameters.AddWithValue("@table_name", tableName)
 
         If openConnection.State = ConnectionState.Open Then
 
-            Dim reader As SQLiteDataReader = command.ExecuteReader()
+            Using reader As SQLiteDataReader = command.ExecuteReader()
 
             If reader.HasRows Then
                 Return True
@@ -485,10 +485,13 @@ Partial Public Class FrmLandStar
                 Return False
             End If
 
+            End Using
+
         Else
 
             Throw New ArgumentException("Data.ConnectionState must be open")
         End If
+        End Using
     End Function
     ''' <summary>
     ''' Returns the index of the station matching NomeStaz (ignoring case), id and HStaz, and puts
