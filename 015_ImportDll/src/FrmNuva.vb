@@ -291,15 +291,15 @@ Public Class FrmNuva
         ' Paints a 60-pixel header strip in the theme colour, and the instruction label takes the
         ' same colours so it blends in.
         Using br As New SolidBrush(GetColorTheme(2))
-            Me.CreateGraphics.FillRectangle(br, 0, 0, Me.ClientRectangle.Width, 60)
+            e.Graphics.FillRectangle(br, 0, 0, Me.ClientRectangle.Width, 60)
             Me.lbl_istruz.BackColor = br.Color
             Me.lbl_istruz.ForeColor = GetColorTheme(4)
         End Using
 
-        Me.CreateGraphics.DrawImage(My.Resources.nuva_48, 10, 4, 48, 48)
+        e.Graphics.DrawImage(My.Resources.nuva_48, 10, 4, 48, 48)
 
         Using p As New Pen(Color.DarkGray, 1)
-            Me.CreateGraphics.DrawLine(p, 0, 0, Me.ClientRectangle.Width, 0)
+            e.Graphics.DrawLine(p, 0, 0, Me.ClientRectangle.Width, 0)
         End Using
     End Sub
 
@@ -642,11 +642,18 @@ Public Class FrmNuva
         Dim connect As SQLiteConnection = Nothing
         Dim dr As SQLiteDataReader = Nothing
         connect = New SQLiteConnection(StringaConn)
-        connect.Open()
         Dim sql As String = "SELECT * FROM TbSurveyPoint"
-        Dim cmd As SQLiteCommand
-        cmd = New SQLiteCommand(sql, connect)
-        dr = cmd.ExecuteReader()
+        Dim cmd As SQLiteCommand = Nothing
+        Try
+            connect.Open()
+            cmd = New SQLiteCommand(sql, connect)
+            dr = cmd.ExecuteReader()
+        Catch ex As Exception
+            MessageBox.Show("File non valido, importazione fallita." & vbCrLf & ex.Message, "Importazione file strumentale", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            If cmd IsNot Nothing Then cmd.Dispose()
+            connect.Dispose()
+            Return False
+        End Try
         NumMaxPunti = 500
 
         ' The buffer grows 500 slots at a time, so its upper bound usually exceeds the number of
@@ -833,7 +840,7 @@ Public Class FrmNuva
         End If
             Libretto.Titolo = NomeStrum
 
-            If NumMisGps = 0 And j = 0 And NumMisCAD = 0 And NumLatLong = 0 And NumXYZ = 0 Then
+            If NumMisGps = 0 And Libretto.LibGPS.GetUpperBound(0) = 0 And NumMisCAD = 0 And NumLatLong = 0 And NumXYZ = 0 Then
                 MessageBox.Show("File non valido, importazione fallita.", "Importazione file strumentale", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Return False
             End If
@@ -1351,6 +1358,7 @@ ProxPunto:
         ' ReDim without Preserve replaces the whole base list with this single base. The only
         ' caller reaches here only when no base was read from the project.
         ReDim Libretto.LibGPS(1)
+        ReDim Libretto.LibGPS(1).NomePtoRil(0)
         Libretto.LibGPS(1).NomeStaz = NomeB
         Libretto.LibGPS(1).Base_RTK = False
         Libretto.LibGPS(1).HBase = 0
