@@ -420,15 +420,15 @@ Public Class FrmObsatoTPS
         mySFB = New SolidBrush(GetColorTheme(2))
         ' The 60-pixel band covers the area above the panels, which start at y 66. lbl_istruz
         ' takes the band colour so it blends in.
-        Me.CreateGraphics.FillRectangle(mySFB, 0, 0, Me.ClientRectangle.Width, 60)
+        e.Graphics.FillRectangle(mySFB, 0, 0, Me.ClientRectangle.Width, 60)
         lbl_istruz.BackColor = mySFB.Color
         lbl_istruz.ForeColor = GetColorTheme(4)
         mySFB.Dispose()
 
-        Me.CreateGraphics.DrawImage(My.Resources.cube_a_48, 10, 4, 48, 48)
+        e.Graphics.DrawImage(My.Resources.cube_a_48, 10, 4, 48, 48)
 
         Dim myPen As Pen = New Pen(Drawing.Color.DarkGray, 1)
-        Me.CreateGraphics.DrawLine(myPen, 0, 0, Me.ClientRectangle.Width, 0)
+        e.Graphics.DrawLine(myPen, 0, 0, Me.ClientRectangle.Width, 0)
         myPen.Dispose()
 
     End Sub
@@ -847,10 +847,10 @@ Public Class FrmObsatoTPS
         Try
             Dim kk As Short = -1
             Dim i As Short
-            ' ListLavoriTPS is 1-based and index 0 is unused. The first full path that contains
-            ' the selected list text is taken.
+            ' ListLavoriTPS is 1-based and index 0 is unused. The full path whose file name
+            ' equals the selected list text is taken.
             For i = 1 To ListLavoriTPS.GetUpperBound(0)
-                If ListLavoriTPS(i).IndexOf(ListaRilievi.SelectedItems(0).Text) >= 0 Then
+                If Path.GetFileName(ListLavoriTPS(i)) = ListaRilievi.SelectedItems(0).Text Then
                     kk = i
                     Exit For
                 End If
@@ -962,7 +962,7 @@ Public Class FrmObsatoTPS
             Dim kk As Short = -1
             Dim i As Short
             For i = 1 To ListLavoriTPS.GetUpperBound(0)
-                If ListLavoriTPS(i).IndexOf(ListaRilievi.SelectedItems(0).Text) >= 0 Then
+                If Path.GetFileName(ListLavoriTPS(i)) = ListaRilievi.SelectedItems(0).Text Then
                     kk = i
                     Exit For
                 End If
@@ -1320,7 +1320,7 @@ Public Class FrmObsatoTPS
                         Libretto.LibStaz(ID_Staz).NomeStaz = StrEstr(1).Trim
 
                         Libretto.LibStaz(ID_Staz).HStaz = Val(StrEstr(5))
-                        If StrEstr(13).Trim = "" Then StrEstr(13) = "Stazione"
+                        If StrEstr(6).Trim = "" Then StrEstr(6) = "Stazione"
                         Libretto.LibStaz(ID_Staz).DescrStaz = StrEstr(6).Trim
 
                     ' "F", "G" and "C" records are all treated as measurements with the same field
@@ -1428,9 +1428,8 @@ Public Class FrmObsatoTPS
         For i = 1 To 20
             stzPar(i) = ""
         Next
-        ' SysAngular stays 0 unless an ANGULAR line is read inside a UNITS block. With 0 no Case
-        ' below matches, and azimuth and zenith keep the default 0.
-        SysAngular = 0
+        ' SysAngular stays 1 (gons) unless an ANGULAR line is read inside a UNITS block.
+        SysAngular = 1
         Titolo = "Obsato R20"
         Dim swIn As StreamReader = New StreamReader(FileStrum, Me.GetFileEncoding(FileStrum))
         Try
@@ -1644,16 +1643,16 @@ Public Class FrmObsatoTPS
         Dim tpp As String
 
         ' The job's existing header must be read before the writer below truncates the same file.
-        ' Field 0 and the numeric field 3 are reused in the new header. This read sits outside the
-        ' Try, so a missing file or a non-numeric field 3 propagates to the caller.
-        Using reader As StreamReader = New StreamReader(NomeJob, System.Text.Encoding.Default)
-            riga = reader.ReadLine
-            n = estrai(",", riga, 5)
-            npr = Convert.ToInt16(StrEstr(3))
-            tpp = StrEstr(0)
-        End Using
-
+        ' Field 0 and the numeric field 3 are reused in the new header. This read sits inside the
+        ' Try, so a missing file or a non-numeric field 3 ends in the Catch.
         Try
+            Using reader As StreamReader = New StreamReader(NomeJob, System.Text.Encoding.Default)
+                riga = reader.ReadLine
+                n = estrai(",", riga, 5)
+                npr = Convert.ToInt16(StrEstr(3))
+                tpp = StrEstr(0)
+            End Using
+
             Using writer As StreamWriter = New StreamWriter(NomeJob, False, System.Text.Encoding.Default)
                 n = ListOut.Items.Count
                 ' Both point counts are right-aligned in 4 characters and npr in 2. Example: 25
@@ -1675,10 +1674,9 @@ Public Class FrmObsatoTPS
                     writer.WriteLine(riga)
                 Next
             End Using
-            ' The index file sits next to the job and has the same name with .INX. The replacement
-            ' matches only ".R15" or ".r15" exactly, so a job listed with a ".dat" extension keeps
-            ' its name and would be overwritten by this second writer.
-            NomeJob = NomeJob.Replace(".R15", ".INX").Replace(".r15", ".inx")
+            ' The index file sits next to the job and has the same name with .INX. The extension
+            ' is replaced in lower case when the job's extension is lower case.
+            NomeJob = Path.ChangeExtension(NomeJob, If(Path.GetExtension(NomeJob) = Path.GetExtension(NomeJob).ToLower, ".inx", ".INX"))
             Using writer As StreamWriter = New StreamWriter(NomeJob, False, System.Text.Encoding.Default)
                 n = ListOut.Items.Count
                 ' The index header holds the same counts without the first field, padded to 18
