@@ -45,7 +45,7 @@ Public Class FrmSelBase
         Using br As New SolidBrush(GetColorTheme(2))
             ' Header band 60 px tall behind the icon and instruction text; the label takes the
             ' same colour so it does not show as a separate box.
-            Me.CreateGraphics.FillRectangle(br, 0, 0, Me.ClientRectangle.Width, 60)
+            e.Graphics.FillRectangle(br, 0, 0, Me.ClientRectangle.Width, 60)
             lbl_istruz.BackColor = br.Color
             lbl_istruz.ForeColor = GetColorTheme(4)
         End Using
@@ -54,13 +54,15 @@ Public Class FrmSelBase
         ' colour into the panel colour.
         Dim rect As New Rectangle(0, BtnModif.Top - 6, Me.ClientRectangle.Width, Me.ClientRectangle.Height - BtnModif.Top + 6)
         Using br1 As New LinearGradientBrush(rect, Me.BackColor, GetColorTheme(2), 90, False)
-            Me.CreateGraphics.FillRectangle(br1, rect)
+            e.Graphics.FillRectangle(br1, rect)
         End Using
         ' The icon sits inside the 60 px header, left of the label at x 65.
-        Me.CreateGraphics.DrawImage(My.Resources.new_base_48, 10, 4, 48, 48)
+        Using img As Bitmap = My.Resources.new_base_48
+            e.Graphics.DrawImage(img, 10, 4, 48, 48)
+        End Using
 
         Using p As New Pen(Color.DarkGray, 1)
-            Me.CreateGraphics.DrawLine(p, 0, 0, Me.ClientRectangle.Width, 0)
+            e.Graphics.DrawLine(p, 0, 0, Me.ClientRectangle.Width, 0)
         End Using
 
     End Sub
