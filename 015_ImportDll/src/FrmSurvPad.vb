@@ -285,15 +285,15 @@ Public Class FrmSurvPad
         ' utilizzo la classe SolidBrush 
         Using pennello As New SolidBrush(GetColorTheme(2))
             ' creo un rettangolo
-            Me.CreateGraphics().FillRectangle(pennello, 0, 0, Me.ClientRectangle.Width, 60)
+            e.Graphics.FillRectangle(pennello, 0, 0, Me.ClientRectangle.Width, 60)
             lbl_istruz.BackColor = pennello.Color
             lbl_istruz.ForeColor = GetColorTheme(4)
         End Using
-        Me.CreateGraphics().DrawImage(My.Resources.dorvevel_48, 10, 4, 48, 48)
+        e.Graphics.DrawImage(My.Resources.dorvevel_48, 10, 4, 48, 48)
         ' utilizzo la classe Pen 
         Using pennino = New Pen(Color.DarkGray, 1)
             ' disegno una linea 
-            Me.CreateGraphics().DrawLine(pennino, 0, 0, Me.ClientRectangle.Width, 0)
+            e.Graphics.DrawLine(pennino, 0, 0, Me.ClientRectangle.Width, 0)
         End Using
     End Sub
 
@@ -635,6 +635,8 @@ Public Class FrmSurvPad
                 Dim newFileS As New FileStream(ThpTempDir + "\survpad_project.pd", FileMode.Create, FileAccess.Write)
 
                 DevFileS.WriteTo(newFileS)
+
+                newFileS.Close()
 
                 NomeFilePD = ThpTempDir + "\survpad_project.pd"
 
@@ -1120,6 +1122,8 @@ Public Class FrmSurvPad
 
                     End While
 
+                    reader.Close()
+
                 Catch ex As Exception
 
 
@@ -1520,7 +1524,7 @@ Public Class FrmSurvPad
 
                 End Try
 
-                reader.Close()
+                If Not IsNothing(reader) Then reader.Close()
             End If
 
             ' Everything from here on works on PuntiGPS and Libretto only.
@@ -1656,7 +1660,7 @@ Public Class FrmSurvPad
 
             Libretto.Titolo = CurrentFileName
 
-            If kX = 0 And iBase = 0 And kL = 0 And kLibLatLong = 0 And kXYZ = 0 Then
+            If kX = 0 And Libretto.LibGPS.GetUpperBound(0) = 0 And kL = 0 And kLibLatLong = 0 And kXYZ = 0 Then
 
                 MessageBox.Show(TradGlob.Traduci("File non valido, importazione fallita.", striLingua, "TabMsg"), TradGlob.Traduci("Importazione file strumentale", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 Return False
@@ -2960,13 +2964,16 @@ Sciroto:
     Private Function TableOK(ByVal openConnection As System.Data.SQLite.SQLiteConnection, ByVal tableName As String) As Boolean
         Dim sql As String = "SELECT name FROM sqlite_master WHERE type='table' AND name=@tableName;"
         If openConnection.State = Data.ConnectionState.Open Then
-            Dim cmd As New System.Data.SQLite.SQLiteCommand(sql, openConnection)
-            cmd.Parameters.AddWithValue("@tableName", tableName)
-            If cmd.ExecuteReader().HasRows Then
-                Return True
-            Else
-                Return False
-            End If
+            Using cmd As New System.Data.SQLite.SQLiteCommand(sql, openConnection)
+                cmd.Parameters.AddWithValue("@tableName", tableName)
+                Using rdr As System.Data.SQLite.SQLiteDataReader = cmd.ExecuteReader()
+                    If rdr.HasRows Then
+                        Return True
+                    Else
+                        Return False
+                    End If
+                End Using
+            End Using
         Else
             Throw New ArgumentException("Data.ConnectionState must be open")
         End If
