@@ -344,15 +344,15 @@ Public Class FrmSurvX
     ''' </summary>
     Private Sub FrmSurvX_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         Using pennello As New SolidBrush(GetColorTheme(ThemeClr.ToolbarBackColor))
-            Me.CreateGraphics.FillRectangle(pennello, 0, 0, Me.ClientRectangle.Width, 60)
+            e.Graphics.FillRectangle(pennello, 0, 0, Me.ClientRectangle.Width, 60)
             lbl_istruz.BackColor = pennello.Color
             lbl_istruz.ForeColor = GetColorTheme(ThemeClr.ToolbarLabelTextColor)
         End Using
 
-        Me.CreateGraphics.DrawImage(My.Resources.kolida_48, 10, 4, 48, 48)
+        e.Graphics.DrawImage(My.Resources.kolida_48, 10, 4, 48, 48)
 
         Using StyleLine As New Pen(Color.DarkGray, 1)
-            Me.CreateGraphics.DrawLine(StyleLine, 0, 0, Me.ClientRectangle.Width, 0)
+            e.Graphics.DrawLine(StyleLine, 0, 0, Me.ClientRectangle.Width, 0)
         End Using
     End Sub
 
@@ -609,6 +609,7 @@ Public Class FrmSurvX
 
         Cursor.Current = Cursors.WaitCursor
 
+        Dim fileStream As FileStream = Nothing
         Try
             'Get the selected portable device.
             Using mtpDevice = MediaDevice.GetDevices().First(Function(d) d.FriendlyName = ListaTablet.SelectedItems(0).Text)
@@ -639,7 +640,7 @@ Public Class FrmSurvX
                 ' The name shown to the user travels separately in NomeLib.
                 If IO.File.Exists(ThpTempDir & "\survx_project.pd") Then IO.File.Delete(ThpTempDir & "\survx_project.pd")
 
-                Dim fileStream As New FileStream(ThpTempDir & "\survx_project.pd", FileMode.Create, FileAccess.Write)
+                fileStream = New FileStream(ThpTempDir & "\survx_project.pd", FileMode.Create, FileAccess.Write)
                 memStream.WriteTo(fileStream)
                 NomeFilePD = ThpTempDir & "\survx_project.pd"
                 NomeLib = ListLavoriCube(NumSel).Name.Replace(".pd", "").Replace(".PD", "")
@@ -656,30 +657,30 @@ Public Class FrmSurvX
                 If mtpDevice.FileExists(ListLavoriCube(NumSel).FullName & "-journal") Then
                     Dim memStr As New MemoryStream()
                     mtpDevice.DownloadFile(ListLavoriCube(NumSel).FullName & "-journal", memStr)
-                    Dim fileStr As New FileStream(ThpTempDir & "\survx_project.pd-journal", FileMode.Create, FileAccess.Write)
-                    memStr.WriteTo(fileStr)
-                    fileStr.Close()
-                    fileStr.Dispose()
+                    Using fileStr As New FileStream(ThpTempDir & "\survx_project.pd-journal", FileMode.Create, FileAccess.Write)
+                        memStr.WriteTo(fileStr)
+                        fileStr.Close()
+                    End Using
                 End If
 
                 If IO.File.Exists(ThpTempDir & "\survx_project.pd-shm") Then IO.File.Delete(ThpTempDir & "\survx_project.pd-shm")
                 If mtpDevice.FileExists(ListLavoriCube(NumSel).FullName & "-shm") Then
                     Dim memStr As New MemoryStream()
                     mtpDevice.DownloadFile(ListLavoriCube(NumSel).FullName & "-shm", memStr)
-                    Dim fileStr As New FileStream(ThpTempDir & "\survx_project.pd-shm", FileMode.Create, FileAccess.Write)
-                    memStr.WriteTo(fileStr)
-                    fileStr.Close()
-                    fileStr.Dispose()
+                    Using fileStr As New FileStream(ThpTempDir & "\survx_project.pd-shm", FileMode.Create, FileAccess.Write)
+                        memStr.WriteTo(fileStr)
+                        fileStr.Close()
+                    End Using
                 End If
 
                 If IO.File.Exists(ThpTempDir & "\survx_project.pd-wal") Then IO.File.Delete(ThpTempDir & "\survx_project.pd-wal")
                 If mtpDevice.FileExists(ListLavoriCube(NumSel).FullName & "-wal") Then
                     Dim memStr As New MemoryStream()
                     mtpDevice.DownloadFile(ListLavoriCube(NumSel).FullName & "-wal", memStr)
-                    Dim fileStr As New FileStream(ThpTempDir & "\survx_project.pd-wal", FileMode.Create, FileAccess.Write)
-                    memStr.WriteTo(fileStr)
-                    fileStr.Close()
-                    fileStr.Dispose()
+                    Using fileStr As New FileStream(ThpTempDir & "\survx_project.pd-wal", FileMode.Create, FileAccess.Write)
+                        memStr.WriteTo(fileStr)
+                        fileStr.Close()
+                    End Using
                 End If
 
                 mtpDevice.Disconnect()
@@ -696,6 +697,7 @@ Public Class FrmSurvX
 
         Catch ex As Exception
             Cursor.Current = Cursors.Default
+            If fileStream IsNot Nothing Then fileStream.Dispose()
             MessageBox.Show(TradGlob.Traduci("Errore nel download del lavoro ", striLingua, "TabMsg") & ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Return False
         End Try
@@ -1025,8 +1027,10 @@ Public Class FrmSurvX
 
             Catch ex As Exception
                 MessageBox.Show(TradGlob.Traduci("Errore imprevisto", striLingua, "TabMsg") & vbCrLf & ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Warning)
-                reader.Close()
+                If Not IsNothing(reader) Then reader.Close()
                 conn.Close()
+                Cursor.Current = Cursors.Default
+                Return False
             End Try
 
             ' leggo le immagine associate ai punti
@@ -1287,7 +1291,7 @@ Public Class FrmSurvX
         Libretto.Titolo = NomeFileIzi
 
         'verifico la presenza di misure valide
-        If NumStaz = 0 And NumStazGps = 0 And NumAllin = 0 And NumLatLong = 0 And NumXYZ = 0 Then
+        If NumStaz = 0 And Libretto.LibGPS.GetUpperBound(0) = 0 And NumAllin = 0 And NumLatLong = 0 And NumXYZ = 0 Then
             MessageBox.Show(TradGlob.Traduci("File non valido, importazione fallita.", striLingua, "TabMsg"), TradGlob.Traduci("Importazione file strumentale", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Return False
         End If
@@ -2443,14 +2447,17 @@ Public Class FrmSurvX
     Private Function TableOK(ByVal openConnection As System.Data.SQLite.SQLiteConnection, ByVal tableName As String) As Boolean
         Dim sqlQuery As String = "SELECT name FROM sqlite_master WHERE type='table' AND name=@name;"
         If openConnection.State = ConnectionState.Open Then
-            Dim command As New SQLiteCommand(sqlQuery, openConnection)
-            command.Parameters.AddWithValue("@name", tableName)
-            If command.ExecuteReader().HasRows Then
-                'la tavola è presente
-                Return True
-            Else
-                Return False
-            End If
+            Using command As New SQLiteCommand(sqlQuery, openConnection)
+                command.Parameters.AddWithValue("@name", tableName)
+                Using tblReader As SQLiteDataReader = command.ExecuteReader()
+                    If tblReader.HasRows Then
+                        'la tavola è presente
+                        Return True
+                    Else
+                        Return False
+                    End If
+                End Using
+            End Using
         Else
             Throw New ArgumentException("Data.ConnectionState must be open")
         End If
