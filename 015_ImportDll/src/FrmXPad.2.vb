@@ -110,17 +110,17 @@ Partial Public Class FrmXPad
         Using penna As New SolidBrush(GetColorTheme(2))
             ' This draws a 60 px header band on every Paint. The label takes the same colour so it
             ' blends into the band.
-            Me.CreateGraphics.FillRectangle(penna, 0, 0, Me.ClientRectangle.Width, 60)
+            e.Graphics.FillRectangle(penna, 0, 0, Me.ClientRectangle.Width, 60)
             lbl_istruz.BackColor = penna.Color
             lbl_istruz.ForeColor = GetColorTheme(4)
         End Using
 
         'Icona
-        Me.CreateGraphics.DrawImage(My.Resources.xpad_48, 10, 4, 48, 48)
+        e.Graphics.DrawImage(My.Resources.xpad_48, 10, 4, 48, 48)
 
         'Bordo
         Using peng As New Pen(Color.DarkGray, 1)
-            Me.CreateGraphics.DrawLine(peng, 0, 0, Me.ClientRectangle.Width, 0)
+            e.Graphics.DrawLine(peng, 0, 0, Me.ClientRectangle.Width, 0)
         End Using
 
     End Sub
@@ -212,9 +212,9 @@ Partial Public Class FrmXPad
             If OpImpImg.Checked = True Then
                 Try
                     Dim JobPath As String = BrowserFile.FileName
-                    ' Example: "C:\Jobs\A.raw" becomes "C:\Jobs\A_Img". Only the exact spellings
-                    ' ".raw" and ".RAW" are stripped.
-                    JobPath = JobPath.Replace(".raw", "").Replace(".RAW", "")
+                    ' Example: "C:\Jobs\A.raw" becomes "C:\Jobs\A_Img". Only the file's own
+                    ' extension is stripped.
+                    JobPath = Path.Combine(Path.GetDirectoryName(JobPath), Path.GetFileNameWithoutExtension(JobPath))
                     JobPath += "_Img"
                     Dim di As New IO.DirectoryInfo(JobPath)
                     'Cerco tutti i file .jpg all'interno della cartella "Immagini"
@@ -243,9 +243,12 @@ Partial Public Class FrmXPad
                         End If
                         FolderDialog.Dispose()
                     End If
-                Catch ex As Exception
+                Catch ex As DirectoryNotFoundException
                     ' rilievo senza immagini... non si fa il caricamento delle immagini
                     MessageBox.Show(Lingue.ModGlobalTranslate.TradGlob.Traduci("Il file selezionato non contiene immagini.", striLingua, "TabMsg"), Lingue.ModGlobalTranslate.TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                Catch ex As Exception
+                    MessageBox.Show(Lingue.ModGlobalTranslate.TradGlob.Traduci("Errore inaspettao nell'importazione delle immagini ", striLingua, "TabMsg") & ex.Message, Lingue.ModGlobalTranslate.TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                    JobImgFolder = ""
                 End Try
             End If
             ' The raw import runs whether or not the images were copied.
