@@ -106,6 +106,7 @@ Partial Public Class FrmXPad
 
                 If OpImpImg.Checked = True Then
                     Try
+                        JobImgFolder = ""
                         FolderPD = ListLavoriXPad(iFound).FullName
                         ' The image folder sits beside the raw file. For example
                         ' "\Storage\X-PAD\Site1\Job1.raw" becomes "\Storage\X-PAD\Site1\Job1_Img".
@@ -146,8 +147,11 @@ Partial Public Class FrmXPad
                             FolderDialog.Dispose()
                         End If
 
-                    Catch ex As Exception
+                    Catch ex As Exception When JobImgFolder = ""
                         MessageBox.Show(TradGlob.Traduci("Il file selezionato non contiene immagini.", striLingua, "TabMsg"), TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                    Catch ex As Exception
+                        MessageBox.Show(TradGlob.Traduci("Errore inaspettao nell'importazione delle immagini ", striLingua, "TabMsg") & ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                        JobImgFolder = ""
                     End Try
                 End If
 
@@ -219,10 +223,11 @@ Partial Public Class FrmXPad
                     If tablet.FileExists(FilePd) Then
                         tablet.DeleteFile(FilePd)
                     End If
-                    Dim str As New FileStream(NomeFileRaw, FileMode.Open)
-                    tablet.UploadFile(str, FilePd)
-                    str.Close()
-                    str.Dispose()
+                    Using str As New FileStream(NomeFileRaw, FileMode.Open)
+                        tablet.UploadFile(str, FilePd)
+                        str.Close()
+                        str.Dispose()
+                    End Using
 
                 End If
                 tablet.Disconnect()
@@ -285,7 +290,7 @@ Partial Public Class FrmXPad
 
     Private Sub CaricaCoordinateDaTracciare()
         Dim riga As String
-        Dim Att As Int16
+        Dim Att As Integer
         Dim Tok As String
 
         ' Both lists are cleared first, so Att - 1 always points at the row just added to
