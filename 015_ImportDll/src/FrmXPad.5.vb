@@ -137,10 +137,12 @@ Partial Public Class FrmXPad
         dx = CoordRil.x - Coord1.x : dy = CoordRil.y - Coord1.y
         Azimut(dx, dy, Az2)
 
-        If Az2 <= Az1 Then
+        Dim dAz As Double = Az2 - Az1
+        If dAz < 0 Then dAz = dAz + 2 * Math.PI
+        If dAz = 0 Then
             AngCorrInterXpad = -50
         Else
-            If Az2 - Az1 > Math.PI Then
+            If dAz > Math.PI Then
                 AngCorrInterXpad = -50
             Else
                 AngCorrInterXpad = 50
