@@ -283,10 +283,10 @@ Partial Public Class FrmXPad
                         End If
                         'NMUTM 33, PJ TM, DMWGS84, EPWGS84, LT0, LN0.157079, FN500000.0000, FE0.0000, SC0.999600000000
                         Dim lat, [long] As Double 'lata e longitudine di riferimento
-                        ' The longitude is written in radians: fuse 33 gives (33 - 29) * 3 = 12
-                        ' degrees, 12 * PI / 180 ≈ 0.209440, and fuse 32 gives 9 degrees, about
+                        ' The longitude is written in radians: fuse 33 gives 33 * 6 - 183 = 15
+                        ' degrees, 15 * PI / 180 ≈ 0.261799, and fuse 32 gives 9 degrees, about
                         ' 0.157080. The latitude is always 0.
-                        [long] = ((Libretto.FusoUTM - 29) * 3) * Math.PI / 180
+                        [long] = ((Libretto.FusoUTM * 6) - 183) * Math.PI / 180
                         lat = 0
                         SW.WriteLine("LCS,NMUTM " & Libretto.FusoUTM.ToString.Trim & _
                                      ",PJTM,DMWGS84,EPWGS84,LT" & MyOutFormat(lat, "0.000000000000", 0) & _
