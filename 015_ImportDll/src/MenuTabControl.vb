@@ -174,6 +174,7 @@ Public Class MenuTabControl
         unselectedBackBrush.Dispose()
         borderPen.Dispose()
         hoverBorderPen.Dispose()
+        sf.Dispose()
 
 
     End Sub
