@@ -179,6 +179,7 @@ Partial Public Class ThImport
 
         Catch ex As Exception
             MessageBox.Show(Traduci("Errore imprevisto nell'importazione ", striLingua, "TabMsg") & ex.Message, Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            file.Close()
             Return False
         End Try
 
