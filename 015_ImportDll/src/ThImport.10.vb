@@ -103,6 +103,8 @@ Partial Public Class ThImport
                         FrmSelBase.Dispose()
                         Exit Sub
                     End If
+                    FrmSelBase.Close()
+                    FrmSelBase.Dispose()
 
                 End If
             End If
