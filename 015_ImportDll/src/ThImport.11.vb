@@ -107,14 +107,16 @@ Partial Public Class ThImport
             Throw New ArgumentException("Data.ConnectionState must be open")
         End If
 
-        Dim cmd = New SQLiteCommand(sql, openConnection)
-        cmd.Parameters.AddWithValue("@name", tableName)
-        Dim reader As SQLiteDataReader = cmd.ExecuteReader()
-        If reader.HasRows Then
-            result = True
-        Else
-            result = False
-        End If
+        Using cmd = New SQLiteCommand(sql, openConnection)
+            cmd.Parameters.AddWithValue("@name", tableName)
+            Using reader As SQLiteDataReader = cmd.ExecuteReader()
+                If reader.HasRows Then
+                    result = True
+                Else
+                    result = False
+                End If
+            End Using
+        End Using
 
         Return result
 
