@@ -59,15 +59,15 @@ Partial Public Class ThImport
                         txtVal = Trim(Mid(line, 5, 16))
                         dbl = Val(txtVal)
                         ' Numeric names are rebuilt through Str, so "0012" becomes "12". Str adds
-                        ' a leading space, hence the Trim. Names whose Val is 0 are kept as text
-                        ' and upper-cased.
-                        If dbl = 0 Then
+                        ' a leading space, hence the Trim. Names whose Val is 0, or that are not
+                        ' wholly numeric, are kept as text and upper-cased.
+                        If dbl = 0 OrElse Not IsNumeric(txtVal) Then
                             txtVal = UCase(txtVal)
                         Else
                             txtVal = Trim(Str(dbl))
                         End If
                         Libretto.LibStaz(nStz).NomeStaz = txtVal
-                        txtVal = Mid(line, 69, 15)
+                        txtVal = Mid(line, 69, 16)
                         If Trim(txtVal) = "" Then txtVal = "0.00"
                         Libretto.LibStaz(nStz).HStaz = Val(txtVal)
                         txtVal = Mid(line, 85)
@@ -93,7 +93,7 @@ Partial Public Class ThImport
                         ReDim Preserve Libretto.LibStaz(nStz).CodePtoRil(nRil)
                         txtVal = Trim(Mid(line, 21, 16))
                         dbl = Val(txtVal)
-                        If dbl = 0 Then
+                        If dbl = 0 OrElse Not IsNumeric(txtVal) Then
                             txtVal = UCase(txtVal)
                         Else
                             txtVal = Trim(Str(dbl))
