@@ -253,6 +253,8 @@ Partial Public Class ThImport
         Catch ex As Exception
             ' The field book keeps whatever was read before the failing line.
             MessageBox.Show(TradGlob.Traduci("Errore imprevisto nell'importazione ", striLingua, "TabMsg") & ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            objReader.Close()
+            objReader.Dispose()
             Return False
         End Try
 
