@@ -108,6 +108,10 @@ Partial Public Class ThImport
                             ' CoorTemp collects the station's name, description and coordinates
                             ' for a possible LibXYZ entry.
                             CoorTemp.nome = Trim(NomeStaz)
+                            CoorTemp.Descriz = ""
+                            CoorTemp.Pos.x = 0
+                            CoorTemp.Pos.y = 0
+                            CoorTemp.Pos.z = 0
                             ' estrare il resto
                             CounterEstr = estrai(" ", linea, 0) - 1
                             For k = 0 To CounterEstr
@@ -153,7 +157,7 @@ Partial Public Class ThImport
                                             ' space before trimming, so 00PALO0A becomes PALO A,
                                             ' and a text made only of zeros becomes NN.
                                             If SoloNumeri(temp) Then
-                                                temp = Trim(Str(CSng(Val(temp))))
+                                                temp = Trim(Str(CDbl(Val(temp))))
                                             Else
                                                 temp = Replace(temp, "0", " ")
                                                 temp = Trim(temp)
@@ -354,7 +358,7 @@ Partial Public Class ThImport
                                         Case "71", "79", "41" 'descrizione punto
                                             temp = Mid(StrEstr(k), 8)
                                             If SoloNumeri(temp) Then
-                                                temp = Trim(Str(CSng(Val(temp))))
+                                                temp = Trim(Str(CDbl(Val(temp))))
                                             Else
                                                 temp = Replace(temp, "0", " ")
                                                 temp = Trim(temp)
@@ -480,7 +484,7 @@ Partial Public Class ThImport
                                         Case "71", "79", "41" 'descrizione punto
                                             temp = Mid(StrEstr(k), 8)
                                             If SoloNumeri(temp) Then
-                                                temp = Trim(Str(CSng(Val(temp))))
+                                                temp = Trim(Str(CDbl(Val(temp))))
                                             Else
                                                 temp = Replace(temp, "0", " ")
                                                 temp = Trim(temp)
@@ -568,7 +572,7 @@ Partial Public Class ThImport
                                         Case "41" 'descrizione punto
                                             temp = Mid(StrEstr(k), 8)
                                             If SoloNumeri(temp) Then
-                                                temp = Trim(Str(CSng(Val(temp))))
+                                                temp = Trim(Str(CDbl(Val(temp))))
                                             Else
                                                 temp = Replace(temp, "0", " ")
                                                 temp = Trim(temp)
@@ -588,6 +592,8 @@ Partial Public Class ThImport
             ' warning and False is returned, leaving the books filled only as far as the reading
             ' got.
             MessageBox.Show(TradGlob.Traduci("Errore imprevisto nell'importazione ", striLingua, "TabMsg") & ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Hand)
+            DirectoryStrum.Close()
+            DirectoryStrum.Dispose()
             Return False
         End Try
 
