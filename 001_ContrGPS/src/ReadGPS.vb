@@ -330,6 +330,7 @@ Public Class ReadGPS
             Return True
         Else
             If ErrLog = False Then FileLogGPS.Close()
+            ErrLog = True
             Return False
         End If
     End Function
@@ -533,6 +534,7 @@ Public Class ReadGPS
                         ' Closing the writer flushes it and releases the temp file so File.Copy
                         ' can read it.
                         FileLogGPS.Close()
+                        ErrLog = True
                         'salva il percorso del documento della tabella libreria corrente
                         Using SaveLog As New SaveFileDialog()
                             'Setta le proprietà della finestra di salvataggio file
@@ -572,6 +574,7 @@ Public Class ReadGPS
                 If System.IO.File.Exists(ThpTempDir + "\loggnss.tmp") = True Then
                     If MessageBox.Show("Salvare il LOG della comunicazione ?", "Controllo dati", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then
                         FileLogGPS.Close()
+                        ErrLog = True
                         'salva il percorso del documento della tabella libreria corrente
                         Using SaveLog As New SaveFileDialog()
                             'Setta le proprietà della finestra di salvataggio file
@@ -975,13 +978,13 @@ Public Class ReadGPS
             End If
         End If
         'definisce il parametro impostato con i secondi
-        Dim TimeInt As Short = NumSec * NumCicli
+        Dim TimeInt As Integer = CInt(NumSec) * NumCicli
         Dim Latit As Double
         Dim Longit As Double
         Dim Quota As Double
         Dim PdopT As Single
         Dim GDopT As Single
-        Dim Counter As Short
+        Dim Counter As Integer
         'inizializza una form di ricerca precisione e un loop di controllo period
         Dim FrmMisura As New frm_misura
         FrmMisura.AnnullaMis = False
@@ -1108,11 +1111,11 @@ Public Class ReadGPS
             End If
         End If
         'definisce il parametro impostato con i secondi
-        Dim TimeInt As Short = NumSec * NumCicli
+        Dim TimeInt As Integer = CInt(NumSec) * NumCicli
         Dim Latit As Double
         Dim Longit As Double
         Dim Quota As Double
-        Dim Counter As Short
+        Dim Counter As Integer
         'inizializza una form di ricerca precisione e un loop di controllo period
         Dim FrmMisura As New frm_misura
         FrmMisura.AnnullaMis = False
@@ -1691,7 +1694,6 @@ Public Class ReadGPS
                 TimerVerConn.Enabled = False
                 TimerVerConn.Dispose()
                 If ErrLog = False Then
-                    ' Close on a writer already closed when the log was saved does nothing.
                     FileLogGPS.Close()
                     FileLogGPS.Dispose()
                 End If
