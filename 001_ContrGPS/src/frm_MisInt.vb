@@ -49,15 +49,16 @@ Public Class frm_MisInt
         Try
             ' Any running keyboard process is ended before a new one starts.
             killOnScreenKeyboard()
-            Process.Start("TabTip.exe")
+            Using tastiera As Process = Process.Start("TabTip.exe")
+            End Using
         Catch ex As Exception
             MessageBox.Show("Errore imprevisto nella tastiera " & ex.Message, "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End Try
     End Sub
     Private Sub killOnScreenKeyboard()
-        If Process.GetProcessesByName("TabTip").Count > 0 Then
-            Process.GetProcessesByName("TabTip").First.Kill()
-        End If
+        Dim tabTips As Process() = Process.GetProcessesByName("TabTip")
+        If tabTips.Count > 0 Then tabTips.First.Kill()
+        For Each p As Process In tabTips : p.Dispose() : Next
     End Sub
 
     ''' <summary>

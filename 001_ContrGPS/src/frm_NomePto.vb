@@ -134,16 +134,17 @@ Public Class frm_NomePto
         Try
             ' Any running TabTip is ended first, so the keyboard always starts again.
             killOnScreenKeyboard()
-            Process.Start("TabTip.exe")
+            Using tastiera As Process = Process.Start("TabTip.exe")
+            End Using
         Catch ex As Exception
             MessageBox.Show("Errore imprevisto nella tastiera " & ex.Message, "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End Try
     End Sub
 
     Private Sub killOnScreenKeyboard()
-        If Process.GetProcessesByName("TabTip").Count > 0 Then
-            Process.GetProcessesByName("TabTip").First.Kill()
-        End If
+        Dim tabTips As Process() = Process.GetProcessesByName("TabTip")
+        If tabTips.Count > 0 Then tabTips.First.Kill()
+        For Each p As Process In tabTips : p.Dispose() : Next
 
     End Sub
 #End Region

@@ -603,18 +603,18 @@ Public Class frm_prof
             ' A running TabTip is ended before a new one starts. Any error from Kill or Start is
             ' shown to the user instead of propagating.
             killOnScreenKeyboard()
-            Process.Start("TabTip.exe")
+            Using tastiera As Process = Process.Start("TabTip.exe")
+            End Using
         Catch ex As Exception
             MessageBox.Show("Errore imprevisto nella tastiera " & ex.Message, "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End Try
     End Sub
 
     Private Sub killOnScreenKeyboard()
-        ' The process list is read twice. If TabTip exits in between, First throws and the Catch
-        ' in MostraTastiera reports it.
-        If Process.GetProcessesByName("TabTip").Count > 0 Then
-            Process.GetProcessesByName("TabTip").First.Kill()
-        End If
+        ' If TabTip exits before Kill, Kill throws and the Catch in MostraTastiera reports it.
+        Dim tabTips As Process() = Process.GetProcessesByName("TabTip")
+        If tabTips.Count > 0 Then tabTips.First.Kill()
+        For Each p As Process In tabTips : p.Dispose() : Next
     End Sub
 
     Private Sub frm_prof_Load(sender As Object, e As EventArgs) Handles Me.Load

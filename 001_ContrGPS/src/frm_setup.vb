@@ -701,7 +701,8 @@ Public Class frm_setup
 
     Private Sub MostraTastiera()
         Try
-            Process.Start("C:\Windows\System32\osk.exe")
+            Using tastiera As Process = Process.Start("C:\Windows\System32\osk.exe")
+            End Using
         Catch ex As Exception
             MessageBox.Show("Errore imprevisto nella tastiera " + ex.Message, "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Exit Sub
