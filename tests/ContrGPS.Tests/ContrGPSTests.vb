@@ -172,6 +172,63 @@ Public Class ContrGPSTests
         End Using
     End Sub
 
+    ''' <summary>Pumps window messages until cond holds or seconds pass.</summary>
+    Private Shared Function WaitFor(cond As Func(Of Boolean), seconds As Integer) As Boolean
+        Dim sw = Stopwatch.StartNew()
+        Do Until cond() OrElse sw.Elapsed.TotalSeconds > seconds
+            Application.DoEvents()
+            Threading.Thread.Sleep(50)
+        Loop
+        Return cond()
+    End Function
+
+    <Fact>
+    Public Sub StartAfterAFailedOpenReadsThePositionWithTheLogOn()
+        Cfg.AntennaType = "NMEA generico" : Cfg.TipoConn = 0
+        Watchdog()
+        Using g As New ReadGPS(Temp) With {.LogON = True}
+            ' The receiver is still off: no port.
+            Dim msgs = Messages(Sub() Assert.False(g.StartMeasure()))
+            Assert.Contains(msgs, Function(m) m.Contains("Errore nella comunicazione"))
+            Using New Receiver("--model ""NMEA generico"" " & Pos)
+                Assert.True(g.StartMeasure())
+                Assert.True(WaitFor(Function() g.LatRad > 0, 10))
+                Assert.Equal(LatRad, g.LatRad, 6)
+                g.LogON = False
+                g.StopCommunication()
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LostNetworkLinkIsReported()
+        Cfg.AntennaType = "NMEA generico" : Cfg.TipoConn = 1
+        Watchdog()
+        Dim rx As New Receiver("--model ""NMEA generico"" " & Pos & " --tcp " & Receiver.TcpPort)
+        Using g As New ReadGPS(Temp)
+            Assert.True(g.StartMeasure())
+            Assert.True(WaitFor(Function() g.LatRad > 0, 10))
+            ' The receiver is switched off while connected.
+            Dim msgs = Messages(Sub()
+                                    rx.Dispose()
+                                    WaitFor(Function() False, 3)
+                                End Sub)
+            Assert.Contains(msgs, Function(m) m.Contains("La connessione si è disattivata"))
+            g.StopCommunication()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub MeasureSecondsAboveTheLimitAreRefused()
+        Using f As New frm_ConfMis With {.SecMis = 5, .PrecXY = 0.05F, .PrecZ = 0.1F, .PrecTraccH = 0.1F, .PrecTraccV = 0.1F, .LimTracc = 1, .DistMinRic = 1, .MaxPtiMisCont = 100}
+            f.Show()
+            f.TxtSecMis.Text = "40000"
+            Dim msgs = Messages(Sub() f.BtnConf.PerformClick())
+            Assert.Contains(msgs, Function(m) m.Contains("Il numero di secondi della misura deve essere al massimo"))
+            Assert.Equal(5S, f.SecMis)
+        End Using
+    End Sub
+
     Private Sub RunSetup(act As Action(Of frm_setup))
         Using f As New frm_setup With {.ThpResDir = ResDir, .ThpTempDir = Temp}
             Watchdog()
@@ -203,6 +260,24 @@ Public Class ContrGPSTests
         Assert.Contains(msgs, Function(m) m.Contains("Ricevitore configurato con successo. Per attivare le modifiche"))
         Assert.Equal("Obsato S9.prf", Cfg.ProfiloCorr)
         Assert.Equal("Obsato S9", Cfg.AntennaType)
+    End Sub
+
+    <Fact>
+    Public Sub EmptyNumericFieldNeitherStopsProgrammingNorLeavingTheWindow()
+        Dim msgs As New List(Of String)
+        Using New Receiver("--model ""Obsato S8""")
+            RunSetup(Sub(f)
+                         f.lst_porta.Text = Receiver.Port
+                         f.TxtTimeout.Text = "1"
+                         f.TxtPortaIp.Text = ""
+                         SelectItem(f.ListProfili, "Obsato S8.prf")
+                         msgs = Messages(Sub() f.BtnProgAntenna.PerformClick())
+                         GetType(Form).GetMethod("OnDeactivate", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {EventArgs.Empty})
+                         f.Close()
+                     End Sub)
+        End Using
+        Assert.Contains(msgs, Function(m) m.Contains("Ricevitore configurato con successo"))
+        Assert.Equal("Obsato S8.prf", Cfg.ProfiloCorr)
     End Sub
 
     <Fact>
