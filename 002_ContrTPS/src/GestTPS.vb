@@ -17,9 +17,9 @@ Public Class GestTPS
         ' All ByRef values are copied back whatever AnnullaCfg holds, so callers decide from
         ' AnnullaCfg whether to use them.
         AnnullaCfg = FrmTracc.AnnullaCfg
-        ' Val returns 0 for text that does not start with a number.
-        HStaz = Val(FrmTracc.TxtHstaz.Text)
-        HPri = Val(FrmTracc.TxtHPrisma.Text)
+        ' Val returns 0 for text that does not start with a number; a typed comma becomes a dot.
+        HStaz = Val(FrmTracc.TxtHstaz.Text.Replace(",", "."))
+        HPri = Val(FrmTracc.TxtHPrisma.Text.Replace(",", "."))
         Si3D = FrmTracc.OpPIcch3D.Checked
         IstrVocal = FrmTracc.OpIstrVocal.Checked
         ' Dispose comes only after every control has been read.
