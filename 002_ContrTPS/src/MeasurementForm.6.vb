@@ -385,7 +385,7 @@ Partial Public Class MeasurementForm
 
     Private Sub MostraTastiera()
         Try
-            System.Diagnostics.Process.Start("C:\Windows\System32\osk.exe")
+            System.Diagnostics.Process.Start("C:\Windows\System32\osk.exe")?.Dispose()
         Catch ex As Exception
             MessageBox.Show("Errore imprevisto nella tastiera " & ex.Message, "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End Try

@@ -254,7 +254,7 @@ Public Class frm_CalcStaz
             sPath = "C:\Windows\System32\osk.exe"
 
             'Apre la tastiera sullo schermo
-            Process.Start(sPath)
+            Process.Start(sPath)?.Dispose()
 
         Catch ex As Exception
             MessageBox.Show("Errore imprevisto nella tastiera " & ex.Message, "Attenzione", _

@@ -117,7 +117,7 @@ Public Class frm_NewLib
 
     Private Sub MostraTastiera()
         Try
-            System.Diagnostics.Process.Start("C:\Windows\System32\osk.exe")
+            System.Diagnostics.Process.Start("C:\Windows\System32\osk.exe")?.Dispose()
         Catch ex As Exception
             MessageBox.Show("Errore imprevisto nella tastiera " & ex.Message, "Attenzione",
                                     MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
