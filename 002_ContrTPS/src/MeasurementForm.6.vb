@@ -472,6 +472,8 @@ Partial Public Class MeasurementForm
         End If
 
         ang = ang.Replace(",", ".")
+        ' "123.45" has no seconds digits: zeros are added so minutes and seconds can be read.
+        ang = ang.PadRight(ang.IndexOf(".") + 5, "0"c)
 
         deg = Val(ang.Substring(0, ang.IndexOf(".")))
         min = Val(ang.Substring(ang.IndexOf(".") + 1, 2))
