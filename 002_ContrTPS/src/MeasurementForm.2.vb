@@ -312,20 +312,20 @@ Partial Public Class MeasurementForm
             If op_rts.Checked = False And op_xon.Checked = True Then PortCOM.Handshake = Handshake.XOnXOff
             'apre la COM
             PortCOM.Open()
+            ' Only reached after a successful Open.
+            If op_dtr.Checked = True Then PortCOM.DtrEnable = True Else PortCOM.DtrEnable = False
+            'Invia il comando reset
+            Dim ComReset As String = vbNullChar
+            ' A single null character is sent as the reset command.
+            PortCOM.Write(ComReset)
+            'e ripulisce la COM
+            PortCOM.DiscardInBuffer()
+            PortCOM.DiscardOutBuffer()
         Catch ex As Exception
             MessageBox.Show("Errore inaspettato " & ex.Message, "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             PortCOM.Close()
             Exit Sub
         End Try
-        ' Only reached after a successful Open.
-        If op_dtr.Checked = True Then PortCOM.DtrEnable = True Else PortCOM.DtrEnable = False
-        'Invia il comando reset
-        Dim ComReset As String = vbNullChar
-        ' A single null character is sent as the reset command.
-        PortCOM.Write(ComReset)
-        'e ripulisce la COM
-        PortCOM.DiscardInBuffer()
-        PortCOM.DiscardOutBuffer()
         PortCOM.Close()
     End Sub
 
