@@ -210,6 +210,27 @@ Public Class ContrTPSTests
     End Sub
 
     <Fact>
+    Public Sub PackedDegreesOnAWholeMinuteGiveTheRightGon()
+        ' Hi-Target "?" reply, DDD.MMSS: 90 30' 00" and 45 30' 00" are 100.5556 and 50.5556 gon.
+        Dim r = Parse("Hi-Targhet ZTS", 1, "?+00050040+0903000+0453000")
+        Assert.Equal({100.5556, 50.5556}, {Math.Round(CSng(r(1)), 4), Math.Round(CSng(r(0)), 4)})
+    End Sub
+
+    <Fact>
+    Public Sub OpensWithNoStationGiven()
+        Dim frm As New MeasurementForm With {.ListaNomiStaz = {""}, .NomePto = "P1"}
+        Dim station As String = Nothing
+        Watchdog()
+        TestHost.OnNextForm(Sub(f)
+                                station = C(Of ComboBox)(f, "ListStaz").Text
+                                f.Close()
+                            End Sub)
+        frm.ShowDialog()
+        frm.Dispose()
+        Assert.Equal("Nessuna stazione", station)
+    End Sub
+
+    <Fact>
     Public Sub StationFromTwoKnownPoints()
         Using New Instrument("Sokkia serie SET")
             Dim frm As New frm_CalcStaz With {.InNomiPunti = {"", "P1", "P2"}, .InListIndex = {0, 11, 12}, .InDescriz = {"", "PF", "PF"}}
@@ -277,6 +298,18 @@ Public Class ContrTPSTests
         Assert.False(cancel)
         Assert.Equal({1.7F, 1.6F}, {hs, hp})
         Assert.True(d3 And voice)
+    End Sub
+
+    <Fact>
+    Public Sub StakeOutHeightsTakeADecimalComma()
+        Dim hs As Single = 1.55F, hp As Single = 1.6F, d3 = False, voice = False, cancel = True
+        TestHost.OnNextForm(Sub(f)
+                                C(Of TextBox)(f, "TxtHstaz").Text = "1,7"
+                                C(Of TextBox)(f, "TxtHPrisma").Text = "1,25"
+                                C(Of Button)(f, "BtnConf").PerformClick()
+                            End Sub)
+        Call New GestTPS().ImpostazioniTracciamento(hs, hp, d3, voice, cancel, False)
+        Assert.Equal({1.7F, 1.25F}, {hs, hp})
     End Sub
 
     <Fact>
