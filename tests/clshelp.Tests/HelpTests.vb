@@ -83,4 +83,24 @@ Public Class HelpTests
             Directory.Delete(work, True)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub AQuotedSemicolonStaysInItsField()
+        Dim work = Path.Combine(Path.GetTempPath(), "clshelp" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(Path.Combine(work, "Database"))
+        File.WriteAllBytes(Path.Combine(work, "thphelp.db"), {})
+        File.WriteAllText(Path.Combine(work, "Database", "comandi_drasanex.csv"), "Disegno;ARCO;;Barra Disegno > Arco;Disegna un arco;""Tre punti; inizio, medio, fine"";;;nn" & vbCrLf)
+        Try
+            Call New cls_THelp With {.DrasanexDirRes = work, .HelpSourceDir = work}.CreaDatabaseComandi()
+            Using cn As New System.Data.SQLite.SQLiteConnection("Data Source=" & Path.Combine(work, "thphelp.db"))
+                cn.Open()
+                Using cmd As New System.Data.SQLite.SQLiteCommand("SELECT DESCRLONG, VIDEO FROM comandi", cn), rd = cmd.ExecuteReader()
+                    Assert.True(rd.Read())
+                    Assert.Equal({"Tre punti; inizio, medio, fine", "nn"}, {rd(0).ToString(), rd(1).ToString()})
+                End Using
+            End Using
+        Finally
+            Directory.Delete(work, True)
+        End Try
+    End Sub
 End Class
