@@ -137,6 +137,34 @@ Public Class GisExeTests
     End Sub
 
     <Fact>
+    Public Sub AnExportThatCannotBeWrittenIsNotReportedAsDone()
+        Dim src = Path.Combine(Cartella, "foto2.png"), dest = Path.Combine(Cartella, "manca", "uscita.jpg")
+        Using b As New Bitmap(40, 30)
+            b.Save(src, Imaging.ImageFormat.Png)
+        End Using
+        Dim ancoraAperta As Boolean
+        TestHost.OnNextForm(Sub(f)
+                                Finestre("", Sub() Premi(f, "BtnSave"))
+                                ancoraAperta = f.Visible
+                                f.Close()
+                            End Sub)
+        Using frm As New gis_exe.frmRasIn With {.Azione = 1, .FileRas = src, .FileEsp = dest}
+            frm.ShowDialog()
+        End Using
+        Assert.Equal({"Attenzione"}, Messaggi)
+        Assert.True(ancoraAperta)
+    End Sub
+
+    <Fact>
+    Public Sub ClosingWithoutImportingLeavesNoFileName()
+        Using frm As New gis_exe.frmRasIn With {.Azione = 0, .FileRas = Path.Combine(Cartella, "importata.png")}
+            TestHost.OnNextForm(Sub(f) f.Close())
+            frm.ShowDialog()
+            Assert.Equal("", frm.FileRas)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub TheWindowSizeIsKeptForTheNextOpening()
         Using f As New gis_exe.frmRasIn
             TestHost.OnNextForm(Sub(x)
