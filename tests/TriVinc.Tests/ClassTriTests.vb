@@ -44,6 +44,15 @@ Public Class ClassTriTests
     End Sub
 
     <Fact>
+    Public Sub EveryTriangleUnderTheToleranceBeforeTheThinPass()
+        ' Flat square: each triangle (area 25) is below the tolerance 30; RappLati 1 then runs the thin-triangle pass.
+        Dim xt(0), yt(0), zt(0) As Double
+        Dim tri As New TriVinc.ClassTri(30) With {.FileLog = Path.GetTempFileName()}
+        Assert.True(tri.TriangolaPunti(X, Y, New Double(5) {}, {0}, 0, {0}, {0}, xt, yt, zt, 1, 0, 1, False))
+        Assert.Equal(0, UBound(xt))
+    End Sub
+
+    <Fact>
     Public Sub RunsFromTheStart()
         Dim log = Path.GetTempFileName()
         Assert.Equal(0, Start.Program.Run({"TriVinc.ClassTri", "0.001", "FileLog=" & log, "TriangolaPunti", "0;0;10;10;0;5", "0;0;0;10;10;5", "0;1;2;3;4;9", "0", "0", "0", "0", "0", "0", "0", "0", "1", "0", "False"}))
