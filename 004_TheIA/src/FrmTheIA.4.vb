@@ -450,6 +450,7 @@ Partial Public Class FrmTheIA
     ''' </summary>
     Private Function RefreshScreen() As Boolean
         Try
+            If BufferGrTmp IsNot Nothing Then BufferGrTmp.Dispose()
             BufferGrTmp = Graphics.FromImage(BufferBmpTmp)
             ' BufferGraphicImg is cleared to transparent, so after this copy the areas outside the
             ' image show the PictureBox background color.
