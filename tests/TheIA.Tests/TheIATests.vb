@@ -199,4 +199,36 @@ Public Class TheIATests
         Assert.True(f.AnnullaExp)
         Assert.Empty(f.PuntiRilievoSafeList)
     End Sub
+
+    <Fact>
+    Public Sub GridNameEditKeepsTheNormalisedName()
+        LoadProject()
+        Measure("IMG_0001.jpg", 300, 250)
+        Invoke("AggiornaGrigliaPunti")
+        Dim grid = Ctl(Of DataGridView)("GridPunti")
+        grid.Rows(0).Cells("nome").Value = "p 2"
+        Invoke("GridPunti_CellEndEdit", grid, New DataGridViewCellEventArgs(grid.Columns("nome").Index, 0))
+        Assert.Equal("P_2", grid.Rows(0).Cells("nome").Value)
+        Assert.Equal("P_2", Assert.Single(Points).Nome)
+    End Sub
+
+    <Fact>
+    Public Sub ExportsTheKmlDescriptionAsMarkup()
+        LoadProject()
+        Measure("IMG_0001.jpg", 300, 250)
+        Dim kml = Path.Combine(tempDir, "punti.kml")
+        Invoke("SalvaInFormatoKML", kml)
+        Dim desc = System.Xml.Linq.XDocument.Load(kml).Descendants().First(Function(x) x.Name.LocalName = "Placemark").Elements().First(Function(x) x.Name.LocalName = "description").Value
+        Assert.StartsWith("<b>Punto:</b> P1<br/>", desc)
+    End Sub
+
+    <Fact>
+    Public Sub SnapshotReportLinksTheImagesOfNamesWithSpaces()
+        LoadProject()
+        Ctl(Of TextBox)("TxtNomeP").Text = "a 10"
+        Measure("IMG_0001.jpg", 300, 250)
+        Ctl(Of ToolStripButton)("BtnAnalisiImg").PerformClick()
+        Assert.True(File.Exists(Path.Combine(tempDir, "PointImages", "a 10_0_0.png")))
+        Assert.Contains("<img src=""PointImages/a%2010_0_0.png""", File.ReadAllText(Path.Combine(tempDir, "theiaptisnapshot.html")))
+    End Sub
 End Class
