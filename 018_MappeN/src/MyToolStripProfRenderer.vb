@@ -24,8 +24,8 @@ Public Class MyToolStripProfRenderer
 
         ' At 96 DPI with a 22 pixel item, the back is (5,3,16,16) and the frame is (4,2,17,17),
         ' one pixel outside it on the left and top.
-        Dim checkRectBack As New Rectangle(ScaleValue(5, dpiScale), ScaleValue(3, dpiScale), ScaleValue(16, dpiScale), ScaleValue(itemHeight - 2 - 4, dpiScale))
-        Dim checkRectBorder As New Rectangle(ScaleValue(4, dpiScale), ScaleValue(2, dpiScale), ScaleValue(17, dpiScale), ScaleValue(itemHeight - 2 - 3, dpiScale))
+        Dim checkRectBack As New Rectangle(ScaleValue(5, dpiScale), ScaleValue(3, dpiScale), ScaleValue(16, dpiScale), itemHeight - ScaleValue(2 + 4, dpiScale))
+        Dim checkRectBorder As New Rectangle(ScaleValue(4, dpiScale), ScaleValue(2, dpiScale), ScaleValue(17, dpiScale), itemHeight - ScaleValue(2 + 3, dpiScale))
 
         'Draw image rect with background
         Dim imgLoc As New Point(ScaleValue(5, dpiScale), (checkRectBack.Height - e.Image.Height) \ 2 + ScaleValue(4, dpiScale))
@@ -195,8 +195,8 @@ Public Class MyToolStripProfRenderer
         Dim arrowWidth As Integer = ScaleValue(8, dpiScale)
         Dim arrowHeight As Integer = ScaleValue(8, dpiScale)
         ' The arrow is 8x8 at 96 DPI, placed 4 pixels from the right edge and centered vertically.
-        Dim arrowX As Integer = dropDownBtn.Bounds.Right - arrowWidth - ScaleValue(4, dpiScale)
-        Dim arrowY As Integer = dropDownBtn.Bounds.Top + (dropDownBtn.Bounds.Height - arrowHeight) \ 2
+        Dim arrowX As Integer = dropDownBtn.Bounds.Width - arrowWidth - ScaleValue(4, dpiScale)
+        Dim arrowY As Integer = (dropDownBtn.Bounds.Height - arrowHeight) \ 2
         Dim arrowRect As New Rectangle(arrowX, arrowY, arrowWidth, arrowHeight)
         Dim arrowE As New ToolStripArrowRenderEventArgs(e.Graphics, dropDownBtn, arrowRect, Color.Black, System.Windows.Forms.ArrowDirection.Down)
         DrawArrow(arrowE)
@@ -220,7 +220,9 @@ Public Class MyToolStripProfRenderer
             If splitBtn.Selected Then
                 FillBlendGradientRectangle(e.Graphics, itemRect, ColorTable.ButtonSelectedGradientBegin, ColorTable.ButtonSelectedGradientMiddle, ColorTable.ButtonSelectedGradientEnd)
                 DrawRoundBorder(e.Graphics, borderRect, ColorTable.ButtonPressedGradientMiddle)
-                e.Graphics.DrawLine(New Pen(ColorTable.ButtonPressedGradientMiddle), splitLeft, borderRect.Y, splitLeft, borderRect.Bottom)
+                Using splitterPen As New Pen(ColorTable.ButtonPressedGradientMiddle)
+                    e.Graphics.DrawLine(splitterPen, splitLeft, borderRect.Y, splitLeft, borderRect.Bottom)
+                End Using
             End If
 
             ' Only the button part gets the pressed fill; the drop-down part stays as drawn above.
@@ -251,7 +253,7 @@ Public Class MyToolStripProfRenderer
     Private Function GetItemRect(itemBounds As Rectangle, dpiScale As Single) As Rectangle
         ' Item coordinates are local, so the fill starts at (1,1). At 96 DPI a 60x22 item gives
         ' (1,1,58,20).
-        Return New Rectangle(New Point(ScaleValue(1, dpiScale), ScaleValue(1, dpiScale)), New Size(ScaleValue(itemBounds.Width - 2, dpiScale), ScaleValue(itemBounds.Height - 2, dpiScale)))
+        Return New Rectangle(New Point(ScaleValue(1, dpiScale), ScaleValue(1, dpiScale)), New Size(itemBounds.Width - ScaleValue(2, dpiScale), itemBounds.Height - ScaleValue(2, dpiScale)))
     End Function
 
     Private Function GetItemBorderRect(itemRect As Rectangle, dpiScale As Single) As Rectangle
