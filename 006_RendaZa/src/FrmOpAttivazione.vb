@@ -63,10 +63,10 @@ Public Class FrmOpAttivazione
         ' At 90 degrees the gradient runs top to bottom, from the window background to the toolbar
         ' colour.
         Using bckBrush As New LinearGradientBrush(rect, Me.BackColor, GetColorTheme(2), 90, False)
-            Me.CreateGraphics.FillRectangle(bckBrush, rect)
+            e.Graphics.FillRectangle(bckBrush, rect)
         End Using
         Using bckPen As New Pen(Color.DarkGray, 1.0)
-            Me.CreateGraphics.DrawLine(bckPen, 0, 0, Me.ClientRectangle.Width, 0)
+            e.Graphics.DrawLine(bckPen, 0, 0, Me.ClientRectangle.Width, 0)
         End Using
     End Sub
 

@@ -92,7 +92,7 @@ Public Class frm_regute
     ''' repainted.
     ''' </summary>
     Private Sub frm_regute_Paint(sender As Object, e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
-        Me.CreateGraphics.DrawImage(My.Resources.registrazione, 40, 260, 96, 96)
+        e.Graphics.DrawImage(My.Resources.registrazione, 40, 260, 96, 96)
     End Sub
 
     Private Sub frm_regute_Load(sender As Object, e As System.EventArgs) Handles MyBase.Load
