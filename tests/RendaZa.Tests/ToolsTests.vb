@@ -89,6 +89,68 @@ Public Class ToolsTests
     End Sub
 
     <Fact>
+    Public Sub CloudFolderNamedLikeItsParentIsPublished()
+        ' Issue 31: the remote subfolder path starts at the work folder, not at the first folder of that name.
+        Dim remote = NewTemp(), nuv = Path.Combine(NewTemp(), "Rilievo", "Rilievo")
+        Directory.CreateDirectory(Path.Combine(nuv, "img"))
+        File.WriteAllText(Path.Combine(nuv, "img", "p.txt"), "1 2 3")
+        Dim probe As New Sockets.TcpListener(IPAddress.Loopback, 0)
+        probe.Start()
+        Dim port = CType(probe.LocalEndpoint, IPEndPoint).Port
+        probe.Stop()
+        Using ftp = Process.Start(New ProcessStartInfo("/usr/bin/python3", $"-m pyftpdlib -i 127.0.0.1 -p {port} -w -d {remote} -u nuv -P segreto") With {.UseShellExecute = False, .RedirectStandardError = True})
+            Try
+                For i = 1 To 50
+                    Try
+                        Using c As New Sockets.TcpClient("127.0.0.1", port)
+                        End Using
+                        Exit For
+                    Catch
+                        Threading.Thread.Sleep(100)
+                    End Try
+                Next
+                For Each work In {nuv, nuv & "/"}
+                    Using f As New FrmPubNuv With {.DirWork = work, .FileHTM = Path.Combine(nuv, "index.htm")}
+                        Dim msgs = Dialogs.Run(Sub() f.ShowDialog(),
+                                               Sub(d)
+                                                   Ctl(Of TextBox)(d, "TxtFtpURL").Text = $"127.0.0.1:{port}"
+                                                   Ctl(Of TextBox)(d, "TxtNomeUte").Text = "nuv"
+                                                   Ctl(Of TextBox)(d, "TxtPassword").Text = "segreto"
+                                                   Click(d, "BtnTransfer")
+                                                   d.Close()
+                                               End Sub)
+                        Assert.StartsWith("Trasferimento completato", msgs.Single())
+                    End Using
+                    Assert.Equal("1 2 3", File.ReadAllText(Path.Combine(remote, "Rilievo", "img", "p.txt")))
+                    Threading.Thread.Sleep(1100)
+                Next
+            Finally
+                ftp.Kill()
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FailedUpdateDownloadIsAnError()
+        ' Issue 31: a download that fails is reported as such and no installer is handed over.
+        Dim tmp = NewTemp()
+        Using f As New FrmAgg With {.FileAgg = "http://127.0.0.1:1/agg.exe", .DownDir = tmp, .Ute = "LIC01", .VerSoft = 1000000}
+            Dim msgs = Dialogs.Run(Sub() f.ShowDialog(),
+                                   Sub(d)
+                                       Click(d, "BtnDownload")
+                                       Dim t = Now
+                                       While Not Ctl(Of Button)(d, "BtnClose").Enabled AndAlso Now.Subtract(t).TotalSeconds < 30
+                                           Application.DoEvents()
+                                           Threading.Thread.Sleep(20)
+                                       End While
+                                       d.Close()
+                                   End Sub)
+            Assert.Equal("Errore! Il download non è stato completato!", msgs(0))
+            Assert.NotEqual(Path.Combine(tmp, "aggthp.exe"), f.FileAgg.Replace("\", "/"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub LicenceRequestIsCopiedAndWrittenAsAReport()
         Dim tmp = NewTemp()
         Using f As New frm_reg("key") With {.ZalvoroTempDir = tmp, .ZalvoroResDir = TestHost.ResDir, .Versione = 1000000, .VerPers = 0, .CodePC = "PC-42"}
