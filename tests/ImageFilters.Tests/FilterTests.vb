@@ -52,6 +52,21 @@ Public Class FormTests
     End Sub
 
     <Fact>
+    Public Sub FilterDialogClosedLeavesTheCallersImage()
+        ' Chiudi after a filter: the caller's bitmap keeps its pixels (issue 31).
+        Dim src = Solid(4, 4, Color.Red)
+        Using f As New frmTest With {.BitmapPass = src}
+            TestHost.OnNextForm(Sub(w)
+                                    Item(w, "tsiInvert").PerformClick()
+                                    Item(w, "BtnClose").PerformClick()
+                                End Sub)
+            f.ShowDialog()
+            Assert.Same(src, f.BitmapPass)
+            Assert.Equal(Color.Red.ToArgb(), src.GetPixel(1, 1).ToArgb())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub DemoGridShowsEveryPictureFiltered()
         ' J2: the embedded sample pictures (read with ResourceReader) plus one extra image.
         Dim shot As Bitmap = Nothing, client As Size
