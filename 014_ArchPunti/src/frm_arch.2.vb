@@ -381,6 +381,7 @@ DataGridViewColumnSortMode.Automatic
                             striLingua, "TabMsg"),
                             MessageBoxButtons.OK,
                             MessageBoxIcon.Warning)
+            objconn.Close()
             Return False
         End Try
         TabDB.Dispose()
