@@ -434,7 +434,6 @@ Partial Public Class frm_arch
     ''' </summary>
     Private Sub ImportaTAF_PregeoRTAA(ByVal NomeArch As String, ByVal FileDati As String)
         If CreaNuovoArchivio(NomeArch) = False Then Exit Sub
-        objconn.Open()
 
         Dim strsql As String = ""
         Dim objCmd As New SQLite.SQLiteCommand(strsql, objconn)
@@ -442,6 +441,7 @@ Partial Public Class frm_arch
         Dim riga As String
         Dim Fp1 As System.IO.StreamReader = New System.IO.StreamReader(FileDati, System.Text.Encoding.Default)
         Try
+            objconn.Open()
             Do Until Fp1.EndOfStream
                 riga = Fp1.ReadLine
                 NumPto = estrai(";", riga)
@@ -471,6 +471,7 @@ Partial Public Class frm_arch
             objconn.Close()
             objCmd.Dispose()
         Finally
+            objconn.Close()
             If Not Fp1 Is Nothing Then CType(Fp1, IDisposable).Dispose()
         End Try
 
