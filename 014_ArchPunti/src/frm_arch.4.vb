@@ -96,7 +96,7 @@ Partial Public Class frm_arch
             scrittore.WriteLine("<?xml version=""1.0"" encoding=""UTF-8""?>")
             scrittore.WriteLine("<kml xmlns=""http://www.opengis.net/kml/2.2"">")
             scrittore.WriteLine("<Document>")
-            scrittore.WriteLine("<name>Elenco PF " & ListTabelle.Text & "</name>")
+            scrittore.WriteLine("<name>Elenco PF " & System.Security.SecurityElement.Escape(ListTabelle.Text) & "</name>")
             ScriviStiliKML(scrittore)
 
             InsertCoordPF(scrittore)
