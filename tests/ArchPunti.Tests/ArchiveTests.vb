@@ -82,4 +82,69 @@ Public Class ArchiveTests
         Assert.Equal(New CalcGPS().DegToRad("45°28'12.36"""), Double.Parse(fields(5), Globalization.CultureInfo.InvariantCulture), 12)
         Assert.Equal("167", fields(7))
     End Sub
+
+    ''' <summary>Answers every message box until stopped: Yes where there is one, else closes it.</summary>
+    Private Shared Function AnswerMessages() As Timer
+        Dim seen As New HashSet(Of Form)
+        Dim tm As New Timer With {.Interval = 150}
+        AddHandler tm.Tick, Sub()
+                                For Each m In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible AndAlso x.GetType().Name.Contains("MessageBox")).ToList()
+                                    If Not seen.Add(m) Then Continue For
+                                    Dim yes = m.Controls.OfType(Of Button)().FirstOrDefault(Function(b) b.DialogResult = DialogResult.Yes OrElse b.Text.Replace("&", "") = "Yes")
+                                    If yes IsNot Nothing Then yes.PerformClick() Else m.Close()
+                                Next
+                            End Sub
+        tm.Start()
+        Return tm
+    End Function
+
+    <Fact>
+    Public Sub ArchivesStayUsableAfterARenameFails()
+        ' Renaming to a name already taken fails; the next archive is still created.
+        Dim tm = AnswerMessages()
+        RunArchive(res, tmp, 4, Sub(f)
+                                    Find(Of TextBox)(f, "TxtNomeArch").Text = "B002"
+                                    Find(Of Button)(f, "BtnAggTable").PerformClick()
+                                    Find(Of ComboBox)(f, "ListTabelle").SelectedItem = "A001"
+                                    Find(Of TextBox)(f, "TxtNomeArch").Text = "B002"
+                                    Find(Of Button)(f, "BtnRenameArch").PerformClick()
+                                    Find(Of TextBox)(f, "TxtNomeArch").Text = "C003"
+                                    Find(Of Button)(f, "BtnAggTable").PerformClick()
+                                    f.Close()
+                                End Sub)
+        tm.Stop()
+        Assert.Equal({"A001", "B002", "C003"}, Query(res, "SELECT name FROM sqlite_master WHERE type='table' ORDER BY name"))
+    End Sub
+
+    <Fact>
+    Public Sub APointsFileWithAStoredNameStoresNothingAndIsKept()
+        ' J11: the second name is already in A001, so no point of the file is stored and the file stays.
+        Dim punti = Path.Combine(tmp, "punti.txt")
+        File.WriteAllLines(punti, {"N1", "PF01/0010/A001"}.Select(Function(n) n & New String(Chr(1), 10)), Text.Encoding.Default)
+        Dim tm = AnswerMessages()
+        Dim fin As New frmInPunti With {.ThpResDir = res, .FilePunti = punti}
+        WhenForm(Function(x) x Is fin, Sub(x)
+                                          Find(Of ComboBox)(x, "ListTabelle").SelectedItem = "A001"
+                                          Find(Of Button)(x, "BtnAggiungi").PerformClick()
+                                          x.Close()
+                                      End Sub)
+        ShowGuarded(fin)
+        tm.Stop()
+        Assert.True(File.Exists(punti))
+        Assert.Empty(Query(res, "SELECT nome FROM A001 WHERE nome='N1'"))
+    End Sub
+
+    <Fact>
+    Public Sub LatitudeTypedAsWholeDegreesWithADotIsStored()
+        ' "45." (degrees and a dot) is shown and stored as whole degrees.
+        RunArchive(res, tmp, 4, Sub(f)
+                                    Dim grid = Find(Of DataGridView)(f, "GridPunti")
+                                    grid.CurrentCell = grid("lat", 4)
+                                    grid.BeginEdit(True)
+                                    grid.EditingControl.Text = "45."
+                                    grid.EndEdit()
+                                    f.Close()
+                                End Sub)
+        Assert.Equal({"45°00'00.0000"""}, Query(res, "SELECT lat FROM A001 WHERE nome='PF05/0010/A001'"))
+    End Sub
 End Class

@@ -65,4 +65,29 @@ Public Class AsciiWizardTests
         Assert.Equal({0, 100.25F, 100.8F, 101.35F}, w.QtProg)
         Assert.Equal({Nothing, "Asse strada", "Ciglio", "Fosso"}, w.DescrP)
     End Sub
+
+    <Fact>
+    Public Sub SectionWizardFromRowZeroKeepsCommasInDescriptions()
+        Dim file = Path.Combine(Path.GetTempPath(), "sez_" & Guid.NewGuid().ToString("N") & ".txt")
+        IO.File.WriteAllLines(file, {"A;0.00;100.25;Asse strada, lato sx", "B;12.50;100.80;Ciglio"})
+        Dim w As New FrmImpASCII_sez()
+        WhenForm(Function(x) x Is w, Sub(x)
+                                        Find(Of TextBox)(w, "txt_file").Text = file
+                                        Find(Of Button)(w, "btnAvanti").PerformClick()
+                                        Find(Of RadioButton)(w, "op_sep2").Checked = True
+                                        Find(Of TextBox)(w, "txt_riga").Text = "0"
+                                        Find(Of Button)(w, "btnAvanti").PerformClick()
+                                        Dim items = {"NomePuntoToolStripMenuItem", "CoordinataXToolStripMenuItem", "CoordinataYToolStripMenuItem", "DescrizToolStripMenuItem"}
+                                        For c = 0 To 3
+                                            Label(w, c, items(c))
+                                        Next
+                                        Find(Of Button)(w, "btnAvanti").PerformClick()
+                                        Find(Of Button)(w, "btnAvanti").PerformClick()
+                                    End Sub)
+        ShowGuarded(w)
+        IO.File.Delete(file)
+        Assert.False(w.Annulla)
+        Assert.Equal({Nothing, "A", "B"}, w.NomiP)
+        Assert.Equal({Nothing, "Asse strada, lato sx", "Ciglio"}, w.DescrP)
+    End Sub
 End Class
