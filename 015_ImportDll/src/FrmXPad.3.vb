@@ -110,7 +110,8 @@ Partial Public Class FrmXPad
                         FolderPD = ListLavoriXPad(iFound).FullName
                         ' The image folder sits beside the raw file. For example
                         ' "\Storage\X-PAD\Site1\Job1.raw" becomes "\Storage\X-PAD\Site1\Job1_Img".
-                        FolderPD = FolderPD.Replace(".raw", "").Replace(".RAW", "")
+                        ' Only the file's own extension is stripped.
+                        FolderPD = FolderPD.Substring(0, FolderPD.LastIndexOf("."))
                         FolderPD = FolderPD & "_Img"
                         ' A missing image folder throws here and shows the "no images" warning,
                         ' but the import itself still returns True.
