@@ -272,7 +272,7 @@ Partial Public Class FrmCube
 
         Dim StrOut As String
         Dim valc As String
-        Dim punti As Short
+        Dim punti As Integer
         ' Encoding.Default is the system ANSI code page, so files in any other encoding may read
         ' wrongly.
         Using sr As StreamReader = New StreamReader(FileCoord, System.Text.Encoding.Default)
@@ -282,8 +282,7 @@ Partial Public Class FrmCube
                 ' Each row takes the first and fifth entries of StrEstr after the estrai call on
                 ' the same line.
                 valc = estrai(",", StrOut, 5)
-                ' punti is a Short, so a file with more than 32767 lines overflows here. punti - 1
-                ' is the index of the row just added.
+                ' punti - 1 is the index of the row just added.
                 punti += 1
                 Me.ListOutView.Items.Add(StrEstr(0))
                 Me.ListOutView.Items(punti - 1).SubItems.Add(StrEstr(4))

@@ -284,7 +284,7 @@ Partial Public Class FrmCube
     ''' </summary>
     Private Function CreaFilePerCube(ByRef SiLL As Boolean) As Boolean
         Dim StrApp As String
-        Dim xx As Short
+        Dim xx As Integer
         If TxtNomeFileRic.Text.Trim = "" Then
             MessageBox.Show(Lingue.ModGlobalTranslate.TradGlob.Traduci("Inserire il nome del file di ricarico", striLingua, "TabMsg"), Lingue.ModGlobalTranslate.TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Return False
@@ -306,7 +306,6 @@ Partial Public Class FrmCube
             Dim FileOutTax As String = ThpTempDir & "\cubeespxyz.tmp"
             If File.Exists(FileOutTax) Then File.Delete(FileOutTax)
             Using SW As New StreamWriter(FileOutTax, False, System.Text.Encoding.Default)
-                ' xx is a Short, so the list may hold at most 32767 rows.
                 For xx = 1 To ListOut.Items.Count
                     StrApp = ListOut.Items.Item(xx - 1).ToString
                     Call estrai(",", StrApp, 5)

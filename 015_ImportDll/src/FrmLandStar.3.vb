@@ -335,7 +335,7 @@ Partial Public Class FrmLandStar
         ListOut.Items.Clear()
         ListOutView.Items.Clear()
         ' Riempe la listbox interna con I dati
-        Dim STR1, StrFindM As String, NPun As Short
+        Dim STR1, StrFindM As String, NPun As Integer
 
         Using MReader As StreamReader = New StreamReader(FileCoord, Encoding.Default)
 
@@ -377,7 +377,7 @@ Partial Public Class FrmLandStar
 
 
         Try
-            Dim i As Short
+            Dim i As Integer
             ' KML e coordinate Cartisane
             '----------------------------New (7.20.b)---------------------------
             ' Riscrive il file delle coordinate e nella forma corretta
