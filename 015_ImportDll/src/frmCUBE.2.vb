@@ -179,13 +179,13 @@ Partial Public Class FrmCube
         Using tBrush As New SolidBrush(GetColorTheme(ThemeColor.PrimoSfumato))
             ' The 60 px title band is drawn directly on the form. The label takes the same colour
             ' so it blends into the band.
-            CreateGraphics.FillRectangle(tBrush, 0, 0, Me.ClientRectangle.Width, 60)
+            e.Graphics.FillRectangle(tBrush, 0, 0, Me.ClientRectangle.Width, 60)
             lbl_istruz.BackColor = tBrush.Color
             lbl_istruz.ForeColor = GetColorTheme(ThemeColor.TestoTitolo)
         End Using
-        CreateGraphics.DrawImage(My.Resources.cube_a_48, 10, 4, 48, 48)
+        e.Graphics.DrawImage(My.Resources.cube_a_48, 10, 4, 48, 48)
         Using tPen As New Pen(Drawing.Color.DarkGray, 1)
-            CreateGraphics.DrawLine(tPen, 0, 0, Me.ClientRectangle.Width, 0)
+            e.Graphics.DrawLine(tPen, 0, 0, Me.ClientRectangle.Width, 0)
         End Using
     End Sub
 
