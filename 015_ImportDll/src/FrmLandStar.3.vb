@@ -231,7 +231,7 @@ Partial Public Class FrmLandStar
                     ' none were found or because the folder dialog was cancelled.
                     JobImgFolder = ""
                     If filesI.Count > 0 Then
-                        Dim DlgSelFolder As New FolderBrowserDialog
+                        Using DlgSelFolder As New FolderBrowserDialog
                         DlgSelFolder.Description = TradGlob.Traduci("Seleziona la cartella dove archiviare le immagini", striLingua, "TabMsg")
                         If DlgSelFolder.ShowDialog = Windows.Forms.DialogResult.OK Then
                             JobImgFolder = DlgSelFolder.SelectedPath
@@ -251,7 +251,7 @@ Partial Public Class FrmLandStar
                                 End If
                             Next
                         End If
-                        DlgSelFolder.Dispose()
+                        End Using
 
                     End If
 

@@ -225,7 +225,7 @@ Partial Public Class FrmXPad
                     If aryFi.Count > 0 Then
                         Dim fi As IO.FileInfo
                         'cerco la cartella  di destinazione
-                        Dim FolderDialog As New FolderBrowserDialog
+                        Using FolderDialog As New FolderBrowserDialog
                         FolderDialog.Description = Lingue.ModGlobalTranslate.TradGlob.Traduci("Seleziona la cartella dove archiviare le immagini", striLingua, "TabMsg")
                         If FolderDialog.ShowDialog = Windows.Forms.DialogResult.OK Then
                             JobImgFolder = FolderDialog.SelectedPath
@@ -241,7 +241,7 @@ Partial Public Class FrmXPad
                                 End If
                             Next
                         End If
-                        FolderDialog.Dispose()
+                        End Using
                     End If
                 Catch ex As DirectoryNotFoundException
                     ' rilievo senza immagini... non si fa il caricamento delle immagini

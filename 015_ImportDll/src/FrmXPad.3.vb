@@ -122,7 +122,7 @@ Partial Public Class FrmXPad
                         ' or the folder dialog is cancelled.
                         JobImgFolder = ""
                         If imgList.Count > 0 Then
-                            Dim FolderDialog As New FolderBrowserDialog()
+                            Using FolderDialog As New FolderBrowserDialog()
                             Dim CopiaFile As String
                             FolderDialog.Description = TradGlob.Traduci("Seleziona la cartella dove archiviare le immagini", striLingua, "TabMsg")
                             If FolderDialog.ShowDialog() = Windows.Forms.DialogResult.OK Then
@@ -145,7 +145,7 @@ Partial Public Class FrmXPad
                                     End If
                                 Next
                             End If
-                            FolderDialog.Dispose()
+                            End Using
                         End If
 
                     Catch ex As Exception When JobImgFolder = ""

@@ -270,7 +270,7 @@ Partial Public Class FrmCube
                     tPhotoFolder = OpenFileDialog.FileName.Replace("\Data\" & tSourceFile, "").Replace(".pd", "").Replace(".PD", "") & "\Photos"
                     If IO.Directory.Exists(tPhotoFolder) Then
                         'Directory presente, chiedo in quale cartella inserirle
-                        Dim tFld As New FolderBrowserDialog
+                        Using tFld As New FolderBrowserDialog
                         tFld.Description = TradGlob.Traduci("Seleziona la cartella dove archiviare le immagini", striLingua, "TabMsg")
                         If tFld.ShowDialog() = DialogResult.OK Then
                             JobImgFolder = tFld.SelectedPath
@@ -308,7 +308,7 @@ Partial Public Class FrmCube
                             Next
                         End If
                         ' The folder dialog is disposed whether or not the user confirmed it.
-                        tFld.Dispose()
+                        End Using
                     End If
                 Catch ex As Exception
                     MessageBox.Show(TradGlob.Traduci("Errore inaspettao nell'importazione delle immagini ", striLingua, "TabMsg") & ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
