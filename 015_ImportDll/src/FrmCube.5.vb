@@ -39,13 +39,12 @@ Partial Public Class FrmCube
         StringaConn = "Data Source=" & FileDb & ";Version=3;"
 
         Try
-            Dim sqlite_conn = New SQLiteConnection(StringaConn)
             ' The connection is opened only to prove the file can be opened; it is closed straight
             ' away and the caller gets just the string.
-            sqlite_conn.Open()
-
-            sqlite_conn.Close()
-            sqlite_conn.Dispose()
+            Using sqlite_conn = New SQLiteConnection(StringaConn)
+                sqlite_conn.Open()
+                sqlite_conn.Close()
+            End Using
 
             Return True
 

@@ -1693,8 +1693,6 @@ Public Class FrmSurvPad
     ''' StringaConn. A missing file returns False without a message.
     ''' </summary>
     Private Function GetDatabaseParam(ByRef StringaConn As String, FileDb As String) As Boolean
-        Dim connection As System.Data.SQLite.SQLiteConnection
-
         If Not System.IO.File.Exists(FileDb) Then
             Return False 'File non esistente
         End If
@@ -1705,13 +1703,13 @@ Public Class FrmSurvPad
 
         Try
 
-            connection = New System.Data.SQLite.SQLiteConnection(StringaConn)
+            Using connection As New System.Data.SQLite.SQLiteConnection(StringaConn)
 
-            connection.Open()
+                connection.Open()
 
-            connection.Close()
+                connection.Close()
 
-            connection.Dispose()
+            End Using
 
             Return True
 

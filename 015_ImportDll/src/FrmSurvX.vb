@@ -1317,13 +1317,12 @@ Public Class FrmSurvX
         StringaConn = "Data Source=" & FileDb & ";Version=3;"
 
         ' fase di controllo della connessione
-        Dim cn As SQLiteConnection
         Try
             'provo ad aprire una connessione con le impostazioni ipotizzate
-            cn = New SQLiteConnection(StringaConn)
-            cn.Open()
-            cn.Close()
-            cn.Dispose()
+            Using cn As New SQLiteConnection(StringaConn)
+                cn.Open()
+                cn.Close()
+            End Using
             Return True
         Catch ex As Exception
             MessageBox.Show(TradGlob.Traduci("Errore accesso al database ", striLingua, "TabMsg") & ex.Message(), TradGlob.Traduci("Apertura file", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Warning)
