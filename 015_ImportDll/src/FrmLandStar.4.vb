@@ -568,9 +568,9 @@ Partial Public Class FrmLandStar
                     If ex.Message.ToLower.IndexOf("no such table") < 0 Then
                         MessageBox.Show(TradGlob.Traduci("Errore imprevisto", striLingua, "TabMsg") & vbCrLf & ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     End If
-                    dataReader.Close()
+                    If IsNothing(dataReader) = False Then dataReader.Close()
                 End Try
-                dataReader.Close()
+                If IsNothing(dataReader) = False Then dataReader.Close()
             End If
 
             ' points_of_line gives each survey point its line-vertex id in PtoId2. Line features
