@@ -277,9 +277,7 @@ Partial Public Class FrmCube
                 Libretto.LibGPS(i).DescrStaz = Libretto.LibGPS(i).DescrStaz.Replace("|", "_")
                 upper2 = Libretto.LibGPS(i).NomePtoRil.GetUpperBound(0)
                 For j = 1 To upper2
-                    ' In this block only a point named "_" is skipped. A missing or empty name is
-                    ' still cleaned.
-                    If Libretto.LibGPS(i).NomePtoRil(j) <> "_" Then
+                    If Libretto.LibGPS(i).NomePtoRil(j) <> Nothing Then
                         If IsNothing(Libretto.LibGPS(i).DescrPtoRil(j)) = True Then Libretto.LibGPS(i).DescrPtoRil(j) = "_"
                         Libretto.LibGPS(i).DescrPtoRil(j) = Libretto.LibGPS(i).DescrPtoRil(j).Replace(vbCrLf, "_")
                         Libretto.LibGPS(i).DescrPtoRil(j) = Libretto.LibGPS(i).DescrPtoRil(j).Replace(vbCr, "_")
