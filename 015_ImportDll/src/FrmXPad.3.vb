@@ -101,6 +101,7 @@ Partial Public Class FrmXPad
                 ' MemoryStream.WriteTo writes the whole buffer whatever its Position, so no rewind
                 ' is needed after the download.
                 stream.WriteTo(FileOut)
+                FileOut.Close()
 
                 NomeFilePD = ThpTempDir & "\xpad_project.raw"
 
