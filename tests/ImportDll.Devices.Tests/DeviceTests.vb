@@ -63,7 +63,7 @@ Public Class DeviceTests
     End Sub
 
     ''' <summary>Device, memory and job chosen on the wizard's three pages, then Import.</summary>
-    Private Function ImportFrom(frm As Form, job As String, Optional opts As String() = Nothing) As String
+    Private Function ImportFrom(frm As Form, job As String, Optional opts As String() = Nothing, Optional off As String() = Nothing) As String
         Dim thr = Path.Combine(Tmp, "out.thr")
         CallByName(frm, "FileTHR", CallType.Let, thr)
         CallByName(frm, "ThpTempDir", CallType.Let, Tmp)
@@ -71,7 +71,7 @@ Public Class DeviceTests
         If modo IsNot Nothing Then modo.SetValue(frm, 1S)
         Show(frm, Sub(f)
                       ' Photos would ask for a folder; automatic processing only tells the caller.
-                      For Each o In {"OpImpImg", "OpElabLib"}
+                      For Each o In {"OpImpImg", "OpElabLib"}.Concat(If(off, {}))
                           For Each c In f.Controls.Find(o, True).OfType(Of CheckBox)()
                               c.Checked = False
                           Next
@@ -104,6 +104,33 @@ Public Class DeviceTests
         For Each block In expected
             Assert.Contains(block.Replace("~", vbLf), thr)
         Next
+    End Sub
+
+    <Fact>
+    Public Sub ImportsACubeJobWhosePointsAllHangOnABase()
+        ' Without the Cube's own plane coordinates, the rovers tied to BASE1 are the whole survey.
+        Dim thr = ImportFrom(New ImportDll.FrmCube, "Lotto1.pd", off:={"OpPuntiCube"})
+        Assert.Contains("#stazione_gps#" & vbLf & "BASE1", thr)
+        Assert.Contains("P2|", thr)
+    End Sub
+
+    <Fact>
+    Public Sub ReloadsPointsAsAnXPadJobInUtmZone33()
+        Dim sr = Path.Combine(Tmp, "sr33.txt")
+        File.WriteAllLines(sr, File.ReadAllLines(Path.Combine(Data, "sr.txt")).Select(Function(l, i) If(i = 3, "33", l)))
+        Show(New ImportDll.FrmXPad With {.ThpTempDir = Tmp, .modo = 2, .FileCoord = Path.Combine(Data, "coord.txt"), .FileSR = sr},
+             Sub(f)
+                 Pick(f, "ListaTablet", "Tablet1")
+                 Click(f, "BtnAvanti1")
+                 Pick(f, "ListaMemorie", "Interna")
+                 Click(f, "BtnAvanti2")
+                 Pick(f, "ListCantieri", "Cantiere1.site")
+                 Ctl(Of TextBox)(f, "TxtNomeJob").Text = "Zona33"
+                 Click(f, "BtnRicarica")
+             End Sub)
+        ' Zone 33 is centred on 15 degrees east: 0.261799 rad.
+        Dim raw = File.ReadAllText(Path.Combine(Root, "Tablet1", "Interna", "X-PAD", "Cantiere1.site", "Zona33.raw"))
+        Assert.Contains("LCS,NMUTM 33,PJTM,DMWGS84,EPWGS84,LT0.000000000000,LN0.261799387799,", raw)
     End Sub
 
     <Fact>
