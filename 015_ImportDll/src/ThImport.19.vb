@@ -96,12 +96,11 @@ Partial Public Class ThImport
                             ReDim Preserve Libretto.LibStaz(x)
                             ReDim Preserve Libretto.LibStaz(x).NomePtoRil(y)
                             campo = Trim(Mid(riga, 5, 16))
-                            ' Val reads the leading number and Str drops leading zeros, so "007"
-                            ' becomes "7" and "12A" becomes "12". Names with no leading number, or
-                            ' "0", are kept as text in upper case. Str pads positive numbers with
-                            ' a space, hence the Trim.
+                            ' Val reads the number and Str drops leading zeros, so "007" becomes
+                            ' "7". Names that are not wholly numeric, or "0", are kept as text in
+                            ' upper case. Str pads positive numbers with a space, hence the Trim.
                             ris = Val(campo)
-                            If ris = 0 Then
+                            If ris = 0 OrElse Not IsNumeric(campo) Then
                                 campo = UCase(campo)
                             Else
                                 campo = Trim(Str(ris))
@@ -121,7 +120,7 @@ Partial Public Class ThImport
                             ReDim Preserve Libretto.LibStaz(x).NomePtoRil(y)
                             campo = Trim(Mid(riga, 5, 16))
                             ris = Val(campo)
-                            If ris = 0 Then
+                            If ris = 0 OrElse Not IsNumeric(campo) Then
                                 campo = UCase(campo)
                             Else
                                 campo = Trim(Str(ris))
@@ -165,7 +164,7 @@ Partial Public Class ThImport
                                 ReDim Preserve Libretto.LibStaz(x).CodePtoRil(y)
                                 campo = Trim(Mid(riga, 21, 16))
                                 ris = Val(campo)
-                                If ris = 0 Then
+                                If ris = 0 OrElse Not IsNumeric(campo) Then
                                     campo = UCase(campo)
                                 Else
                                     campo = Trim(Str(ris))
@@ -207,7 +206,7 @@ Partial Public Class ThImport
                                 ReDim Preserve Libretto.LibStaz(x).CodePtoRil(y)
                                 campo = Trim(Mid(riga, 21, 16))
                                 ris = Val(campo)
-                                If ris = 0 Then
+                                If ris = 0 OrElse Not IsNumeric(campo) Then
                                     campo = UCase(campo)
                                 Else
                                     campo = Trim(Str(ris))
