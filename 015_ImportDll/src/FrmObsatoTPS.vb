@@ -888,7 +888,7 @@ Public Class FrmObsatoTPS
             Dim kk As Short = -1
             Dim i As Short
             For i = 1 To ListLavoriTPS.GetUpperBound(0)
-                If ListLavoriTPS(i).IndexOf(ListaRilievi.SelectedItems(0).Text) >= 0 Then
+                If Path.GetFileName(ListLavoriTPS(i)) = ListaRilievi.SelectedItems(0).Text Then
                     kk = i
                     Exit For
                 End If
@@ -923,7 +923,7 @@ Public Class FrmObsatoTPS
             Dim kk As Short = -1
             Dim i As Short
             For i = 1 To ListLavoriTPS.GetUpperBound(0)
-                If ListLavoriTPS(i).IndexOf(ListaRilievi.SelectedItems(0).Text) >= 0 Then
+                If Path.GetFileName(ListLavoriTPS(i)) = ListaRilievi.SelectedItems(0).Text Then
                     kk = i
                     Exit For
                 End If
