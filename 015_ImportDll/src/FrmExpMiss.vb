@@ -65,7 +65,9 @@ Public Class FrmExpMiss
             e.Graphics.FillRectangle(oBrush, rect)
         End Using
         ' The 48 px icon sits inside the 60 px header, left of lbl_istruz (which starts at x=65).
-        e.Graphics.DrawImage(My.Resources.drone_48, 10, 4, 48, 48)
+        Using img As Bitmap = My.Resources.drone_48
+            e.Graphics.DrawImage(img, 10, 4, 48, 48)
+        End Using
         'disegno linea superiore
         Using oPen As New Pen(Color.DarkGray, 1)
             e.Graphics.DrawLine(oPen, 0, 0, Me.ClientRectangle.Width, 0)

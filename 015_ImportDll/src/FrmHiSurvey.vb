@@ -303,7 +303,9 @@ Public Class FrmHiSurvey
             lbl_istruz.ForeColor = GetColorTheme(4)
         End Using
         'Disegno icona
-        e.Graphics.DrawImage(My.Resources.landstar_48, 10, 4, 48, 48)
+        Using img As Bitmap = My.Resources.landstar_48
+            e.Graphics.DrawImage(img, 10, 4, 48, 48)
+        End Using
 
         'Disegno il bordo
         Using PennaBordo As New Pen(Color.DarkGray, 1)

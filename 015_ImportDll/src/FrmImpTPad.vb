@@ -109,7 +109,9 @@ Public Class FrmImpTPad
 
         End Using
 
-        e.Graphics.DrawImage(My.Resources.tpad_48, 10, 4, 48, 48)
+        Using img As Bitmap = My.Resources.tpad_48
+            e.Graphics.DrawImage(img, 10, 4, 48, 48)
+        End Using
 
         'Linea Separo
 

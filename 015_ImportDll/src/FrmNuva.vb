@@ -296,7 +296,9 @@ Public Class FrmNuva
             Me.lbl_istruz.ForeColor = GetColorTheme(4)
         End Using
 
-        e.Graphics.DrawImage(My.Resources.nuva_48, 10, 4, 48, 48)
+        Using img As Bitmap = My.Resources.nuva_48
+            e.Graphics.DrawImage(img, 10, 4, 48, 48)
+        End Using
 
         Using p As New Pen(Color.DarkGray, 1)
             e.Graphics.DrawLine(p, 0, 0, Me.ClientRectangle.Width, 0)

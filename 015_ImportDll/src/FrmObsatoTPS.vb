@@ -425,7 +425,9 @@ Public Class FrmObsatoTPS
         lbl_istruz.ForeColor = GetColorTheme(4)
         mySFB.Dispose()
 
-        e.Graphics.DrawImage(My.Resources.cube_a_48, 10, 4, 48, 48)
+        Using img As Bitmap = My.Resources.cube_a_48
+            e.Graphics.DrawImage(img, 10, 4, 48, 48)
+        End Using
 
         Dim myPen As Pen = New Pen(Drawing.Color.DarkGray, 1)
         e.Graphics.DrawLine(myPen, 0, 0, Me.ClientRectangle.Width, 0)

@@ -106,15 +106,21 @@ Partial Public Class ThImport
     End Sub
 
     Private Sub TabFormato_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles TabFormato.Paint
-        TabFormato.CreateGraphics.DrawImage(My.Resources.setup_formato, ListFormat.Left + ListFormat.Width + 110, ListFormat.Top - 20, 64, 64)
+        Using img As Bitmap = My.Resources.setup_formato
+            e.Graphics.DrawImage(img, ListFormat.Left + ListFormat.Width + 110, ListFormat.Top - 20, 64, 64)
+        End Using
     End Sub
 
     Private Sub TabStrum_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles TabStrum.Paint
-        TabStrum.CreateGraphics.DrawImage(My.Resources.setup_strum, BtnImpStrum.Left + 55, BtnImpStrum.Top + BtnImpStrum.Height + 30, 64, 64)
+        Using img As Bitmap = My.Resources.setup_strum
+            e.Graphics.DrawImage(img, BtnImpStrum.Left + 55, BtnImpStrum.Top + BtnImpStrum.Height + 30, 64, 64)
+        End Using
     End Sub
 
     Private Sub TabProfili_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles TabProfili.Paint
-        TabProfili.CreateGraphics.DrawImage(My.Resources.prof_strum, TxtNoteProf.Left + TxtNoteProf.Width + 120, TxtNoteProf.Top - 10, 64, 64)
+        Using img As Bitmap = My.Resources.prof_strum
+            e.Graphics.DrawImage(img, TxtNoteProf.Left + TxtNoteProf.Width + 120, TxtNoteProf.Top - 10, 64, 64)
+        End Using
     End Sub
 
     Private Sub BtnSaveProf_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles BtnSaveProf.Click

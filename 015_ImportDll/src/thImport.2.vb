@@ -167,11 +167,11 @@ Public Property VerPers As Short
         ' An angle of 90 makes the gradient vertical, from the form BackColor at the top to theme
         ' colour 2 at the bottom.
         Using LBrush As New System.Drawing.Drawing2D.LinearGradientBrush(Rect, BackColor, GetColorTheme(2), 90, False)
-            CreateGraphics.FillRectangle(LBrush, Rect)
+            e.Graphics.FillRectangle(LBrush, Rect)
         End Using
         Using Pn As New Pen(Color.DarkGray, 1)
             ' The one-pixel dark grey line marks the top edge of the client area.
-            CreateGraphics.DrawLine(Pn, 0, 0, ClientRectangle.Width, 0)
+            e.Graphics.DrawLine(Pn, 0, 0, ClientRectangle.Width, 0)
         End Using
     End Sub
 
