@@ -1534,6 +1534,7 @@ Public Class FrmHiSurvey
             Return False
         Else
             ReDim Libretto.LibGPS(1)
+            ReDim Libretto.LibGPS(1).NomePtoRil(0)
             Libretto.LibGPS(1).NomeStaz = NomeB
             Libretto.LibGPS(1).Base_RTK = False
             Libretto.LibGPS(1).HBase = 0

@@ -255,6 +255,7 @@ Partial Public Class ThImport
         ' ReDim without Preserve discards every GPS station loaded before, so the chosen point
         ' becomes the only base, at index 1.
         ReDim Libretto.LibGPS(1)
+        ReDim Libretto.LibGPS(1).NomePtoRil(0)
         Libretto.LibGPS(1).NomeStaz = NomeB
         Libretto.LibGPS(1).Metodo = 0 'Base singola
         Libretto.LibGPS(1).HBase = 0
