@@ -810,6 +810,7 @@ Partial Public Class ThImport
             ' Every failure in the loop ends here, including short words, CInt overflow and read
             ' errors, and the import returns False.
             MessageBox.Show(TradGlob.Traduci("Errore imprevisto nell'importazione ", striLingua, "TabMsg") + ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            LeggiFile.Close()
             Return False
         End Try
         ' Title, notes and timestamp are written only when the whole file was read without an

@@ -469,6 +469,7 @@ Partial Public Class ThImport
             ' Libretto.
             MessageBox.Show(Language.Lingue.ModGlobalTranslate.TradGlob.Traduci("Errore imprevisto nell'importazione ", striLingua, "TabMsg") & ex.Message, Language.Lingue.ModGlobalTranslate.TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Error)
             Importa_LeicaLGO_Drasanex = False
+            loggy.Close()
             Exit Function
         End Try
 

@@ -194,6 +194,7 @@ Partial Public Class ThImport
 
         Catch ex As Exception
             MessageBox.Show(TradGlob.Traduci("Errore imprevisto nell'importazione ", striLingua, "TabMsg") & ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            LineeF.Close()
             Return False
         End Try
         Libretto.Titolo = ElStrum
@@ -483,6 +484,7 @@ Analizza:
             End While
         Catch ex As Exception
             MessageBox.Show(TradGlob.Traduci("Errore imprevisto nell'importazione ", striLingua, "TabMsg") & ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            LineeF.Close()
             Return False
         End Try
 

@@ -514,6 +514,7 @@ Partial Public Class ThImport
             ' Any exception ends the import at the failing line and returns False. Records read
             ' before it stay in the tables.
             MessageBox.Show(TradGlob.Traduci("Errore imprevisto nell'importazione ", striLingua, "TabMsg") & ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Hand)
+            cSr.Close()
             Return False
         End Try
         Libretto.Titolo = Ambiente

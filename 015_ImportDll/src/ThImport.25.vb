@@ -240,6 +240,7 @@ GiroCerca:
             ' After an exception the arrays stay filled up to the failing line and the title is
             ' not set.
             MessageBox.Show(Lingue.ModGlobalTranslate.TradGlob.Traduci("Errore imprevisto nell'importazione ", striLingua, "TabMsg") & ex.Message, Lingue.ModGlobalTranslate.TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            n.Close()
             Return False
         End Try
 

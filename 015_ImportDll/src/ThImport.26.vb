@@ -192,6 +192,7 @@ Partial Public Class ThImport
         Catch ex As Exception
             MessageBox.Show(TradGlob.Traduci("Errore imprevisto nell'importazione ", striLingua, "TabMsg") + ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Error)
             Importa_Pentax_r100300_dir = False
+            s.Close()
             Exit Function
         End Try
 
@@ -299,6 +300,7 @@ Partial Public Class ThImport
         Catch ex As Exception
             MessageBox.Show(TradGlob.Traduci("Errore imprevisto nell'importazione ", striLingua, "TabMsg") + ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Error)
             Importa_Pentax_r300file = False
+            s.Close()
             Exit Function
         End Try
 

@@ -147,6 +147,7 @@ Partial Public Class ThImport
         Catch ex As Exception
             MessageBox.Show(TradGlob.Traduci("Errore imprevisto nell'importazione ", striLingua, "TabMsg") & ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Error)
             Importa_Foif_RTS_300 = False
+            objReader.Close()
             Exit Function
         End Try
 

@@ -312,6 +312,7 @@ Partial Public Class ThImport
             ' Any exception, such as an overflow in CInt or CSng, aborts the whole import and
             ' returns False.
             MessageBox.Show(TradGlob.Traduci("Errore imprevisto nell'importazione ", striLingua, "TabMsg") + ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            sr.Close()
             Return False
         End Try
 

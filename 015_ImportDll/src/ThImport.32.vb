@@ -176,6 +176,7 @@ Partial Public Class ThImport
             MessageBox.Show(TradGlob.Traduci("Errore imprevisto nell'importazione ", striLingua, "TabMsg") & ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Error)
 
             Importa_South_N = False
+            mStream.Close()
             Exit Function
         End Try
 

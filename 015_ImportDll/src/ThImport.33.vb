@@ -233,6 +233,7 @@ Partial Public Class ThImport
             ' Libretto.
             MessageBox.Show(TradGlob.Traduci("Errore imprevisto nell'importazione ", striLingua, "TabMsg") + ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Error)
             Importa_PFCAD_GPSKit = False
+            reader.Close()
             Exit Function
         End Try
 

@@ -171,6 +171,7 @@ Partial Public Class ThImport
             ' Any parse error ends the import here, and whatever was already written into Libretto
             ' stays there.
             MessageBox.Show(TradGlob.Traduci("Errore imprevisto nell'importazione ", striLingua, "TabMsg") & ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Sr.Close()
             Return False
         End Try
         Libretto.Titolo = fDsRes
@@ -272,6 +273,7 @@ Partial Public Class ThImport
             Loop
         Catch ex As Exception
             MessageBox.Show(TradGlob.Traduci("Errore imprevisto nell'importazione ", striLingua, "TabMsg") & ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Sr.Close()
             Return False
         End Try
 

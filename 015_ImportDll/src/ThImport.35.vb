@@ -169,6 +169,7 @@ Partial Public Class ThImport
         Catch ex As Exception
             ' Libretto keeps whatever was read before the failure.
             MessageBox.Show(TradGlob.Traduci("Errore imprevisto nell'importazione ", striLingua, "TabMsg") & ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            INPUTStaz.Close()
             Return False
         End Try
 
@@ -296,6 +297,7 @@ Partial Public Class ThImport
 
         Catch ex As Exception
             MessageBox.Show(TradGlob.Traduci("Errore imprevisto nell'importazione ", striLingua, "TabMsg") & ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            INPUTStaz.Close()
             Return False
         End Try
 

@@ -96,6 +96,7 @@ Partial Public Class ThImport
             Loop
         Catch ex As Exception
             MessageBox.Show(TradGlob.Traduci("Errore imprevisto nell'importazione ", striLingua, "TabMsg") & ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error)
+            objReader.Close()
             Return False
         End Try
         Libretto.Titolo = Resp
@@ -333,6 +334,7 @@ Partial Public Class ThImport
             Loop
         Catch ex As Exception
             MessageBox.Show(TradGlob.Traduci("Errore imprevisto nell'importazione ", striLingua, "TabMsg") & ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error)
+            objReader.Close()
             Return False
         End Try
         Libretto.Titolo = Resp

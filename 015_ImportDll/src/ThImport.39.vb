@@ -127,6 +127,7 @@ Partial Public Class ThImport
                             ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"),
                             MessageBoxButtons.OK, MessageBoxIcon.Error)
             ' On any error the booklet is left partly filled.
+            SR.Close()
             Return False
         End Try
         ' The title comes from the last non-empty STL line, or from the default set above.
@@ -238,6 +239,7 @@ Partial Public Class ThImport
             MessageBox.Show(TradGlob.Traduci("Errore imprevisto nell'importazione ", striLingua, "TabMsg") &
                             ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"),
                             MessageBoxButtons.OK, MessageBoxIcon.Error)
+            SR.Close()
             Return False
         End Try
         Libretto.Titolo = dd

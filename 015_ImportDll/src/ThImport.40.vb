@@ -141,6 +141,7 @@ LetturaFirma:
             MessageBox.Show(TradGlob.Traduci("Errore imprevisto nell'importazione ", striLingua, "TabMsg") & ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Error)
             Importa_Sokkia_REDA2 = False
 
+            File_Strum.Close()
             Exit Function
         End Try
 
@@ -237,6 +238,7 @@ LetturaFirma:
             MessageBox.Show(TradGlob.Traduci("Errore imprevisto nell'importazione ", striLingua, "TabMsg") & ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Error)
             Importa_Sokkia_SRG = False
 
+            File_Strum.Close()
             Exit Function
         End Try
 

@@ -169,6 +169,7 @@ Partial Public Class ThImport
             Loop
         Catch ex As Exception
             MessageBox.Show(Language.Lingue.ModGlobalTranslate.TradGlob.Traduci("Errore imprevisto nell'importazione ", striLingua, "TabMsg") & ex.Message, Language.Lingue.ModGlobalTranslate.TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Hand)
+            reader.Close()
             Return False
         End Try
         calc = Nothing
@@ -243,6 +244,7 @@ Partial Public Class ThImport
             Loop
         Catch ex As Exception
             MessageBox.Show(Language.Lingue.ModGlobalTranslate.TradGlob.Traduci("Errore imprevisto nell'importazione ", striLingua, "TabMsg") & ex.Message, Language.Lingue.ModGlobalTranslate.TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Hand)
+            reader.Close()
             Return False
         End Try
         Libretto.Titolo = titolo
@@ -307,6 +309,7 @@ Partial Public Class ThImport
             Loop
         Catch ex As Exception
             MessageBox.Show(Language.Lingue.ModGlobalTranslate.TradGlob.Traduci("Errore imprevisto nell'importazione ", striLingua, "TabMsg") & ex.Message, Language.Lingue.ModGlobalTranslate.TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Hand)
+            reader.Close()
             Return False
         End Try
         Libretto.Titolo = titolo

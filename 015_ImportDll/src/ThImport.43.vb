@@ -1798,6 +1798,7 @@ Partial Public Class ThImport
             ' are not run.
             MessageBox.Show(Language.Lingue.ModGlobalTranslate.TradGlob.Traduci("Errore imprevisto nell'importazione ", striLingua, "TabMsg") & ex.Message, Language.Lingue.ModGlobalTranslate.TradGlob.Traduci("Attenzione", striLingua, "TabMsg"),
                         MessageBoxButtons.OK, MessageBoxIcon.Error)
+            xmlFileCad.Close()
             Return False
         End Try
         Libretto.Titolo = Titolo

@@ -142,6 +142,7 @@ Partial Public Class ThImport
             MessageBox.Show(TradGlob.Traduci("Errore imprevisto nell'importazione ", striLingua, "TabMsg") & ex.Message,
                    TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Error)
             ' Returning here skips the titling and all of the section filling below.
+            F.Close()
             Return False
         End Try
 

@@ -111,6 +111,7 @@ nextLine:
             ' partly filled field-book.
             MessageBox.Show(TradGlob.Traduci("Errore imprevisto nell'importazione ", striLingua, "TabMsg") & ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"),
                        MessageBoxButtons.OK, MessageBoxIcon.Error)
+            sReader.Close()
             Return False
         End Try
         ' Title, notes and timestamp are set only after the whole file was read without error.

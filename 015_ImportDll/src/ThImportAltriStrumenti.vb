@@ -459,6 +459,7 @@ Partial Public Class ThImport
             End While
         Catch ex As Exception
             MessageBox.Show(TradGlob.Traduci("Errore imprevisto nell'importazione ", striLingua, "TabMsg") & ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            LeggiFileSokkiaAsync.Close()
             Return False
         End Try
 
