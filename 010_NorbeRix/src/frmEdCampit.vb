@@ -386,7 +386,9 @@ Public Class frmEdCampit
 
         'Aggiorna il canvas utilizzando il contenuto dell'immagine temp
         If Not BufferBitmapPic Is Nothing Then
-            PicCAD.CreateGraphics.DrawImage(BufferBitmapPic, 0, 0)
+            Using gPic As Graphics = PicCAD.CreateGraphics
+                gPic.DrawImage(BufferBitmapPic, 0, 0)
+            End Using
         End If
 
     End Sub
@@ -1467,6 +1469,8 @@ osnap4:         'os4
     Private Function NomeValido(ByRef Nome As String, idSimb As Int16) As Boolean
         Dim s As Int16
 
+        ' An empty name marks a deleted pattern, so it is refused.
+        If Nome = "" Then Return False
         If Nome.Length > 30 Then
             MessageBox.Show(TradGlob.Traduci("Il nome può essere lungo al massimo 30 caratteri", striLingua, "TabMsg"), TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Return False
@@ -1644,12 +1648,14 @@ osnap4:         'os4
                                         MessageBox.Show(TradGlob.Traduci("File corrotto o modificato", striLingua, "TabMsg"), TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Error)
                                         ReadTHP.Close()
                                         ReadTHP.Dispose()
+                                        DisegnaGrafica(BufferGraphicPic)
                                         Exit Sub
                                 End Select
                             Catch ex As Exception
                                 MessageBox.Show(TradGlob.Traduci("File corrotto o modificato", striLingua, "TabMsg"), TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Error)
                                 ReadTHP.Close()
                                 ReadTHP.Dispose()
+                                DisegnaGrafica(BufferGraphicPic)
                                 Exit Sub
                             End Try
                         Else
@@ -2148,13 +2154,7 @@ osnap4:         'os4
                     End If
                 Case 8
                     If memDXF(i).Nvrt >= 0 Then
-                        Upmdxf = Upmdxf + 1
-                        CountEntis = CountEntis + 1
-                        If CountEntis = AddProtect + 1 Then
-                            CountEntis = 1
-                            ReDim Preserve EntDis(Upmdxf + AddProtect - 1)
-                        End If
-                        EntDis(Upmdxf).Tipo = 1
+                        ArcoToLine(i, Upmdxf, CountEntis, AddProtect)
                     End If
                 Case 3, 10
                     If memDXF(i).Nvrt >= 1 Then
@@ -2214,6 +2214,32 @@ osnap4:         'os4
             ang = ang + (2 * Math.PI) / nfig
             EntDis(ne).a.X = memDXF(idxE).Vert(0).X + memDXF(idxE).TextHeight * Math.Sin(ang)  'coordinate punto finale
             EntDis(ne).a.Y = memDXF(idxE).Vert(0).Y + memDXF(idxE).TextHeight * Math.Cos(ang)
+        Next i
+    End Sub
+
+    'converte l'arco in una serie di tratti: angle e ang2 valgono 2π meno gli angoli DXF, l'arco va da angle a ang2 decrescendo
+    Private Sub ArcoToLine(idxE As Integer, ByRef ne As Integer, ByRef ne_agg As Integer, ByRef ne_sup As Integer)
+        Dim nfig As Int32
+        Dim ang, apertura As Double
+        Dim i As Int32
+
+        apertura = memDXF(idxE).angle - memDXF(idxE).ang2
+        If apertura <= 0 Then apertura = apertura + 2 * Math.PI
+        nfig = Math.Max(1, CInt(Math.Sqrt(memDXF(idxE).TextHeight) * 50 / 0.5 * apertura / (2 * Math.PI)))
+        ang = memDXF(idxE).angle
+        For i = 1 To nfig
+            ne = ne + 1
+            ne_agg = ne_agg + 1
+            If ne_agg = ne_sup + 1 Then
+                ne_agg = 1
+                ReDim Preserve EntDis(ne + ne_sup - 1)
+            End If
+            EntDis(ne).Tipo = 1
+            EntDis(ne).p.X = memDXF(idxE).Vert(0).X + memDXF(idxE).TextHeight * Math.Cos(ang)
+            EntDis(ne).p.Y = memDXF(idxE).Vert(0).Y - memDXF(idxE).TextHeight * Math.Sin(ang)
+            ang = ang - apertura / nfig
+            EntDis(ne).a.X = memDXF(idxE).Vert(0).X + memDXF(idxE).TextHeight * Math.Cos(ang)
+            EntDis(ne).a.Y = memDXF(idxE).Vert(0).Y - memDXF(idxE).TextHeight * Math.Sin(ang)
         Next i
     End Sub
 
