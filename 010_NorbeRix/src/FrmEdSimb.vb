@@ -582,10 +582,6 @@ Public Class FrmEdSimb
         ElseIf VarCmdS = 2 Then
             'scartati elementi senza lunghezza
             If Abs(P1Click.X - CoordImp.X) < Teta And Abs(P1Click.Y - CoordImp.Y) < Teta Then Exit Sub
-            'Predispone e memorizza file undo
-            ReindirFileUndo()
-            MemUndo.Write(CType(1, Short))
-            MemEntDis()
 
             Raggio = Math.Sqrt((P1Click.X - CoordImp.X) ^ 2 + (P1Click.Y - CoordImp.Y) ^ 2)
             ' The whole circle must fit inside the ±0.5 box, not just the two clicked points.
@@ -593,6 +589,10 @@ Public Class FrmEdSimb
                 MessageBox.Show(TradGlob.Traduci("Raggio troppo elevato. Selezionare un altro punto", striLingua, "TabMsg"), TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Exit Sub
             End If
+            'Predispone e memorizza file undo
+            ReindirFileUndo()
+            MemUndo.Write(CType(1, Short))
+            MemEntDis()
 
             'Calcolo dei segmenti su cui costruire il cerchio = 50 segmenti per 0.5 m
             NumSegm = CType(Math.Sqrt((Raggio)) * 50 / 0.5, Short)
@@ -1639,6 +1639,8 @@ Public Class FrmEdSimb
     Private Function NomeValido(ByRef Nome As String, idSimb As Short) As Boolean
         Dim i As Short
 
+        ' An empty name marks a deleted symbol, so it is refused.
+        If Nome = "" Then Return False
         If Nome.Length > 30 Then
             MessageBox.Show(TradGlob.Traduci("Il nome può essere lungo al massimo 30 caratteri", striLingua, "TabMsg"), TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Return False
@@ -1651,8 +1653,7 @@ Public Class FrmEdSimb
 
         For i = 1 To EntSimb.GetUpperBound(0)
             ' Names must be unique ignoring case, apart from the symbol whose id is idSimb. A new
-            ' symbol passes 0, which no symbol has because idLibero starts from 1. An empty name
-            ' also passes, and that symbol is then treated as deleted.
+            ' symbol passes 0, which no symbol has because idLibero starts from 1.
             If EntSimb(i).Nome.ToLower = Nome.ToLower And EntSimb(i).id <> idSimb Then
                 MessageBox.Show(TradGlob.Traduci("Il nome scelto esiste già. Cambiare nome", striLingua, "TabMsg"), TradGlob.Traduci("Atenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Return False
@@ -1833,6 +1834,7 @@ Prossimo:
                                                     MessageBox.Show(TradGlob.Traduci("File corrotto o modificato", striLingua, "TabMsg"), TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Error)
                                                     objReader.Close()
                                                     objReader.Dispose()
+                                                    Call DisegnaGrafica(BufferGraphicPic)
                                                     Exit Sub
                                             End Select
                                         Catch ex As Exception
@@ -1840,6 +1842,7 @@ Prossimo:
                                             MessageBox.Show(TradGlob.Traduci("File corrotto o modificato", striLingua, "TabMsg"), TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Error)
                                             objReader.Close()
                                             objReader.Dispose()
+                                            Call DisegnaGrafica(BufferGraphicPic)
                                             Exit Sub
                                         End Try
                                     Case Else
