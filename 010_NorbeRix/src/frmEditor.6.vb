@@ -231,15 +231,15 @@ Partial Public Class frmEditor
         End With
 
         'Coloro lo sfondo della testata
-        PanelPregeo.CreateGraphics.FillRectangle(New SolidBrush(Color.FromArgb(255, 49, 111, 21)), ret_PanelPregeo)
+        e.Graphics.FillRectangle(New SolidBrush(Color.FromArgb(255, 49, 111, 21)), ret_PanelPregeo)
 
         'Coloro i bordi della testata
         Dim pnCornice As New Pen(SystemColors.ActiveBorder)
         pnCornice.Width = 1.0F
-        PanelPregeo.CreateGraphics.DrawRectangle(pnCornice, ret_PanelPregeo)
+        e.Graphics.DrawRectangle(pnCornice, ret_PanelPregeo)
 
         'Scrivo nella testata
-        PanelPregeo.CreateGraphics.DrawString(TradGlob.Traduci("Relazione Tecnica per Pregeo", striLingua, "TabMsg"), New Font("Microsoft Sans Serif", 9, FontStyle.Regular), New SolidBrush(SystemColors.ControlLightLight), 3, 0)
+        e.Graphics.DrawString(TradGlob.Traduci("Relazione Tecnica per Pregeo", striLingua, "TabMsg"), New Font("Microsoft Sans Serif", 9, FontStyle.Regular), New SolidBrush(SystemColors.ControlLightLight), 3, 0)
 
         pnCornice.Dispose()
     End Sub
@@ -430,15 +430,15 @@ Partial Public Class frmEditor
         End With
 
         'Coloro lo sfondo della testata
-        PanelConfini.CreateGraphics.FillRectangle(New SolidBrush(Color.FromArgb(255, 49, 111, 21)), RetTxtID)
+        e.Graphics.FillRectangle(New SolidBrush(Color.FromArgb(255, 49, 111, 21)), RetTxtID)
 
         'Coloro i bordi della testata
         Dim pnCornice As New Pen(SystemColors.ActiveBorder)
         pnCornice.Width = 1.0F
-        PanelConfini.CreateGraphics.DrawRectangle(pnCornice, RetTxtID)
+        e.Graphics.DrawRectangle(pnCornice, RetTxtID)
 
         'Scrivo nella testata
-        PanelConfini.CreateGraphics.DrawString(TradGlob.Traduci("Relazione di riconfinamanto", striLingua, "TabMsg"), New Font("Microsoft Sans Serif", 9, FontStyle.Regular), New SolidBrush(SystemColors.ControlLightLight), 3, 0)
+        e.Graphics.DrawString(TradGlob.Traduci("Relazione di riconfinamanto", striLingua, "TabMsg"), New Font("Microsoft Sans Serif", 9, FontStyle.Regular), New SolidBrush(SystemColors.ControlLightLight), 3, 0)
 
         pnCornice.Dispose()
     End Sub
@@ -594,15 +594,15 @@ Partial Public Class frmEditor
         End With
 
         'Coloro lo sfondo della testata
-        PanelIndice.CreateGraphics.FillRectangle(New SolidBrush(Color.FromArgb(255, 49, 111, 21)), RetTxtID)
+        e.Graphics.FillRectangle(New SolidBrush(Color.FromArgb(255, 49, 111, 21)), RetTxtID)
 
         'Coloro i bordi della testata
         Dim pnCornice As New Pen(SystemColors.ActiveBorder)
         pnCornice.Width = 1.0F
-        PanelIndice.CreateGraphics.DrawRectangle(pnCornice, RetTxtID)
+        e.Graphics.DrawRectangle(pnCornice, RetTxtID)
 
         'Scrivo nella testata
-        PanelIndice.CreateGraphics.DrawString(TradGlob.Traduci("Indice rapporto di elaborazione", striLingua, "TabMsg"), New Font("Microsoft Sans Serif", 9, FontStyle.Regular), New SolidBrush(SystemColors.ControlLightLight), 3, 0)
+        e.Graphics.DrawString(TradGlob.Traduci("Indice rapporto di elaborazione", striLingua, "TabMsg"), New Font("Microsoft Sans Serif", 9, FontStyle.Regular), New SolidBrush(SystemColors.ControlLightLight), 3, 0)
 
         pnCornice.Dispose()
     End Sub
