@@ -376,6 +376,7 @@ Public Class FrmEdSimb
 
     Private Sub ListSimboli_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ListSimboli.SelectedIndexChanged
         Dim NomeSimb As String
+        If ListSimboli.SelectedItem Is Nothing Then Exit Sub
         NomeSimb = ListSimboli.SelectedItem.ToString
         Call LeggiSimbolo(IdxSimboloByNome(NomeSimb))
     End Sub

@@ -333,6 +333,7 @@ Public Class frmEdLine
         Dim nomeSimb As String
         ' The text picked here must match a Nome exactly, because IdxSimboloByNome compares
         ' case-sensitively.
+        If ListSimboli.SelectedItem Is Nothing Then Exit Sub
         nomeSimb = ListSimboli.SelectedItem.ToString
         Call LeggiSimbolo(IdxSimboloByNome(nomeSimb))
     End Sub
