@@ -192,6 +192,47 @@ Public Class EditorTests
     End Sub
 
     <Fact>
+    Public Sub ReportScriptRowAspectAndImageWithoutMarker()
+        Dim script = Path.Combine(Path.GetTempPath(), "norberix_rowaspect_test.rep")
+        File.WriteAllLines(script, {"ADDTEXT", "Intestazione", "Arial", "200", "-16777216", "-1", "0", "0", "0", "sx",
+                                    "ADDTABLE", "2", "2", "0",
+                                    "ROWASPECT", "1", Color.Yellow.ToArgb().ToString(), "15", "15", "15", "15", "0", "0",
+                                    "GOTOEND",
+                                    "ADDIMAGEPOS", "40", "20", "[NON PRESENTE]", Res("logo.png"),
+                                    "ADDTEXT", "Fine", "Arial", "200", "-16777216", "-1", "0", "0", "0", "sx"})
+        Dim text As String = Nothing, backs As New List(Of Integer), undo As Boolean
+        OnForm(Of frmEditor)(Sub(f)
+                                 Dim tc = FindControl(Of TXTextControl.TextControl)(f)
+                                 text = tc.Text
+                                 Dim t = tc.Tables(11)
+                                 For Each rc In {(1, 1), (1, 2), (2, 1), (2, 2)}
+                                     backs.Add(t.Cells(rc.Item1, rc.Item2).CellFormat.BackColor.ToArgb())
+                                 Next
+                                 undo = tc.AllowUndo
+                                 NotDirty(f)
+                             End Sub)
+        Assert.Equal(0, ShowEditor(script, 2))
+        Assert.Empty(Messages)
+        ' ROWASPECT 1 colours the cells of row 1, not those of the column last named.
+        Assert.Equal({Color.Yellow.ToArgb(), Color.Yellow.ToArgb(), Color.White.ToArgb(), Color.White.ToArgb()}, backs.ToArray())
+        ' A marker that is not in the text leaves the text whole and the script goes on to its end.
+        Assert.StartsWith("Intestazione", text)
+        Assert.EndsWith("Fine" & vbLf, text)
+        Assert.True(undo)
+    End Sub
+
+    <Fact>
+    Public Sub RtfDocumentCanBeUndone()
+        Dim undo As Boolean
+        OnForm(Of frmEditor)(Sub(f)
+                                 undo = FindControl(Of TXTextControl.TextControl)(f).AllowUndo
+                                 NotDirty(f)
+                             End Sub)
+        Assert.Equal(0, ShowEditor(Res("estratto.rtf"), 6))
+        Assert.True(undo)
+    End Sub
+
+    <Fact>
     Public Sub PregeoReportListsTextBlocks()
         Dim blocks As New List(Of String), first As String = Nothing
         OnForm(Of frmEditor)(Sub(f)

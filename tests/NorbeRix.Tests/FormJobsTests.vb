@@ -188,6 +188,21 @@ Public Class FormJobsTests
         Assert.StartsWith("Poligonale 7 bis" & ChrW(1) & "Poligonale" & ChrW(1), File.ReadAllText(archive))
     End Sub
 
+    <Fact>
+    Public Sub CalculationDeletedFromTheKeyboardStaysDeleted()
+        Dim archive = Path.Combine(_dir, "calcoli.rel"), S = ChrW(1)
+        Dim first = "Primo" & S & "Poligonale" & S & "01/01/2026" & S & "10:00" & S & "Nessuna" & S & "GOTOEND" & S
+        File.WriteAllText(archive, first & "Secondo" & S & "Livellazione" & S & "02/01/2026" & S & "11:00" & S & "Nessuna" & S & "GOTOEND" & S)
+        EditorTests.OnForm(Of FrmVisCalc)(Sub(f)
+                                              ' Selected without a mouse click, as the arrow keys select, then the window is closed.
+                                              f.ListElab.Items(1).Selected = True
+                                              f.BtnElimElab.PerformClick()
+                                              f.Close()
+                                          End Sub)
+        Assert.Equal(0, Start("NorbeRix.FrmVisCalc", "FileRel=" & archive, "ThpTempDir=" & _dir))
+        Assert.Equal(first, File.ReadAllText(archive))
+    End Sub
+
     Private Shared Function Ctl(Of C)(f As Form, name As String) As C
         Return CType(f.GetType().GetProperty(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f), C)
     End Function

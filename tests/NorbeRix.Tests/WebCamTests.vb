@@ -30,4 +30,13 @@ Public Class WebCamTests
             Assert.False(f.BtnSave.Enabled)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub ClosingWithoutSaveIsACancel()
+        Using f As New NorbeRix.frmWebCam
+            TestHost.OnNextForm(Sub(w) f.Close())
+            f.ShowDialog()
+            Assert.True(f.Annulla)
+        End Using
+    End Sub
 End Class
