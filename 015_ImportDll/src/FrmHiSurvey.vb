@@ -1077,10 +1077,10 @@ Public Class FrmHiSurvey
 
         'Verifico la stringa di connessione
         Try
-            Dim TestConn As New SQLiteConnection(StringaConn)
-            TestConn.Open()
-            TestConn.Close()
-            TestConn.Dispose()
+            Using TestConn As New SQLiteConnection(StringaConn)
+                TestConn.Open()
+                TestConn.Close()
+            End Using
         Catch ex As Exception
             MessageBox.Show(TradGlob.Traduci("Errore accesso al database ", striLingua, "TabMsg") & ex.Message, TradGlob.Traduci("Apertura file", striLingua, "TabMsg"),
                             MessageBoxButtons.OK, MessageBoxIcon.Exclamation)

@@ -875,10 +875,10 @@ Public Class FrmNuva
         StringaConn = "Data Source=" & FileDb & ";Version=3;"
 
         Try
-            Dim conn As New SQLiteConnection(StringaConn)
-            conn.Open()
-            conn.Close()
-            conn.Dispose()
+            Using conn As New SQLiteConnection(StringaConn)
+                conn.Open()
+                conn.Close()
+            End Using
         Catch ex As Exception
             MessageBox.Show("Errore accesso al database " & ex.Message, "Apertura file", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Return False

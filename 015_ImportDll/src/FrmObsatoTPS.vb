@@ -741,7 +741,7 @@ Public Class FrmObsatoTPS
     Private Sub CaricaCoordinateDaTracciare()
 
         Dim riga As String
-        Dim ContaPunti As Short
+        Dim ContaPunti As Integer
 
         ListOut.Items.Clear()
         ListOutView.Items.Clear()

@@ -1732,7 +1732,7 @@ Partial Public Class ThImport
                     For u = 1 To Libretto.LibXYZ.GetUpperBound(0)
                         ' For exactly these two rotation values only the height shift is applied,
                         ' and the plan coordinates stay as read.
-                        If Libretto.Rotazione = Math.PI / 2 Or Libretto.Rotazione = 2 * Math.PI / 3 Then
+                        If Libretto.Rotazione = Math.PI / 2 Or Libretto.Rotazione = 3 * Math.PI / 2 Then
                             Libretto.LibXYZ(u).PosPtoRil.z = Libretto.LibXYZ(u).PosPtoRil.z - Libretto.Traslazione.z
                         Else
                             ' Inverts the plane Helmert model X = Tx + s·(x·cosθ + y·sinθ), Y = Ty
