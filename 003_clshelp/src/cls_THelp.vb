@@ -18,15 +18,25 @@ Public Class cls_THelp
 	''' </summary>
 	Private StrEstr() As String
 
-	Private Function estrai(cr As String, StriTot As String) As Int16
+	Private Function estrai(cr As Char, StriTot As String) As Int16
 		'---------------------------------------------------------------------------------
 		' funzione di estrazione delle sottostringhe separate da <cr>
 		'---------------------------------------------------------------------------------
-		Dim TipoStringa(0) As String
-		TipoStringa(0) = cr
-		' StringSplitOptions.None keeps empty fields, so "a;;c" still yields three entries and the
-		' column positions stay aligned.
-		StrEstr = StriTot.Split(TipoStringa, StringSplitOptions.None)
+		' A <cr> between double quotes stays in its field. Empty fields are kept, so "a;;c" still
+		' yields three entries and the column positions stay aligned.
+		Dim campi As New System.Collections.Generic.List(Of String)
+		Dim inizio As Integer = 0
+		Dim traVirgolette As Boolean = False
+		For k As Integer = 0 To StriTot.Length - 1
+			If StriTot(k) = """"c Then
+				traVirgolette = Not traVirgolette
+			ElseIf StriTot(k) = cr AndAlso Not traVirgolette Then
+				campi.Add(StriTot.Substring(inizio, k - inizio))
+				inizio = k + 1
+			End If
+		Next
+		campi.Add(StriTot.Substring(inizio))
+		StrEstr = campi.ToArray()
 		Try
 			' Field count is the upper bound plus one, so "a;b;c" gives 3. A count beyond the
 			' Int16 range ends in the Catch and yields 0.
@@ -35,23 +45,6 @@ Public Class cls_THelp
 			estrai = 0
 		End Try
 
-	End Function
-
-	Private Function estraiCampiCsv(cr As Char, riga As String) As String()
-		' divide la riga su <cr> ignorando quelli racchiusi tra virgolette
-		Dim campi As New System.Collections.Generic.List(Of String)
-		Dim inizio As Integer = 0
-		Dim traVirgolette As Boolean = False
-		For k As Integer = 0 To riga.Length - 1
-			If riga(k) = """"c Then
-				traVirgolette = Not traVirgolette
-			ElseIf riga(k) = cr AndAlso Not traVirgolette Then
-				campi.Add(riga.Substring(inizio, k - inizio))
-				inizio = k + 1
-			End If
-		Next
-		campi.Add(riga.Substring(inizio))
-		Return campi.ToArray()
 	End Function
 
 	Private Function GetDatabaseParam(ByRef StringaConn As String, FileDbHelp As String) As Boolean
@@ -176,10 +169,10 @@ Public Class cls_THelp
 				While Not srcsv.EndOfStream()
 					stringa = srcsv.ReadLine
 
-					' Splits on every semicolon outside quoted fields. The nine fields are taken
-					' from StrEstr after ReDim pads or trims the row to
-					' indices 0-8.
-					StrEstr = estraiCampiCsv(";"c, stringa)
+					' Splits on every semicolon outside quoted fields. The field count returned by
+					' estrai is not used; the nine fields are taken from StrEstr after ReDim pads or
+					' trims the row to indices 0-8.
+					estrai(";"c, stringa)
 					'
 					ReDim Preserve StrEstr(8)
 					'
