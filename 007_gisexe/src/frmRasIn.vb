@@ -206,21 +206,7 @@ Public Class frmRasIn
                                 End If
 
                         End Select
-                        Try
-                            If MyImage.Save(ImgFile, True, MapWinGIS.ImageType.USE_FILE_EXTENSION, Nothing) = False Then
-                                Windows.Forms.Cursor.Current = Cursors.Default
-                                MessageBox.Show("Errore nel salvataggio dell'immagine.", _
-                                                "Attenzione", _
-                                                MessageBoxButtons.OK, _
-                                                MessageBoxIcon.Warning)
-                            End If
-                        Catch ex As Exception
-                            Windows.Forms.Cursor.Current = Cursors.Default
-                            MessageBox.Show("Errore inaspettato nel salvataggio dell'immagine." & Chr(13) & Chr(10) & ex.Message, _
-                                            "Attenzione", _
-                                            MessageBoxButtons.OK, _
-                                            MessageBoxIcon.Warning)
-                        End Try
+                        SalvaSuFile(ImgFile)
 
                         Windows.Forms.Cursor.Current = Cursors.Default
                     End If
@@ -231,23 +217,7 @@ Public Class frmRasIn
             ' Export mode writes straight to FileEsp, set by the caller, with no dialog; the
             ' extension of FileEsp picks the format.
             Windows.Forms.Cursor.Current = Cursors.WaitCursor
-            Try
-                If MyImage.Save(FileEsp, True, MapWinGIS.ImageType.USE_FILE_EXTENSION, Nothing) = False Then
-                    Windows.Forms.Cursor.Current = Cursors.Default
-                    MessageBox.Show("Errore nel salvataggio dell'immagine.", _
-                                    "Attenzione", _
-                                    MessageBoxButtons.OK, _
-                                    MessageBoxIcon.Warning)
-                    Exit Sub
-                End If
-            Catch ex As Exception
-                Windows.Forms.Cursor.Current = Cursors.Default
-                MessageBox.Show("Errore inaspettato nel salvataggio dell'immagine." & Chr(13) & Chr(10) & ex.Message, _
-                                "Attenzione", _
-                                MessageBoxButtons.OK, _
-                                MessageBoxIcon.Warning)
-                Exit Sub
-            End Try
+            If SalvaSuFile(FileEsp) = False Then Exit Sub
 
             Windows.Forms.Cursor.Current = Cursors.Default
             MessageBox.Show("Immagine esportata con successo", _
@@ -261,6 +231,28 @@ Public Class frmRasIn
         End If
 
     End Sub
+
+    ''' <summary>
+    ''' Saves MyImage to NomeFile; the extension picks the format. A failed save or an exception is
+    ''' shown to the user and gives False.
+    ''' </summary>
+    Private Function SalvaSuFile(ByVal NomeFile As String) As Boolean
+        Try
+            If MyImage.Save(NomeFile, True, MapWinGIS.ImageType.USE_FILE_EXTENSION, Nothing) = True Then Return True
+            Windows.Forms.Cursor.Current = Cursors.Default
+            MessageBox.Show("Errore nel salvataggio dell'immagine.", _
+                            "Attenzione", _
+                            MessageBoxButtons.OK, _
+                            MessageBoxIcon.Warning)
+        Catch ex As Exception
+            Windows.Forms.Cursor.Current = Cursors.Default
+            MessageBox.Show("Errore inaspettato nel salvataggio dell'immagine." & Chr(13) & Chr(10) & ex.Message, _
+                            "Attenzione", _
+                            MessageBoxButtons.OK, _
+                            MessageBoxIcon.Warning)
+        End Try
+        Return False
+    End Function
 
     ''' <summary>
     ''' Loads the image the caller put in FileRas; this runs from Shown, after Load has set
