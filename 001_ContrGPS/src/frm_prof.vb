@@ -163,33 +163,26 @@ Public Class frm_prof
 
         NomeProf = ThpResDir & "\Controller\Profili\" & NomeProf
 
-        If ListGPS.Text = "Nessuno" Then
-            MessageBox.Show("Selezionare un ricevitore GPS", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-            Return False
-        End If
-
         If modo = 0 Then
             If File.Exists(NomeProf) Then
                 MessageBox.Show("Profilo già esistente, cambiare nome!", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Return False
             Else
-                CreaFileProfilo(NomeProf)
-                Return True
+                Return CreaFileProfilo(NomeProf)
             End If
         ElseIf modo = 1 Then
-            CreaFileProfilo(NomeProf)
-            Return True
+            Return CreaFileProfilo(NomeProf)
         End If
 
         Return False
     End Function
 
-    Private Sub CreaFileProfilo(ByVal NomeProf As String)
+    Private Function CreaFileProfilo(ByVal NomeProf As String) As Boolean
         ' Each case must match a ListGPS item exactly. A text that matches no case writes no file.
         Select Case ListGPS.Text
             Case "Nessuno"
                 MessageBox.Show("Selezionare un ricevitore GPS", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-                Exit Sub
+                Return False
             Case "Geomax Zenit 10/20"
                 CreaProfiloGeomaxZenit20(NomeProf)
             Case "Obsato S8"
@@ -201,7 +194,8 @@ Public Class frm_prof
             Case "NMEA generico"
                 CreaProfiloNMEA_Generico(NomeProf)
         End Select
-    End Sub
+        Return True
+    End Function
 
     ''' <summary>
     ''' Writes a header of key|value lines, then a "[start setup]" section of device commands in
