@@ -282,19 +282,17 @@ Public Class FrmEdSimb
     End Sub
 
     Private Sub FrmEdit_Paint(sender As Object, e As PaintEventArgs) Handles MyBase.Paint
-        Using GrForm As Graphics = Me.CreateGraphics
-            'Cornice dell'area di disegno
-            GrForm.FillRectangle(Brushes.Black, PicCAD.Left - 3, PicCAD.Top - 3, PicCAD.Width + 6, PicCAD.Height + 6)
+        'Cornice dell'area di disegno
+        e.Graphics.FillRectangle(Brushes.Black, PicCAD.Left - 3, PicCAD.Top - 3, PicCAD.Width + 6, PicCAD.Height + 6)
 
-            'Disegna barra superiore e laterale
-            GrForm.DrawImage(My.Resources.barra_sup, PicCAD.Left, 0, PicCAD.Width, PicCAD.Top)
-            GrForm.DrawImage(My.Resources.barra_lat, PicCAD.Left - 20, PicCAD.Top, 20, PicCAD.Height)
+        'Disegna barra superiore e laterale
+        e.Graphics.DrawImage(My.Resources.barra_sup, PicCAD.Left, 0, PicCAD.Width, PicCAD.Top)
+        e.Graphics.DrawImage(My.Resources.barra_lat, PicCAD.Left - 20, PicCAD.Top, 20, PicCAD.Height)
 
-            GrForm.DrawImage(My.Resources.edit_simb_64, BtnClose.Left - 34, BtnImpDXF.Top + BtnImpDXF.Height + 45, 64, 64)
+        e.Graphics.DrawImage(My.Resources.edit_simb_64, BtnClose.Left - 34, BtnImpDXF.Top + BtnImpDXF.Height + 45, 64, 64)
 
-            Using myPen As System.Drawing.Pen = New System.Drawing.Pen(Drawing.Color.DarkGray, 1)
-                GrForm.DrawLine(myPen, 0, 0, Me.ClientRectangle.Width, 0)
-            End Using
+        Using myPen As System.Drawing.Pen = New System.Drawing.Pen(Drawing.Color.DarkGray, 1)
+            e.Graphics.DrawLine(myPen, 0, 0, Me.ClientRectangle.Width, 0)
         End Using
 
     End Sub

@@ -234,15 +234,13 @@ Public Class frmEdCampit
     End Sub
 
     Private Sub FrmEdCampit_Paint(sender As Object, e As PaintEventArgs) Handles Me.Paint
-        Using g As Graphics = CreateGraphics()
-            g.FillRectangle(Brushes.Black, PicCAD.Left - 3, PicCAD.Top - 3, PicCAD.Width + 6, PicCAD.Height + 6)
-            g.DrawImage(My.Resources.barra_sup_c, PicCAD.Left, 0, PicCAD.Width, PicCAD.Top)
-            g.DrawImage(My.Resources.barra_lat_c, PicCAD.Left - 20, PicCAD.Top, 20, PicCAD.Height)
-            g.DrawImage(My.Resources.edit_campit_64, BtnClose.Left - 34, BtnImpDXF.Top + BtnImpDXF.Height + 45, 64, 64)
+        e.Graphics.FillRectangle(Brushes.Black, PicCAD.Left - 3, PicCAD.Top - 3, PicCAD.Width + 6, PicCAD.Height + 6)
+        e.Graphics.DrawImage(My.Resources.barra_sup_c, PicCAD.Left, 0, PicCAD.Width, PicCAD.Top)
+        e.Graphics.DrawImage(My.Resources.barra_lat_c, PicCAD.Left - 20, PicCAD.Top, 20, PicCAD.Height)
+        e.Graphics.DrawImage(My.Resources.edit_campit_64, BtnClose.Left - 34, BtnImpDXF.Top + BtnImpDXF.Height + 45, 64, 64)
 
-            Using p As New Pen(Color.DarkGray, 1)
-                g.DrawLine(p, 0, 0, ClientRectangle.Width, 0)
-            End Using
+        Using p As New Pen(Color.DarkGray, 1)
+            e.Graphics.DrawLine(p, 0, 0, ClientRectangle.Width, 0)
         End Using
     End Sub
 

@@ -249,21 +249,19 @@ Public Class frmEdLine
     End Sub
 
     Private Sub FrmEdLIne_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
-        Using gFrm As Graphics = Me.CreateGraphics
-            'Schermo nero
-            gFrm.FillRectangle(Brushes.Black, PicCAD.Left - 3, PicCAD.Top - 3, PicCAD.Width + 6, PicCAD.Height + 6)
-            'Barra superiore
-            gFrm.DrawImage(My.Resources.barra_sup_c, PicCAD.Left, 0, PicCAD.Width, PicCAD.Top)
-            'Barra laterale
-            gFrm.DrawImage(My.Resources.barra_lat, PicCAD.Left - 20, PicCAD.Top, 20, PicCAD.Height)
-            '---------------------------------------------------------------------------------------
-            'Disegno dell'immagine ed intestazione
-            gFrm.DrawImage(My.Resources.edit_line_64, BtnClose.Left - 34, BtnImpTHP.Top + BtnImpTHP.Height + 60, 64, 64)
-            '---------------------------------------------------------------------------------------
-            'Disegno della linea
-            Using MyPen As Pen = New Pen(Color.DarkGray, 1.0F)
-                gFrm.DrawLine(MyPen, 0, 0, Me.ClientRectangle.Width, 0)
-            End Using
+        'Schermo nero
+        e.Graphics.FillRectangle(Brushes.Black, PicCAD.Left - 3, PicCAD.Top - 3, PicCAD.Width + 6, PicCAD.Height + 6)
+        'Barra superiore
+        e.Graphics.DrawImage(My.Resources.barra_sup_c, PicCAD.Left, 0, PicCAD.Width, PicCAD.Top)
+        'Barra laterale
+        e.Graphics.DrawImage(My.Resources.barra_lat, PicCAD.Left - 20, PicCAD.Top, 20, PicCAD.Height)
+        '---------------------------------------------------------------------------------------
+        'Disegno dell'immagine ed intestazione
+        e.Graphics.DrawImage(My.Resources.edit_line_64, BtnClose.Left - 34, BtnImpTHP.Top + BtnImpTHP.Height + 60, 64, 64)
+        '---------------------------------------------------------------------------------------
+        'Disegno della linea
+        Using MyPen As Pen = New Pen(Color.DarkGray, 1.0F)
+            e.Graphics.DrawLine(MyPen, 0, 0, Me.ClientRectangle.Width, 0)
         End Using
     End Sub
 
