@@ -41,19 +41,6 @@ Public Class FormTests
 
     <Fact>
     Public Sub FilterDialogClosedGivesNoFilter()
-        Using f As New frmTest With {.BitmapPass = Solid(4, 4, Color.Red)}
-            TestHost.OnNextForm(Sub(w)
-                                    Item(w, "tsiInvert").PerformClick()
-                                    Item(w, "BtnClose").PerformClick()
-                                End Sub)
-            f.ShowDialog()
-            Assert.Equal(0S, f.TypeFilter)
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub FilterDialogClosedLeavesTheCallersImage()
-        ' Chiudi after a filter: the caller's bitmap keeps its pixels (issue 31).
         Dim src = Solid(4, 4, Color.Red)
         Using f As New frmTest With {.BitmapPass = src}
             TestHost.OnNextForm(Sub(w)
@@ -61,6 +48,8 @@ Public Class FormTests
                                     Item(w, "BtnClose").PerformClick()
                                 End Sub)
             f.ShowDialog()
+            Assert.Equal(0S, f.TypeFilter)
+            ' Chiudi after a filter: the caller's bitmap keeps its pixels (issue 31).
             Assert.Same(src, f.BitmapPass)
             Assert.Equal(Color.Red.ToArgb(), src.GetPixel(1, 1).ToArgb())
         End Using
