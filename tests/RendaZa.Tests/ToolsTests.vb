@@ -16,6 +16,37 @@ Public Class ToolsTests
         Return d
     End Function
 
+    ''' <summary>Runs body with a loopback FTP server (user nuv, password segreto) on root; body gets its port.</summary>
+    Private Shared Sub WithFtpServer(root As String, body As Action(Of Integer))
+        Dim probe As New Sockets.TcpListener(IPAddress.Loopback, 0)
+        probe.Start()
+        Dim port = CType(probe.LocalEndpoint, IPEndPoint).Port
+        probe.Stop()
+        Using ftp = Process.Start(New ProcessStartInfo("/usr/bin/python3", $"-m pyftpdlib -i 127.0.0.1 -p {port} -w -d {root} -u nuv -P segreto") With {.UseShellExecute = False, .RedirectStandardError = True})
+            Try
+                For i = 1 To 50
+                    Try
+                        Using c As New Sockets.TcpClient("127.0.0.1", port)
+                        End Using
+                        Exit For
+                    Catch
+                        Threading.Thread.Sleep(100)
+                    End Try
+                Next
+                body(port)
+            Finally
+                ftp.Kill()
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>Types that server's address, user and password into FrmPubNuv.</summary>
+    Private Shared Sub TypeFtpLogin(d As Form, port As Integer)
+        Ctl(Of TextBox)(d, "TxtFtpURL").Text = $"127.0.0.1:{port}"
+        Ctl(Of TextBox)(d, "TxtNomeUte").Text = "nuv"
+        Ctl(Of TextBox)(d, "TxtPassword").Text = "segreto"
+    End Sub
+
     <Fact>
     Public Sub EncryptedConnectionStringIsDecryptedParsedAndBuilt()
         Dim plain = "topo|ute|pw|127.0.0.1|3306|10|utf8"
@@ -46,41 +77,22 @@ Public Class ToolsTests
         Directory.CreateDirectory(Path.Combine(nuv, "img"))
         File.WriteAllText(Path.Combine(nuv, "index.htm"), "<html></html>")
         File.WriteAllText(Path.Combine(nuv, "img", "p.txt"), "1 2 3")
-        Dim probe As New Sockets.TcpListener(IPAddress.Loopback, 0)
-        probe.Start()
-        Dim port = CType(probe.LocalEndpoint, IPEndPoint).Port
-        probe.Stop()
-        Using ftp = Process.Start(New ProcessStartInfo("/usr/bin/python3", $"-m pyftpdlib -i 127.0.0.1 -p {port} -w -d {remote} -u nuv -P segreto") With {.UseShellExecute = False, .RedirectStandardError = True})
-            Try
-                For i = 1 To 50
-                    Try
-                        Using c As New Sockets.TcpClient("127.0.0.1", port)
-                        End Using
-                        Exit For
-                    Catch
-                        Threading.Thread.Sleep(100)
-                    End Try
-                Next
-                For pass = 1 To 2
-                    Using f As New FrmPubNuv With {.DirWork = nuv, .FileHTM = Path.Combine(nuv, "index.htm")}
-                        Dim msgs = Dialogs.Run(Sub() f.ShowDialog(),
-                                               Sub(d)
-                                                   Click(d, "BtnTransfer")
-                                                   Ctl(Of TextBox)(d, "TxtFtpURL").Text = $"127.0.0.1:{port}"
-                                                   Ctl(Of TextBox)(d, "TxtNomeUte").Text = "nuv"
-                                                   Ctl(Of TextBox)(d, "TxtPassword").Text = "segreto"
-                                                   Click(d, "BtnTransfer")
-                                                   d.Close()
-                                               End Sub)
-                        Assert.Equal("Inserire l'indirizzo del server", msgs(0))
-                        Assert.StartsWith("Trasferimento completato", msgs(1))
-                    End Using
-                    Threading.Thread.Sleep(1100)
-                Next
-            Finally
-                ftp.Kill()
-            End Try
-        End Using
+        WithFtpServer(remote, Sub(port)
+            For pass = 1 To 2
+                Using f As New FrmPubNuv With {.DirWork = nuv, .FileHTM = Path.Combine(nuv, "index.htm")}
+                    Dim msgs = Dialogs.Run(Sub() f.ShowDialog(),
+                                           Sub(d)
+                                               Click(d, "BtnTransfer")
+                                               TypeFtpLogin(d, port)
+                                               Click(d, "BtnTransfer")
+                                               d.Close()
+                                           End Sub)
+                    Assert.Equal("Inserire l'indirizzo del server", msgs(0))
+                    Assert.StartsWith("Trasferimento completato", msgs(1))
+                End Using
+                Threading.Thread.Sleep(1100)
+            Next
+        End Sub)
         Assert.Equal("1 2 3", File.ReadAllText(Path.Combine(remote, "Nuvola", "img", "p.txt")))
         Assert.Equal("<html></html>", File.ReadAllText(Path.Combine(remote, "Nuvola", "index.htm")))
         Dim old = Directory.GetDirectories(remote).Select(Function(d) Path.GetFileName(d)).Single(Function(n) n <> "Nuvola")
@@ -94,40 +106,21 @@ Public Class ToolsTests
         Dim remote = NewTemp(), nuv = Path.Combine(NewTemp(), "Rilievo", "Rilievo")
         Directory.CreateDirectory(Path.Combine(nuv, "img"))
         File.WriteAllText(Path.Combine(nuv, "img", "p.txt"), "1 2 3")
-        Dim probe As New Sockets.TcpListener(IPAddress.Loopback, 0)
-        probe.Start()
-        Dim port = CType(probe.LocalEndpoint, IPEndPoint).Port
-        probe.Stop()
-        Using ftp = Process.Start(New ProcessStartInfo("/usr/bin/python3", $"-m pyftpdlib -i 127.0.0.1 -p {port} -w -d {remote} -u nuv -P segreto") With {.UseShellExecute = False, .RedirectStandardError = True})
-            Try
-                For i = 1 To 50
-                    Try
-                        Using c As New Sockets.TcpClient("127.0.0.1", port)
-                        End Using
-                        Exit For
-                    Catch
-                        Threading.Thread.Sleep(100)
-                    End Try
-                Next
-                For Each work In {nuv, nuv & "/"}
-                    Using f As New FrmPubNuv With {.DirWork = work, .FileHTM = Path.Combine(nuv, "index.htm")}
-                        Dim msgs = Dialogs.Run(Sub() f.ShowDialog(),
-                                               Sub(d)
-                                                   Ctl(Of TextBox)(d, "TxtFtpURL").Text = $"127.0.0.1:{port}"
-                                                   Ctl(Of TextBox)(d, "TxtNomeUte").Text = "nuv"
-                                                   Ctl(Of TextBox)(d, "TxtPassword").Text = "segreto"
-                                                   Click(d, "BtnTransfer")
-                                                   d.Close()
-                                               End Sub)
-                        Assert.StartsWith("Trasferimento completato", msgs.Single())
-                    End Using
-                    Assert.Equal("1 2 3", File.ReadAllText(Path.Combine(remote, "Rilievo", "img", "p.txt")))
-                    Threading.Thread.Sleep(1100)
-                Next
-            Finally
-                ftp.Kill()
-            End Try
-        End Using
+        WithFtpServer(remote, Sub(port)
+            For Each work In {nuv, nuv & "/"}
+                Using f As New FrmPubNuv With {.DirWork = work, .FileHTM = Path.Combine(nuv, "index.htm")}
+                    Dim msgs = Dialogs.Run(Sub() f.ShowDialog(),
+                                           Sub(d)
+                                               TypeFtpLogin(d, port)
+                                               Click(d, "BtnTransfer")
+                                               d.Close()
+                                           End Sub)
+                    Assert.StartsWith("Trasferimento completato", msgs.Single())
+                End Using
+                Assert.Equal("1 2 3", File.ReadAllText(Path.Combine(remote, "Rilievo", "img", "p.txt")))
+                Threading.Thread.Sleep(1100)
+            Next
+        End Sub)
     End Sub
 
     <Fact>
