@@ -233,14 +233,17 @@ Public Class FrmPubNuv
             UploadAllFolderFiles(DirPathtoUpload, BaseDirectory)
             If Interrompi Then Return
 
+            ' The remote path starts at BaseDirectory, the last segment of the upload path,
+            ' e.g. "C:\out\nuvola\img" gives "nuvola\img".
+            Dim InizioRemoto As Integer = DirPathtoUpload.TrimEnd("\"c, "/"c).Length - BaseDirectory.Length
+
             'Per l'albero delle sottodirectory, riapplicare sempre questo ciclo 'For ..Each
             For Each subDirectory In Directory.GetDirectories(DirPathtoUpload, "*", SearchOption.AllDirectories)
 
-                ' The remote path starts at BaseDirectory, the last segment of the upload path,
-                ' e.g. "C:\out\nuvola\img" gives "nuvola\img". Any folder not answered with
-                ' PathnameCreated stops the whole upload.
-                If CreateDir(subDirectory.Substring(DirPathtoUpload.TrimEnd("\"c, "/"c).Length - BaseDirectory.Length)) = True Then
-                    ListFileUpload.Items.Add(subDirectory.Substring(DirPathtoUpload.TrimEnd("\"c, "/"c).Length - BaseDirectory.Length))
+                ' Any folder not answered with PathnameCreated stops the whole upload.
+                Dim DirRemota As String = subDirectory.Substring(InizioRemoto)
+                If CreateDir(DirRemota) = True Then
+                    ListFileUpload.Items.Add(DirRemota)
                     ListFileUpload.SelectedIndex = ListFileUpload.Items.Count - 1
                     ' The upload runs on the UI thread, so DoEvents is what lets a BtnInter click
                     ' set Interrompi between folders.
@@ -255,7 +258,7 @@ Public Class FrmPubNuv
                             Interrompi = False
                         End If
                     End If
-                    UploadAllFolderFiles(subDirectory, subDirectory.Substring(DirPathtoUpload.TrimEnd("\"c, "/"c).Length - BaseDirectory.Length))
+                    UploadAllFolderFiles(subDirectory, DirRemota)
                     If Interrompi Then Return
 
                 Else
