@@ -191,9 +191,6 @@ Partial Public Class frm_arch
                             striLingua, "TabMsg"),
                             MessageBoxButtons.OK,
                             MessageBoxIcon.Warning)
-
-            If myReader IsNot Nothing Then myReader.Close()
-            objconn.Close()
         End Try
 
 
