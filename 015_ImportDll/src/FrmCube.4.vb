@@ -38,7 +38,6 @@ Partial Public Class FrmCube
         Dim Lat0Radio, Long0Radio, H_Ell0Radio As Double
         Dim TrasLocaleConPointSist As Co3D
         Dim strMeridCentr, StrOrigLat, StrOrigLong, StrScalaLoc As Double
-        Dim AppFloat, AppFloatX As Double
         Dim strEllipse As String = ""
         Dim StrLocalSys As String = ""
         Dim ConTraslRot As Boolean = False
@@ -1007,17 +1006,7 @@ Partial Public Class FrmCube
                         Libretto.OrigRoto.y = strVertAxes
 
                         For i As Integer = 1 To Libretto.LibXYZ.GetUpperBound(0)
-                            ' For these two angle values only the height offset is applied. The
-                            ' planar formulas divide by Cos(rotation), which is zero at PI/2.
-                            If Libretto.Rotazione = PI / 2 Or Libretto.Rotazione = PI * 1.5 Then
-                                Libretto.LibXYZ(i).PosPtoRil.z = Libretto.LibXYZ(i).PosPtoRil.z - Libretto.Traslazione.z
-                            Else
-                                AppFloat = (Libretto.LibXYZ(i).PosPtoRil.y - Libretto.Traslazione.y + Libretto.LibXYZ(i).PosPtoRil.x * Tan(Libretto.Rotazione) - Libretto.Traslazione.x * Tan(Libretto.Rotazione)) / ((Tan(Libretto.Rotazione) * Sin(Libretto.Rotazione) + Cos(Libretto.Rotazione)) * Libretto.FattScala)
-                                AppFloatX = Libretto.LibXYZ(i).PosPtoRil.x / (Cos(Libretto.Rotazione) * Libretto.FattScala) - Libretto.Traslazione.x / (Cos(Libretto.Rotazione) * Libretto.FattScala) - AppFloat * Tan(Libretto.Rotazione)
-                                Libretto.LibXYZ(i).PosPtoRil.x = AppFloatX
-                                Libretto.LibXYZ(i).PosPtoRil.y = AppFloat
-                                Libretto.LibXYZ(i).PosPtoRil.z = Libretto.LibXYZ(i).PosPtoRil.z - Libretto.Traslazione.z
-                            End If
+                            TrasformaPosXYZ(Libretto.LibXYZ(i).PosPtoRil)
                         Next
                         XYZConTrasf = True
                     Else
@@ -1203,9 +1192,11 @@ Partial Public Class FrmCube
     End Function
 
     ''' <summary>
-    ''' Applies to one XYZ position the same conversion used for the CAD auxiliary vertices.
+    ''' Applies to one XYZ position the job's translation, rotation and scale.
     ''' </summary>
     Private Sub TrasformaPosXYZ(ByRef Pos As Co3D)
+        ' For these two angle values only the height offset is applied. The
+        ' planar formulas divide by Cos(rotation), which is zero at PI/2.
         If Libretto.Rotazione = PI / 2 Or Libretto.Rotazione = PI * 1.5 Then
             Pos.z = Pos.z - Libretto.Traslazione.z
         Else
