@@ -803,18 +803,12 @@ Public Class FrmImpTPad
                 End If
 
                 'upload file di testo 
-                Dim FileToRC As FileStream
                 ' In recharge mode NomeJob carries a file path, not a job name. The file must
                 ' already exist, because FileMode.Open throws otherwise and the catch returns
                 ' False.
-                FileToRC = New FileStream(NomeJob, FileMode.Open)
-
-                Try
+                Using FileToRC As New FileStream(NomeJob, FileMode.Open)
                     DevTab.UploadFile(FileToRC, CartellaRicaricaTpad)
-                Finally
-                    FileToRC.Close()
-                    FileToRC.Dispose()
-                End Try
+                End Using
 
 
                 ' Uploads start at index 1, so FileRaster(0) is never sent and a single-element

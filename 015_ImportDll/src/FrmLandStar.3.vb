@@ -416,7 +416,6 @@ Partial Public Class FrmLandStar
         Try
             Dim FileTempCart As String
             Dim NewFile As String
-            Dim FileS As FileStream
             Using device As MediaDevice = MediaDevice.GetDevices.First(
                     Function(d) d.FriendlyName = ListaTablet.SelectedItems(0).Text)
                 device.Connect()
@@ -431,13 +430,9 @@ Partial Public Class FrmLandStar
                     If device.FileExists(NewFile) Then
                         device.DeleteFile(NewFile)
                     End If
-                    FileS = New FileStream(FileTempCart, FileMode.Open)
-                    Try
+                    Using FileS As New FileStream(FileTempCart, FileMode.Open)
                         device.UploadFile(FileS, NewFile)
-                    Finally
-                        FileS.Close()
-                        FileS.Dispose()
-                    End Try
+                    End Using
                 End If
 
                 'KML
@@ -446,13 +441,9 @@ Partial Public Class FrmLandStar
                     If device.FileExists(NewFile) Then
                         device.DeleteFile(NewFile)
                     End If
-                    FileS = New FileStream(FileKML, FileMode.Open)
-                    Try
+                    Using FileS As New FileStream(FileKML, FileMode.Open)
                         device.UploadFile(FileS, NewFile)
-                    Finally
-                        FileS.Close()
-                        FileS.Dispose()
-                    End Try
+                    End Using
                 End If
 
                 device.Disconnect()
