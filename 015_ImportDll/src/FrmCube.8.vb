@@ -380,8 +380,6 @@ Partial Public Class FrmCube
                     If device.FileExists(DirInCart) Then device.DeleteFile(DirInCart)
                     Using fs = New FileStream(DirOutCart, FileMode.Open)
                         device.UploadFile(fs, DirInCart)
-                        fs.Close()
-                        fs.Dispose()
                     End Using
 
                 End If
@@ -394,8 +392,6 @@ Partial Public Class FrmCube
                         If device.FileExists(DirInGeo) Then device.DeleteFile(DirInGeo)
                         Using fs = New FileStream(DirOutGeo, FileMode.Open)
                             device.UploadFile(fs, DirInGeo)
-                            fs.Close()
-                            fs.Dispose()
                         End Using
 
                     End If
@@ -406,8 +402,6 @@ Partial Public Class FrmCube
                         If device.FileExists(DirInGeo) Then device.DeleteFile(DirInGeo)
                         Using fs = New FileStream(FileKML, FileMode.Open)
                             device.UploadFile(fs, DirInGeo)
-                            fs.Close()
-                            fs.Dispose()
                         End Using
                     End If
                 End If

@@ -17,7 +17,6 @@ Partial Public Class FrmLandStar
             Using myConn As New System.Data.SQLite.SQLiteConnection(StringaConn)
                 myConn.Open()
                 myConn.Close()
-                myConn.Dispose()
             End Using
         Catch ex As Exception
             Call MessageBox.Show(Language.Lingue.ModGlobalTranslate.TradGlob.Traduci("Errore accesso al database ", striLingua, "TabMsg") & ex.Message, Language.Lingue.ModGlobalTranslate.TradGlob.Traduci("Apertura file", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)

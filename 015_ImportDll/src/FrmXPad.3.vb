@@ -227,8 +227,6 @@ Partial Public Class FrmXPad
                     End If
                     Using str As New FileStream(NomeFileRaw, FileMode.Open)
                         tablet.UploadFile(str, FilePd)
-                        str.Close()
-                        str.Dispose()
                     End Using
 
                 End If
