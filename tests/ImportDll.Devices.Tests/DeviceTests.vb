@@ -115,25 +115,6 @@ Public Class DeviceTests
     End Sub
 
     <Fact>
-    Public Sub ReloadsPointsAsAnXPadJobInUtmZone33()
-        Dim sr = Path.Combine(Tmp, "sr33.txt")
-        File.WriteAllLines(sr, File.ReadAllLines(Path.Combine(Data, "sr.txt")).Select(Function(l, i) If(i = 3, "33", l)))
-        Show(New ImportDll.FrmXPad With {.ThpTempDir = Tmp, .modo = 2, .FileCoord = Path.Combine(Data, "coord.txt"), .FileSR = sr},
-             Sub(f)
-                 Pick(f, "ListaTablet", "Tablet1")
-                 Click(f, "BtnAvanti1")
-                 Pick(f, "ListaMemorie", "Interna")
-                 Click(f, "BtnAvanti2")
-                 Pick(f, "ListCantieri", "Cantiere1.site")
-                 Ctl(Of TextBox)(f, "TxtNomeJob").Text = "Zona33"
-                 Click(f, "BtnRicarica")
-             End Sub)
-        ' Zone 33 is centred on 15 degrees east: 0.261799 rad.
-        Dim raw = File.ReadAllText(Path.Combine(Root, "Tablet1", "Interna", "X-PAD", "Cantiere1.site", "Zona33.raw"))
-        Assert.Contains("LCS,NMUTM 33,PJTM,DMWGS84,EPWGS84,LT0.000000000000,LN0.261799387799,", raw)
-    End Sub
-
-    <Fact>
     Public Sub ImportsAnObsatoJobFromTheInstrumentDrive()
         Dim thr = Path.Combine(Tmp, "out.thr")
         Show(New ImportDll.FrmObsatoTPS With {.FileTHR = thr, .ThpTempDir = Tmp, .Modo = 1},
@@ -169,20 +150,29 @@ Public Class DeviceTests
         frm.Dispose()
     End Sub
 
-    <Fact>
-    Public Sub ReloadsPointsAsAnXPadJobOnTheTablet()
-        Show(New ImportDll.FrmXPad With {.ThpTempDir = Tmp, .modo = 2, .FileCoord = Path.Combine(Data, "coord.txt"), .FileSR = Path.Combine(Data, "sr.txt")},
+    ''' <summary>zone, when given, replaces the UTM zone (line 4) of the sample sr.txt; zone 33 is centred on
+    ''' 15 degrees east: 0.261799 rad.</summary>
+    <Theory>
+    <InlineData(Nothing, "Ricarico 1", "Ricarico_1.raw", "NMP2")>
+    <InlineData("33", "Zona33", "Zona33.raw", "LCS,NMUTM 33,PJTM,DMWGS84,EPWGS84,LT0.000000000000,LN0.261799387799,")>
+    Public Sub ReloadsPointsAsAnXPadJobOnTheTablet(zone As String, job As String, rawName As String, expected As String)
+        Dim sr = Path.Combine(Data, "sr.txt")
+        If zone IsNot Nothing Then
+            sr = Path.Combine(Tmp, "sr" & zone & ".txt")
+            File.WriteAllLines(sr, File.ReadAllLines(Path.Combine(Data, "sr.txt")).Select(Function(l, i) If(i = 3, zone, l)))
+        End If
+        Show(New ImportDll.FrmXPad With {.ThpTempDir = Tmp, .modo = 2, .FileCoord = Path.Combine(Data, "coord.txt"), .FileSR = sr},
              Sub(f)
                  Pick(f, "ListaTablet", "Tablet1")
                  Click(f, "BtnAvanti1")
                  Pick(f, "ListaMemorie", "Interna")
                  Click(f, "BtnAvanti2")
                  Pick(f, "ListCantieri", "Cantiere1.site")
-                 Ctl(Of TextBox)(f, "TxtNomeJob").Text = "Ricarico 1"
+                 Ctl(Of TextBox)(f, "TxtNomeJob").Text = job
                  Click(f, "BtnRicarica")
              End Sub)
-        Dim raw = Path.Combine(Root, "Tablet1", "Interna", "X-PAD", "Cantiere1.site", "Ricarico_1.raw")
-        Assert.Contains("NMP2", File.ReadAllText(raw))
+        Dim raw = Path.Combine(Root, "Tablet1", "Interna", "X-PAD", "Cantiere1.site", rawName)
+        Assert.Contains(expected, File.ReadAllText(raw))
     End Sub
 
     <Fact>
