@@ -114,21 +114,48 @@ Public Class DeviceTests
         Assert.Contains("P2|", thr)
     End Sub
 
-    <Fact>
-    Public Sub ImportsAnObsatoJobFromTheInstrumentDrive()
+    ''' <summary>Instrument (index in ListStrum) and job chosen on the Obsato wizard's drive "E:", then Import.</summary>
+    Private Function ImportObsato(strum As Integer, job As String) As String
         Dim thr = Path.Combine(Tmp, "out.thr")
         Show(New ImportDll.FrmObsatoTPS With {.FileTHR = thr, .ThpTempDir = Tmp, .Modo = 1},
              Sub(f)
-                 Ctl(Of ComboBox)(f, "ListStrum").SelectedIndex = 0
+                 Ctl(Of ComboBox)(f, "ListStrum").SelectedIndex = strum
                  Ctl(Of CheckBox)(f, "OpElabLib").Checked = False
                  Pick(f, "ListaTablet", Path.Combine(Root, "E:") & Path.DirectorySeparatorChar)
                  Click(f, "BtnAvanti1")
-                 Pick(f, "ListaRilievi", "JOB1.R15")
+                 Pick(f, "ListaRilievi", job)
                  Click(f, "BtnImp")
              End Sub)
-        Dim txt = File.ReadAllText(thr).Replace(vbCr, "")
+        Return File.ReadAllText(thr).Replace(vbCr, "")
+    End Function
+
+    <Fact>
+    Public Sub ImportsAnObsatoJobFromTheInstrumentDrive()
+        Dim txt = ImportObsato(0, "JOB1.R15")
         Assert.Contains("#stazione#" & vbLf & "S1" & vbLf & "1.55", txt)
         Assert.Contains("T2|", txt)
+    End Sub
+
+    <Fact>
+    Public Sub ObsatoR20WithoutUnitsKeepsItsAnglesInGons()
+        File.WriteAllText(Path.Combine(Root, "E:", "Jobs", "JOB4.r20"),
+                          "THEODOLITE" & vbCrLf & vbTab & "SETUP" & vbCrLf & vbTab & vbTab & "STN_ID ""S1""" & vbCrLf & vbTab & vbTab & "INST_HT 1.550;" & vbCrLf & vbTab & "END" & vbCrLf &
+                          vbTab & "SLOPE" & vbCrLf & vbTab & vbTab & "1,""T1"",0,50.0000,100.0000,14.142,1.800" & vbCrLf & vbTab & "END" & vbCrLf & "END" & vbCrLf)
+        Assert.Contains(vbLf & "T1|50|100|14.142|1.8|", ImportObsato(2, "JOB4.r20"))
+    End Sub
+
+    <Fact>
+    Public Sub NuwaProjectWithoutPointsIsRefused()
+        Dim dir = Path.Combine(Root, "Tablet1", "Interna", "TersusSurvey", "Projects")
+        File.Copy(Path.Combine(dir, "Nuwa1.tw"), Path.Combine(dir, "Vuoto.tw"))
+        Using cn As New System.Data.SQLite.SQLiteConnection("Data Source=" & Path.Combine(dir, "Vuoto.tw"))
+            cn.Open()
+            Using cmd As New System.Data.SQLite.SQLiteCommand("DELETE FROM TbSurveyPoint", cn)
+                cmd.ExecuteNonQuery()
+            End Using
+        End Using
+        ImportFrom(New ImportDll.FrmNuva, "Vuoto.tw")
+        Assert.False(File.Exists(Path.Combine(Tmp, "out.thr")))
     End Sub
 
     <Fact>
