@@ -505,7 +505,9 @@ Public Class FrmImpASCII_graf
             e.Graphics.FillRectangle(BrushTitle, 0, 0, Me.ClientRectangle.Width, 60)
             lbl_istruz.BackColor = BrushTitle.Color
             lbl_istruz.ForeColor = GetColorTheme(4)
-            e.Graphics.DrawImage(My.Resources.imp_ascii_48, 10, 4, 48, 48)
+            Using img As Bitmap = My.Resources.imp_ascii_48
+                e.Graphics.DrawImage(img, 10, 4, 48, 48)
+            End Using
         End Using
         ' The gradient band starts 6 px above the buttons and runs to the bottom edge.
         Dim tb As New Rectangle(0, btnAnnulla.Top - 6, Me.ClientRectangle.Width, Me.ClientRectangle.Height - btnAnnulla.Top + 6)

@@ -528,7 +528,9 @@ Public Class FrmImpASCII_sez
             e.Graphics.FillRectangle(SolidBrush, 0, 0, ClientRectangle.Width, 60)
             lbl_istruz.BackColor = SolidBrush.Color
             lbl_istruz.ForeColor = GetColorTheme(4)
-            e.Graphics.DrawImage(My.Resources.imp_ascii_48, 10, 4, 48, 48)
+            Using img As Bitmap = My.Resources.imp_ascii_48
+                e.Graphics.DrawImage(img, 10, 4, 48, 48)
+            End Using
 
         End Using
 

@@ -163,7 +163,9 @@ Partial Public Class FrmLandStar
             lbl_istruz.ForeColor = GetColorTheme(4)
         End Using
 
-        e.Graphics.DrawImage(My.Resources.landstar_48, 10, 4, 48, 48)
+        Using img As Bitmap = My.Resources.landstar_48
+            e.Graphics.DrawImage(img, 10, 4, 48, 48)
+        End Using
 
         Using ssPen As New Pen(Color.DarkGray, 1)
             e.Graphics.DrawLine(ssPen, 0, 0, Me.ClientRectangle.Width, 0)

@@ -289,7 +289,9 @@ Public Class FrmSurvPad
             lbl_istruz.BackColor = pennello.Color
             lbl_istruz.ForeColor = GetColorTheme(4)
         End Using
-        e.Graphics.DrawImage(My.Resources.dorvevel_48, 10, 4, 48, 48)
+        Using img As Bitmap = My.Resources.dorvevel_48
+            e.Graphics.DrawImage(img, 10, 4, 48, 48)
+        End Using
         ' utilizzo la classe Pen 
         Using pennino = New Pen(Color.DarkGray, 1)
             ' disegno una linea 

@@ -349,7 +349,9 @@ Public Class FrmSurvX
             lbl_istruz.ForeColor = GetColorTheme(ThemeClr.ToolbarLabelTextColor)
         End Using
 
-        e.Graphics.DrawImage(My.Resources.kolida_48, 10, 4, 48, 48)
+        Using img As Bitmap = My.Resources.kolida_48
+            e.Graphics.DrawImage(img, 10, 4, 48, 48)
+        End Using
 
         Using StyleLine As New Pen(Color.DarkGray, 1)
             e.Graphics.DrawLine(StyleLine, 0, 0, Me.ClientRectangle.Width, 0)

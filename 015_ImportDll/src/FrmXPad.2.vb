@@ -116,7 +116,9 @@ Partial Public Class FrmXPad
         End Using
 
         'Icona
-        e.Graphics.DrawImage(My.Resources.xpad_48, 10, 4, 48, 48)
+        Using img As Bitmap = My.Resources.xpad_48
+            e.Graphics.DrawImage(img, 10, 4, 48, 48)
+        End Using
 
         'Bordo
         Using peng As New Pen(Color.DarkGray, 1)
