@@ -450,7 +450,7 @@ Partial Public Class ThImport
 
                         LineaDecod = estrai("|", LineaLetta, 5)
                         TogliSpazi(LineaDecod)
-                        n = n + 1
+                        n = 1
                         ReDim Preserve Libretto.LibAllin(Nmallin).NomePtoRil(n)
                         ReDim Preserve Libretto.LibAllin(Nmallin).Distanza(n)
                         ReDim Preserve Libretto.LibAllin(Nmallin).Squadro(n)
@@ -476,7 +476,7 @@ Partial Public Class ThImport
         loggy.Close()
         loggy.Dispose()
         ' If nothing was counted, the import fails with a warning and no post-processing runs.
-        If NMP = 0 And NMGps = 0 And Nmallin = 0 And NMPLL = 0 And NMPtXYZ = 0 Then
+        If NMP = 0 And NMGps = 0 And Nmallin = 0 And NRLE = 0 And NMPtXYZ = 0 Then
             MessageBox.Show(Language.Lingue.ModGlobalTranslate.TradGlob.Traduci("File non valido, importazione fallita.", striLingua, "TabMsg"), Language.Lingue.ModGlobalTranslate.TradGlob.Traduci("Importazione file strumentale", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Importa_LeicaLGO_Drasanex = False
         Else

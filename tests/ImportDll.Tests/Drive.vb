@@ -17,11 +17,12 @@ Public Module Drive
         b.PerformClick()
     End Sub
 
-    ''' <summary>Answers the next file dialog with a path and Open.</summary>
-    Public Sub AnswerFileDialog(file As String)
+    ''' <summary>Answers the next file dialog with a path and Open; thenNext, if given, gets the window after it.</summary>
+    Public Sub AnswerFileDialog(file As String, Optional thenNext As Action(Of Form) = Nothing)
         TestHost.OnNextForm(Sub(dlg)
                                 Dim box = dlg.Controls.OfType(Of ComboBox)().First(Function(c) TypeOf c IsNot DirComboBoxMarker AndAlso c.Text = "")
                                 box.Text = file
+                                If thenNext IsNot Nothing Then TestHost.OnNextForm(thenNext)
                                 dlg.Controls.OfType(Of Button)().First(Function(b) b.Text = "Open").PerformClick()
                             End Sub)
     End Sub
