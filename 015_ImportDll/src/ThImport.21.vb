@@ -47,18 +47,15 @@ Partial Public Class ThImport
         Dim StrumReader As New StreamReader(FileStrum, GetFileEncoding(FileStrum))
 
         ' This divisor applies only to words 84, 85 and 86 of station records. Example:
-        ' "+00001234567" gives 1234.567 when unchecked and 0.0001234567 when checked.
-        If OpAgg1.Checked = False Then
-            FattoreDist = 1000
-        Else
-            FattoreDist = 10000000
-        End If
+        ' "+00001234567" gives 1234.567.
+        FattoreDist = 1000
 
         Try
             While (Not StrumReader.EndOfStream)
                 strBuff = StrumReader.ReadLine()
                 ' The record type comes from characters 17-18 (offset 16). A line shorter than 18
-                ' characters throws here, and the Catch below ends the whole import with False.
+                ' characters carries no record type and is skipped.
+                If strBuff.Length < 18 Then Continue While
                 tipoRic = strBuff.Substring(16, 2)
                 'Decide tipo record
                 Select Case tipoRic
@@ -91,6 +88,9 @@ Partial Public Class ThImport
                         Libretto.LibStaz(Stazione).DescrStaz = "Stazione"
                         Libretto.LibStaz(Stazione).NomeStaz = strBuffer.Trim
                         PtoWork.nome = Trim(strBuffer)
+                        PtoWork.Pos.x = 0
+                        PtoWork.Pos.y = 0
+                        PtoWork.Pos.z = 0
 
                         ' The loop relies on estrai returning the number of entries it left in
                         ' StrEstr.
@@ -213,6 +213,7 @@ Partial Public Class ThImport
                         Libretto.LibStaz(Stazione).DescrPtoRil(PtoStaz) = strRic
                         Libretto.LibStaz(Stazione).CodePtoRil(PtoStaz) = strRic.ToUpper
                         PtoWork.nome = Trim(strBuffer)
+                        PtoWork.Descriz = strRic
                         ' Coordinates are cleared so that values from the previous record do not
                         ' create an XYZ point.
                         PtoWork.Pos.x = 0
