@@ -124,6 +124,7 @@ Partial Public Class ThImport
                                 Next
 
                             Case "22"
+                                nsum = estrai(" ", LineaLetta, 0)
                                 For i = 0 To nsum - 1
                                     If StrEstr(i).Length > 2 Then
                                         'Puntamento
@@ -334,6 +335,8 @@ Partial Public Class ThImport
             MessageBox.Show(
                 TradGlob.Traduci("Errore imprevisto nell'importazione ", striLingua, "TabMsg") & Ecc.Message,
                 TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Rigo.Close()
+            Rigo.Dispose()
             Return False
         End Try
 
@@ -470,6 +473,8 @@ Partial Public Class ThImport
             MessageBox.Show(
                 TradGlob.Traduci("Errore imprevisto nell'importazione ", striLingua, "TabMsg") & Ecc.Message,
                 TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Rigo.Close()
+            Rigo.Dispose()
             Return False
         End Try
 
