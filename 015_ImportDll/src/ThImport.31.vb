@@ -209,6 +209,8 @@ Partial Public Class ThImport
 
         Catch errore As Exception
             MessageBox.Show(Traduci("Errore imprevisto nell'importazione ", striLingua, "TabMsg") & errore.Message, Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            StreamOwner.Close()
+            StreamOwner.Dispose()
             Importa_Geotronics_GEO = False
             Exit Function
         End Try
@@ -418,6 +420,8 @@ Partial Public Class ThImport
 
         Catch errore As Exception
             MessageBox.Show(Traduci("Errore imprevisto nell'importazione ", striLingua, "TabMsg") & errore.Message, Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            StreamOwner.Close()
+            StreamOwner.Dispose()
             Importa_Topcon_GTS700 = False
             Exit Function
         End Try
