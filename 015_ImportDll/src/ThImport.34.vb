@@ -214,6 +214,7 @@ Partial Public Class ThImport
         Libretto.LibXYZ = New LibrettoXYZ(0) {}
         Libretto.Inquadramenti = New LibrettoInquadramenti(0) {}
         fDsRes = "Topcon GTS formato lbc"
+        Libretto.DataOra = Format(Now, "dd/MM/yyyy HH:mm")
         'leggo il job name
         Dim Sr As New IO.StreamReader(FileStrum, GetFileEncoding(FileStrum))
         Try
@@ -279,7 +280,6 @@ Partial Public Class ThImport
 
         Libretto.Titolo = fDsRes
         Libretto.Annotazioni = "Importazione file in formato Topcon lbc"
-        Libretto.DataOra = Format(Now, "dd/MM/yyyy HH:mm")
 
 
         Sr.Close()
