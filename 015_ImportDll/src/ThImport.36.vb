@@ -16,7 +16,7 @@ Partial Public Class ThImport
     Private Function Importa_Topcon_mm3(ByVal FileStrum As String, ByVal Titolo As String) As Boolean
         Dim codici As New CalcGPS
         Dim i, j, jGps As Short
-        Dim DataGlob As Date
+        Dim DataGlob As String = Format(Now, "dd/MM/yyyy")
         Dim NomePto$ = ""
         Dim CodPto$ = ""
         Dim VetOrtMin(6) As Single
@@ -129,6 +129,7 @@ Partial Public Class ThImport
                                             ' the description.
                                             Libretto.LibStaz(RecStaz).DescrPtoRil(j) = "nn"
                                             Libretto.LibStaz(RecStaz).CodePtoRil(j) = "NN"
+                                            CodPto = "nn"
                                             UltRif = TipoRif.All
                                         Case "desc"
                                             Libretto.LibStaz(RecStaz).DescrPtoRil(j) = XmlReader.Value
