@@ -86,6 +86,7 @@ Partial Public Class ThImport
             Catch ex As Exception
                 ' Rows read before the failure remain in Libretto.
                 MessageBox.Show(TradGlob.Traduci("Errore imprevisto nell'importazione ", striLingua, "TabMsg") & ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                .Close()
                 Return False
             End Try
             Libretto.Titolo = Titolo
@@ -204,6 +205,7 @@ Partial Public Class ThImport
                 End While
             Catch ex As Exception
                 MessageBox.Show(TradGlob.Traduci("Errore imprevisto nell'importazione ", striLingua, "TabMsg") & ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                .Close()
                 Return False
             End Try
             Libretto.Titolo = Titolo
@@ -245,7 +247,7 @@ Partial Public Class ThImport
         Titolo = "Nikon Registra PRE"
         With New StreamReader(FileStrum, GetFileEncoding(FileStrum))
             'controllo se il file è ocme il nuovo ma terminatore tutti in una riga
-            LineaOss = .ReadLine.Trim
+            LineaOss = If(.ReadLine, "").Trim
             ' A NUL in the first line marks a file whose records sit on one NUL-separated line.
             ' The file on disk is replaced by a copy with CRLF breaks, written with
             ' Encoding.Default, and then read again below.
@@ -268,8 +270,8 @@ Partial Public Class ThImport
             With New StreamReader(FileStrum, GetFileEncoding(FileStrum))
                 Try
                     While Not .EndOfStream
-                        LineaOss = .ReadLine.Trim
-                        LineaOss = LineaOss.Substring(1) 'tolgo il tab iniziale 
+                        LineaOss = .ReadLine.TrimEnd
+                        LineaOss = Mid(LineaOss, 2) 'tolgo il tab iniziale 
                         ' Lines shorter than four characters are skipped.
                         If Len(LineaOss) >= 4 Then
                             Dim lenStrEstr As Short = estrai("|", LineaOss, 7) - 1  'numero di elementi di StrEstr da 0 a Lenstretr
@@ -316,6 +318,7 @@ Partial Public Class ThImport
                     End While
                 Catch ex As Exception
                     MessageBox.Show(TradGlob.Traduci("Errore imprevisto nell'importazione ", striLingua, "TabMsg") & ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    .Close()
                     Return False
                 End Try
                 Libretto.Titolo = Titolo
