@@ -317,11 +317,11 @@ Partial Public Class ThImport
                                             Case Is = "TimeStamp"
                                                 word1 = xmlreader.Value              ' 2012-01-19T11:20:47.717Z
                                                 ' Records with a timestamp get their date as
-                                                ' dd/MM/yyyy, while the default taken from Now uses
-                                                ' dd-MM-yyyy.
+                                                ' dd-MM-yyyy, the same format as the default taken
+                                                ' from Now.
                                                 dataRil1 = word1.Substring(0, word1.IndexOf("T"))
                                                 If IsDate(dataRil1) Then
-                                                    dataRil1 = Format(Convert.ToDateTime(dataRil1), "dd/MM/yyyy")
+                                                    dataRil1 = Format(Convert.ToDateTime(dataRil1), "dd-MM-yyyy")
                                                 End If
                                                 oraRil1 = word1.Substring(word1.IndexOf("T") + 1)
                                             Case Is = "ID"
@@ -1768,6 +1768,7 @@ Partial Public Class ThImport
             MessageBox.Show(Lingue.ModGlobalTranslate.TradGlob.Traduci("Errore imprevisto nell'importazione ", striLingua, "TabMsg") + ex.Message,
                         Lingue.ModGlobalTranslate.TradGlob.Traduci("Attenzione", striLingua, "TabMsg"),
                         MessageBoxButtons.OK, MessageBoxIcon.Error)
+            xmlreader.Close()
             ritorno = False
             ' Exit Function returns the function's default value, False; ritorno is not what is
             ' returned here.
