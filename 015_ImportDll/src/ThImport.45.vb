@@ -106,6 +106,7 @@ Partial Public Class ThImport
             ' The field book collections were already reset above, so a failure leaves them empty
             ' or only partly filled.
             MessageBox.Show(TradGlob.Traduci("Errore imprevisto nell'importazione ", striLingua, "TabMsg") & err.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            LeggiFile.Close()
             Return False
         End Try
         Libretto.Titolo = NomeStazione
@@ -202,7 +203,7 @@ Partial Public Class ThImport
         Dim y As Double
         Dim z As Double
         Dim CalcoloGps As New CalcGPS
-        Dim FasiDataTps As Date
+        Dim FasiDataTps As String = Format(Now, "dd/MM/yyyy")
 
         numtps = 0
         numgps = 0
@@ -365,7 +366,7 @@ Partial Public Class ThImport
                             Libretto.LibAllin(numallin).PtoEnd = StrEstr(1)
                             Libretto.LibAllin(numallin).AngCorr = 0
                             Libretto.LibAllin(numallin).DescrAllin = "*S* Intersezione"
-                            NumAllinPiu1 += 1
+                            NumAllinPiu1 = 1
                             ReDim Preserve Libretto.LibAllin(numallin).NomePtoRil(NumAllinPiu1)
                             ReDim Preserve Libretto.LibAllin(numallin).Distanza(NumAllinPiu1)
                             ReDim Preserve Libretto.LibAllin(numallin).Squadro(NumAllinPiu1)
@@ -385,7 +386,7 @@ Partial Public Class ThImport
                                 ReDim Preserve Libretto.LibLivell(numlivell)
                                 Libretto.LibLivell(numlivell).NomePtoStaz = StrEstr(5)
                                 Libretto.LibLivell(numlivell).HLivello = 0
-                                Libretto.LibLivell(numlivell).NomePtoOss = StrEstr(3)
+                                Libretto.LibLivell(numlivell).NomePtoOss = StrEstr(1)
                                 Libretto.LibLivell(numlivell).Lettura = -Val(StrEstr(7))
 
                             End If
@@ -394,7 +395,7 @@ Partial Public Class ThImport
                                 ReDim Preserve Libretto.LibLivell(numlivell)
                                 Libretto.LibLivell(numlivell).NomePtoStaz = StrEstr(8)
                                 Libretto.LibLivell(numlivell).HLivello = 0
-                                Libretto.LibLivell(numlivell).NomePtoOss = StrEstr(3)
+                                Libretto.LibLivell(numlivell).NomePtoOss = StrEstr(1)
                                 Libretto.LibLivell(numlivell).Lettura = -Val(StrEstr(10))
                             End If
 #End Region
@@ -406,6 +407,7 @@ Partial Public Class ThImport
             Loop
         Catch err As Exception
             MessageBox.Show(TradGlob.Traduci("Errore imprevisto nell'importazione ", striLingua, "TabMsg") & err.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            LeggiFile.Close()
             Return False
         End Try
         ' The GPS transformation type is set back to 0 after every successful read.
