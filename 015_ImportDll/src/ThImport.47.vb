@@ -97,12 +97,12 @@ Partial Public Class ThImport
                     Case "PT", "PR"
                         contaXYZ += 1
                         ReDim Preserve Libretto.LibXYZ(contaXYZ)
-                        Libretto.LibXYZ(contaXYZ).NomePtoRil = StrEstr(0)
-                        Libretto.LibXYZ(contaXYZ).PosPtoRil.x = Val(StrEstr(1))
-                        Libretto.LibXYZ(contaXYZ).PosPtoRil.y = Val(StrEstr(2))
-                        Libretto.LibXYZ(contaXYZ).PosPtoRil.z = Val(StrEstr(3))
-                        Libretto.LibXYZ(contaXYZ).DescrPtoRil = StrEstr(4)
-                        Libretto.LibXYZ(contaXYZ).CodePtoRil = StrEstr(4).ToUpper
+                        Libretto.LibXYZ(contaXYZ).NomePtoRil = StrEstr(1).ToUpper.Trim
+                        Libretto.LibXYZ(contaXYZ).PosPtoRil.x = Val(StrEstr(2))
+                        Libretto.LibXYZ(contaXYZ).PosPtoRil.y = Val(StrEstr(3))
+                        Libretto.LibXYZ(contaXYZ).PosPtoRil.z = Val(StrEstr(4))
+                        Libretto.LibXYZ(contaXYZ).DescrPtoRil = StrEstr(5)
+                        Libretto.LibXYZ(contaXYZ).CodePtoRil = StrEstr(5).ToUpper
                 End Select
             Loop
         Catch ex As Exception
