@@ -165,7 +165,7 @@ Partial Public Class ThImport
                                 PuntiGPS(Contapunti).PosLoc.z = Val(StrEstr(3))
                                 PuntiGPS(Contapunti).Lat = Val(StrEstr(4)) * Math.PI / 180
                                 PuntiGPS(Contapunti).lon = Val(StrEstr(5)) * Math.PI / 180
-                                PuntiGPS(Contapunti).H_ell = Val(StrEstr(5))
+                                PuntiGPS(Contapunti).H_ell = Val(StrEstr(6))
 
                             Loop
                             objReader.Close()
@@ -185,6 +185,7 @@ Partial Public Class ThImport
                 StrSql = "select * from Point"
 
 
+                MySqlCommand.Dispose()
                 MySqlCommand = New SQLiteCommand(StrSql, DbaseSD)
                 Reader = MySqlCommand.ExecuteReader()
                 While Reader.Read()
@@ -209,6 +210,7 @@ Partial Public Class ThImport
                 StrSql = "select * from GPSCoordinate"
 
 
+                MySqlCommand.Dispose()
                 MySqlCommand = New SQLiteCommand(StrSql, DbaseSD)
                 Reader = MySqlCommand.ExecuteReader()
 
@@ -295,6 +297,11 @@ Partial Public Class ThImport
                     Reader.Close()
                 End If
                 DbaseSD.Close()
+                If MySqlCommand IsNot Nothing Then
+                    MySqlCommand.Dispose()
+                End If
+                DbaseSD.Dispose()
+                Return False
 
             End Try
             DbaseSD.Close()
@@ -403,7 +410,7 @@ Partial Public Class ThImport
             End If
 
             Libretto.Titolo = StrTmp1
-            If i = 0 And J = 0 And K = 0 And Lista = 0 And PtoTemp = 0 Then
+            If i = 0 And Libretto.LibGPS.GetUpperBound(0) = 0 And K = 0 And Lista = 0 And PtoTemp = 0 Then
                 MessageBox.Show(TradGlob.Traduci("File non valido, importazione fallita.", striLingua, "TabMsg"), TradGlob.Traduci("Importazione file strumentale", striLingua, "TabMsg"),
                     MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Return False

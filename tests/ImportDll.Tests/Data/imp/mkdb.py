@@ -2,7 +2,8 @@
 """Writes the SQLite import samples beside this script (test data for ImportTests), with only the
 tables and columns that ThImport's routines read: Alpha-Geo SurPro .sd (ThImport.48) and .pd (49),
 e-Survey SurPad .pd (50), Kolida KSurvey .data (52). Each job holds point 201 measured from base
-BASE1 and point 202 with no base (the import puts it on BASE1 too)."""
+BASE1 and point 202 with no base (the import puts it on BASE1 too). gnss/gnss.pd is a GNSS-only job
+with no base (see gnss())."""
 import os
 import sqlite3
 
@@ -88,7 +89,31 @@ def ksurvey():
             BaseAltitude REAL, BaseStationId TEXT);""", rows)
 
 
+def gnss():
+    """The same two points measured with no base, and an empty Point table: e-Survey then takes each
+    GPSCoordinate row, which carries the Point columns too, as a point. Also the (empty) tables the other
+    imports read: Alpha-Geo .pd and KSurvey find nothing in it; Alpha-Geo .sd finds only the .gpt beside it."""
+    rows = []
+    for i, p in enumerate(PTS, 1):
+        b = ("", 0, 0, 0)
+        rows.append(("INSERT INTO GPSCoordinate VALUES (?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,'2024-05-10','10:20:30',"
+                     "?,?,?,'FIXED',?,?,0,0,0)", (100 + i, p[0], 100 + i, p[1], p[2], p[3], p[4], p[5], p[6], p[7], p[5],
+                                                  p[6], p[7], p[8], p[9], p[10], p[11], p[12], b[0], b[1], b[2], b[3],
+                                                  p[10], p[10])))
+    db(os.path.join("gnss", "gnss.pd"), """
+        CREATE TABLE Entity (ID INTEGER, Type INTEGER, Name TEXT, Code TEXT, ImageList TEXT);
+        CREATE TABLE Point (ID INTEGER, NAME TEXT, GPSID INTEGER, CODE TEXT);
+        CREATE TABLE GPSCoordinate (ID INTEGER, NAME TEXT, GPSID INTEGER, CODE TEXT, East REAL, North REAL,
+            Height REAL, Latitude REAL, Longitude REAL, Altitude REAL, WGS84Latitude REAL, WGS84Longitude REAL,
+            WGS84Altitude REAL, Antenna_AntennaHeight REAL, PDOP REAL, HRMS REAL, VRMS REAL, Satellite_Locked INTEGER,
+            Base_ID TEXT, LocalDate TEXT, LocalTime TEXT, Base_Latitude REAL, Base_Longitude REAL, Base_Altitude REAL,
+            Pos_State TEXT, NRMS REAL, ERMS REAL, Pitch REAL, Roll REAL, Rot REAL);
+        CREATE TABLE SurveyBaseTable (IsDelete INTEGER, SurveyBaseId INTEGER);
+        CREATE TABLE SurveyExtTable (SurveyBaseId INTEGER);""", rows)
+
+
 alphageo_sd()
 pd("alphageo.pd", True)
 pd("esurvey.pd", False)
 ksurvey()
+gnss()
