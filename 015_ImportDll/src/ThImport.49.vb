@@ -171,6 +171,7 @@ Partial Public Class ThImport
 
                 'Leggo tutte le coordinate Gps
                 sqlSplit = "select * from GPSCoordinate"
+                commandSplit.Dispose()
                 commandSplit = New SQLiteCommand(sqlSplit, connectionSplit)
                 drSplit = commandSplit.ExecuteReader()
 
@@ -302,6 +303,7 @@ Partial Public Class ThImport
                 'Lavoro n. 20210222
                 If TableOK(connectionSplit, "Covariance") Then
                     sqlSplit = "select * from Covariance"
+                    commandSplit.Dispose()
                     commandSplit = New SQLiteCommand(sqlSplit, connectionSplit)
                     drSplit = commandSplit.ExecuteReader()
 
@@ -457,7 +459,7 @@ Partial Public Class ThImport
 
             Libretto.Titolo = Titolo
             'Lavoro n. 20201228
-            If NumStaz = 0 And NumPtiStaz = 0 And NumPtiAllin = 0 And NumPtiLoc = 0 And TotLocXYZ = 0 Then
+            If Libretto.LibGPS.GetUpperBound(0) = 0 And NumPtiStaz = 0 And NumPtiAllin = 0 And NumPtiLoc = 0 And TotLocXYZ = 0 Then
                 MessageBox.Show(TradGlob.Traduci("File non valido, importazione fallita.", striLingua, "TabMsg"), TradGlob.Traduci("Importazione file strumentale", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 RetVal = False
             Else
