@@ -120,6 +120,7 @@ Partial Public Class ThImport
 					' The spare slots are dropped so that GetUpperBound(0) equals the number of
 					' points read from Point.
 					ReDim Preserve ArrPuntiGPS(NumPunti)
+					NumRecord = NumPunti
 
 				Else
 
@@ -518,7 +519,7 @@ Partial Public Class ThImport
 			Libretto.Titolo = DBName
 
 			' messaggio file non valido
-			If NumGruppi = 0 And NumPuntiGPS = 0 And NumPuntiLatLong = 0 And NumPuntiLivell = 0 And NumPuntiXYZ = 0 Then
+			If Libretto.LibGPS.GetUpperBound(0) = 0 And NumPuntiGPS = 0 And NumPuntiLatLong = 0 And NumPuntiLivell = 0 And NumPuntiXYZ = 0 Then
 				MessageBox.Show(Lingue.ModGlobalTranslate.TradGlob.Traduci("File non valido, importazione fallita.", striLingua, "TabMsg"), Lingue.ModGlobalTranslate.TradGlob.Traduci("Importazione file strumentale", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Warning)
 				Importa_ESurveyDatabase_PD = False
 			Else
