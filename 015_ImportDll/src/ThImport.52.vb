@@ -184,6 +184,8 @@ Partial Public Class ThImport
                                 MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 If Rst IsNot Nothing Then Rst.Close()
                 Cn.Close()
+                sqlcomando.Dispose()
+                Return False
             End Try
 
             If OpAgg3.Checked And TitoloSerie <> "" Then
@@ -358,7 +360,7 @@ Partial Public Class ThImport
                 Next j
             End If
             Libretto.Titolo = TipoStrum
-            If Kstaz = 0 And Kgps = 0 And Kallin = 0 And KLatLong = 0 And k = 0 Then
+            If Kstaz = 0 And Libretto.LibGPS.GetUpperBound(0) = 0 And Kallin = 0 And KLatLong = 0 And k = 0 Then
                 MessageBox.Show(TradGlob.Traduci("File non valido, importazione fallita.", striLingua, "TabMsg"),
                     TradGlob.Traduci("Importazione file strumentale", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Return False
