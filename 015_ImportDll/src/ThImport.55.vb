@@ -23,14 +23,15 @@ Partial Public Class ThImport
         ' Puts back the normal cursor before the modal windows open.
         Cursor.Current = Cursors.Default
         Fl = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) & "\DrasanexN\Strumenti\errscarico.rtf"
-        ' Without the help file this also skips the save dialog, so the received text is not
+        ' Without the help file only the help is skipped; the received text is still
         ' offered for saving.
-        If Not System.IO.File.Exists(Fl) Then Exit Sub
+        If System.IO.File.Exists(Fl) Then
         Using VisualEd As New ShowEditor
             VisualEd.ThpResDir = ThpResDir
             VisualEd.VisualizzaEditor(Fl, 6, Nothing, 0, 0)
             Cursor = Cursors.Default
         End Using
+        End If
         Using SaveFileDialog1 As New SaveFileDialog
             SaveFileDialog1.FileName = ""
             SaveFileDialog1.Filter = "File di testo txt (*.txt)|*.txt|Tutti i file (*.*)|*.*"
