@@ -21,7 +21,7 @@ Partial Public Class ThImport
         End If
         ' The name is padded to 16 below so that "121111" always starts at the same column.
         If Stringa.Length > 16 Then
-            Stringa = Stringa.Substring(0, 15)
+            Stringa = Stringa.Substring(0, 16)
         End If
 
 
@@ -95,7 +95,7 @@ Partial Public Class ThImport
             Return False
         End If
         If Stringa.Length > 16 Then
-            Stringa = Stringa.Substring(0, 15)
+            Stringa = Stringa.Substring(0, 16)
         End If
 
 
