@@ -166,11 +166,10 @@ Partial Public Class ThImport
             For i = 1 To ListOut.Items.Count
                 StrApp = ListOut.Items(i - 1).ToString
                 Call estrai(",", StrApp, 8)
-                ' A row gets past this line only if its latitude field is numeric. CDbl raises an
-                ' exception on empty or non-numeric text, where Val would return 0. CDbl also
-                ' reads the decimal separator from the current culture, while Val always takes a
-                ' dot.
-                If CDbl(StrEstr(5)) <> 0 Then
+                ' Val reads an empty or non-numeric latitude field as 0, so such a row is written
+                ' as a grid-only record. Val always takes a dot as the decimal separator, as in
+                ' the lines below.
+                If Val(StrEstr(5)) <> 0 Then
                     VarLat = Val(StrEstr(5))
                     VarLon = Val(StrEstr(6))
                     ' A point with a position can get a GPS record, an SP record or both, one per
@@ -441,7 +440,7 @@ Partial Public Class ThImport
                     .WriteElementString("Type", "UniversalTransverseMercator")
                     .WriteElementString("ShiftGridFileName", "") 'ShiftGridFileName
                     .WriteElementString("CentralLatitude", "0")
-                    .WriteElementString("CentralLongitude", "15")
+                    .WriteElementString("CentralLongitude", (Libretto.FusoUTM * 6 - 183).ToString.Trim)
                     .WriteElementString("FalseNorthing", "0")
                     .WriteElementString("FalseEasting", "500000")
                     .WriteElementString("Scale", "0.9996")
