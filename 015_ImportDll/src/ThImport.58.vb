@@ -7,7 +7,7 @@ Partial Public Class ThImport
 
     Private Structure Strumento
         Dim Nome As String
-        Dim Baud As Short
+        Dim Baud As Integer
         Dim BitDati As Short
         Dim BitStop As Single
         Dim Parity As String

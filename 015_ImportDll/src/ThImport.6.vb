@@ -79,7 +79,7 @@ Partial Public Class ThImport
                         ReDim Preserve ElencoStrumenti(NumStru)
 
                         ElencoStrumenti(NumStru).Nome = StrEstr(0)
-                        ElencoStrumenti(NumStru).Baud = Convert.ToInt16(StrEstr(1))
+                        ElencoStrumenti(NumStru).Baud = Convert.ToInt32(StrEstr(1))
                         ElencoStrumenti(NumStru).BitDati = Convert.ToInt16(StrEstr(2))
                         ElencoStrumenti(NumStru).BitStop = Convert.ToSingle(StrEstr(3))
                         ElencoStrumenti(NumStru).Parity = StrEstr(4)
@@ -245,13 +245,13 @@ Partial Public Class ThImport
         Gradi = Int(ang_tot)
 
         'prende i primi
-        appo = (ang_tot - Gradi) * 100
+        appo = (CDec(ang_tot) - CDec(Gradi)) * 100
         Primi = Int(appo)
         Primi = Primi / 60
 
         'prende i secondi
         L_dec = ang_tot - Gradi
-        secondi = L_dec * 100
+        secondi = (CDec(ang_tot) - CDec(Gradi)) * 100
         appo = secondi - Int(secondi)
         appo = appo * 100
         secondi = appo / 3600
@@ -375,14 +375,14 @@ Partial Public Class ThImport
             Primi = CInt(Primi)
         End If
         'compone i secondi arrotondati
-        If TruePrimi >= 60 Then
-            TrueGradi += 1
-            TruePrimi = TruePrimi - 60
-        End If
         ' Seconds rounded up to 60 are carried into the minutes.
         If Primi >= 60 Then
             TruePrimi += 1
             Primi = Primi - 60
+        End If
+        If TruePrimi >= 60 Then
+            TrueGradi += 1
+            TruePrimi = TruePrimi - 60
         End If
 
         StriPrimi = TruePrimi.ToString.Trim
@@ -762,7 +762,7 @@ Partial Public Class ThImport
                         Stri = .ReadLine 'codice formato attivo
                         FormatoAttivo = Convert.ToInt16(Stri)
 
-                        If FormatoAttivo <= ListFormat.Items.Count - 1 Then
+                        If FormatoAttivo <= ListFormat.Items.Count Then
                             ListFormat.SelectedIndex = FormatoAttivo - 1
                         Else
                             ListFormat.SelectedIndex = 0
@@ -792,7 +792,7 @@ Partial Public Class ThImport
 
         Primi /= 60
         Secondi /= 3600
-        DegToRad = (Gradi + Primi + Secondi) * PI / 180
+        DegToRad = (Math.Abs(Gradi) + Primi + Secondi) * PI / 180
         If NNegativo Then DegToRad = DegToRad * -1
     End Function
 
