@@ -13,7 +13,7 @@ Partial Public Class ThImport
 
     Private Sub MemorizzaFileCAD(ByVal FileCAD As String)
         'elimina elementi non validi
-        Dim i, j As Int16
+        Dim i, j As Int32
         Dim ContaV As Int16
         Dim Punti() As String
         Dim Max As Int32
@@ -159,7 +159,7 @@ Partial Public Class ThImport
                     If EntCAD(i).Numv < 3 Then EntCAD(i).Tipo = 0
             End Select
         Next
-        Dim conta As Int16
+        Dim conta As Int32
 
         conta = 0
         ' The count is taken after splitting, so the header includes the appended triangles and
@@ -331,6 +331,7 @@ Partial Public Class ThImport
             db.Dispose()
             Return (True)
         Catch ex As Exception
+            If db IsNot Nothing Then db.Dispose()
             MessageBox.Show(Language.Lingue.ModGlobalTranslate.TradGlob.Traduci("Errore accesso al database ", striLingua, "TabMsg") & ex.Message, Language.Lingue.ModGlobalTranslate.TradGlob.Traduci("Apertura file", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Return (False)
         End Try
