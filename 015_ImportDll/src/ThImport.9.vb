@@ -32,6 +32,9 @@ Partial Public Class ThImport
         ' because the last point has no later point to compare with; it is handled after the loop.
         For i = 1 To Libretto.LibLatLong.GetUpperBound(0) - 1
             'controllo nella prima metà del libretto i ptiril
+            For k = 1 To Cont
+                If Libretto.LibLatLong(i).NomePtoRil = LibPtiRil(k).NomePtoRil Then GoTo NextPto
+            Next
             PtoCaricato = False
             For j = i + 1 To Libretto.LibLatLong.GetUpperBound(0)
                 If Libretto.LibLatLong(i).NomePtoRil = Libretto.LibLatLong(j).NomePtoRil Then
@@ -55,6 +58,7 @@ Partial Public Class ThImport
                     Else
                         LibPtiRil(Cont) = Libretto.LibLatLong(i)
                     End If
+                    Exit For
                 End If
             Next
             ' With no later duplicate, the point is added only if an earlier pair has not already
