@@ -294,7 +294,7 @@ Partial Public Class ThImport
                 Case "104;0;25" : EntCAD(idxEnt).Colore = 246
                 Case "104;69;78" : EntCAD(idxEnt).Colore = 247
                 Case "79;0;19" : EntCAD(idxEnt).Colore = 248
-                Case "79;53;59" : EntCAD(idxEnt).Colore = 248
+                Case "79;53;59" : EntCAD(idxEnt).Colore = 249
                 ' Indices 250 to 254 are a run of neutral greys, and there is no case that yields
                 ' 255.
                 Case "51;51;51" : EntCAD(idxEnt).Colore = 250
