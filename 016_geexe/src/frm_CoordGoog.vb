@@ -211,18 +211,18 @@ Public Class frm_CoordGoog
         Valore = (Vaz - Gradi) * 60
         minuti = Int(Valore)
         secondi = (Valore - minuti) * 60
-        ' Format can give a comma under some cultures; after the comma is replaced, Mid drops the
-        ' leading "0." and keeps six digits of the seconds fraction.
+        ' Format can give a comma under some cultures; after the comma is replaced, the whole part
+        ' (1 when the fraction rounds up) goes to the seconds, and Mid keeps the six digits.
         Stri1 = Format(CSng(secondi - Int(secondi)), "0.000000").Replace(",", ".")
+        secondi = Int(secondi) + Int(Val(Stri1))
         Stri1 = Mid(Stri1, 3)
-        secondi = Int(secondi)
-        If minuti >= 60 Then
-            Gradi += 1
-            minuti = minuti - 60
-        End If
         If secondi >= 60 Then
             minuti += 1
             secondi -= 60
+        End If
+        If minuti >= 60 Then
+            Gradi += 1
+            minuti = minuti - 60
         End If
         StrMin = Trim(Str(minuti))
         StrSec = Trim(Str(secondi))
