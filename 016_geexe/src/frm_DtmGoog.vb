@@ -124,6 +124,8 @@ Public Class frm_DtmGoog
                     Next
                 Else
                     MessageBox.Show("Attendere l'avvio completo di Google Earth", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                    GEapp = Nothing
+                    Exit Sub
                 End If
 
                 Dim AltQuota As Single
@@ -181,6 +183,9 @@ Public Class frm_DtmGoog
                 GEapp.LoadKmlData(KmlData)
             Catch ex As Exception
                 MessageBox.Show("Impossibile leggere le coordinate" + ex.Message, "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                InterrompiCalcolo()
+                GEapp = Nothing
+                Exit Sub
             End Try
             GEapp = Nothing
             ' Annulla is False only after a completed generation; BtnClose sets it to True.
@@ -257,9 +262,9 @@ Public Class frm_DtmGoog
         Dim Sfondo As New SolidBrush(Color.White)
         ' A white 60-pixel band sits behind the icon, and the label takes the same colour so it
         ' blends in.
-        Me.CreateGraphics.FillRectangle(Sfondo, 0, 0, Me.ClientRectangle.Width, 60)
+        e.Graphics.FillRectangle(Sfondo, 0, 0, Me.ClientRectangle.Width, 60)
         LblCentro.BackColor = Sfondo.Color
-        Me.CreateGraphics.DrawImage(My.Resources.dtm_goog_48, 10, 4, 48, 48)
+        e.Graphics.DrawImage(My.Resources.dtm_goog_48, 10, 4, 48, 48)
         Sfondo.Dispose()
     End Sub
 
