@@ -20,7 +20,7 @@ Public Class Traduttore
     ''' <returns>Testo tradotto, preservando spazi iniziali e finali</returns>
     Public Function Traduci(ByVal testoItaliano As String, ByVal lingua As String, Optional ByVal tabella As String = "TabInter") As String
         ' Lingua italiana: fast path
-        If lingua = "ITA" Then
+        If lingua = "ITA" AndAlso Not IsNothing(testoItaliano) Then
             ' The ¤ character marks a line break in stored texts, and it becomes CRLF here too.
             testoItaliano = testoItaliano.Replace("¤", vbCrLf)
             Return testoItaliano

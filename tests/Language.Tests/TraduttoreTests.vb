@@ -15,6 +15,8 @@ Public Class TraduttoreTests
         Assert.Equal("Nessuna riga", TradGlob.Traduci("Nessuna riga", "ENG", "TabMsg"))
         ' Italian: line-break marks only.
         Assert.Equal("a" & vbCrLf & "b", TradGlob.Traduci("a¤b", "ITA", "TabMsg"))
+        ' No text gives an empty one in every language, Italian too.
+        Assert.Equal("", TradGlob.Traduci(Nothing, "ITA"))
         ' A language or table name that is no identifier never reaches the database.
         Assert.Equal("Attenzione", TradGlob.Traduci("Attenzione", "ENG; DROP", "TabMsg"))
     End Sub
