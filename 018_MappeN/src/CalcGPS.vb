@@ -428,6 +428,8 @@ Public Class CalcGPS
             End Using
             Return True
         Catch ex As Exception
+            OrigLatGeoid = 0.0
+            OrigLonGeoid = 0.0
             MessageBox.Show(Language.Lingue.ModGlobalTranslate.TradGlob.Traduci("La griglia del geoide risulta non conforme alle specifiche. Impossibile procedere con il caricamento", striLingua, "TabMsg"),
                             Language.Lingue.ModGlobalTranslate.TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Return False
