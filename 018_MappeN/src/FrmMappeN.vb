@@ -276,14 +276,14 @@ Public Class FrmMappeN
         Using rb As New SolidBrush(Color.FromArgb(255, 240, 240, 240))
             ' This is a 60 px header band in the same grey as LblLL. The two labels get that
             ' colour so they blend into it.
-            CreateGraphics.FillRectangle(rb, 0, 0, ClientRectangle.Width, 60)
+            e.Graphics.FillRectangle(rb, 0, 0, ClientRectangle.Width, 60)
             lbl_istruz.BackColor = rb.Color
             LblTit1.BackColor = rb.Color
         End Using
 
-        CreateGraphics.DrawImage(My.Resources.drasanex_mappe, 10, 4, 48, 48)
+        e.Graphics.DrawImage(My.Resources.drasanex_mappe, 10, 4, 48, 48)
         Using gp As New Pen(Color.DarkGray, 1)
-            CreateGraphics.DrawLine(gp, 0, 0, ClientRectangle.Width, 0)
+            e.Graphics.DrawLine(gp, 0, 0, ClientRectangle.Width, 0)
         End Using
 
     End Sub
