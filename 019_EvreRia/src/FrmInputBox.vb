@@ -40,28 +40,28 @@ Public Class FrmInputBox
         ' downward from BackColor to the toolbar colour.
         Dim myGrad As New Rectangle(0, btnConf.Top - 6, ClientRectangle.Width, ClientRectangle.Height - btnConf.Top + 6)
         Using Dgru As New LinearGradientBrush(myGrad, BackColor, GetSettingColor("ClrSfondoTb", "34, 35, 38"), 90, False)
-            CreateGraphics().FillRectangle(Dgru, myGrad)
+            e.Graphics.FillRectangle(Dgru, myGrad)
         End Using
 
         Using Dbru As New SolidBrush(GetSettingColor("ClrSfondoTb", "34, 35, 38"))
             ' This dark 140 px header sits behind the prompt. The label gets the same back colour
             ' so it blends in.
-            CreateGraphics().FillRectangle(Dbru, 0, 0, ClientRectangle.Width, 140)
+            e.Graphics.FillRectangle(Dbru, 0, 0, ClientRectangle.Width, 140)
 
             Using Ybru As New SolidBrush(ControlPaint.Light(Dbru.Color, 0.2F))
                 ' This lighter strip is 65 px wide, exactly where lbl_istruz begins at x 65, so
                 ' the icon column stays separate from the prompt text.
-                CreateGraphics().FillRectangle(Ybru, 0, 0, 65, 140)
+                e.Graphics.FillRectangle(Ybru, 0, 0, 65, 140)
             End Using
 
             lbl_istruz.BackColor = Dbru.Color
             lbl_istruz.ForeColor = GetSettingColor("ClrTextLbl", "255, 255, 255")
         End Using
 
-        CreateGraphics().DrawImage(My.Resources.key_press_48, 10, 4, 48, 48)
+        e.Graphics.DrawImage(My.Resources.key_press_48, 10, 4, 48, 48)
 
         Using Gp As New Pen(Color.DarkGray, 1)
-            CreateGraphics().DrawLine(Gp, 0, 0, ClientRectangle.Width, 0)
+            e.Graphics.DrawLine(Gp, 0, 0, ClientRectangle.Width, 0)
         End Using
 
     End Sub
