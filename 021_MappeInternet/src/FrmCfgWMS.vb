@@ -3,6 +3,7 @@ Imports System.IO
 Imports System.Text
 Imports NorbeRix
 Imports System.Net
+Imports System.Collections.Generic
 
 ''' <summary>
 ''' Reads a WMS server's capabilities and writes one tile-layer script per connection name, into the
@@ -17,6 +18,7 @@ Public Class FrmCfgWMS
     ''' parameter is sent empty.
     ''' </summary>
     Private Stili As String
+    Private StiliLayer As New List(Of String)
     Private Interrompi As Boolean
     Private ThpResDir As String        'directory RES del programma
     Private ThpTempDir As String       'directory Temp del programma
@@ -82,10 +84,10 @@ Public Class FrmCfgWMS
         ' makes the gradient vertical.
         rectang = New Rectangle(0, btn_annulla.Top - 6, Me.ClientRectangle.Width, Me.ClientRectangle.Height - btn_annulla.Top + 6)
         Using BackBrush As New System.Drawing.Drawing2D.LinearGradientBrush(rectang, MyBase.BackColor, GetColorTheme(2), 90.0F, False)
-            Me.CreateGraphics.FillRectangle(BackBrush, rectang)
+            e.Graphics.FillRectangle(BackBrush, rectang)
         End Using
         Using MyPen As New Pen(Color.DarkGray, 1)
-            Me.CreateGraphics.DrawLine(MyPen, 0, 0, Me.ClientRectangle.Width, 0)
+            e.Graphics.DrawLine(MyPen, 0, 0, Me.ClientRectangle.Width, 0)
         End Using
 
     End Sub
@@ -231,6 +233,9 @@ Public Class FrmCfgWMS
         If e.Cancelled Then
             MessageBox.Show("Errore! Il download non è stato completato!", "Errore!", MessageBoxButtons.OK, MessageBoxIcon.Error)
             DownInter = True
+        ElseIf e.Error IsNot Nothing Then
+            MessageBox.Show("Errore! " & e.Error.Message, "Errore!", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            DownInter = True
         Else
             DownEnd = True
         End If
@@ -258,6 +263,8 @@ Public Class FrmCfgWMS
         indice = 0
         Stili = ""
         ListLayer.Items.Clear()
+        ListEPSG.Items.Clear()
+        StiliLayer.Clear()
 
         Try
             Do While (reader.Read())
@@ -319,11 +326,13 @@ Public Class FrmCfgWMS
                                             'nell' 'area di definizione del layer
                                             Stringa = reader.Value
                                             ListLayer.Items.Add(Stringa)
+                                            StiliLayer.Add("")
                                         End If
                                         If Nome(indice - 1) = "Style" Then
                                             'nell' 'area di definizione dello style
                                             Stringa = reader.Value
                                             Stili = Stili + Stringa + ","
+                                            If StiliLayer.Count > 0 AndAlso StiliLayer(StiliLayer.Count - 1) = "" Then StiliLayer(StiliLayer.Count - 1) = Stringa
 
                                         End If
                                     End If
@@ -387,11 +396,12 @@ Public Class FrmCfgWMS
         ' These characters become "_" because the name is used both as a file name and inside
         ' JavaScript variable names. For example, "Carta base.v2" becomes "Carta_base_v2". All
         ' other characters are kept as typed.
-        NomeServerPulito = TxtNomeServer.Text.Trim.Replace(" ", "_").Replace(".", "_").Replace(":", "_").Replace(";", "_").Replace("°", "_").Replace("|", "_").Replace("'", "_")
+        NomeServerPulito = TxtNomeServer.Text.Trim.Replace(" ", "_").Replace(".", "_").Replace(":", "_").Replace(";", "_").Replace("°", "_").Replace("|", "_").Replace("'", "_").Replace("-", "_").Replace("(", "_").Replace(")", "_")
+        Stili = StiliSelezionati()
         If Stili.Trim = "" Then
         Else
             ' Drops the trailing comma after the last style, so "a,b," becomes "a,b". The second
-            ' file writer then finds no comma left.
+            ' file writer rebuilds and trims the list the same way.
             If Stili.EndsWith(",") Then Stili = Stili.Substring(0, Stili.Length - 1)
         End If
 
@@ -509,7 +519,8 @@ Public Class FrmCfgWMS
         Dim MyStreamWriter As StreamWriter
         Dim NomeServerPulito As String
 
-        NomeServerPulito = TxtNomeServer.Text.Trim.Replace(" ", "_").Replace(".", "_").Replace(":", "_").Replace(";", "_").Replace("°", "_").Replace("|", "_").Replace("'", "_")
+        NomeServerPulito = TxtNomeServer.Text.Trim.Replace(" ", "_").Replace(".", "_").Replace(":", "_").Replace(";", "_").Replace("°", "_").Replace("|", "_").Replace("'", "_").Replace("-", "_").Replace("(", "_").Replace(")", "_")
+        Stili = StiliSelezionati()
         If Stili.Trim = "" Then
         Else
             If Stili.EndsWith(",") Then Stili = Stili.Substring(0, Stili.Length - 1)
@@ -531,7 +542,7 @@ Public Class FrmCfgWMS
             ' The value is a single-quoted JavaScript string. EscapeJS also escapes "'", so no
             ' inserted piece can close it. {bbox} is left as a placeholder for Bing Maps to fill
             ' in for each tile.
-            Stringa = Stringa & "'" & EscapeJS(LblConn.Text) & "REQUEST=GetMap&SERVICE=WMS&VERSION=" & EscapeJS(TxtWMS_ver.Text.Trim) & "&LAYERS="
+            Stringa = Stringa & "'" & EscapeJS(LblConn.Text) & If(LblConn.Text.EndsWith("?"), "", "&") & "REQUEST=GetMap&SERVICE=WMS&VERSION=" & EscapeJS(TxtWMS_ver.Text.Trim) & "&LAYERS="
             For i = 1 To ListLayer.CheckedItems.Count
                 Stringa = Stringa & EscapeJS(ListLayer.CheckedItems.Item(i - 1).ToString) & ","
             Next
@@ -568,6 +579,16 @@ Public Class FrmCfgWMS
     '-------------------------------------------------------------------------
     Private Function AddApex(ByVal Stri As String) As String
         AddApex = Chr(34) + EscapeJS(Stri) + Chr(34)
+    End Function
+
+    '-------------------------------------------------------------------------
+    '-------------------------------------------------------------------------
+    Private Function StiliSelezionati() As String
+        Dim Risultato As String = ""
+        For Each j As Integer In ListLayer.CheckedIndices
+            Risultato = Risultato + StiliLayer(j) + ","
+        Next
+        Return Risultato
     End Function
 
     '-------------------------------------------------------------------------

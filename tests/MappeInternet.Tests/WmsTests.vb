@@ -129,7 +129,7 @@ Public Class WmsTests
         Assert.Contains("opacity:0.5,", g)
         Dim b = File.ReadAllLines(Path.Combine(dir, "wmsB", "Cat_2"))
         Assert.Equal("uriConstructor: '" & srv.Url & "?REQUEST=GetMap&SERVICE=WMS&VERSION=1.3.0&LAYERS=CP.CadastralParcel,fabbricati&FORMAT=image/png&TRANSPARENT=TRUE&SRS=EPSG:4326&CRS=EPSG:4326&STYLES=" &
-                     String.Join(",", Enumerable.Repeat("default", WmsStandIn.Layers.Length)) & "&BBOX={bbox}&WIDTH=256&HEIGHT=256',", b(1))
+                     String.Join(",", Enumerable.Repeat("default", 2)) & "&BBOX={bbox}&WIDTH=256&HEIGHT=256',", b(1))
         Assert.Equal("WMS_Cat_2 = new Microsoft.Maps.TileLayer({", b(5))
     End Sub
 
