@@ -40,10 +40,10 @@ Public Class FrmCfgWmsMap
         ' The band runs from 6 px above the buttons to the bottom of the client area.
         Dim FRct As New Rectangle(0, btn_annulla.Top - 6, Me.ClientRectangle.Width, Me.ClientRectangle.Height - btn_annulla.Top + 6)
         Using Pn As New LinearGradientBrush(FRct, Me.BackColor, GetColorTheme(2), 90.0F, False)
-            Me.CreateGraphics().FillRectangle(Pn, FRct)
+            e.Graphics.FillRectangle(Pn, FRct)
         End Using
         Using P As New Pen(Color.DarkGray, 1)
-            Me.CreateGraphics.DrawLine(P, 0, 0, Me.ClientRectangle.Width, 0)
+            e.Graphics.DrawLine(P, 0, 0, Me.ClientRectangle.Width, 0)
         End Using
     End Sub
 
@@ -129,7 +129,7 @@ Public Class FrmCfgWmsMap
         End While
     End Function
     Private Sub PrgComplete(ByVal sender As Object, ByVal e As System.ComponentModel.AsyncCompletedEventArgs) Handles TCP.DownloadFileCompleted
-        If e.Cancelled = True Then
+        If e.Cancelled = True OrElse e.Error IsNot Nothing Then
             MessageBox.Show("Errore! Il download non è stato completato!", "Errore!", MessageBoxButtons.OK, MessageBoxIcon.Error)
             DownInter = True : Exit Sub
         Else
@@ -148,7 +148,7 @@ Public Class FrmCfgWmsMap
         ' The path stack holds 20 levels; a deeper document raises an exception, which the Catch
         ' reports as a failed read.
         For CurValue2 = 1 To 20 : out(CurValue2) = "" : Next
-        Tipo = 0 : ListLayer.Items.Clear() : Stili = ""
+        Tipo = 0 : ListLayer.Items.Clear() : ListEPSG.Items.Clear() : Stili = ""
         Try
             While xmlRdr.Read() = True
                 Select Case xmlRdr.NodeType
@@ -193,6 +193,7 @@ Public Class FrmCfgWmsMap
                         ' Empty elements such as <Layer/> raise no EndElement, so they are popped
                         ' here; otherwise the depth would drift and every later path match would
                         ' fail.
+                        xmlRdr.MoveToElement()
                         If xmlRdr.IsEmptyElement Then out(Tipo) = "" : Tipo = (Tipo - 1)
                     Case XmlNodeType.Text
                         If Tipo >= 1 Then
@@ -267,6 +268,7 @@ NextStep:
         ' extension.
         Dim NomeServer As String = TxtNomeServer.Text.Trim.Replace(" ", "_").Replace(".", "_").Replace(":", "_").Replace(";", "_").Replace("°", "_").Replace("|", "_").Replace("'", "_")
         Directory.CreateDirectory(ThpResDir & "\wmsM")
+        For Each c As Char In Path.GetInvalidFileNameChars() : NomeServer = NomeServer.Replace(c, "_"c) : Next
         FileConn = ThpResDir & "\wmsM\" & NomeServer
         If File.Exists(FileConn) Then File.Delete(FileConn)
         CurFile = New StreamWriter(FileConn, False, System.Text.Encoding.Default)

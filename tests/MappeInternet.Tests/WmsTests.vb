@@ -77,13 +77,16 @@ Public Class WmsTests
         If b IsNot Nothing Then b.PerformClick() Else f.Close()
     End Sub
 
-    <Fact>
-    Public Sub ConnectionFileHoldsCapabilities()
+    ''' <summary>The connection file is named after the connection, characters illegal in file names made "_".</summary>
+    <Theory>
+    <InlineData("Catasto prova", "Catasto_prova")>
+    <InlineData("Catasto 1/2", "Catasto_1_2")>
+    Public Sub ConnectionFileHoldsCapabilities(name As String, fileName As String)
         Dim messages As New List(Of String)
         Steps(Sub(f)
                   Find(Of TextBox)(f, "TxtServerWMS").Text = srv.Url
                   Find(Of Button)(f, "BtnConfig").PerformClick()
-                  Find(Of TextBox)(f, "TxtNomeServer").Text = "Catasto prova"
+                  Find(Of TextBox)(f, "TxtNomeServer").Text = name
                   ' Larger than the server's MaxHeight (2048): refused with a message.
                   Find(Of ComboBox)(f, "ListTileSize").Text = "4096"
                   TestHost.OnNextForm(Sub(m)
@@ -98,7 +101,7 @@ Public Class WmsTests
             f.ShowDialog()
         End Using
         Assert.Single(messages)
-        Dim lines = File.ReadAllLines(Path.Combine(dir, "wmsM", "Catasto_prova"))
+        Dim lines = File.ReadAllLines(Path.Combine(dir, "wmsM", fileName))
         Dim c1 = Chr(1)
         Assert.Equal({srv.Url & "?", "512", "512", "1.3.0", "CRS", "upgrade", "upgrade",
                       String.Join(c1, WmsStandIn.Layers) & c1,
