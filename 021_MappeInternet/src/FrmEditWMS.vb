@@ -42,10 +42,10 @@ Public Class FrmEditWMS
         ' toolbar colour.
         Dim rect As Rectangle = New Rectangle(0, btn_annulla.Top - 6, Me.ClientRectangle.Width, Me.ClientRectangle.Height - btn_annulla.Top + 6)
         Using linearBrush As Drawing2D.LinearGradientBrush = New Drawing2D.LinearGradientBrush(rect, BackColor, GetColorTheme(2), 90.0F, False)
-            CreateGraphics().FillRectangle(linearBrush, rect)
+            e.Graphics.FillRectangle(linearBrush, rect)
         End Using
         Using pen As Pen = New Pen(Color.DarkGray, 1)
-            CreateGraphics().DrawLine(pen, 0, 0, Me.ClientRectangle.Width, 0)
+            e.Graphics.DrawLine(pen, 0, 0, Me.ClientRectangle.Width, 0)
         End Using
     End Sub
 
