@@ -184,9 +184,12 @@ Public Class FrmRilMap
             End If
 
         Next
-        ' A name with no digits leaves to2 empty, and Convert.ToInt32 throws on an empty string.
-        ' The exception is not handled here.
-        valinti = Convert.ToInt32(to2) + 1
+        ' A name with no digits, or a digit run too large to increment, restarts the number at 1.
+        If Int32.TryParse(to2, valinti) AndAlso valinti < Int32.MaxValue Then
+            valinti = valinti + 1
+        Else
+            valinti = 1
+        End If
         NomePuntoProposto = to1 & valinti.ToString.Trim
 
 

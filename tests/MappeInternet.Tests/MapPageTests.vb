@@ -180,6 +180,26 @@ Public Class MapPageTests
         End Using
     End Sub
 
+    ''' <summary>J7: after a point named without digits, the next name proposed is that name numbered 1.</summary>
+    <Fact>
+    Public Sub NextNameAfterNameWithoutDigits()
+        Dim proposed As String = Nothing
+        TestHost.OnNextForm(Sub(f)
+                                WmsTests.Find(Of TextBox)(f, "TxtLocGoogle").Text = Lat & ", " & Lon
+                                WmsTests.Find(Of Button)(f, "BtnFinLocGoogle").PerformClick()
+                                Dim map = WmsTests.Find(Of Control)(f, "webViewGoogle")
+                                MouseAt(map, Centre(map).X, Centre(map).Y)
+                                WmsTests.Find(Of TextBox)(f, "TxtNomeGogle").Text = "Casa"
+                                WmsTests.Find(Of Button)(f, "PosizGoogle").PerformClick()
+                                proposed = WmsTests.Find(Of TextBox)(f, "TxtNomeGogle").Text
+                                f.Close()
+                            End Sub)
+        Using f As New FrmRilMap(TestHost.ResDir, dir, "")
+            f.ShowDialog()
+        End Using
+        Assert.Equal("Casa1", proposed)
+    End Sub
+
     ''' <summary>J9: a line and a circle drawn on the map are exported to dismapgoog.tmp.</summary>
     <Fact>
     Public Sub DrawnShapesExported()
