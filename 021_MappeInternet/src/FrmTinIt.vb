@@ -30,13 +30,13 @@ Public Class FrmTinIt
     Private Sub FrmTinIt_Paint(sender As Object, e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         Using brshTopb As New SolidBrush(GetColorTheme(2))
             ' The top band starts at x 224, just right of lblMappa, which ends at 218.
-            Me.CreateGraphics.FillRectangle(brshTopb, 224, 0, Me.ClientRectangle.Width - 224, CInt(60)) 'sfondo angolo alto
+            e.Graphics.FillRectangle(brshTopb, 224, 0, Me.ClientRectangle.Width - 224, CInt(60)) 'sfondo angolo alto
             lbl_istruz.BackColor = brshTopb.Color
             lbl_istruz.ForeColor = GetColorTheme(4)
         End Using
 
         Using pnr = New Pen(Drawing.Color.DarkGray, 1)
-            Me.CreateGraphics.DrawLine(pnr, 0, 0, Me.ClientRectangle.Width, 0)  'linea bordo se titlebar non c'è
+            e.Graphics.DrawLine(pnr, 0, 0, Me.ClientRectangle.Width, 0)  'linea bordo se titlebar non c'è
         End Using
     End Sub
 
