@@ -143,6 +143,7 @@ Public Class cls_mappe
                                        FileGrid & "~" & _
                                        ThpTempDir & "\coordge.tmp" & Chr(34)
             proc.StartInfo.WindowStyle = ProcessWindowStyle.Normal
+            If System.IO.File.Exists(ThpTempDir & "\coordge.tmp") Then IO.File.Delete(ThpTempDir & "\coordge.tmp")
             proc.Start()
             proc.WaitForExit()
             proc.Dispose()
