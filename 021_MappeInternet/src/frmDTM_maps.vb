@@ -131,7 +131,7 @@ Public Class frmDTM_maps
 
     Private Sub RicaricaGoogle()
         _webViewGoogle.Stop()
-        _webViewGoogle.Refresh()
+        _webViewGoogle.Reload()
     End Sub
 
     Private Sub TrovaIndirizzoGoogle()
@@ -271,10 +271,10 @@ Public Class frmDTM_maps
     Private Sub frmDTM_maps_Paint(sender As Object, e As PaintEventArgs) Handles Me.Paint
         Using mybrush As New SolidBrush(SystemColors.ControlDarkDark)
             ' Draws a 3 px dark frame around the browser and a line along the top edge.
-            Me.CreateGraphics.FillRectangle(mybrush, _webViewGoogle.Left - 3, _webViewGoogle.Top - 3, _webViewGoogle.Width + 6, _webViewGoogle.Height + 6)
+            e.Graphics.FillRectangle(mybrush, _webViewGoogle.Left - 3, _webViewGoogle.Top - 3, _webViewGoogle.Width + 6, _webViewGoogle.Height + 6)
         End Using
         Using mypen As New Pen(Color.DarkGray, 1)
-            Me.CreateGraphics.DrawLine(mypen, 0, 0, Me.ClientRectangle.Width, 0)
+            e.Graphics.DrawLine(mypen, 0, 0, Me.ClientRectangle.Width, 0)
         End Using
 
     End Sub
@@ -320,7 +320,7 @@ Public Class frmDTM_maps
     Private Sub InitializeWebViewGoogle()
         Dim userDataFolder As String = System.IO.Path.GetTempPath() & "thptmpedge"
         ' Opzioni per la modalitàIncognito
-        Dim options As New CoreWebView2EnvironmentOptions("–incognito ")
+        Dim options As New CoreWebView2EnvironmentOptions("--incognito ")
         ' Crea l'ambiente WebView2 asincrono
         Dim environmentTask = CoreWebView2Environment.CreateAsync(Nothing, userDataFolder, options)
         ' Result blocks the constructor until the browser environment exists.
@@ -438,14 +438,17 @@ Public Class frmDTM_maps
         LblIstruz.Text = "Scansione mappa in corso" & Chr(13) + Chr(10) & "Attendere ..."
         Interrompi = False
         IndLat = 0
-        For LatG = FinLatG To CurLatG Step LatStep
+        For LatG = FinLatG To CurLatG + LatStep / 2 Step LatStep
             IndLat = IndLat + 1
             IndLon = 0
             ' Progress reaches 100 on the last row, since IndLat runs up to PassoN+1.
             ProgBar.Value = Int(IndLat * 100 / (PassoN + 1))
-            For [LonG] = FinLonG To CurLonG Step LonStep
+            For [LonG] = FinLonG To CurLonG + LonStep / 2 Step LonStep
                 IndLon = IndLon + 1
                 Try
+                    TsL = "document.getElementById('altitude').innerHTML='';"
+                    Await _webViewGoogle.ExecuteScriptAsync(TsL)
+                    QtOldCurr = ""
                     TsL = "findElevationLL('" & LatG.ToString.Trim.Replace(",", ".") & "','" & [LonG].ToString.Trim.Replace(",", ".") & "');"
                     ' findElevationLL only starts the lookup in the page. Its result appears later
                     ' in the 'altitude' element, which the loop below polls.
@@ -482,8 +485,8 @@ Public Class frmDTM_maps
                         ValJav = Await _webViewGoogle.ExecuteScriptAsync(JavScr)
                         If IsNothing(ValJav) = False Then
                             QtLastRef = ValJav.Replace("""", "")
-                            ' Two neighbouring points with identical altitude text look like no
-                            ' update, so the second one ends as 9999.
+                            ' The element is cleared before each lookup, so any new text counts
+                            ' as the update for this point.
                             If QtOldCurr <> QtLastRef Then
                                 QtOldCurr = QtLastRef
                                 LatRad(IndLat, IndLon) = LatG * Math.PI / 180
@@ -600,8 +603,8 @@ Public Class frmDTM_maps
         MessageBox.Show("Dimensioni area mappa :" & Chr(13) + Chr(10) & "Base = " & MyOutFormat(CurLonUTM - FinLonUTM, "0.00", 0) & Chr(13) + Chr(10) &
                         "Altezza = " & MyOutFormat(CurLatUTM - FinLatUTM, "0.00", 0) & Chr(13) + Chr(10) &
                         "Dimensioni griglia:" & Chr(13) + Chr(10) &
-                        "Base = " & MyOutFormat((CurLonUTM - FinLonUTM) / (PassoE - 1), "0.00", 0) & Chr(13) + Chr(10) &
-                        "Altezza = " & MyOutFormat((CurLatUTM - FinLatUTM) / (PassoN - 1), "0.00", 0), "Informazioni griglia", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                        "Base = " & MyOutFormat((CurLonUTM - FinLonUTM) / PassoE, "0.00", 0) & Chr(13) + Chr(10) &
+                        "Altezza = " & MyOutFormat((CurLatUTM - FinLatUTM) / PassoN, "0.00", 0), "Informazioni griglia", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
     End Sub
 

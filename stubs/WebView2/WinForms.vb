@@ -102,6 +102,11 @@ Namespace Microsoft.Web.WebView2.WinForms
         Public Sub [Stop]()
         End Sub
 
+        ''' <summary>Loads the page named by Source again, as setting Source does (a map page starts from its own view).</summary>
+        Public Sub Reload()
+            If _source IsNot Nothing Then Source = _source
+        End Sub
+
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit
         End Sub
 

@@ -152,12 +152,15 @@ Public Class MapPageTests
         End Using
     End Sub
 
-    ''' <summary>J8: a 5 x 5 scan of the area round the survey gives 6 x 6 sea-level heights, none missing.</summary>
-    <Fact>
-    Public Sub DtmGridOfMapHeights()
+    ''' <summary>J8: a scan of the area round the survey gives the sea-level heights of all grid nodes, none missing:
+    ''' 5 x 5 cells, and 35 x 10 cells, whose summed steps end just past the last column and row.</summary>
+    <Theory>
+    <InlineData(0, 0)>
+    <InlineData(6, 1)>
+    Public Sub DtmGridOfMapHeights(eastIndex As Integer, northIndex As Integer)
         TestHost.OnNextForm(Sub(f)
-                                WmsTests.Find(Of ComboBox)(f, "GridEstOvest").SelectedIndex = 0
-                                WmsTests.Find(Of ComboBox)(f, "GridNordSud").SelectedIndex = 0
+                                WmsTests.Find(Of ComboBox)(f, "GridEstOvest").SelectedIndex = eastIndex
+                                WmsTests.Find(Of ComboBox)(f, "GridNordSud").SelectedIndex = northIndex
                                 WmsTests.Find(Of Button)(f, "BtnZoomRil").PerformClick()
                                 WmsTests.Find(Of Button)(f, "BtnDTM").PerformClick()
                                 If f.Visible Then f.Close()
@@ -166,9 +169,9 @@ Public Class MapPageTests
             f.ShowDialog()
             Assert.True(f.DTM_ok)
             Assert.Equal(1S, f.SistRif)
-            Assert.Equal(5S, f.PassoN)
-            For i = 1 To 6
-                For j = 1 To 6
+            Assert.Equal({5 * (eastIndex + 1), 5 * (northIndex + 1)}, {CInt(f.PassoE), CInt(f.PassoN)})
+            For i = 1 To f.PassoN + 1
+                For j = 1 To f.PassoE + 1
                     Dim la = f.LatRad(i, j) * 180 / Math.PI, lo = f.LonRad(i, j) * 180 / Math.PI
                     Assert.InRange(la, Lat - 0.01, Lat + 0.01)
                     Assert.InRange(lo, Lon - 0.01, Lon + 0.01)
