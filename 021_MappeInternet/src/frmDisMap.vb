@@ -75,12 +75,12 @@ Public Class frmDisMap
 
         Using myBrush As New SolidBrush(SystemColors.ControlDarkDark)
             ' Draws a 3 px dark frame around the browser control.
-            Me.CreateGraphics().FillRectangle(myBrush, _webViewGoogle.Left - 3, _webViewGoogle.Top - 3, _webViewGoogle.Width + 6, _webViewGoogle.Height + 6)
+            e.Graphics.FillRectangle(myBrush, _webViewGoogle.Left - 3, _webViewGoogle.Top - 3, _webViewGoogle.Width + 6, _webViewGoogle.Height + 6)
 
         End Using
 
         Using myPen As Pen = New Pen(Color.DarkGray, 1)
-            Me.CreateGraphics().DrawLine(myPen, 0, 0, Me.ClientRectangle.Width, 0)
+            e.Graphics.DrawLine(myPen, 0, 0, Me.ClientRectangle.Width, 0)
         End Using
 
     End Sub
@@ -129,7 +129,7 @@ Public Class frmDisMap
                 Using myStreamWrite = New StreamWriter(FileHtmKey, False, System.Text.Encoding.Default)
                     Do While myStreamRead.EndOfStream = False
                         StrIni = myStreamRead.ReadLine.Trim
-                        If StrIni.IndexOf("~*~GoogleMapsKey~*~") > 0 Then
+                        If StrIni.IndexOf("~*~GoogleMapsKey~*~") >= 0 Then
                             StrTmp = StrIni.Replace("~*~GoogleMapsKey~*~", KeyGoog)
                             myStreamWrite.WriteLine(StrTmp)
                         Else
@@ -176,7 +176,7 @@ Public Class frmDisMap
 
     Private Sub RicaricaGoogle()
         _webViewGoogle.Stop()
-        _webViewGoogle.Refresh()
+        _webViewGoogle.Reload()
 
     End Sub
 
@@ -236,7 +236,7 @@ Public Class frmDisMap
         ' Creazione dell'ambiente CoreWebView2
         Dim PathTmpEd As String = System.IO.Path.GetTempPath & "thptmpedge"
         ' Define the CoreWebView2EnvironmentOptions
-        Dim options As CoreWebView2EnvironmentOptions = New CoreWebView2EnvironmentOptions("–incognito ", Nothing, Nothing, False, Nothing)
+        Dim options As CoreWebView2EnvironmentOptions = New CoreWebView2EnvironmentOptions("--incognito ", Nothing, Nothing, False, Nothing)
         ' The environment is awaited synchronously, with the user data folder thptmpedge under the
         ' system temp path.
         Dim env = CoreWebView2Environment.CreateAsync(Nothing, PathTmpEd, options)
