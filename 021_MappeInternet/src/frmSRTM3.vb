@@ -236,10 +236,10 @@ Public Class frmSRTM3
     End Sub
 
     Private Sub frmSRTM3_Paint(sender As Object, e As PaintEventArgs) Handles MyBase.Paint
-        Dim g As Graphics = Me.CreateGraphics
+        Dim g As Graphics = e.Graphics
         g.DrawImage(My.Resources.shuttle_80, 10, 175, 80, 72)
         Using myPen As System.Drawing.Pen = New System.Drawing.Pen(Color.DarkGray, 1)
-            Dim formGraphics As Graphics = Me.CreateGraphics()
+            Dim formGraphics As Graphics = e.Graphics
             formGraphics.DrawLine(myPen, 0, 0, Me.ClientRectangle.Width, 0)
         End Using
     End Sub
