@@ -41,10 +41,10 @@ Public Class frm_CfgMapCat
         ' from the window color to theme color 2.
         Dim mRect As Rectangle = New Rectangle(0, Me.btn_annulla.Top - 6, Me.ClientRectangle.Width, Me.ClientRectangle.Height - Me.btn_annulla.Top + 6)
         Using myBrush As New LinearGradientBrush(mRect, Me.BackColor, GetColorTheme(2), 90.0F, False)
-            Me.CreateGraphics.FillRectangle(myBrush, mRect)
+            e.Graphics.FillRectangle(myBrush, mRect)
         End Using
         Using penCurr As Pen = New Pen(Color.DarkGray, 1)
-            Me.CreateGraphics.DrawLine(penCurr, 0, 0, Me.ClientRectangle.Width, 0)
+            e.Graphics.DrawLine(penCurr, 0, 0, Me.ClientRectangle.Width, 0)
         End Using
 
     End Sub
@@ -141,8 +141,14 @@ Public Class frm_CfgMapCat
         ' Both fields must hold whole numbers. Typed input is held to 4 characters, at most 9999,
         ' inside Int16's 32767; values filled from the capabilities document are not length
         ' limited.
-        My.Settings.WMSWidth = Convert.ToInt16(Me.TxtWidth.Text.Trim)
-        My.Settings.WMSHeight = Convert.ToInt16(Me.TxtHeight.Text.Trim)
+        Dim mW As Int16
+        Dim mH As Int16
+        If Not Int16.TryParse(Me.TxtWidth.Text.Trim, mW) OrElse Not Int16.TryParse(Me.TxtHeight.Text.Trim, mH) Then
+            MessageBox.Show("Inserire valori numerici per le dimensioni dell'immagine", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            Return False
+        End If
+        My.Settings.WMSWidth = mW
+        My.Settings.WMSHeight = mH
 
         My.Settings.ServerWMS = Me.TxtServerWMS.Text.Trim
         My.Settings.VerServerWMS = Me.TxtVerServer.Text.Trim
@@ -240,10 +246,9 @@ Public Class frm_CfgMapCat
 
     Private Sub PrgComplete(ByVal sender As Object, ByVal e As System.ComponentModel.AsyncCompletedEventArgs) Handles TCP.DownloadFileCompleted
 
-        ' Any completion that is not a cancellation sets DownEnd, including one that ended with an
-        ' error, so the caller relies on the file size check.
-        If e.Cancelled Then
-            MessageBox.Show("Errore! Il download non è stato completato!", "Errore!", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        ' Only a completion that is neither cancelled nor ended with an error sets DownEnd.
+        If e.Cancelled OrElse e.Error IsNot Nothing Then
+            MessageBox.Show("Errore! Il download non è stato completato!" & If(e.Error IsNot Nothing, " " & e.Error.Message, ""), "Errore!", MessageBoxButtons.OK, MessageBoxIcon.Error)
             DownInter = True
         Else
             DownEnd = True

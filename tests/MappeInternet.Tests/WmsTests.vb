@@ -163,6 +163,28 @@ Public Class WmsTests
         Assert.Equal({"1.3.0", "2048"}, {version, width})
     End Sub
 
+    ''' <summary>J1: an image width that is not a number is refused with a warning, and the dialog stays open.</summary>
+    <Fact>
+    Public Sub CatastoSettingsWithNonNumericWidthRefused()
+        Dim messages As New List(Of String), stillOpen As Boolean
+        Steps(Sub(f)
+                  For Each n In {"TxtServerWMS", "TxtVerServer", "TxtHeight", "TxtLayerParticelle", "TxtLayerFabbricati", "TxtLayerStrade", "TxtLayerAcque", "TxtLayerProvince", "TxtLayerFogli", "TxtLayerGraffe", "TxtLayerNumeri"}
+                      Find(Of TextBox)(f, n).Text = "1"
+                  Next
+                  Find(Of TextBox)(f, "TxtWidth").Text = "2O48"
+                  Using CloseMessages(messages)
+                      Find(Of Button)(f, "BtnSel").PerformClick()
+                  End Using
+                  stillOpen = f.Visible
+                  f.Close()
+              End Sub)
+        Using f As New frm_CfgMapCat With {.ThpTempDir = dir}
+            f.ShowDialog()
+        End Using
+        Assert.Equal({"Attenzione"}, messages)
+        Assert.True(stillOpen)
+    End Sub
+
     ''' <summary>J1 typed settings saved, then J5 reads them: the parcel report from GetFeatureInfo.</summary>
     <Fact>
     Public Sub ParcelReportFromSavedServer()
