@@ -563,14 +563,14 @@ Public Class frm_CoordMap
 
         ' Row i covers latitudes from origin + (i-1)·step up to, but not including, origin +
         ' i·step. Example: a latitude 2.5 steps above the origin falls in row 3.
-        For i = 1 To GridEGM2008.GetUpperBound(0) Step 1
+        For i = 1 To GridEGM2008.GetUpperBound(0) - 1 Step 1
             If LatRad >= OrigLatEGM2008 + (i - 1) * EGM2008_sampling And LatRad < OrigLatEGM2008 + (i) * EGM2008_sampling Then
                 Hor_int_orig = i
                 Exit For
             End If
         Next i
 
-        For i = 1 To GridEGM2008.GetUpperBound(1) Step 1
+        For i = 1 To GridEGM2008.GetUpperBound(1) - 1 Step 1
             If LongRad >= OrigLongEGM2008 + (i - 1) * EGM2008_sampling And LongRad < OrigLongEGM2008 + (i) * EGM2008_sampling Then
                 Vert_int_orig = i
                 Exit For
@@ -733,7 +733,7 @@ Public Class frm_CoordMap
             ' ends in the message below.
             LocB = LocB.Substring(LocB.IndexOf("coordinates"))
             LocB = LocB.Substring(LocB.IndexOf("[") + 1)
-            LocB = LocB.Substring(0, LocB.IndexOf("]") - 1)
+            LocB = LocB.Substring(0, LocB.IndexOf("]"))
 
             VerificaQuanteCoord = estrai(",", LocB)
 
@@ -1001,7 +1001,11 @@ Public Class frm_CoordMap
         ' LatRad and LongRad hold degrees at this point; only the grid lookup converts them to
         ' radians. The exported height is the map altitude plus the geoid value, or the plain
         ' altitude when the point is outside the grid.
-        OndulazioneGeoid = Quota + OndulazioneEGM2008(LatRad * Math.PI / 180.0, LongRad * Math.PI / 180.0, InternoGriglia)
+        If GridLoad Then
+            OndulazioneGeoid = Quota + OndulazioneEGM2008(LatRad * Math.PI / 180.0, LongRad * Math.PI / 180.0, InternoGriglia)
+        Else
+            InternoGriglia = True
+        End If
 
         If InternoGriglia Then
             MessageBox.Show("Quota ellissoidica non calcolata. Punto fuori grigliato.", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Warning)
@@ -1134,6 +1138,8 @@ Public Class frm_CoordMap
         data = Await _webViewBing.ExecuteScriptAsync(command)
 
         If Not IsNothing(data) Then
+
+            data = data.Replace("""", "")
 
             If data.Trim.IndexOf(";") >= 0 Then
 

@@ -58,13 +58,16 @@ Public Class MapPageTests
         Return g.OndulazioneEGM2008(latDeg * Math.PI / 180, lonDeg * Math.PI / 180, False)
     End Function
 
-    ''' <summary>J6: the point clicked on the Google map comes back in radians with its ellipsoidal height.</summary>
-    <Fact>
-    Public Sub CoordinateFromMapClick()
+    ''' <summary>J6: the point clicked on the Google map comes back in radians with its ellipsoidal height; in the geoid
+    ''' grid's last row, past its last node, with its map height and a warning.</summary>
+    <Theory>
+    <InlineData(Lat, Lon, 0)>
+    <InlineData(44.01, Lon, 1)>
+    Public Sub CoordinateFromMapClick(pLat As Double, pLon As Double, warnings As Integer)
         Dim c As New cls_mappe(TestHost.ResDir, dir, "")
         c.SetProp(1, 0)
         TestHost.OnNextForm(Sub(f)
-                                WmsTests.Find(Of TextBox)(f, "TxtLocGoogle").Text = Lat & ", " & Lon
+                                WmsTests.Find(Of TextBox)(f, "TxtLocGoogle").Text = pLat & ", " & pLon
                                 WmsTests.Find(Of Button)(f, "BtnFinLocGoogle").PerformClick()
                                 Dim map = WmsTests.Find(Of Control)(f, "webViewGoogle")
                                 MouseAt(map, Centre(map).X, Centre(map).Y)
@@ -73,11 +76,16 @@ Public Class MapPageTests
                                 If f.Visible Then f.Close()
                             End Sub)
         Dim la, lo As Double, h As Single
-        Assert.True(c.CoordinateDaMappa(Path.Combine(TestHost.ResDir, "Grids", "grid_it.e08"), la, lo, h))
+        Dim messages As New List(Of String)
+        Using WmsTests.CloseMessages(messages)
+            Assert.True(c.CoordinateDaMappa(Path.Combine(TestHost.ResDir, "Grids", "grid_it.e08"), la, lo, h))
+        End Using
+        Assert.Equal(warnings, messages.Count)
         la = la * 180 / Math.PI : lo = lo * 180 / Math.PI
-        Assert.Equal(Lat, la, 4)
-        Assert.Equal(Lon, lo, 4)
+        Assert.Equal(pLat, la, 4)
+        Assert.Equal(pLon, lo, 4)
         Dim ground = WmsStandIn.Height(la, lo)
+        ' Outside the grid Geoid gives 0.
         Near(ground + Geoid(la, lo), h, 0.01)
     End Sub
 
