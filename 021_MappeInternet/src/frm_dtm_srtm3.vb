@@ -103,11 +103,11 @@ Public Class frm_dtm_srtm3
 
     Private Sub frm_dtm_srtm3_Paint(sender As Object, e As PaintEventArgs) Handles MyBase.Paint
         ' il disegno del logo
-        Me.CreateGraphics.DrawImage(My.Resources.shuttle_80, 10, 200, 80, 72)
+        e.Graphics.DrawImage(My.Resources.shuttle_80, 10, 200, 80, 72)
         ' definisco un oggetto penna
         Using myPen As New Drawing.Pen(Drawing.Color.DarkGray, 1)
             ' Linea superiore
-            Me.CreateGraphics.DrawLine(myPen, 0, 0, Me.ClientRectangle.Width, 0)
+            e.Graphics.DrawLine(myPen, 0, 0, Me.ClientRectangle.Width, 0)
         End Using
     End Sub
 
