@@ -16,6 +16,7 @@ Public Class EditCloud
         Dim strRiga As String
         Dim i As Short = 0
 
+        Try
         While filecolor.EndOfStream <> True
             strRiga = filecolor.ReadLine
             ' Only lines with exactly four fields are used. Field 0 is ignored, and fields 1 to 3
@@ -29,8 +30,10 @@ Public Class EditCloud
                 If i >= 262 Then Exit While
             End If
         End While
+        Finally
         filecolor.Close()
         filecolor.Dispose()
+        End Try
     End Sub
     Private Function Estrai(ByVal cr As String, ByVal StriTot As String) As Short
         Dim sep(0) As String
