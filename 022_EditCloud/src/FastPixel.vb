@@ -25,7 +25,7 @@ Public Class FastPixel
         Try
             ' Writes TryColor into the centre pixel of the caller's bitmap so that LockBits can
             ' detect the byte layout. Bitmap.SetPixel throws on indexed formats, which forces
-            ' layout 1.
+            ' layout 2.
             source.SetPixel(Width / 2, Height / 2, TryColor)
         Catch ex As Exception
             ByteSeq = -1
@@ -56,7 +56,7 @@ Public Class FastPixel
 
             'Verifica la scansione dei Pixels
             If ByteSeq = -1 Then
-                ByteSeq = 1
+                ByteSeq = 2
             Else
                 ByteSeq = 0
                 ' Each layout is tried by reading back the centre pixel. Layout 0 packs rows,
