@@ -110,13 +110,16 @@ Public Class FastPixelInt
                 Dim g1 As Integer = ((color >> 8) And &HFF) * a1
                 Dim b1 As Integer = (color And &HFF) * a1
 
-                ' Each channel is weighted by its alpha. For example, r1=200 with a1=255 and
-                ' r0=100 with a0=128 gives (51000+12800)\255 = 250.
-                Dim r As Integer = (r1 + r0a0) \ 255
-                Dim g As Integer = (g1 + g0a0) \ 255
-                Dim b As Integer = (b1 + b0a0) \ 255
-                ' Alphas add up, for example 255+128=383, so the clamp below is needed.
-                Dim a As Integer = a1 + a0
+                ' The source is drawn over the destination: a = a0 + a1*(255-a0)/255.
+                Dim a As Integer = a0 + (a1 * (255 - a0)) \ 255
+                Dim d As Integer = If(a > 0, a, 1)
+                ' Each channel is weighted by its alpha, the destination also by 255-a0, then
+                ' divided by the result alpha. For example, r1=200 with a1=255 and r0=100 with
+                ' a0=128 gives (51000*127\255+12800)\255 = 149.
+                Dim r As Integer = ((r1 * (255 - a0)) \ 255 + r0a0) \ d
+                Dim g As Integer = ((g1 * (255 - a0)) \ 255 + g0a0) \ d
+                Dim b As Integer = ((b1 * (255 - a0)) \ 255 + b0a0) \ d
+                ' Integer rounding can push a channel slightly above 255, so the clamp below is needed.
 
                 If r > 255 Then r = 255
                 If g > 255 Then g = 255
