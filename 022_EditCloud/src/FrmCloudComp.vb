@@ -109,11 +109,11 @@ Public Class FrmCloudComp
 
             ' This is a 60 px header band in theme colour 2. lbl_info takes the same back colour
             ' so it blends in, and the panels start below it at y 65.
-            CreateGraphics.FillRectangle(bwBrush, 0, 0, Me.ClientRectangle.Width, 60)
+            e.Graphics.FillRectangle(bwBrush, 0, 0, Me.ClientRectangle.Width, 60)
             lbl_info.BackColor = bwBrush.Color
             lbl_info.ForeColor = GetColorTheme(4)
             ' The icon is drawn at 48 x 48, to the left of lbl_info, which starts at x 65.
-            CreateGraphics.DrawImage(My.Resources.cc_calc, 10, 4, 48, 48)
+            e.Graphics.DrawImage(My.Resources.cc_calc, 10, 4, 48, 48)
 
         End Using
 
