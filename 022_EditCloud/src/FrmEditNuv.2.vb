@@ -170,7 +170,9 @@ Partial Public Class FrmEditNuv
         If BufferBitmap3D IsNot Nothing Then
             ' This always shows BufferBitmap3D, so the screen changes only when BufferGraphic
             ' draws into that bitmap.
-            PicCAD3D.CreateGraphics.DrawImage(BufferBitmap3D, 0, 0)
+            Using ScreenGraphic As Graphics = PicCAD3D.CreateGraphics
+                ScreenGraphic.DrawImage(BufferBitmap3D, 0, 0)
+            End Using
         End If
 
     End Sub
@@ -230,15 +232,20 @@ Partial Public Class FrmEditNuv
         'Creazione Buffer Grafico
         Try
             ' The buffers take the PictureBox size at the time of the call.
-            BufferBitmap3D = New Bitmap(PicCAD3D.Size.Width, PicCAD3D.Size.Height, PicCAD3D.CreateGraphics)
-            BufferGraphic3D = Graphics.FromImage(BufferBitmap3D)
-            SetGDIPerformance(BufferGraphic3D, GdiQual)
-            BufferGraphic3D.Clear(PicCAD3D.BackColor)
+            BufferGraphic3D?.Dispose()
+            BufferBitmap3D?.Dispose()
+            BufferBitmapTemp?.Dispose()
+            Using ScreenGraphic As Graphics = PicCAD3D.CreateGraphics
+                BufferBitmap3D = New Bitmap(PicCAD3D.Size.Width, PicCAD3D.Size.Height, ScreenGraphic)
+                BufferGraphic3D = Graphics.FromImage(BufferBitmap3D)
+                SetGDIPerformance(BufferGraphic3D, GdiQual)
+                BufferGraphic3D.Clear(PicCAD3D.BackColor)
 
-            BufferBitmapTemp = New Bitmap(PicCAD3D.Size.Width, PicCAD3D.Size.Height, PicCAD3D.CreateGraphics)
-            If BufferBitmap3D IsNot Nothing Then
-                BufferGraphic3D.DrawImage(BufferBitmap3D, 0, 0)
-            End If
+                BufferBitmapTemp = New Bitmap(PicCAD3D.Size.Width, PicCAD3D.Size.Height, ScreenGraphic)
+                If BufferBitmap3D IsNot Nothing Then
+                    BufferGraphic3D.DrawImage(BufferBitmap3D, 0, 0)
+                End If
+            End Using
         Catch ex As Exception
             MessageBox.Show(Language.Lingue.ModGlobalTranslate.TradGlob.Traduci("Errore imprevisto nella grafica. Salvare il lavoro e riavviare il programma ",
                                                                  striLingua, "TabMsg") + ex.Message,
@@ -328,7 +335,7 @@ Partial Public Class FrmEditNuv
 
 
             FastPix.UnlockBits()
-            BufferGraphic.DrawImage(TempBitmap.Clone, 0, 0, FinX3D, FinY3D)
+            BufferGraphic.DrawImage(TempBitmap, 0, 0, FinX3D, FinY3D)
             FastPix.Dispose()
             TempBitmap.Dispose()
         Catch ex As Exception
