@@ -698,7 +698,7 @@ Partial Public Class FrmEditNuv
         End If
 
         'Sortaggio
-        Array.Sort(Nord, NuvOut, 1, NuvOut.GetUpperBound(0) - 1)
+        Array.Sort(Nord, NuvOut, 1, NuvOut.GetUpperBound(0))
 
         'Libera memoria
         Erase Nord

@@ -169,6 +169,29 @@ Public Class EditCloudTests
         Assert.True(table(256).IsEmpty)
     End Sub
 
+    ''' <summary>
+    ''' The last point (far, blue) and point 2 (near, red) fall on the same pixels: the near one is drawn over it.
+    ''' </summary>
+    <Theory>
+    <InlineData(0, 201, 17)>
+    Public Sub NearerPointIsDrawnOverTheLastFartherOne(mode As Short, r As Integer, b As Integer)
+        Dim drawn As New HashSet(Of Integer)
+        Using f As New FrmEditNuv(3, True, 1, mode, 2, False, 100, 1000, 2000, 100, 1, 10, Color.Black, Color.White, False, 1)
+            ' Seen from the start angles, the far point 4 and 4 + 2 * (1, -1, 1.414), point 2, fall on the same pixels.
+            f.Nxs = {0, -5, 4, 5, 2} : f.Nys = {0, -5, -2, 5, 0} : f.Nzs = {0, -5, 2.828F, 5, 0}
+            f.NcolorOrig = {Color.Empty, Color.Lime, Color.FromArgb(201, 0, 17), Color.Lime, Color.FromArgb(17, 0, 201)}
+            f.NNump = 4
+            f.NMinX = 995 : f.NMaxX = 1005 : f.NMinY = 1995 : f.NMaxY = 2005 : f.NMinZ = 95 : f.NMaxZ = 105
+            TestHost.OnNextForm(Sub(frm)
+                                    Dim bmp = CType(GetType(FrmEditNuv).GetField("BufferBitmap3D", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(frm), Bitmap)
+                                    drawn.UnionWith(From x In Enumerable.Range(0, bmp.Width) From y In Enumerable.Range(0, bmp.Height) Select bmp.GetPixel(x, y).ToArgb())
+                                    frm.Close()
+                                End Sub)
+            f.ShowDialog()
+        End Using
+        Assert.Contains(drawn, Function(c) Math.Abs((c >> 16 And 255) - r) <= 3 AndAlso (c >> 8 And 255) = 0 AndAlso Math.Abs((c And 255) - b) <= 3)
+    End Sub
+
     <Fact>
     Public Sub SpatialSubsamplingRunsCloudCompareAndShowsTheEndPanel()
         Dim inp = Path.Combine(tmp, "terrain.las")
