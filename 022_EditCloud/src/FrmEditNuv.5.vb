@@ -773,10 +773,18 @@ Partial Public Class FrmEditNuv
 
         Try
             ' Each bitmap takes its resolution from the picture box's Graphics.
-            BufferBitmap3D = New Bitmap(PicCAD3D.Size.Width, PicCAD3D.Size.Height, PicCAD3D.CreateGraphics())
-            BufferBitmapTemp = New Bitmap(PicCAD3D.Size.Width, PicCAD3D.Size.Height, PicCAD3D.CreateGraphics())
+            Dim OldBitmap3D As Bitmap = BufferBitmap3D
+            Dim OldBitmapTemp As Bitmap = BufferBitmapTemp
+            Dim OldGraphic3D As Graphics = BufferGraphic3D
+            Using gPic As Graphics = PicCAD3D.CreateGraphics()
+                BufferBitmap3D = New Bitmap(PicCAD3D.Size.Width, PicCAD3D.Size.Height, gPic)
+                BufferBitmapTemp = New Bitmap(PicCAD3D.Size.Width, PicCAD3D.Size.Height, gPic)
+            End Using
             BufferGraphic3D = Graphics.FromImage(BufferBitmap3D)
             SetGDIPerformance(BufferGraphic3D, 0)
+            If OldGraphic3D IsNot Nothing Then OldGraphic3D.Dispose()
+            If OldBitmap3D IsNot Nothing Then OldBitmap3D.Dispose()
+            If OldBitmapTemp IsNot Nothing Then OldBitmapTemp.Dispose()
         Catch ex As Exception
             Msg = ex.Message
             MessageBox.Show(Msg & "Errore imprevisto nella grafica 3D. Salvare il lavoro e riavviare il programma", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
