@@ -7,6 +7,8 @@ Imports Language.Lingue.ModGlobalTranslate
 Partial Public Class FrmEditNuv
     Inherits System.Windows.Forms.Form
 
+    Private CursoreOrbita As System.Windows.Forms.Cursor
+
 #Region " EntitÓ 3D RenderSingle e procedure zoom pan orbit "
 
     ''' <summary>
@@ -22,7 +24,8 @@ Partial Public Class FrmEditNuv
             ' The 100 by 100 pixel top-right corner is an orbit hot zone. MouseDown tests the same
             ' area, so the cursor shape matches what a left click there will do.
             If e.X > FinX3D - 100 And e.Y < 100 Then
-                PicCAD3D.Cursor = New System.Windows.Forms.Cursor(New IO.MemoryStream(My.Resources.orbita))
+                If CursoreOrbita Is Nothing Then CursoreOrbita = New System.Windows.Forms.Cursor(New IO.MemoryStream(My.Resources.orbita))
+                PicCAD3D.Cursor = CursoreOrbita
             Else
                 PicCAD3D.Cursor = Cursors.Cross
             End If
@@ -169,7 +172,9 @@ Partial Public Class FrmEditNuv
             myBrushRed.Dispose()
 
             If Not BufferBitmapTemp Is Nothing Then
-                PicCAD3D.CreateGraphics.DrawImage(BufferBitmapTemp, 0, 0)
+                Using g As Graphics = PicCAD3D.CreateGraphics
+                    g.DrawImage(BufferBitmapTemp, 0, 0)
+                End Using
             End If
 
             PicCAD3D.Focus()
