@@ -403,7 +403,7 @@ Partial Public Class FrmEditNuv
         For i = CInt(PercSel / 2) To NNump
             If PFlag(i) = 0 Then Contat += 1S
             If Contat < 100 Then
-                If ((Contat - 1) / Interv) = Int((Contat - 1) / Interv) Then PFlag(i) = 1
+                If PFlag(i) = 0 AndAlso ((Contat - 1) / Interv) = Int((Contat - 1) / Interv) Then PFlag(i) = 1
             Else
                 Contat = 0
             End If

@@ -111,6 +111,26 @@ Public Class EditCloudTests
     End Sub
 
     <Fact>
+    Public Sub PercentSelectionAfterADeletionLeavesTheDeletedPointsOut()
+        Using f = NewEditor()
+            TestHost.OnNextForm(Sub(frm)
+                                    Answer(Nothing, "50")
+                                    Press(frm, "BtnselPerc")
+                                    Press(frm, "BtnCancSel")
+                                    ' The second 50 % runs over the gaps left by 25, 27 ... 39; clearing it must not bring them back.
+                                    Answer(Nothing, "50")
+                                    Press(frm, "BtnselPerc")
+                                    Press(frm, "BtnAnnullaSel")
+                                    Answer("Yes")
+                                    Press(frm, "BtnConferma")
+                                End Sub)
+            f.ShowDialog()
+            Assert.Equal(32, f.NNump)
+            Assert.DoesNotContain(27.0F, f.Nxs)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub NewCloudIsWrittenAsNuvWithTheOriginAdded()
         Dim nuv = Path.Combine(tmp, "new.nuv")
         Using f = NewEditor()
