@@ -163,8 +163,8 @@ Partial Public Class FrmEditNuv
                 ListColorNuv.BackColor = Color.FromArgb(250, 250, 250)
                 ListPixSizeNuv.BackColor = Color.FromArgb(250, 250, 250)
 
-                TabMenu.TabBackColor = ConfigLib.ConfigManager.GetSettingColor("ClrScuro", "24, 25, 28")
-                TabMenu.UnselectedTabBackColor = ConfigLib.ConfigManager.GetSettingColor("ClrScuro", "24, 25, 28")
+                TabMenu.TabBackColor = Color.FromArgb(220, 220, 220)
+                TabMenu.UnselectedTabBackColor = Color.FromArgb(220, 220, 220)
 
                 TabMenu.BorderColor = Color.FromArgb(220, 220, 220)
                 TabMenu.SelectedFontColor = Color.Black
