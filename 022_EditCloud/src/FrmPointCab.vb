@@ -50,12 +50,12 @@ Public Class FrmPointCab
     End Sub
 
     Private Sub InviaNuvola()
+        Dim NewProcess As Process = Nothing
         Try
             ' Every error path resets the cursor; on success the form closes instead.
             Cursor.Current = Cursors.WaitCursor
 
             Dim NewProcessInfo As New System.Diagnostics.ProcessStartInfo
-            Dim NewProcess As Process
 
             ' The public fields are rewritten in place, so after a call the caller sees
             ' forward-slash paths. FilePointCab keeps this form for the existence check and the
@@ -138,6 +138,8 @@ Public Class FrmPointCab
         Catch ex As Exception
             Cursor.Current = Cursors.Default
             MessageBox.Show(TradGlob.Traduci("Errore inaspettato", striLingua, "TabMsg") & ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+        Finally
+            If NewProcess IsNot Nothing Then NewProcess.Dispose()
         End Try
     End Sub
 
