@@ -12,12 +12,14 @@ Public Class frm_info
     Private Sub frm_info_Paint(sender As Object, e As PaintEventArgs) Handles MyBase.Paint
         '-- parte superiore -----------------------------------------------------------------------------------------
         Using sbr As New SolidBrush(Color.FromArgb(255, 240, 240, 240))
-            Me.CreateGraphics.FillRectangle(sbr, 0, 0, Me.ClientRectangle.Width, 60)
+            e.Graphics.FillRectangle(sbr, 0, 0, Me.ClientRectangle.Width, 60)
             ' Transparent labels show the form's Window colour, not this painted band, so they get
             ' the band's grey directly.
             Me.lbl_istruz.BackColor = sbr.Color
             Me.lbl_info_lib.BackColor = sbr.Color
-            Me.CreateGraphics.DrawImage(My.Resources.info_48_b, 10, 4, 48, 48)
+            Using bmp As Image = My.Resources.info_48_b
+                e.Graphics.DrawImage(bmp, 10, 4, 48, 48)
+            End Using
         End Using
 
         '-- parte inferiore ---------------------------------------------------------------
@@ -25,12 +27,12 @@ Public Class frm_info
         ' The band starts 6 px above btnClose and reaches the client bottom. An angle of 90 fades
         ' it from white to grey going down.
         Using myLinearGradientBrush As New System.Drawing.Drawing2D.LinearGradientBrush(rec, Color.FromArgb(255, 255, 255, 255), Color.FromArgb(255, 180, 180, 180), 90, False)
-            Me.CreateGraphics.FillRectangle(myLinearGradientBrush, rec)
+            e.Graphics.FillRectangle(myLinearGradientBrush, rec)
         End Using
 
         Using pn1 As New Pen(Color.DarkGray, 1)
             '-- bordo superiore ----------------------------------------------
-            Me.CreateGraphics.DrawLine(pn1, 0, 0, Me.ClientRectangle.Width, 0)
+            e.Graphics.DrawLine(pn1, 0, 0, Me.ClientRectangle.Width, 0)
         End Using
     End Sub
 
