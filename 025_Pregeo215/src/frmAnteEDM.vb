@@ -3,6 +3,7 @@ Imports System.IO
 Public Class frmAnteEDM
 
     Public FileEMP As String
+    Private AvvisoNoCoord As Boolean
     Private Structure PtoEdm
         Dim X As Double
         Dim Y As Double
@@ -57,7 +58,10 @@ Public Class frmAnteEDM
                         ' Coordinate records must come before any record 7, because vertices are
                         ' resolved only against points already read. Otherwise nothing is drawn.
                         If NC = 0 Then
-                            MessageBox.Show("Il file EMP non è valido in quanto non contiene nessuna coordinata", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                            If Not AvvisoNoCoord Then
+                                AvvisoNoCoord = True
+                                MessageBox.Show("Il file EMP non è valido in quanto non contiene nessuna coordinata", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                            End If
                             LeggiEDM.Close()
                             LeggiEDM.Dispose()
                             Exit Sub
@@ -209,8 +213,10 @@ Public Class frmAnteEDM
         Dim pVert As PointF
         ' The 500 px size and the position 10,65 used below match the frame drawn in the Paint
         ' handler, so change them together.
-        Dim bmap As New Bitmap(Wcanv, Wcanv, Me.CreateGraphics)
+        Dim gForm As Graphics = Me.CreateGraphics
+        Dim bmap As New Bitmap(Wcanv, Wcanv, gForm)
         Dim GraphBmap As Graphics = Graphics.FromImage(bmap)
+        Try
 
         GraphBmap.Clear(Color.White)
 
@@ -232,6 +238,7 @@ Public Class frmAnteEDM
         Dim bb As Integer = ElemDis.GetUpperBound(0)
 
         For K = 1 To bb
+            If ElemDis(K).rot < 2 Then Continue For
 
             Select Case ElemDis(K).tipo
                 Case 20, 22 ' disegn vertici e testo
@@ -283,10 +290,13 @@ Public Class frmAnteEDM
         Next
 
         PtoLinea1 = Nothing
-        Me.CreateGraphics.DrawImage(bmap, 10, 65)
-        bmap.Dispose()
-        GraphBmap.Dispose()
-        f.Dispose()
+        gForm.DrawImage(bmap, 10, 65)
+        Finally
+            bmap.Dispose()
+            GraphBmap.Dispose()
+            f.Dispose()
+            gForm.Dispose()
+        End Try
 
     End Sub
 
@@ -335,22 +345,24 @@ Public Class frmAnteEDM
 
     Private Sub frmAnteEDM_Paint(sender As Object, e As PaintEventArgs) Handles Me.Paint
         Dim brush As New SolidBrush(GetColorTheme(2))
+        Dim gf As Graphics = Me.CreateGraphics
         ' The header band is 60 px high, and the label takes its colour so it blends in.
-        Me.CreateGraphics.FillRectangle(brush, 0, 0, Me.ClientRectangle.Width, 60)
+        gf.FillRectangle(brush, 0, 0, Me.ClientRectangle.Width, 60)
         lbl_istruz.BackColor = brush.Color
         lbl_istruz.ForeColor = GetColorTheme(4)
-        Me.CreateGraphics.DrawImage(My.Resources.anteprima_48, 10, 4, 48, 48)
+        gf.DrawImage(My.Resources.anteprima_48, 10, 4, 48, 48)
 
         ' Every Paint event reopens and parses the whole file. The frame is then drawn over the
         ' preview.
         DisegnaAnteprimaEDM()
-        Me.CreateGraphics.DrawRectangle(Pens.DarkGray, 10, 65, 500, 500)
+        gf.DrawRectangle(Pens.DarkGray, 10, 65, 500, 500)
 
         brush.Dispose()
         'linea bordo
         Using PenB As New Pen(Color.DarkGray, 1)
-            Me.CreateGraphics.DrawLine(PenB, 0, 0, Me.ClientRectangle.Width, 0)
+            gf.DrawLine(PenB, 0, 0, Me.ClientRectangle.Width, 0)
         End Using
+        gf.Dispose()
 
     End Sub
 

@@ -65,6 +65,40 @@ Public Class Pregeo215Tests
         Assert.Equal(Color.White.ToArgb(), canvas.GetPixel(100, 460).ToArgb())
     End Sub
 
+    ''' <summary>Lines split at ";". Element records before any coordinate are refused with one warning, however often
+    ''' the preview repaints; elements with fewer than two known points are left out of the drawing.</summary>
+    <Theory>
+    <InlineData("7|1|P1%|P2%|P1%|101||;8|P1%|1000.00|2000.00", 1)>
+    <InlineData("8|P1%|1000.00|2000.00;8|P2%|1000.00|2060.00;7|1|P1%|X1%|101||;7|1|X2%|X3%|102||;7|1|P1%|P2%|P1%|103||", 0)>
+    Public Sub ElementsWithoutTheirPointsWarnOnceOrAreLeftOut(righe As String, avvisi As Integer)
+        Dim file = Path.Combine(Path.GetTempPath(), "pregeo215_punti.emp"), errors As New List(Of Exception), shown = 0, paints = 0
+        IO.File.WriteAllLines(file, righe.Split(";"c))
+        Dim tm As New Windows.Forms.Timer With {.Interval = 200}
+        ' Each tick closes the message box, if one is open, or else repaints the preview, three times, then closes it.
+        AddHandler tm.Tick, Sub()
+                                Dim forms = Application.OpenForms.Cast(Of Form)().ToList()
+                                Dim box = forms.LastOrDefault(Function(f) f.GetType().Name.Contains("MessageBox"))
+                                Dim preview = forms.OfType(Of Pregeo215.frmAnteEDM)().FirstOrDefault()
+                                If box IsNot Nothing Then
+                                    shown += 1
+                                    box.Close()
+                                    ' One warning too many: the sample file ends the repeats, so the window can close.
+                                    If shown > avvisi Then preview.FileEMP = sample
+                                ElseIf preview IsNot Nothing AndAlso preview.Visible Then
+                                    paints += 1
+                                    If paints < 4 Then preview.Invalidate() Else preview.Close()
+                                End If
+                            End Sub
+        tm.Start()
+        Try
+            Assert.Equal(0, RunStart({"Pregeo215.frmAnteEDM", "FileEMP=" & file}, Nothing, errors))
+        Finally
+            tm.Dispose()
+        End Try
+        Assert.Empty(errors)
+        Assert.Equal(avvisi, shown)
+    End Sub
+
     <Fact>
     Public Sub BackgroundFollowsTheSavedThemeColour()
         Dim back As Color
