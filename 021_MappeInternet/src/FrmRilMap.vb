@@ -386,9 +386,9 @@ Public Class FrmRilMap
     ''' <remarks></remarks>
     Private Sub RicaricaGoogle()
 
-        ' Stop is called before Refresh so that a pending load doesn't race the reload.
+        ' Stop is called before Reload so that a pending load doesn't race the reload.
         _webViewGoogle.Stop()
-        _webViewGoogle.Refresh()
+        _webViewGoogle.Reload()
 
     End Sub
 
@@ -399,7 +399,7 @@ Public Class FrmRilMap
     Private Sub RicaricaBing()
 
         _webViewBing.Stop()
-        _webViewBing.Refresh()
+        _webViewBing.Reload()
 
     End Sub
 

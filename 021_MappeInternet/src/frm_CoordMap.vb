@@ -660,14 +660,14 @@ Public Class frm_CoordMap
     Private Sub RicaricaGoogle()
 
         _webViewGoogle.Stop()
-        _webViewGoogle.Refresh()
+        _webViewGoogle.Reload()
 
     End Sub
 
     Private Sub RicaricaBing()
 
         _webViewBing.Stop()
-        _webViewBing.Refresh()
+        _webViewBing.Reload()
 
     End Sub
 
