@@ -957,7 +957,7 @@ Public Class FrmRilMap
     Private Sub InitializeWebViewGoogle()
 
         Dim userFolder As String = System.IO.Path.GetTempPath() & "thptmpedge"
-        Dim options = New WebView2.Core.CoreWebView2EnvironmentOptions("–incognito ")
+        Dim options = New WebView2.Core.CoreWebView2EnvironmentOptions("--incognito ")
         Dim asyncResult = WebView2.Core.CoreWebView2Environment.CreateAsync(Nothing, userFolder, options)
         ' .Result blocks the UI thread until the environment exists. Both views use the same user
         ' data folder and identical options, which WebView2 requires for environments that share a
@@ -1007,7 +1007,7 @@ Public Class FrmRilMap
     Private Sub InitializeWebViewBing()
 
         Dim userFolder As String = System.IO.Path.GetTempPath() & "thptmpedge"
-        Dim options = New WebView2.Core.CoreWebView2EnvironmentOptions("–incognito ")
+        Dim options = New WebView2.Core.CoreWebView2EnvironmentOptions("--incognito ")
         Dim asyncResult = WebView2.Core.CoreWebView2Environment.CreateAsync(Nothing, userFolder, options)
         _environmentBing = asyncResult.Result
 

@@ -837,7 +837,7 @@ Public Class frm_CoordMap
 
         Dim UserDataFolder As String = System.IO.Path.GetTempPath & "thptmpedge"
 
-        Dim options As CoreWebView2EnvironmentOptions = New CoreWebView2EnvironmentOptions("–incognito ", Nothing, Nothing, False, Nothing)
+        Dim options As CoreWebView2EnvironmentOptions = New CoreWebView2EnvironmentOptions("--incognito ", Nothing, Nothing, False, Nothing)
 
         Dim environmentAsync = CoreWebView2Environment.CreateAsync(Nothing, UserDataFolder, options)
         _environmentGoogle = environmentAsync.Result
@@ -897,7 +897,7 @@ Public Class frm_CoordMap
 
         Dim UserDataFolder As String = System.IO.Path.GetTempPath & "thptmpedge"
 
-        Dim options As CoreWebView2EnvironmentOptions = New CoreWebView2EnvironmentOptions("–incognito ", Nothing, Nothing, False, Nothing)
+        Dim options As CoreWebView2EnvironmentOptions = New CoreWebView2EnvironmentOptions("--incognito ", Nothing, Nothing, False, Nothing)
 
         Dim environmentAsync = CoreWebView2Environment.CreateAsync(Nothing, UserDataFolder, options)
         _environmentBing = environmentAsync.Result
