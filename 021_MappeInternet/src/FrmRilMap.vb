@@ -521,7 +521,7 @@ Public Class FrmRilMap
                 Do While Not RiFtx.EndOfStream
                     ' Every line is written back trimmed, with the same encoding it was read with.
                     RigRif = RiFtx.ReadLine.Trim
-                    If RigRif.IndexOf("~*~GoogleMapsKey~*~") > 0 Then
+                    If RigRif.IndexOf("~*~GoogleMapsKey~*~") >= 0 Then
                         RigRif = RigRif.Replace("~*~GoogleMapsKey~*~", KeyGoog)
                         RiFts.WriteLine(RigRif)
                     Else

@@ -111,7 +111,7 @@ Public Class frmDTM_maps
                 Using tfOUT As New StreamWriter(FileHtmKey, False, System.Text.Encoding.Default)
                     Do While tfIN.EndOfStream = False
                         tmpstr = tfIN.ReadLine.Trim
-                        If tmpstr.IndexOf("~*~GoogleMapsKey~*~") > 0 Then
+                        If tmpstr.IndexOf("~*~GoogleMapsKey~*~") >= 0 Then
                             tmpstr = tmpstr.Replace("~*~GoogleMapsKey~*~", KeyGoog)
                             tfOUT.WriteLine(tmpstr)
                         Else

@@ -460,7 +460,7 @@ Public Class frm_CoordMap
 
                         StrRead = LetFile.ReadLine.Trim
 
-                        If StrRead.IndexOf("~*~GoogleMapsKey~*~") > 0 Then
+                        If StrRead.IndexOf("~*~GoogleMapsKey~*~") >= 0 Then
                             StrRead = StrRead.Replace("~*~GoogleMapsKey~*~", KeyGoog)
                             ScriveFile.WriteLine(StrRead)
                         Else
