@@ -464,10 +464,10 @@ Public Class FrmRilMap
 
             jsonind = jsonind.Substring(jsonind.IndexOf("coordinates"))
             jsonind = jsonind.Substring(jsonind.IndexOf("[") + 1)
-            ' The text between the first "[" after "coordinates" and the next "]" is kept, minus
-            ' its last character. If "coordinates" is missing, IndexOf returns -1, Substring
-            ' throws, and the Catch below shows the message.
-            jsonind = jsonind.Substring(0, jsonind.IndexOf("]") - 1)
+            ' The text between the first "[" after "coordinates" and the next "]" is kept. If
+            ' "coordinates" is missing, IndexOf returns -1, Substring throws, and the Catch below
+            ' shows the message.
+            jsonind = jsonind.Substring(0, jsonind.IndexOf("]"))
             numc = estrai(",", jsonind)
 
         Catch ex As Exception
