@@ -1326,6 +1326,7 @@ Public Class FrmRilMap
             Result = Await _webViewBing.ExecuteScriptAsync("document.getElementById('pixcenter').innerHTML;")
 
             letto = Result
+            If Not IsNothing(letto) Then letto = letto.Replace("""", "")
             If Not IsNothing(letto) AndAlso letto.Trim.IndexOf(";") >= 0 Then
 
                 Dim bit As New Bitmap(130, 130)
