@@ -394,9 +394,10 @@ Public Class FrmCfgWMS
         Dim NomeServerPulito As String
 
         ' These characters become "_" because the name is used both as a file name and inside
-        ' JavaScript variable names. For example, "Carta base.v2" becomes "Carta_base_v2". All
-        ' other characters are kept as typed.
+        ' JavaScript variable names. For example, "Carta base.v2" becomes "Carta_base_v2". So do
+        ' characters not allowed in file names; all other characters are kept as typed.
         NomeServerPulito = TxtNomeServer.Text.Trim.Replace(" ", "_").Replace(".", "_").Replace(":", "_").Replace(";", "_").Replace("°", "_").Replace("|", "_").Replace("'", "_").Replace("-", "_").Replace("(", "_").Replace(")", "_")
+        For Each c As Char In Path.GetInvalidFileNameChars() : NomeServerPulito = NomeServerPulito.Replace(c, "_"c) : Next
         Stili = StiliSelezionati()
         If Stili.Trim = "" Then
         Else
@@ -520,6 +521,7 @@ Public Class FrmCfgWMS
         Dim NomeServerPulito As String
 
         NomeServerPulito = TxtNomeServer.Text.Trim.Replace(" ", "_").Replace(".", "_").Replace(":", "_").Replace(";", "_").Replace("°", "_").Replace("|", "_").Replace("'", "_").Replace("-", "_").Replace("(", "_").Replace(")", "_")
+        For Each c As Char In Path.GetInvalidFileNameChars() : NomeServerPulito = NomeServerPulito.Replace(c, "_"c) : Next
         Stili = StiliSelezionati()
         If Stili.Trim = "" Then
         Else
