@@ -309,6 +309,7 @@ Public Class FrmCfgWMS
                                     End If
                                 End If
                         End Select
+                        reader.MoveToElement()
                         If reader.IsEmptyElement Then
                             Nome(indice) = ""
                             indice = indice - 1
