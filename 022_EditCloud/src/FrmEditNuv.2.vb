@@ -199,6 +199,7 @@ Partial Public Class FrmEditNuv
     Private Function RefreshScreen() As Boolean
         'Copia la vista aggiornata nel buffer temporaneo
         Try
+            BufferGraphicTemp?.Dispose()
             BufferGraphicTemp = Graphics.FromImage(BufferBitmapTemp)
             SetGDIPerformance(BufferGraphicTemp, 1)
             BufferGraphicTemp.DrawImage(BufferBitmap3D, 0, 0)
