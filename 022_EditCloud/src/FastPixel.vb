@@ -191,17 +191,17 @@ Public Class FastPixel
             For i As Short = 0 To size - 1
                 second = (j * Width + i) * 4                        '# seconda area del pixel
                 Dim Apart As Integer
-                Apart = Pixels(first + second + 3)
-                ' Each channel is old times old alpha plus new times new alpha, over 255, capped
-                ' at 255. Old red 200 at alpha 128 under new red 100 at alpha 64 gives 32000/255,
-                ' which rounds to 125.
-                Dim t As Integer = CInt(Math.Min(255, Math.Max(0, (Pixels(first + second + 2) * Apart + colorP.R * Astart) / 255)))
-                Dim t1 As Integer = CInt(Math.Min(255, Math.Max(0, (Pixels(first + second + 1) * Apart + colorP.G * Astart) / 255)))
-                Dim t2 As Integer = CInt(Math.Min(255, Math.Max(0, (Pixels(first + second) * Apart + colorP.B * Astart) / 255)))
+                Apart = Pixels(first + second + 3) * (255 - Astart) \ 255
+                ' The new colour is laid over the old one: the old alpha is weighted by 255 minus the
+                ' new alpha, and each channel is divided by the resulting alpha. Old red 200 at alpha
+                ' 128 under new red 100 at alpha 64 gives (200*95 + 100*64)/159, which rounds to 160.
+                Dim t As Integer = CInt(Math.Min(255, Math.Max(0, (Pixels(first + second + 2) * Apart + colorP.R * Astart) / Math.Max(1, Apart + Astart))))
+                Dim t1 As Integer = CInt(Math.Min(255, Math.Max(0, (Pixels(first + second + 1) * Apart + colorP.G * Astart) / Math.Max(1, Apart + Astart))))
+                Dim t2 As Integer = CInt(Math.Min(255, Math.Max(0, (Pixels(first + second) * Apart + colorP.B * Astart) / Math.Max(1, Apart + Astart))))
                 Pixels(first + second) = t2
                 Pixels(first + second + 1) = t1
                 Pixels(first + second + 2) = t
-                ' Alpha adds up and saturates: 128 + 64 gives 192, and 200 + 100 gives 255.
+                ' The alphas combine without passing 255: 128 under 64 gives 95 + 64 = 159.
                 Pixels(first + second + 3) = Math.Min(255, Apart + Astart)
             Next i
         Next j

@@ -190,10 +190,12 @@ Public Class EditCloudTests
     End Sub
 
     ''' <summary>
-    ''' The last point (far, blue) and point 2 (near, red) fall on the same pixels: the near one is drawn over it.
+    ''' The last point (far, blue) and point 2 (near, red) fall on the same pixels: the near one is drawn over it,
+    ''' in real colours as it is, in X-ray at alpha 100 over the far one and the black background.
     ''' </summary>
     <Theory>
     <InlineData(0, 201, 17)>
+    <InlineData(13, 83, 54)>
     Public Sub NearerPointIsDrawnOverTheLastFartherOne(mode As Short, r As Integer, b As Integer)
         Dim drawn As New HashSet(Of Integer)
         Using f As New FrmEditNuv(3, True, 1, mode, 2, False, 100, 1000, 2000, 100, 1, 10, Color.Black, Color.White, False, 1)
