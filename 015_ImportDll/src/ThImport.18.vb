@@ -147,6 +147,9 @@ Partial Public Class ThImport
                             Libretto.LibStaz(NStazScarica).DescrStaz = "Stazione"
                             Libretto.LibStaz(NStazScarica).NomeStaz = RiferimentoString.Trim
                             PuntoGSI.nome = Trim(RiferimentoString)
+                            PuntoGSI.Pos.x = 0
+                            PuntoGSI.Pos.y = 0
+                            PuntoGSI.Pos.z = 0
 
 
                             'recupero il valore dell'altezza strumentale...
