@@ -132,15 +132,17 @@ Partial Public Class ThImport
                         StrEstr(1) = Replace(StrEstr(1), "OP", "")
                         StrEstr(1) = Replace(StrEstr(1), "op", "")
                         Libretto.LibStaz(ProgrStaz).NomeStaz = StrEstr(1)
-                        ' The instrument height is set by the next LS line, not from the OC line,
-                        ' and stays 0 until then.
-                        Libretto.LibStaz(ProgrStaz).HStaz = 0
+                        ' The instrument height comes from the HI field of the OC line, and a
+                        ' later LS line carrying a height replaces it.
+                        StrEstr(2) = Replace(StrEstr(2), "HI", "")
+                        StrEstr(2) = Replace(StrEstr(2), "hi", "")
+                        Libretto.LibStaz(ProgrStaz).HStaz = CSng(Val(StrEstr(2)))
                         If StrEstr(5) = "" Then StrEstr(5) = "stazione"
                         Libretto.LibStaz(ProgrStaz).DescrStaz = StrEstr(5)
 
                     Case "LS"       'chiudo stazione
                         ' An LS line before any station only updates the target height.
-                        If ProgrStaz > 0 Then
+                        If ProgrStaz > 0 AndAlso StrEstr(1).ToUpper.StartsWith("HI") Then
                             StrEstr(1) = Replace(StrEstr(1), "HI", "")
                             StrEstr(1) = Replace(StrEstr(1), "hi", "")
                             Libretto.LibStaz(ProgrStaz).HStaz = CSng(Val(StrEstr(1)))
@@ -167,8 +169,10 @@ Partial Public Class ThImport
                         ReDim Preserve Libretto.LibStaz(ProgrStaz).DescrPtoRil(ProgrSpari)
                         ReDim Preserve Libretto.LibStaz(ProgrStaz).CodePtoRil(ProgrSpari)
 
-                        ' Fields 2 to 6 hold the name, AR, ZE, SD and description. Each tag is
+                        ' An OB line has no station field: one is put in, so that fields 2 to 6
+                        ' hold the name, AR, ZE, SD and description as on an SS line. Each tag is
                         ' removed wherever it appears, in either case.
+                        If StrEstr(0) = "OB" Then estrai(",", "OB," & NumberLine, 7)
                         StrEstr(2) = Replace(StrEstr(2), "FP", "")
                         StrEstr(2) = Replace(StrEstr(2), "fp", "")
                         Libretto.LibStaz(ProgrStaz).NomePtoRil(ProgrSpari) = StrEstr(2)
