@@ -252,6 +252,7 @@ Partial Public Class ThImport
         Try
             Do While s.EndOfStream = False
                 FileLetto = s.ReadLine().Trim
+                If FileLetto = "" Then Continue Do
                 ' One observation per line, fields separated by spaces: 0 station, 1 point, 2
                 ' fallback description, 4 station height, 5 prism height, 6 zenith, 7 horizontal
                 ' angle, 8 distance, 9 description.
