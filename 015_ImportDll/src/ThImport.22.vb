@@ -136,6 +136,7 @@ Partial Public Class ThImport
                                 Next
 
                             Case "12" 'Nomi associati al punto successivo
+                                nsum = estrai(" ", LineaLetta, 0)
                                 For i = 0 To nsum - 1
                                     If StrEstr(i).Length > 2 Then
                                         temp2 = Mid(StrEstr(i), 8)
