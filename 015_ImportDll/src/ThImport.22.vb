@@ -65,9 +65,9 @@ Partial Public Class ThImport
                 'Stazione, misure angolari
 
                 LineaLetta = Rigo.ReadLine
-                ' Every line needs at least two characters, and a "41" line needs at least fifteen
-                ' for Substring(7, 8). A shorter line throws, and the Catch below ends the whole
-                ' import with False.
+                ' A line shorter than a whole first word (fifteen characters, as Substring(7, 8)
+                ' of a "41" line needs) carries no record and is skipped.
+                If LineaLetta.Length < 15 Then Continue Do
                 Dim LeidorCODE As String = LineaLetta.Substring(0, 2)
                 Select Case LeidorCODE
 
