@@ -223,6 +223,7 @@ Partial Public Class ThImport
                         Libretto.LibStaz(IngressoPerStaz).HPrPtoRil(nco) = tmpnum
 
                         Pto.nome = Trim(temp2)
+                        Pto.Descriz = DescrStaz
                         Pto.Pos.x = 0
                         Pto.Pos.y = 0
                         Pto.Pos.z = 0
