@@ -46,8 +46,8 @@ Partial Public Class ThImport
             ' modifica i parametri di comunicazione
             lst_baud.Text = ElencoStrumenti(IdStrum).Baud.ToString.Trim()
             lst_dati.Text = ElencoStrumenti(IdStrum).BitDati.ToString.Trim()
-            ' Fractional stop-bit values are shown with a decimal comma.
-            lst_stop.Text = ElencoStrumenti(IdStrum).BitStop.ToString.Trim.Replace(".", ",")
+            ' Fractional stop-bit values are shown with a decimal point, as the list holds them.
+            lst_stop.Text = ElencoStrumenti(IdStrum).BitStop.ToString.Trim.Replace(",", ".")
             lst_par.Text = ElencoStrumenti(IdStrum).Parity.ToString.Trim
             op_dtr.Checked = ElencoStrumenti(IdStrum).DTR_DSR
             op_rts.Checked = ElencoStrumenti(IdStrum).RTS_CTS
@@ -149,7 +149,7 @@ Partial Public Class ThImport
         Dim r As Rectangle = e.Bounds
 
         r.Inflate(-1, -1)
-        e.Graphics.FillRectangle(New SolidBrush(SystemColors.Window), New RectangleF(e.Bounds.X, e.Bounds.Y, e.Bounds.Width, e.Bounds.Height))
+        e.Graphics.FillRectangle(SystemBrushes.Window, New RectangleF(e.Bounds.X, e.Bounds.Y, e.Bounds.Width, e.Bounds.Height))
         Dim selectedInfo As String = ListFormat.Items(e.Index).ToString()
 
         ' The first matching prefix wins. Several brands share an icon, and names with no match
@@ -208,7 +208,9 @@ Partial Public Class ThImport
         If (isSelected) Then
             ' The selection fill is translucent (alpha 32) and is drawn after the text, so the
             ' text stays readable.
-            e.Graphics.FillRectangle(New SolidBrush(Color.FromArgb(32, 0, 125, 255)), r)
+            Using selBrush As New SolidBrush(Color.FromArgb(32, 0, 125, 255))
+                e.Graphics.FillRectangle(selBrush, r)
+            End Using
             e.Graphics.DrawRectangle(Pens.Blue, r)
         End If
         e.DrawFocusRectangle()
@@ -317,6 +319,7 @@ Partial Public Class ThImport
             Exit Sub
         End Try
 
+        Try
         'imposta il flag USO DTR/DSR
         If op_dtr.Checked = True Then
             PortCOM.DtrEnable = True
@@ -415,15 +418,19 @@ Partial Public Class ThImport
 
         End While
 
-        ' ferma il timer
-        Timer.Enabled = False
-
         PortCOM.DiscardInBuffer()
         PortCOM.DiscardOutBuffer()
-        PortCOM.Close()
 
-        ' riattiva i controlli  nel form
-        AttivaControlli()
+        Catch Ex As Exception
+            MessageBox.Show(TradGlob.Traduci("Errore inaspettato ", striLingua, "TabMsg") & Ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            Exit Sub
+        Finally
+            ' ferma il timer
+            Timer.Enabled = False
+            PortCOM.Close()
+            ' riattiva i controlli  nel form
+            AttivaControlli()
+        End Try
 
         If DatiSeriali <> "" Then
 

@@ -98,4 +98,27 @@ Public Class SerialTests
         Dim block = "#stazione#~ST01~1.55~Stazione~101|45|98|25.432|1.8|CASA|CASA|~102|120|101|40|1.8|||".Replace("~", vbLf)
         Assert.Equal(2, (st.Length - st.Replace(block, "").Length) \ block.Length)
     End Sub
+
+    <Fact>
+    Public Sub FailedReceptionGivesTheDialogBack()
+        Dim boxes As New List(Of String)
+        Dim usable As Boolean
+        Line("start -p " & Port & " file --send """ & Path.Combine(TestHost.ResDir, "DrasanexN", "Strumenti", "Esempi", "leicagsi16.gsi") & """")
+        Try
+            WithThImport(NewTemp(), 1, Sub(frm)
+                                           SelectFormat(frm, "Leica GSI codifica a 16 caratteri")
+                                           Ctl(Of ComboBox)(frm, "lst_porta").Text = Port
+                                           Ctl(Of ComboBox)(frm, "lst_baud").Text = "9600"
+                                           ' A start string whose code is not a number fails once the port is open.
+                                           Ctl(Of ComboBox)(frm, "ListStartFile").Text = "ESC ; 1B"
+                                           Using AnswerBoxes(boxes)
+                                               Click(frm, "BtnScarico")
+                                           End Using
+                                           usable = Ctl(Of Button)(frm, "BtnClose").Enabled AndAlso Ctl(Of Button)(frm, "BtnScarico").Enabled
+                                       End Sub)
+        Finally
+            Line("stop -p " & Port)
+        End Try
+        Assert.True(usable, "boxes: " & String.Join(" | ", boxes))
+    End Sub
 End Class
