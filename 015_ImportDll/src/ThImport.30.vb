@@ -83,10 +83,11 @@ Partial Public Class ThImport
                                         Case "41"
                                             nomeStazCorr = UCase(Mid(StrEstr(i), 8))
                                             ' Zeros become spaces so LTrim drops only the leading
-                                            ' ones. Unlike code 42, they are not restored here, so
-                                            ' "00CODE10" leaves "CODE1 " in strPunto.
+                                            ' ones. As for code 42, the inner ones are then restored,
+                                            ' so "00CODE10" leaves "CODE10" in strPunto.
                                             nomeStazCorr = Replace(nomeStazCorr, "0", " ")
                                             nomeStazCorr = LTrim(nomeStazCorr)
+                                            nomeStazCorr = Replace(nomeStazCorr, " ", "0")
 
                                             strPunto = nomeStazCorr
                                             If nomeStazCorr = "RE" Then
