@@ -272,24 +272,26 @@ Partial Public Class ThImport
                                 Libretto.LibStaz(NumStaz).NomePtoRil(ff) = StrEstr(1).Replace("P", "").Replace("p", "").Replace("S", "").Replace("s", "").Replace("D", "").Replace("d", "")
                             End If
                         Case "HP"
-                            If NumStaz > 0 Then
+                            If NumStaz > 0 AndAlso ff > 0 Then
                                 Libretto.LibStaz(NumStaz).HPrPtoRil(ff) = Val(StrEstr(1))
                             End If
                         Case "ZN1", "ZN"
-                            If NumStaz > 0 Then
+                            If NumStaz > 0 AndAlso ff > 0 Then
                                 Libretto.LibStaz(NumStaz).ZenPtoRil(ff) = Val(StrEstr(1))
                             End If
                         Case "AZ1", "AZ"
-                            If NumStaz > 0 Then
+                            If NumStaz > 0 AndAlso ff > 0 Then
                                 Libretto.LibStaz(NumStaz).AzimPtoRil(ff) = Val(StrEstr(1))
                             End If
                         Case "DT1", "DT"
-                            If NumStaz > 0 Then
+                            If NumStaz > 0 AndAlso ff > 0 Then
                                 Libretto.LibStaz(NumStaz).DistPtoRil(ff) = Val(StrEstr(1))
                             End If
                         Case "IP" ' descrizione e codice punto
-                            Libretto.LibStaz(NumStaz).DescrPtoRil(ff) = StrEstr(1)
-                            Libretto.LibStaz(NumStaz).CodePtoRil(ff) = StrEstr(1).ToUpper
+                            If NumStaz > 0 AndAlso ff > 0 Then
+                                Libretto.LibStaz(NumStaz).DescrPtoRil(ff) = StrEstr(1)
+                                Libretto.LibStaz(NumStaz).CodePtoRil(ff) = StrEstr(1).ToUpper
+                            End If
                     End Select
 
                 End If
