@@ -507,6 +507,7 @@ Partial Public Class ThImport
             ' post-processing below are not applied.
             MessageBox.Show(TradGlob.Traduci("Errore imprevisto nell'importazione ", striLingua, "TabMsg") & exc.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Error)
             Riuscita = False
+            objReader.Close()
             GoTo Uscita
         End Try
         Libretto.Titolo = TitLav
