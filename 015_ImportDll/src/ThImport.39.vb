@@ -43,7 +43,7 @@ Partial Public Class ThImport
                     End If
                     ' The last character of every line is dropped, so the value does not carry it.
                     ' For example, "STS:A1" plus one trailing character keeps "STS:A1".
-                    StrLl = StrLl.Substring(0, StrLl.Length - 1)
+                    If StrLl.Length > 0 Then StrLl = StrLl.Substring(0, StrLl.Length - 1)
                     ' Only lines that split into exactly two fields are used; other lines are
                     ' skipped without error.
                     If estrai(":", StrLl, 0) = 2 Then 'esegue lo split dei valori nel vettore StrEstr()
