@@ -365,7 +365,8 @@ Partial Public Class ThImport
 
                                 'p1 del comando di riga
                                 If s >= 7 Then
-                                    If StrEstr(6).Replace("DS", "").Trim = "" Then StrEstr(6) = "nn"
+                                    StrEstr(6) = StrEstr(6).Replace("DS", "").Trim
+                                    If StrEstr(6) = "" Then StrEstr(6) = "nn"
                                     Libretto.LibStaz(NStaz).DescrPtoRil(NPRil) = StrEstr(6)
                                     Libretto.LibStaz(NStaz).CodePtoRil(NPRil) = StrEstr(6).ToUpper
                                 Else
