@@ -80,7 +80,7 @@ Partial Public Class ThImport
                     End If
                 ElseIf riga.StartsWith("PUNTI") Then
                     inPunti = True
-                ElseIf inPunti AndAlso estrai(",", riga, 0) > 1 Then
+                ElseIf inPunti AndAlso estrai(",", riga, 0) > 14 Then
                     StrEstr(0) = Replace(StrEstr(0), """", "")
                     StrEstr(1) = Replace(StrEstr(1), """", "")
                     If StrEstr(1).Trim() = "" Then
