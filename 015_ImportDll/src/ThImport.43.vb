@@ -1441,10 +1441,13 @@ Partial Public Class ThImport
                                 VetTipo(0) = 0
 
                             Case "ObservationGroup"
-                                VetTipo(0) = 0
+                                ' Inside a Survey the section goes back to the Survey, so the GPS elements
+                                ' after the observations are still read.
+                                If NuDim(NuPiaE - 1) = "Survey" Then VetTipo(0) = 3 Else VetTipo(0) = 0
 
                             Case "RawObservation", "Backsight"
                                 VetTipo(1) = 0
+                                If NuDim(NuPiaE - 1) = "Survey" Then VetTipo(0) = 3
 
                             Case "HexagonLandXML"
                                 VetTipo(0) = 0
@@ -1810,8 +1813,8 @@ Partial Public Class ThImport
             ReDim Libretto.LibXYZ(0)
         End If
 
-        ' Fails only when none of the counters shows any imported data.
-        If (Staz = 0 And Gps = 0 And Allin = 0 And LatLong = 0 And Xyz = 0) Then
+        ' Fails only when none of the station arrays and counters shows any imported data.
+        If (Libretto.LibStaz.GetUpperBound(0) = 0 And Libretto.LibGPS.GetUpperBound(0) = 0 And Allin = 0 And LatLong = 0 And Xyz = 0) Then
             MessageBox.Show(Language.Lingue.ModGlobalTranslate.TradGlob.Traduci("File non valido, importazione fallita.", striLingua, "TabMsg"),
                             Language.Lingue.ModGlobalTranslate.TradGlob.Traduci("Importazione file strumentale", striLingua, "TabMsg"),
                             MessageBoxButtons.OK,
