@@ -109,7 +109,7 @@ Partial Public Class ThImport
                             ReDim Preserve PtoBaseTopoGPS(N_PtoBaseTopoGPS)
                             PtoBaseTopoGPS(N_PtoBaseTopoGPS).nome = StrEstr(24).ToUpper
                             If StrEstr(25).IndexOf("d") > 0 _
-                                Or StrEstr(8).IndexOf(":") > 0 Or StrEstr(8).IndexOf("°") > 0 Then
+                                Or StrEstr(25).IndexOf(":") > 0 Or StrEstr(25).IndexOf("°") > 0 Then
                                 PtoBaseTopoGPS(N_PtoBaseTopoGPS).Pos.x = DegToRag_SurvX(StrEstr(25))
                                 PtoBaseTopoGPS(N_PtoBaseTopoGPS).Pos.y = DegToRag_SurvX(StrEstr(26))
                                 PtoBaseTopoGPS(N_PtoBaseTopoGPS).Pos.z = Val(StrEstr(27))
