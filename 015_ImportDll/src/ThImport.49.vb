@@ -6,8 +6,8 @@ Partial Public Class ThImport
 
     ''' <summary>
     ''' Imports a Point / GPSCoordinate / optional Covariance SQLite project into Libretto. Returns
-    ''' False when the database path is not resolved, the connection fails, or nothing was imported.
-    ''' A read error after opening keeps the points read so far.
+    ''' False when the database path is not resolved, the connection fails, a read fails, or nothing
+    ''' was imported.
     ''' </summary>
     Private Function Importa_AlphaGeoDatabase_PD(FileStrum As String, NomeLib As String) As Boolean
         Dim RetVal As Boolean
@@ -338,10 +338,10 @@ Partial Public Class ThImport
                 MessageBox.Show(TradGlob.Traduci("Errore imprevisto", striLingua, "TabMsg") & vbCrLf & ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 If drSplit IsNot Nothing Then drSplit.Close()
                 connectionSplit.Close()
+                commandSplit.Dispose()
+                Return False
             End Try
 
-            ' Close on an already closed connection does nothing, so reaching here from the Catch
-            ' is harmless.
             connectionSplit.Close()
             commandSplit.Dispose()
             connectionSplit.Dispose()

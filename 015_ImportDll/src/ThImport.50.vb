@@ -408,10 +408,11 @@ Partial Public Class ThImport
 
 			Catch ex As Exception
 				MessageBox.Show(Lingue.ModGlobalTranslate.TradGlob.Traduci("Errore imprevisto", striLingua, "TabMsg") & vbCrLf & ex.Message, Lingue.ModGlobalTranslate.TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Warning)
-				' After the message, processing continues and the library is built from the points
-				' read so far.
 				If objDSet IsNot Nothing Then objDSet.Close()
 				objConnection.Close()
+				If objCmd IsNot Nothing Then objCmd.Dispose()
+				Importa_ESurveyDatabase_PD = False
+				Exit Function
 			End Try
 			objConnection.Close()
 			objCmd.Dispose()
