@@ -130,6 +130,7 @@ Partial Public Class ThImport
 				End If
 
 				SQLString = "SELECT * FROM GPSCoordinate"
+				If objCmd IsNot Nothing Then objCmd.Dispose()
 				objCmd = New SQLiteCommand(SQLString, objConnection)
 				objDSet = objCmd.ExecuteReader
 
@@ -382,6 +383,7 @@ Partial Public Class ThImport
 					' Rows here replace the RMS-derived matrix in slots 1..6. They are matched on
 					' ID against PtoId1, and only the first point with that GPSID is updated.
 					SQLString = "select * from Covariance"
+					objCmd.Dispose()
 					objCmd = New SQLiteCommand(SQLString, objConnection)
 					objDSet = objCmd.ExecuteReader
 

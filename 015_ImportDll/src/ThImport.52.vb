@@ -142,6 +142,7 @@ Partial Public Class ThImport
                 ' nothing.
                 ReDim Preserve PtoGPS(Kfa) 'diminuisce l'array al totale dei punti trovati
                 tableName = "select * from SurveyExtTable" 'aggiunge altre info
+                sqlcomando.Dispose()
                 sqlcomando = New SQLiteCommand(tableName, Cn)
                 Rst = sqlcomando.ExecuteReader()
 
@@ -191,6 +192,7 @@ Partial Public Class ThImport
             If OpAgg3.Checked And TitoloSerie <> "" Then
                 Try
                     tableName = "select * from ImageTable" 'risorse allegate
+                    sqlcomando.Dispose()
                     sqlcomando = New SQLiteCommand(tableName, Cn)
                     Rst = sqlcomando.ExecuteReader()
                     While Rst.Read()
