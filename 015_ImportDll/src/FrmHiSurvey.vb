@@ -851,6 +851,7 @@ Public Class FrmHiSurvey
 
             StrComand = "select * from surveypointproperty"
 
+            ComHSur.Dispose()
             ComHSur = New SQLiteCommand(StrComand, ConHSur)
             ReadData = ComHSur.ExecuteReader
             While ReadData.Read()
@@ -898,6 +899,7 @@ Public Class FrmHiSurvey
             Try
                 StrComand = "select * from Point_Media_Info"
 
+                ComHSur.Dispose()
                 ComHSur = New SQLiteCommand(StrComand, ConHSur)
                 ReadData = ComHSur.ExecuteReader
                 While ReadData.Read()

@@ -295,6 +295,7 @@ Partial Public Class FrmLandStar
                 ReDim Preserve punto_vs_landstar(NumP)
 
                 query = "select * from surveypointproperty"
+                command.Dispose()
                 command = New SQLiteCommand(query, connSQL)
                 dataReader = command.ExecuteReader
 
@@ -392,6 +393,7 @@ Partial Public Class FrmLandStar
             ' skip this part.
             If TableOK(connSQL, "TsStationHistoryTable") Then
                 query = "select * from TsStationHistoryTable"
+                command.Dispose()
                 command = New SQLiteCommand(query, connSQL)
                 dataReader = command.ExecuteReader
 
@@ -429,6 +431,7 @@ Partial Public Class FrmLandStar
             ' Depends on the station pass above, which sets each station's idBack and OrientBack.
             If TableOK(connSQL, "TsBackSightPointTable") Then
                 query = "select * from TsBackSightPointTable"
+                command.Dispose()
                 command = New SQLiteCommand(query, connSQL)
                 dataReader = command.ExecuteReader
 
@@ -480,6 +483,7 @@ Partial Public Class FrmLandStar
 
             If TableOK(connSQL, "TsPointPropertyTable") Then
                 query = "select * from TsPointPropertyTable"
+                command.Dispose()
                 command = New SQLiteCommand(query, connSQL)
                 dataReader = command.ExecuteReader
 
@@ -541,6 +545,7 @@ Partial Public Class FrmLandStar
                 Try
 
                     query = "select * from Point_Media_Info"
+                    command.Dispose()
                     command = New SQLiteCommand(query, connSQL)
                     dataReader = command.ExecuteReader
 
@@ -578,6 +583,7 @@ Partial Public Class FrmLandStar
             ' query.
             Try
                 query = "select * from points_of_line"
+                command.Dispose()
                 command = New SQLiteCommand(query, connSQL)
                 dataReader = command.ExecuteReader
 
@@ -597,6 +603,7 @@ Partial Public Class FrmLandStar
                 dataReader.Close()
 
                 query = "select * from linefeatures"
+                command.Dispose()
                 command = New SQLiteCommand(query, connSQL)
                 dataReader = command.ExecuteReader
                 ' EntCAD(0) stays unused, and entities fill from 1.

@@ -885,6 +885,7 @@ Public Class FrmSurvX
 
                 ' leggo la tavola dai riferimenti GPS
                 sqlQuery = "select * from GPSCoordinate"
+                sqlCmd.Dispose()
                 sqlCmd = New SQLiteCommand(sqlQuery, conn)
 
                 reader = sqlCmd.ExecuteReader()
@@ -1005,6 +1006,7 @@ Public Class FrmSurvX
                 If TableOK(conn, "Covariance") Then
                     'verifico se tavola esistente
                     sqlQuery = "select * from Covariance"
+                    sqlCmd.Dispose()
                     sqlCmd = New SQLiteCommand(sqlQuery, conn)
                     reader = sqlCmd.ExecuteReader()
 
@@ -1040,6 +1042,7 @@ Public Class FrmSurvX
                 'verifico immagini associate
                 Try
                     sqlQuery = "select * from ImageRemark"
+                    sqlCmd.Dispose()
                     sqlCmd = New SQLiteCommand(sqlQuery, conn)
                     reader = sqlCmd.ExecuteReader()
 
@@ -1098,6 +1101,7 @@ Public Class FrmSurvX
                     'leggo la tavola dei paramentri ed importo sistemi di rif. se richiesto
                     If TableOK(conn, "CoordinateSystemDetail") Then
                         sqlQuery = "select * from CoordinateSystemDetail"
+                        sqlCmd.Dispose()
                         sqlCmd = New SQLiteCommand(sqlQuery, conn)
                         reader = sqlCmd.ExecuteReader()
 
