@@ -353,9 +353,8 @@ Partial Public Class ThImport
         ' file.
         FS.Modo = 2
         NomeJob = TxtNomeJob.Text.Trim
-        ' Only names longer than 16 characters are cut, and they are cut to 15. A 17-character
-        ' name becomes 15 characters, while a name of exactly 16 is kept whole.
-        If NomeJob.Length > 16 Then NomeJob = NomeJob.Substring(0, 15)
+        ' Names longer than 16 characters are cut to 16, the length the Obsato job name takes.
+        If NomeJob.Length > 16 Then NomeJob = NomeJob.Substring(0, 16)
         ' Checked after trimming, so a name made only of blanks also gets the default. Unlike in
         ' the MM3 export, commas and spaces are kept.
         If NomeJob = "" Then NomeJob = "JOB_Obsato"
