@@ -654,12 +654,12 @@ Partial Public Class ThImport
 
             For i = 1 To ListOut.Items.Count
                 str = ListOut.Items.Item(i - 1).ToString
-                ' StrEstr(5) must be numeric. CDbl raises InvalidCastException on text, while Val
-                ' would give 0.
+                ' Val reads an empty or non-numeric latitude field as 0, so such a row is written
+                ' as a single SP line.
                 estrai(",", str, 8)
 
                 ' Obtener datos GPS
-                If CDbl(StrEstr(5)) <> 0 Then
+                If Val(StrEstr(5)) <> 0 Then
                     ' Latitude and longitude are multiplied by 180/PI below to turn radians into
                     ' degrees, e.g. 0.785398 becomes about 45.0.
                     lat = Val(StrEstr(5))
