@@ -2148,9 +2148,9 @@ Public Class FrmObsatoTPS
             n = n * -1
         End If
         m = Int(n)
-        s = Int((n - m) * 100)
+        s = Int((CDec(n) - CDec(m)) * 100)
         s = s / 60
-        rs = (n - m) * 100
+        rs = (CDec(n) - CDec(m)) * 100
         n = (rs - Int(rs)) * 100
         rs = n / 3600
         DegToRad_1 = (CDbl(m) + CDbl(s) + CDbl(rs)) / 57.29577951308232

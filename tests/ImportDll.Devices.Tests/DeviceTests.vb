@@ -145,6 +145,15 @@ Public Class DeviceTests
     End Sub
 
     <Fact>
+    Public Sub ObsatoR20InDmsReadsWholeMinutes()
+        File.WriteAllText(Path.Combine(Root, "E:", "Jobs", "JOB5.r20"),
+                          "HEADER" & vbCrLf & vbTab & "UNITS" & vbCrLf & vbTab & vbTab & "ANGULAR DMS" & vbCrLf & vbTab & "END" & vbCrLf & "END" & vbCrLf &
+                          "THEODOLITE" & vbCrLf & vbTab & "SETUP" & vbCrLf & vbTab & vbTab & "STN_ID ""S1""" & vbCrLf & vbTab & vbTab & "INST_HT 1.550;" & vbCrLf & vbTab & "END" & vbCrLf &
+                          vbTab & "SLOPE" & vbCrLf & vbTab & vbTab & "1,""T1"",0,45.3000,90.0000,14.142,1.800" & vbCrLf & vbTab & "END" & vbCrLf & "END" & vbCrLf)
+        Assert.Contains(vbLf & "T1|50.55556|100|14.142|1.8|", ImportObsato(2, "JOB5.r20"))
+    End Sub
+
+    <Fact>
     Public Sub NuwaProjectWithoutPointsIsRefused()
         Dim dir = Path.Combine(Root, "Tablet1", "Interna", "TersusSurvey", "Projects")
         File.Copy(Path.Combine(dir, "Nuwa1.tw"), Path.Combine(dir, "Vuoto.tw"))
