@@ -37,7 +37,7 @@ Partial Public Class ThImport
         Dim PuntInire As String
         Dim NewIndice As Integer
 
-        Dim ContPInire As Short
+        Dim ContPInire As Integer
 
         Dim FileLetto As Boolean
         Dim FileEOF As Boolean
@@ -199,7 +199,7 @@ Partial Public Class ThImport
                             Case 4
                                 PuntInire = ElemXML.Value
                                 ' Each coordinates element gives one open polyline. ListPoint gets
-                                ' a fixed 2000-slot buffer, filled from index 1.
+                                ' an initial 2000-slot buffer, filled from index 1.
                                 UltPInire = UltPInire + 1
                                 ReDim Preserve EntCAD(UltPInire)
                                 ReDim EntCAD(UltPInire).ListPoint(2000)
@@ -238,11 +238,12 @@ Partial Public Class ThImport
                                         'Quota ellissoidica
                                         Libretto.LibLatLong(ContPInire).HEllPtoRil = Val(StrEstr(i - 1).Substring(PkPosVirg2 + 1))
                                         EntCAD(UltPInire).Numv = EntCAD(UltPInire).Numv + 1
-                                        ' Only the first 2000 vertices are linked into ListPoint,
-                                        ' but later ones still become LatLong points.
-                                        If EntCAD(UltPInire).Numv <= 2000 Then
-                                            EntCAD(UltPInire).ListPoint(EntCAD(UltPInire).Numv) = NumPuntoInt.ToString.Trim()
+                                        ' The 2000-slot buffer grows when a line has more vertices,
+                                        ' so every vertex is linked into ListPoint.
+                                        If EntCAD(UltPInire).Numv > 2000 Then
+                                            ReDim Preserve EntCAD(UltPInire).ListPoint(EntCAD(UltPInire).Numv)
                                         End If
+                                        EntCAD(UltPInire).ListPoint(EntCAD(UltPInire).Numv) = NumPuntoInt.ToString.Trim()
                                     End If
                                 Next i
                                 ' Resizes the list to Numv, so vertices run from 1 to Numv.
@@ -285,9 +286,10 @@ Partial Public Class ThImport
                                         'Quota ellissoidica
                                         Libretto.LibLatLong(ContPInire).HEllPtoRil = Val(StrEstr(i - 1).Substring(PkPosVirg2 + 1))
                                         EntCAD(UltPInire).Numv = EntCAD(UltPInire).Numv + 1
-                                        If EntCAD(UltPInire).Numv <= 2000 Then
-                                            EntCAD(UltPInire).ListPoint(EntCAD(UltPInire).Numv) = NumPuntoInt.ToString.Trim()
+                                        If EntCAD(UltPInire).Numv > 2000 Then
+                                            ReDim Preserve EntCAD(UltPInire).ListPoint(EntCAD(UltPInire).Numv)
                                         End If
+                                        EntCAD(UltPInire).ListPoint(EntCAD(UltPInire).Numv) = NumPuntoInt.ToString.Trim()
                                     End If
                                 Next i
                                 ReDim Preserve EntCAD(UltPInire).ListPoint(EntCAD(UltPInire).Numv)
@@ -297,14 +299,14 @@ Partial Public Class ThImport
                         Select Case ElemXML.Name
                             Case Is = "Placemark"
                                 ListaElem(0) = 0
-                            Case Is = "name"
-                                TipoElemento = 0
-                            Case Is = "description"
-                                TipoElemento = 0
                                 ' Description and code go back to their defaults here, so the next
                                 ' placemark does not inherit them.
                                 DescrPInire1 = "nn"
                                 CodePInire1 = "NN"
+                            Case Is = "name"
+                                TipoElemento = 0
+                            Case Is = "description"
+                                TipoElemento = 0
                             Case Is = "Point"
                                 ListaElem(1) = 0
                             Case Is = "coordinates"
@@ -318,6 +320,7 @@ Partial Public Class ThImport
                 End Select
             Loop
         Catch ex As Exception
+            ElemXML.Close()
             MessageBox.Show(TradGlob.Traduci("Errore imprevisto nell'importazione ", striLingua, "TabMsg") & ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return False
         End Try
