@@ -418,7 +418,7 @@ nextLine:
                 End If
             Next
 
-            Dim ContaLongLat As Short
+            Dim ContaLongLat As Integer
 
             For ContaLongLat = 1 To Libretto.LibLatLong.GetUpperBound(0)
                 If Libretto.LibLatLong(ContaLongLat).NomePtoRil <> "" Then
