@@ -32,7 +32,7 @@ Partial Public Class ThImport
         Dim DescrPInire As String
         Dim UltIndice As Integer
         Dim ContElem As Short
-        Dim UltPInire As Short
+        Dim UltPInire As Integer
 
         Dim PuntInire As String
         Dim NewIndice As Integer
