@@ -183,7 +183,9 @@ Partial Public Class FrmCube
             lbl_istruz.BackColor = tBrush.Color
             lbl_istruz.ForeColor = GetColorTheme(ThemeColor.TestoTitolo)
         End Using
-        e.Graphics.DrawImage(My.Resources.cube_a_48, 10, 4, 48, 48)
+        Using img As Bitmap = My.Resources.cube_a_48
+            e.Graphics.DrawImage(img, 10, 4, 48, 48)
+        End Using
         Using tPen As New Pen(Drawing.Color.DarkGray, 1)
             e.Graphics.DrawLine(tPen, 0, 0, Me.ClientRectangle.Width, 0)
         End Using
