@@ -154,13 +154,15 @@ Partial Public Class ThImport
                                             ' When SoloNumeri accepts the text, it is turned into
                                             ' a number and back, which drops leading zeros:
                                             ' 00000105 becomes 105. Otherwise every zero becomes a
-                                            ' space before trimming, so 00PALO0A becomes PALO A,
-                                            ' and a text made only of zeros becomes NN.
+                                            ' space before trimming and the others are turned
+                                            ' back, so 00PALO0A becomes PALO0A, and a text made
+                                            ' only of zeros becomes NN.
                                             If SoloNumeri(temp) Then
                                                 temp = Trim(Str(CDbl(Val(temp))))
                                             Else
                                                 temp = Replace(temp, "0", " ")
-                                                temp = Trim(temp)
+                                                temp = LTrim(temp)
+                                                temp = Replace(temp, " ", "0")
                                                 If temp = "" Then
                                                     temp = "NN"
                                                 End If
@@ -361,7 +363,8 @@ Partial Public Class ThImport
                                                 temp = Trim(Str(CDbl(Val(temp))))
                                             Else
                                                 temp = Replace(temp, "0", " ")
-                                                temp = Trim(temp)
+                                                temp = LTrim(temp)
+                                                temp = Replace(temp, " ", "0")
                                                 If temp = "" Then
                                                     temp = "NN"
                                                 End If
@@ -487,7 +490,8 @@ Partial Public Class ThImport
                                                 temp = Trim(Str(CDbl(Val(temp))))
                                             Else
                                                 temp = Replace(temp, "0", " ")
-                                                temp = Trim(temp)
+                                                temp = LTrim(temp)
+                                                temp = Replace(temp, " ", "0")
                                                 If temp = "" Then
                                                     temp = "NN"
                                                 End If
@@ -575,7 +579,8 @@ Partial Public Class ThImport
                                                 temp = Trim(Str(CDbl(Val(temp))))
                                             Else
                                                 temp = Replace(temp, "0", " ")
-                                                temp = Trim(temp)
+                                                temp = LTrim(temp)
+                                                temp = Replace(temp, " ", "0")
                                                 If temp = "" Then
                                                     temp = "NN"
                                                 End If

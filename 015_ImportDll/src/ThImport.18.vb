@@ -213,11 +213,12 @@ Partial Public Class ThImport
                                             If SoloNumeri(Valore_str) Then
                                                 Valore_str = Trim(Str(CInt(Val(Valore_str))))
                                             Else
-                                                ' Every zero becomes a space before trimming, so
-                                                ' zeros inside the text also end up as spaces. An
-                                                ' all-zero value becomes "NN".
+                                                ' Every zero becomes a space before trimming, and the
+                                                ' others are turned back. An all-zero value
+                                                ' becomes "NN".
                                                 Valore_str = Replace(Valore_str, "0", " ")
-                                                Valore_str = Trim(Valore_str)
+                                                Valore_str = LTrim(Valore_str)
+                                                Valore_str = Replace(Valore_str, " ", "0")
                                                 If Valore_str = "" Then
                                                     Valore_str = "NN"
                                                 End If
@@ -501,7 +502,8 @@ Partial Public Class ThImport
                                                 Valore_str = Trim(Str(CInt(Val(Valore_str))))
                                             Else
                                                 Valore_str = Replace(Valore_str, "0", " ")
-                                                Valore_str = Trim(Valore_str)
+                                                Valore_str = LTrim(Valore_str)
+                                                Valore_str = Replace(Valore_str, " ", "0")
                                                 If Valore_str = "" Then
                                                     Valore_str = "NN"
                                                 End If
@@ -677,7 +679,8 @@ Partial Public Class ThImport
                                                 Valore_str = Trim(Str(CInt(Val(Valore_str))))
                                             Else
                                                 Valore_str = Replace(Valore_str, "0", " ")
-                                                Valore_str = Trim(Valore_str)
+                                                Valore_str = LTrim(Valore_str)
+                                                Valore_str = Replace(Valore_str, " ", "0")
                                                 If Valore_str = "" Then
                                                     Valore_str = "NN"
                                                 End If
@@ -792,7 +795,8 @@ Partial Public Class ThImport
                                                 Valore_str = Trim(Str(CInt(Val(Valore_str))))
                                             Else
                                                 Valore_str = Replace(Valore_str, "0", " ")
-                                                Valore_str = Trim(Valore_str)
+                                                Valore_str = LTrim(Valore_str)
+                                                Valore_str = Replace(Valore_str, " ", "0")
                                                 If Valore_str = "" Then
                                                     Valore_str = "NN"
                                                 End If

@@ -121,10 +121,11 @@ Partial Public Class ThImport
                                             strBuffer = Trim(Str(iVal1))
                                         Else
                                             ' For non-numeric codes, every zero becomes a space
-                                            ' and the result is trimmed. A code made only of zeros
-                                            ' becomes "NN".
+                                            ' and the result is trimmed, then the remaining spaces turn
+                                            ' back into zeros. A code made only of zeros becomes "NN".
                                             strBuffer = Replace(strBuffer, "0", " ")
-                                            strBuffer = Trim(strBuffer)
+                                            strBuffer = LTrim(strBuffer)
+                                            strBuffer = Replace(strBuffer, " ", "0")
                                             If strBuffer = "" Then strBuffer = "NN"
                                         End If
 
@@ -246,7 +247,8 @@ Partial Public Class ThImport
                                             strBuffer = Trim(Str(iVal3))
                                         Else
                                             strBuffer = Replace(strBuffer, "0", " ")
-                                            strBuffer = Trim(strBuffer)
+                                            strBuffer = LTrim(strBuffer)
+                                            strBuffer = Replace(strBuffer, " ", "0")
                                             If strBuffer = "" Then strBuffer = "NN"
                                         End If
                                         Libretto.LibStaz(Stazione).DescrPtoRil(PtoStaz) = strBuffer
@@ -326,7 +328,8 @@ Partial Public Class ThImport
                                             strBuffer = Trim(Str(iVal2))
                                         Else
                                             strBuffer = Replace(strBuffer, "0", " ")
-                                            strBuffer = Trim(strBuffer)
+                                            strBuffer = LTrim(strBuffer)
+                                            strBuffer = Replace(strBuffer, " ", "0")
                                             If strBuffer = "" Then strBuffer = "NN"
                                         End If
                                         PtoWork.Descriz = strBuffer

@@ -149,7 +149,8 @@ Partial Public Class ThImport
                                             temp2 = Trim(Str(rc))
                                         Else
                                             temp2 = Replace(temp2, "0", " ")
-                                            temp2 = Trim(temp2)
+                                            temp2 = LTrim(temp2)
+                                            temp2 = Replace(temp2, " ", "0")
                                             If temp2 = "" Then temp2 = "NN"
                                         End If
                                         'Origine dati
@@ -270,7 +271,8 @@ Partial Public Class ThImport
                                             temp2 = Trim(Str(rc))
                                         Else
                                             temp2 = Replace(temp2, "0", " ")
-                                            temp2 = Trim(temp2)
+                                            temp2 = LTrim(temp2)
+                                            temp2 = Replace(temp2, " ", "0")
                                             If temp2 = "" Then temp2 = "NN"
                                         End If
                                         Libretto.LibStaz(IngressoPerStaz).DescrPtoRil(nco) = temp2
