@@ -44,7 +44,8 @@ Public Class EditorTests
         Dim tm As New Timer With {.Interval = 200}
         AddHandler tm.Tick, Sub()
                                 Dim f = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(x) x.Visible)
-                                If f Is Nothing Then Return
+                                ' A message box still open over the form is answered first (AnswerMessageBoxes).
+                                If f Is Nothing OrElse Application.OpenForms.Cast(Of Form)().Any(Function(x) x.GetType().Name = "MessageBoxForm") Then Return
                                 tm.Stop()
                                 Try
                                     act(f)
