@@ -449,10 +449,10 @@ Partial Public Class ThImport
 
         Dim Pos As Integer
         Dim Car As String
-        Dim Nuvelle As Single
+        Dim ValoreNum As Single
 
         stri = Trim(stri)
-        Nuvelle = Val(stri)
+        ValoreNum = Val(stri)
         WordForLeica = ""
 
         For Pos = 1 To Len(stri)
@@ -466,7 +466,7 @@ Partial Public Class ThImport
             WordForLeica = New String("0"c, NCar - Len(WordForLeica)) & WordForLeica
         End If
 
-        If Nuvelle > 0 Then
+        If ValoreNum > 0 Then
             WordForLeica = "+" + WordForLeica
         Else
             WordForLeica = "-" + WordForLeica

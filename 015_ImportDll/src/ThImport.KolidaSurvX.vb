@@ -81,8 +81,8 @@ Partial Public Class ThImport
                     ' 0.7941 rad.
                     If StrEstr(8).IndexOf("d") > 0 _
                         Or StrEstr(8).IndexOf(":") > 0 Or StrEstr(8).IndexOf("°") > 0 Then
-                        .Lat = DegToRag_SurvX(StrEstr(8))
-                        .Lon = DegToRag_SurvX(StrEstr(9))
+                        .Lat = DegToRad_SurvX(StrEstr(8))
+                        .Lon = DegToRad_SurvX(StrEstr(9))
                         .H_Ell = Val(StrEstr(10))
                     Else
                         .Lat = Val(StrEstr(8)) * PI / 180
@@ -110,8 +110,8 @@ Partial Public Class ThImport
                             PtoBaseTopoGPS(N_PtoBaseTopoGPS).nome = StrEstr(24).ToUpper
                             If StrEstr(25).IndexOf("d") > 0 _
                                 Or StrEstr(25).IndexOf(":") > 0 Or StrEstr(25).IndexOf("°") > 0 Then
-                                PtoBaseTopoGPS(N_PtoBaseTopoGPS).Pos.x = DegToRag_SurvX(StrEstr(25))
-                                PtoBaseTopoGPS(N_PtoBaseTopoGPS).Pos.y = DegToRag_SurvX(StrEstr(26))
+                                PtoBaseTopoGPS(N_PtoBaseTopoGPS).Pos.x = DegToRad_SurvX(StrEstr(25))
+                                PtoBaseTopoGPS(N_PtoBaseTopoGPS).Pos.y = DegToRad_SurvX(StrEstr(26))
                                 PtoBaseTopoGPS(N_PtoBaseTopoGPS).Pos.z = Val(StrEstr(27))
                             Else
                                 PtoBaseTopoGPS(N_PtoBaseTopoGPS).Pos.x = Val(StrEstr(25)) * PI / 180

@@ -51,8 +51,8 @@ Partial Public Class ThImport
         ' value, or reading it throws.
         Dim angle_unit As Short = 2
 
-        Dim codeamber() As String
-        Dim descramber() As String
+        Dim codeIds() As String
+        Dim codeNames() As String
 
         Try
             Dim xmlDoc As New XmlDocument()
@@ -84,33 +84,33 @@ Partial Public Class ThImport
                 CodeNodes = xmlDoc.DocumentElement.SelectNodes("//tps:CodeDescriptions/tps:CodeDescription", nsMgr)
                 ' The arrays hold Count + 1 slots and filling starts at index 1, so slot 0 stays
                 ' empty. This matches the 1-based tables of the field book.
-                ReDim codeamber(CodeNodes.Count)
-                ReDim descramber(CodeNodes.Count)
+                ReDim codeIds(CodeNodes.Count)
+                ReDim codeNames(CodeNodes.Count)
                 Dim idx As Integer = 1
                 For Each codice As XmlNode In CodeNodes
                     Dim CodeId As String
                     CodeId = codice.Attributes("id")?.Value
                     If CodeId IsNot Nothing Then
-                        codeamber(idx) = CodeId
+                        codeIds(idx) = CodeId
                     Else
                         ' "nn" keeps codes and descriptions aligned by index even when an entry
                         ' lacks an id or a name.
-                        codeamber(idx) = "nn"
+                        codeIds(idx) = "nn"
                     End If
                     Dim CodeName As XmlNode
                     CodeName = codice.SelectSingleNode("tps:Name", nsMgr)
                     If CodeName IsNot Nothing Then
-                        descramber(idx) = CodeName.InnerText
+                        codeNames(idx) = CodeName.InnerText
                     Else
-                        descramber(idx) = "nn"
+                        codeNames(idx) = "nn"
                     End If
                     idx = idx + 1
                 Next
             Catch ex As Exception
                 ' When reading the codes fails, both arrays keep only the empty slot 0.
                 ' Descriptions are then looked up in arrays with no entries.
-                ReDim codeamber(0)
-                ReDim descramber(0)
+                ReDim codeIds(0)
+                ReDim codeNames(0)
             End Try
 
 
@@ -240,7 +240,7 @@ Partial Public Class ThImport
                                     Dim CodeId As String
                                     CodeId = CodiceNode.Attributes("idRef")?.Value
                                     PtoGPS(NumPuntiGPS).Code = CodeId
-                                    PtoGPS(NumPuntiGPS).Descr = DescrizioneDaId(CodeId, codeamber, descramber)
+                                    PtoGPS(NumPuntiGPS).Descr = DescrizioneDaId(CodeId, codeIds, codeNames)
                                 Catch ex As Exception
                                     PtoGPS(NumPuntiGPS).Descr = ""
                                     PtoGPS(NumPuntiGPS).Code = ""
@@ -346,7 +346,7 @@ Partial Public Class ThImport
                                 Dim CodeId As String
                                 CodeId = CodiceNode.Attributes("idRef")?.Value
                                 PtoGPS(NumPuntiGPS).Code = CodeId
-                                PtoGPS(NumPuntiGPS).Descr = DescrizioneDaId(CodeId, codeamber, descramber)
+                                PtoGPS(NumPuntiGPS).Descr = DescrizioneDaId(CodeId, codeIds, codeNames)
                             Catch ex As Exception
                                 PtoGPS(NumPuntiGPS).Descr = ""
                                 PtoGPS(NumPuntiGPS).Code = ""

@@ -109,7 +109,7 @@ Partial Public Class ThImport
         ' lo imposta come stazione GPS
 
         Dim i As Integer, AppL As Short, NumStaz As Short
-        Dim Ltasf As New CalcGPS, GeoPont As Co3D
+        Dim CalcoloGPS As New CalcGPS, GeoPont As Co3D
         Dim NameRef(0) As String, NumStazione As Short = 0
         ' Collects the distinct reference names, in upper case, starting at index 1. Index 0 of
         ' NameRef stays unused.
@@ -150,7 +150,7 @@ Partial Public Class ThImport
                         Libretto.LibGPS(NumStaz).Metodo = 0
                         Libretto.LibGPS(NumStaz).HBase = 0
                         Libretto.LibGPS(NumStaz).DescrStaz = PuntiLetti(i).Descr
-                        Ltasf.GeograficheToGeocentriche(PuntiLetti(i).Lat, PuntiLetti(i).Lon, PuntiLetti(i).H_Ell, 3, GeoPont.x, GeoPont.y, GeoPont.z)
+                        CalcoloGPS.GeograficheToGeocentriche(PuntiLetti(i).Lat, PuntiLetti(i).Lon, PuntiLetti(i).H_Ell, 3, GeoPont.x, GeoPont.y, GeoPont.z)
                         Libretto.LibGPS(NumStaz).Geocentriche = GeoPont
                         Dim DataT As DateTime
 
@@ -192,7 +192,7 @@ Partial Public Class ThImport
                 Next i
 
             Next NumStaz
-            Ltasf = Nothing
+            CalcoloGPS = Nothing
 
         End If
 
@@ -408,7 +408,7 @@ Partial Public Class ThImport
 
     End Function
 
-    Private Function DegToRag_HiTarghet(ByVal StriAng As String) As Double
+    Private Function DegToRad_HiTarghet(ByVal StriAng As String) As Double
         StriAng = StriAng.Replace("""", "").Trim
         ' The sign is read and removed before parsing, so "-0:30:00" still comes out negative even
         ' though its degree part is 0.
@@ -421,11 +421,11 @@ Partial Public Class ThImport
         Dim Sec As Double = Val(StriAng.Substring(StriAng.LastIndexOf(":") + 1))
         Minut /= 60
         Sec /= 3600
-        DegToRag_HiTarghet = (Deg + Minut + Sec) / (180 / PI)
-        If NegativeValue Then DegToRag_HiTarghet *= -1
+        DegToRad_HiTarghet = (Deg + Minut + Sec) / (180 / PI)
+        If NegativeValue Then DegToRad_HiTarghet *= -1
     End Function
 
-    Private Function DegToRag_SurvX(ByVal StriAng As String) As Double
+    Private Function DegToRad_SurvX(ByVal StriAng As String) As Double
         Dim NegativeValue As Boolean = StriAng.StartsWith("-")
         ' The unit letters are turned into ":" so that "12d30m36s" and "12°30'36" both become
         ' "12:30:36". "s" is removed first, before the other markers are mapped.
@@ -435,8 +435,8 @@ Partial Public Class ThImport
         Dim Sec As Double = Val(StriAng.Substring(StriAng.LastIndexOf(":") + 1))
         Minut /= 60
         Sec /= 3600
-        DegToRag_SurvX = (Deg + Minut + Sec) / (180 / PI)
-        If NegativeValue Then DegToRag_SurvX *= -1
+        DegToRad_SurvX = (Deg + Minut + Sec) / (180 / PI)
+        If NegativeValue Then DegToRad_SurvX *= -1
     End Function
 
     Private Sub VerificaMatrice(ByRef Matrice As String)

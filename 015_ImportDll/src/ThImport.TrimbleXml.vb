@@ -30,7 +30,7 @@ Partial Public Class ThImport
         Dim IndCad As Short                 ' entità CAD corrente
         Dim CoordUTM As Co2D
         Dim ritorno As Boolean
-        Dim ess As String                   ' titolo del libretto
+        Dim TitoloLib As String                   ' titolo del libretto
         Dim st1 As String
         Dim IndStaz As Short                'staz
         Dim IndBase As Short                'base
@@ -111,7 +111,7 @@ Partial Public Class ThImport
         ReDim Libretto.LibLivell(0)
         ReDim Libretto.LibXYZ(0)
         ReDim Libretto.Inquadramenti(0)
-        ess = "Trimble JobXML"
+        TitoloLib = "Trimble JobXML"
         st1 = ""
         '
         nomepasso = "NON_TROVATO"
@@ -175,10 +175,10 @@ Partial Public Class ThImport
                                         '
                                         Case Is = "jobName"
                                             word1 = xmlreader.Value
-                                            ess = word1
+                                            TitoloLib = word1
                                             '
-                                            If ess = "" Then
-                                                ess = "Trimble XML"
+                                            If TitoloLib = "" Then
+                                                TitoloLib = "Trimble XML"
                                             End If
                                             '
                                         Case Is = "TimeStamp"
@@ -1920,7 +1920,7 @@ Partial Public Class ThImport
             Libretto.TipoTrasfGPS = 0
         End If
         '
-        Libretto.Titolo = ess
+        Libretto.Titolo = TitoloLib
         ' The notes keep the job timestamp line plus the file name after the last backslash:
         ' "...\rilievo.jxl" gives "rilievo.jxl".
         Libretto.Annotazioni = st1 & vbCrLf & FileStrum.Substring(FileStrum.LastIndexOf("\") + 1)
