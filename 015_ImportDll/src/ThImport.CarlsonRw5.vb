@@ -325,21 +325,21 @@ Partial Public Class ThImport
                             If NumGPS > 0 And NumGPSPto > 0 Then
                                 ' The covariance string is stored in the order XX,XY,XZ,YY,YZ,ZZ,
                                 ' the upper triangle row by row, with nine decimals.
-                                LibMx = CStr(MyOutFormat(EList(1), "0.000000000", False) & "," & _
+                                LibMx = MyOutFormat(EList(1), "0.000000000", False) & "," & _
                                              MyOutFormat(EList(2), "0.000000000", False) & "," & _
                                              MyOutFormat(EList(3), "0.000000000", False) & "," & _
                                              MyOutFormat(EList(4), "0.000000000", False) & "," & _
                                              MyOutFormat(EList(5), "0.000000000", False) & "," & _
-                                             MyOutFormat(EList(6), "0.000000000", False))
+                                             MyOutFormat(EList(6), "0.000000000", False)
                                 Libretto.LibGPS(NumGPS).Matrice(NumGPSPto) = LibMx
                             End If
                             If NumLL > 0 Then
-                                LibMx = CStr(MyOutFormat(EList(1), "0.000000000", False) & "," & _
+                                LibMx = MyOutFormat(EList(1), "0.000000000", False) & "," & _
                                              MyOutFormat(EList(2), "0.000000000", False) & "," & _
                                              MyOutFormat(EList(3), "0.000000000", False) & "," & _
                                              MyOutFormat(EList(4), "0.000000000", False) & "," & _
                                              MyOutFormat(EList(5), "0.000000000", False) & "," & _
-                                             MyOutFormat(EList(6), "0.000000000", False))
+                                             MyOutFormat(EList(6), "0.000000000", False)
                                 Libretto.LibLatLong(NumLL).Matrice = LibMx
                             End If
 

@@ -430,45 +430,45 @@ Partial Public Class ThImport
 					' A point joins a group only when its Reference equals the group's NomeStaz
 					' and all three base components are non-zero. The fourteen arrays are grown
 					' together, so they must stay the same length.
-					If ArrPuntiGPS(i).Reference <> "" And ArrPuntiGPS(i).Reference = Libretto.LibGPS(CShort(NumGruppi)).NomeStaz And ArrPuntiGPS(i).PosBase.x <> 0 And ArrPuntiGPS(i).PosBase.y <> 0 And ArrPuntiGPS(i).PosBase.z <> 0 Then
+					If ArrPuntiGPS(i).Reference <> "" And ArrPuntiGPS(i).Reference = Libretto.LibGPS(NumGruppi).NomeStaz And ArrPuntiGPS(i).PosBase.x <> 0 And ArrPuntiGPS(i).PosBase.y <> 0 And ArrPuntiGPS(i).PosBase.z <> 0 Then
 						NPuntiGPS += 1
-						ReDim Preserve Libretto.LibGPS(CShort(NumGruppi)).NomePtoRil(NPuntiGPS)
-						ReDim Preserve Libretto.LibGPS(CShort(NumGruppi)).BaselinePtoRil(NPuntiGPS)
-						ReDim Preserve Libretto.LibGPS(CShort(NumGruppi)).HAntenna(NPuntiGPS)
-						ReDim Preserve Libretto.LibGPS(CShort(NumGruppi)).CodePtoRil(NPuntiGPS)
-						ReDim Preserve Libretto.LibGPS(CShort(NumGruppi)).DescrPtoRil(NPuntiGPS)
-						ReDim Preserve Libretto.LibGPS(CShort(NumGruppi)).Matrice(NPuntiGPS)
-						ReDim Preserve Libretto.LibGPS(CShort(NumGruppi)).Pdop(NPuntiGPS)
-						ReDim Preserve Libretto.LibGPS(CShort(NumGruppi)).Gdop(NPuntiGPS)
-						ReDim Preserve Libretto.LibGPS(CShort(NumGruppi)).Hprec(NPuntiGPS)
-						ReDim Preserve Libretto.LibGPS(CShort(NumGruppi)).Vprec(NPuntiGPS)
-						ReDim Preserve Libretto.LibGPS(CShort(NumGruppi)).NSat(NPuntiGPS)
-						ReDim Preserve Libretto.LibGPS(CShort(NumGruppi)).Qual(NPuntiGPS)
-						ReDim Preserve Libretto.LibGPS(CShort(NumGruppi)).DataRil(NPuntiGPS)
-						ReDim Preserve Libretto.LibGPS(CShort(NumGruppi)).OraRil(NPuntiGPS)
-						Libretto.LibGPS(CShort(NumGruppi)).NomePtoRil(NPuntiGPS) = ArrPuntiGPS(i).Nome
+						ReDim Preserve Libretto.LibGPS(NumGruppi).NomePtoRil(NPuntiGPS)
+						ReDim Preserve Libretto.LibGPS(NumGruppi).BaselinePtoRil(NPuntiGPS)
+						ReDim Preserve Libretto.LibGPS(NumGruppi).HAntenna(NPuntiGPS)
+						ReDim Preserve Libretto.LibGPS(NumGruppi).CodePtoRil(NPuntiGPS)
+						ReDim Preserve Libretto.LibGPS(NumGruppi).DescrPtoRil(NPuntiGPS)
+						ReDim Preserve Libretto.LibGPS(NumGruppi).Matrice(NPuntiGPS)
+						ReDim Preserve Libretto.LibGPS(NumGruppi).Pdop(NPuntiGPS)
+						ReDim Preserve Libretto.LibGPS(NumGruppi).Gdop(NPuntiGPS)
+						ReDim Preserve Libretto.LibGPS(NumGruppi).Hprec(NPuntiGPS)
+						ReDim Preserve Libretto.LibGPS(NumGruppi).Vprec(NPuntiGPS)
+						ReDim Preserve Libretto.LibGPS(NumGruppi).NSat(NPuntiGPS)
+						ReDim Preserve Libretto.LibGPS(NumGruppi).Qual(NPuntiGPS)
+						ReDim Preserve Libretto.LibGPS(NumGruppi).DataRil(NPuntiGPS)
+						ReDim Preserve Libretto.LibGPS(NumGruppi).OraRil(NPuntiGPS)
+						Libretto.LibGPS(NumGruppi).NomePtoRil(NPuntiGPS) = ArrPuntiGPS(i).Nome
 						' ToString follows the current culture, so a decimal comma becomes a dot
 						' before the six values are joined with commas. For example, "0,0003" is
 						' stored as "0.0003".
-						Libretto.LibGPS(CShort(NumGruppi)).Matrice(NPuntiGPS) = ArrPuntiGPS(i).MatrixVarCov(1).ToString.Trim.Replace(",", ".") & "," & ArrPuntiGPS(i).MatrixVarCov(2).ToString.Trim.Replace(",", ".") & "," & ArrPuntiGPS(i).MatrixVarCov(3).ToString.Trim.Replace(",", ".") & "," & ArrPuntiGPS(i).MatrixVarCov(4).ToString.Trim.Replace(",", ".") & "," & ArrPuntiGPS(i).MatrixVarCov(5).ToString.Trim.Replace(",", ".") & "," & ArrPuntiGPS(i).MatrixVarCov(6).ToString.Trim.Replace(",", ".")
-						VerificaMatrice(Libretto.LibGPS(CShort(NumGruppi)).Matrice(NPuntiGPS))
-						Libretto.LibGPS(CShort(NumGruppi)).Pdop(NPuntiGPS) = ArrPuntiGPS(i).Pdop
-						Libretto.LibGPS(CShort(NumGruppi)).Gdop(NPuntiGPS) = ArrPuntiGPS(i).Gdop
-						Libretto.LibGPS(CShort(NumGruppi)).DescrPtoRil(NPuntiGPS) = ArrPuntiGPS(i).Descr
-						Libretto.LibGPS(CShort(NumGruppi)).CodePtoRil(NPuntiGPS) = ArrPuntiGPS(i).Code
-						Libretto.LibGPS(CShort(NumGruppi)).Hprec(NPuntiGPS) = ArrPuntiGPS(i).H_Prec
-						Libretto.LibGPS(CShort(NumGruppi)).Vprec(NPuntiGPS) = ArrPuntiGPS(i).V_Prec
-						Libretto.LibGPS(CShort(NumGruppi)).NSat(NPuntiGPS) = ArrPuntiGPS(i).NSat
-						Libretto.LibGPS(CShort(NumGruppi)).Qual(NPuntiGPS) = ArrPuntiGPS(i).Qual
-						Libretto.LibGPS(CShort(NumGruppi)).HAntenna(NPuntiGPS) = ArrPuntiGPS(i).H_Ant
-						Libretto.LibGPS(CShort(NumGruppi)).DataRil(NPuntiGPS) = ArrPuntiGPS(i).DataRil
-						Libretto.LibGPS(CShort(NumGruppi)).OraRil(NPuntiGPS) = ArrPuntiGPS(i).OraRil
+						Libretto.LibGPS(NumGruppi).Matrice(NPuntiGPS) = ArrPuntiGPS(i).MatrixVarCov(1).ToString.Trim.Replace(",", ".") & "," & ArrPuntiGPS(i).MatrixVarCov(2).ToString.Trim.Replace(",", ".") & "," & ArrPuntiGPS(i).MatrixVarCov(3).ToString.Trim.Replace(",", ".") & "," & ArrPuntiGPS(i).MatrixVarCov(4).ToString.Trim.Replace(",", ".") & "," & ArrPuntiGPS(i).MatrixVarCov(5).ToString.Trim.Replace(",", ".") & "," & ArrPuntiGPS(i).MatrixVarCov(6).ToString.Trim.Replace(",", ".")
+						VerificaMatrice(Libretto.LibGPS(NumGruppi).Matrice(NPuntiGPS))
+						Libretto.LibGPS(NumGruppi).Pdop(NPuntiGPS) = ArrPuntiGPS(i).Pdop
+						Libretto.LibGPS(NumGruppi).Gdop(NPuntiGPS) = ArrPuntiGPS(i).Gdop
+						Libretto.LibGPS(NumGruppi).DescrPtoRil(NPuntiGPS) = ArrPuntiGPS(i).Descr
+						Libretto.LibGPS(NumGruppi).CodePtoRil(NPuntiGPS) = ArrPuntiGPS(i).Code
+						Libretto.LibGPS(NumGruppi).Hprec(NPuntiGPS) = ArrPuntiGPS(i).H_Prec
+						Libretto.LibGPS(NumGruppi).Vprec(NPuntiGPS) = ArrPuntiGPS(i).V_Prec
+						Libretto.LibGPS(NumGruppi).NSat(NPuntiGPS) = ArrPuntiGPS(i).NSat
+						Libretto.LibGPS(NumGruppi).Qual(NPuntiGPS) = ArrPuntiGPS(i).Qual
+						Libretto.LibGPS(NumGruppi).HAntenna(NPuntiGPS) = ArrPuntiGPS(i).H_Ant
+						Libretto.LibGPS(NumGruppi).DataRil(NPuntiGPS) = ArrPuntiGPS(i).DataRil
+						Libretto.LibGPS(NumGruppi).OraRil(NPuntiGPS) = ArrPuntiGPS(i).OraRil
 						' The baseline is the rover's geocentric position minus the group's
 						' Geocentriche. PosGeoBase is reused here as scratch space.
 						CalcoloGPS.GeograficheToGeocentriche(ArrPuntiGPS(i).Lat, ArrPuntiGPS(i).Lon, ArrPuntiGPS(i).H_Ell, 3, PosGeoBase.x, PosGeoBase.y, PosGeoBase.z)
-						Libretto.LibGPS(CShort(NumGruppi)).BaselinePtoRil(NPuntiGPS).x = PosGeoBase.x - Libretto.LibGPS(CShort(NumGruppi)).Geocentriche.x
-						Libretto.LibGPS(CShort(NumGruppi)).BaselinePtoRil(NPuntiGPS).y = PosGeoBase.y - Libretto.LibGPS(CShort(NumGruppi)).Geocentriche.y
-						Libretto.LibGPS(CShort(NumGruppi)).BaselinePtoRil(NPuntiGPS).z = PosGeoBase.z - Libretto.LibGPS(CShort(NumGruppi)).Geocentriche.z
+						Libretto.LibGPS(NumGruppi).BaselinePtoRil(NPuntiGPS).x = PosGeoBase.x - Libretto.LibGPS(NumGruppi).Geocentriche.x
+						Libretto.LibGPS(NumGruppi).BaselinePtoRil(NPuntiGPS).y = PosGeoBase.y - Libretto.LibGPS(NumGruppi).Geocentriche.y
+						Libretto.LibGPS(NumGruppi).BaselinePtoRil(NPuntiGPS).z = PosGeoBase.z - Libretto.LibGPS(NumGruppi).Geocentriche.z
 					End If
 				Next
 				ModificaDataOraInizioFine(NumGruppi)

@@ -157,9 +157,9 @@ NextPto:
         Dim i As Int16
         Dim j As Int16
         'ciclo gps
-        For i = 1 To CInt(Libretto.LibGPS.GetUpperBound(0))
+        For i = 1 To Libretto.LibGPS.GetUpperBound(0)
             If Libretto.LibGPS(i).NomeStaz.ToUpper <> "" Then
-                For j = 1 To CInt(Libretto.LibGPS(i).NomePtoRil.GetUpperBound(0))
+                For j = 1 To Libretto.LibGPS(i).NomePtoRil.GetUpperBound(0)
                     If Libretto.LibGPS(i).NomePtoRil(j) <> "" Then
                         ' The tag is found in any case and anywhere in the description, but only
                         ' on points with a name, inside stations with a name.
@@ -169,7 +169,7 @@ NextPto:
             End If
         Next i
         'ciclo ril
-        For i = 1 To CInt(Libretto.LibLatLong.GetUpperBound(0))
+        For i = 1 To Libretto.LibLatLong.GetUpperBound(0)
             If Libretto.LibLatLong(i).NomePtoRil <> "" Then
                 If Libretto.LibLatLong(i).DescrPtoRil.ToUpper.IndexOf("[VRS]") >= 0 Then Return True
             End If
@@ -184,9 +184,9 @@ NextPto:
         Dim i As Int16
         Dim j As Int16
         'ciclo gps
-        For i = 1 To CInt(Libretto.LibGPS.GetUpperBound(0))
+        For i = 1 To Libretto.LibGPS.GetUpperBound(0)
             If Libretto.LibGPS(i).NomeStaz.ToUpper <> "" Then
-                For j = 1 To CInt(Libretto.LibGPS(i).NomePtoRil.GetUpperBound(0))
+                For j = 1 To Libretto.LibGPS(i).NomePtoRil.GetUpperBound(0)
                     If Libretto.LibGPS(i).NomePtoRil(j) <> "" Then
                         Libretto.LibGPS(i).DescrPtoRil(j) = Libretto.LibGPS(i).DescrPtoRil(j) & "[VRS]"
                         Return
@@ -195,7 +195,7 @@ NextPto:
             End If
         Next i
         'ciclo ril
-        For i = 1 To CInt(Libretto.LibLatLong.GetUpperBound(0))
+        For i = 1 To Libretto.LibLatLong.GetUpperBound(0)
             If Libretto.LibLatLong(i).NomePtoRil <> "" Then
                 Libretto.LibLatLong(i).DescrPtoRil = Libretto.LibLatLong(i).DescrPtoRil & "[VRS]"
                 Return
@@ -210,7 +210,7 @@ NextPto:
         If Not StriRes.LastIndexOf("/") < 0 Then StriRes = StriRes.Substring(StriRes.LastIndexOf("/") + 1)
 
         Dim i As Int16
-        For i = 1 To CInt(PuntiGPS.GetUpperBound(0))
+        For i = 1 To PuntiGPS.GetUpperBound(0)
             ' Every point with this ID gets the resource, not just the first one.
             If PuntiGPS(i).PtoId1 = IdPto Then
                 PuntiGPS(i).Risorsa = StriRes
@@ -226,7 +226,7 @@ NextPto:
         ' the point name and the resource, separated by Chr(1).
         Using DatoreRes As New StreamWriter(FileRes, False, System.Text.Encoding.Default)
 
-            For i = 1 To CInt(PuntiGPS.GetUpperBound(0))
+            For i = 1 To PuntiGPS.GetUpperBound(0)
                 If Not IsNothing(PuntiGPS(i).Risorsa) Then
                     If PuntiGPS(i).Risorsa.Trim <> "" Then
                         DatoreRes.WriteLine(PuntiGPS(i).Nome & Chr(1) & PuntiGPS(i).Risorsa)

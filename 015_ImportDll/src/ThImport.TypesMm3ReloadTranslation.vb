@@ -388,7 +388,7 @@ Partial Public Class ThImport
 
     Private Sub TraduciInterfaccia()
         Me.Text = ModGlobalTranslate.TradGlob.TraduciDaMemoria(Me.Text)
-        TraduciControlli(CType(Me.Controls, Control.ControlCollection))
+        TraduciControlli(Me.Controls)
         If TypeOf Me Is Form Then
             For Each c In CType(Me, Form).Controls
                 If TypeOf c Is ToolStrip Then
