@@ -15,7 +15,7 @@ Public Class FormTests
 
     <Fact>
     Public Sub FilterDialogAppliesUndoesAndConfirms()
-        ' J1: two filters, undo of the second one, another filter, then "Conferma filtro".
+        ' Two filters, undo of the second one, another filter, then "Conferma filtro".
         Dim src = Solid(8, 8, Color.FromArgb(255, 200, 40, 10))
         Dim undoText As String = Nothing, undone As Color
         Using f As New frmTest With {.BitmapPass = src}
@@ -49,7 +49,7 @@ Public Class FormTests
                                 End Sub)
             f.ShowDialog()
             Assert.Equal(0S, f.TypeFilter)
-            ' Chiudi after a filter: the caller's bitmap keeps its pixels (issue 31).
+            ' Chiudi after a filter: the caller's bitmap keeps its pixels.
             Assert.Same(src, f.BitmapPass)
             Assert.Equal(Color.Red.ToArgb(), src.GetPixel(1, 1).ToArgb())
         End Using
@@ -57,7 +57,7 @@ Public Class FormTests
 
     <Fact>
     Public Sub DemoGridShowsEveryPictureFiltered()
-        ' J2: the embedded sample pictures (read with ResourceReader) plus one extra image.
+        ' The embedded sample pictures (read with ResourceReader) plus one extra image.
         Dim shot As Bitmap = Nothing, client As Size
         Using f As New frmSimpleTest()
             TestHost.OnNextForm(Sub(w)
@@ -86,7 +86,7 @@ Public Class FormTests
     End Function
 End Class
 
-''' <summary>J3: the engine as other code calls it.</summary>
+''' <summary>The engine as other code calls it.</summary>
 Public Class EngineTests
     Public Sub New()
         TestHost.Init()
