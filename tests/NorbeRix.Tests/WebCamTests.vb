@@ -1,6 +1,6 @@
 Imports Xunit
 
-''' <summary>J14: a still from the capture device (the stand-in camera of stubs/WebCamCapture).</summary>
+''' <summary>A still from the capture device (the stand-in camera of stubs/WebCamCapture).</summary>
 Public Class WebCamTests
     Public Sub New()
         TestHost.Init()
