@@ -51,7 +51,7 @@ Public Class FileHandler
     ReadOnly Property PrintDocumentName As String
         Get
             ' With no file name this gives "<ProductName> – [untitled]".
-            Return Convert.ToString(MainForm.ProductName) & " – " & DocumentTitle
+            Return MainForm.ProductName & " – " & DocumentTitle
         End Get
     End Property
 
@@ -74,7 +74,7 @@ Public Class FileHandler
                 _bDocumentDirty = True
                 ' Prevents a second "*" when edits keep marking the document dirty.
                 If MainForm.Text.EndsWith("*") = False Then
-                    MainForm.Text = Convert.ToString(MainForm.Text) & "*"
+                    MainForm.Text = MainForm.Text & "*"
                 End If
             Else
                 _bDocumentDirty = False

@@ -451,7 +451,7 @@ Public Class FrmEdSimb
             Do
                 Y = 0
                 Do
-                    BufferGraphic.FillRectangle(Brushes.LightYellow, CType(X, Integer), CType(Y, Integer), CType(1, Integer), CType(1, Integer))
+                    BufferGraphic.FillRectangle(Brushes.LightYellow, CType(X, Integer), CType(Y, Integer), 1, 1)
                     Y += 10
                 Loop Until Y > FattScreen
                 X += 10
@@ -1401,7 +1401,7 @@ Public Class FrmEdSimb
 
         'Scrivi file
         NumEnt = EntDis.GetUpperBound(0)
-        MemUndo.Write(CType(NumEnt, Short))
+        MemUndo.Write(NumEnt)
 
         For x = 1 To EntDis.GetUpperBound(0)
             MemUndo.Write(EntDis(x).Tipo)

@@ -150,7 +150,7 @@ Partial Public Class frmEditor
                 If _fileHandler.DocumentFileName <> "" Then
 
                     ' The title changes only when the open produced a file name.
-                    Me.Text = Me.ProductName.ToString & " - " & Convert.ToString(_fileHandler.DocumentTitle)
+                    Me.Text = Me.ProductName & " - " & _fileHandler.DocumentTitle
 
                 End If
             Else
@@ -205,7 +205,7 @@ Partial Public Class frmEditor
         If _fileHandler.DocumentDirty Then
 
             ' Prompt the user to save the document or cancel the closing operation
-            Dim result As DialogResult = MessageBox.Show(TradGlob.Traduci("Salvare i cambiamenti a ", striLingua, "TabMsg") & Convert.ToString(_fileHandler.DocumentTitle) & "?", TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.YesNoCancel)
+            Dim result As DialogResult = MessageBox.Show(TradGlob.Traduci("Salvare i cambiamenti a ", striLingua, "TabMsg") & _fileHandler.DocumentTitle & "?", TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.YesNoCancel)
 
             If result = Windows.Forms.DialogResult.Yes Then
 
@@ -334,7 +334,7 @@ Partial Public Class frmEditor
 
                         If _fileHandler.DocumentDirty Then
 
-                            Dim result As DialogResult = MessageBox.Show(TradGlob.Traduci("Salvare i cambiamenti a ", striLingua, "TabMsg") & Convert.ToString(_fileHandler.DocumentTitle) & "?", TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.YesNoCancel)
+                            Dim result As DialogResult = MessageBox.Show(TradGlob.Traduci("Salvare i cambiamenti a ", striLingua, "TabMsg") & _fileHandler.DocumentTitle & "?", TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.YesNoCancel)
                             If result = Windows.Forms.DialogResult.Yes Then
                                 _fileHandler.FileSave()
                             ElseIf result = Windows.Forms.DialogResult.Cancel Then

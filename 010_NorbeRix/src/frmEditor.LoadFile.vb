@@ -511,7 +511,7 @@ Partial Public Class frmEditor
                                     Continue Do
                                 End If
                                 ' Appended at the end of the document text.
-                                _textControl.Images.Add(imm, CType(_textControl.Text.Length, Integer))
+                                _textControl.Images.Add(imm, _textControl.Text.Length)
 
                             Case "ADDIMAGEPOS"
                                 Dim widthimage As Int16
@@ -544,7 +544,7 @@ Partial Public Class frmEditor
                                     If Not (ElaboraImmagine(st, widthimage, heigthimage, imm)) Then
                                         Continue Do
                                     End If
-                                    _textControl.Images.Add(imm, CType(_textControl.Text.Length, Integer))
+                                    _textControl.Images.Add(imm, _textControl.Text.Length)
                                 End If
 
                             Case "PAGEBREAK"

@@ -155,8 +155,8 @@ Partial Public Class frmEditor
 
         ' ViewMode is compared only against Draft and PageLayout, so in any other view mode
         ' neither item is checked.
-        mnuView_Draft.Checked = CType(_textControl.ViewMode, TXTextControl.ViewMode) = TXTextControl.ViewMode.Draft
-        mnuView_PageLayout.Checked = CType(_textControl.ViewMode, TXTextControl.ViewMode) = TXTextControl.ViewMode.PageLayout
+        mnuView_Draft.Checked = _textControl.ViewMode = TXTextControl.ViewMode.Draft
+        mnuView_PageLayout.Checked = _textControl.ViewMode = TXTextControl.ViewMode.PageLayout
 
         mnuView_Toolbar.Checked = _toolStrip.Visible
         mnuView_ButtonBar.Checked = ButtonBar1.Visible
@@ -1271,7 +1271,7 @@ Partial Public Class frmEditor
 
             ' Manual prompt
             Select Case MessageBox.Show(Lingue.TradGlob.Traduci("Salvare i cambiamenti a ", striLingua, "TabMsg") &
-                            Convert.ToString(_fileHandler.DocumentTitle) & "?", Lingue.TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.YesNoCancel)
+                            _fileHandler.DocumentTitle & "?", Lingue.TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.YesNoCancel)
                 Case System.Windows.Forms.DialogResult.Cancel
                     Exit Sub
                 Case System.Windows.Forms.DialogResult.Yes
@@ -1296,7 +1296,7 @@ Partial Public Class frmEditor
         _textControl.ResetContents()
 
         ' Update document title
-        Me.Text = Me.ProductName.ToString & " - " & Convert.ToString(_fileHandler.DocumentTitle)
+        Me.Text = Me.ProductName & " - " & _fileHandler.DocumentTitle
 
         ' No document changes
         _fileHandler.DocumentDirty = False
@@ -1315,7 +1315,7 @@ Partial Public Class frmEditor
 
             ' Manual prompt
             Select Case MessageBox.Show(Lingue.TradGlob.Traduci("Salvare i cambiamenti a ", striLingua, "TabMsg") &
-                            Convert.ToString(_fileHandler.DocumentTitle) & "?", Lingue.TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.YesNoCancel)
+                            _fileHandler.DocumentTitle & "?", Lingue.TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.YesNoCancel)
                 Case System.Windows.Forms.DialogResult.Yes
                     ' Same rule as in FileNew: an empty DocumentFileName after saving stops the
                     ' open, and the current text is kept.
@@ -1373,7 +1373,7 @@ Partial Public Class frmEditor
     Public Sub Print()
 
         ' The document title is passed as the name of the print job.
-        _textControl.Print(Convert.ToString(_fileHandler.DocumentTitle))
+        _textControl.Print(_fileHandler.DocumentTitle)
 
     End Sub
 
@@ -1382,7 +1382,7 @@ Partial Public Class frmEditor
     '
     Public Sub PrintPreview()
 
-        _textControl.PrintPreview(Convert.ToString(_fileHandler.DocumentTitle))
+        _textControl.PrintPreview(_fileHandler.DocumentTitle)
 
     End Sub
 

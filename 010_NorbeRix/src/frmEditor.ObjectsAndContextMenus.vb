@@ -236,7 +236,7 @@ Partial Public Class frmEditor
     Private Sub DragDropFile()
         If _fileDragDrop.CanDrop Then
             If _fileHandler.DocumentDirty Then
-                Dim ret = MessageBox.Show(TradGlob.Traduci("Salvare i cambiamenti a ", striLingua, "TabMsg") & Convert.ToString(_fileHandler.DocumentTitle) & "?", TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.YesNoCancel)
+                Dim ret = MessageBox.Show(TradGlob.Traduci("Salvare i cambiamenti a ", striLingua, "TabMsg") & _fileHandler.DocumentTitle & "?", TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.YesNoCancel)
 
                 If ret = DialogResult.Yes Then
                     _fileHandler.FileSave()
