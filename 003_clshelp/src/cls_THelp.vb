@@ -98,7 +98,7 @@ Public Class cls_THelp
 	Private Function BlobToImage(blob As Object) As Bitmap
 		Dim mStream As New MemoryStream()
 		Dim pData As Byte() = CType(blob, Byte())
-		mStream.Write(pData, 0, Convert.ToInt32(pData.Length))
+		mStream.Write(pData, 0, pData.Length)
 
 		Dim bmStream As New Bitmap(mStream, False)
 		Dim bm As New Bitmap(bmStream)
