@@ -136,7 +136,7 @@ Partial Public Class frmEditor
 
 #Region " form handling "
 
-    Private Sub frmMain_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmEditor_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' Mono's ToolStripPanel gives every toolbar in it a column, hidden or not: the hidden side
         ' toolbars move onto the form (still hidden), so the shown one takes the first column.
         For Each ts As ToolStrip In {TbPregeo, TbConfini, TbIndice}
@@ -200,7 +200,7 @@ Partial Public Class frmEditor
     End Sub
 
 
-    Private Sub frmMain_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub frmEditor_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
 
         If _fileHandler.DocumentDirty Then
 
@@ -225,11 +225,11 @@ Partial Public Class frmEditor
         End If
     End Sub
 
-    Private Sub frmMain_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Me.DragDrop
+    Private Sub frmEditor_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Me.DragDrop
         DragDropFile()
     End Sub
 
-    Private Sub frmMain_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Me.DragEnter
+    Private Sub frmEditor_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Me.DragEnter
         ' The old result is cleared first so a previous drag cannot allow this one. GetData
         ' returns Nothing when no files are being dragged.
         _fileDragDrop.Reset()
@@ -237,7 +237,7 @@ Partial Public Class frmEditor
 
     End Sub
 
-    Private Sub frmMain_DragOver(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Me.DragOver
+    Private Sub frmEditor_DragOver(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Me.DragOver
         ' When the files cannot be dropped, Effect is left as the framework set it, so no effect
         ' is granted here.
         If _fileDragDrop.CanDrop Then

@@ -1433,7 +1433,7 @@ Partial Public Class frmEditor
     '
     ' Nuovo file
     '
-    Private Sub toolStripButton1_Click(sender As Object, e As EventArgs) Handles toolStripNewFile.Click
+    Private Sub toolStripNewFile_Click(sender As Object, e As EventArgs) Handles toolStripNewFile.Click
 
         ' create a new document
         FileNew()
@@ -1443,7 +1443,7 @@ Partial Public Class frmEditor
     '
     ' Apri
     '
-    Private Sub toolStripButton2_Click(ByVal sender As Object, ByVal e As System.EventArgs) _
+    Private Sub toolStripOpenFile_Click(ByVal sender As Object, ByVal e As System.EventArgs) _
             Handles toolStripOpenFile.Click
 
         ' load a new document into the application
@@ -1454,7 +1454,7 @@ Partial Public Class frmEditor
     '
     ' Salva
     '
-    Private Sub toolStripButton3_Click(ByVal sender As Object, ByVal e As System.EventArgs) _
+    Private Sub toolStripSave_Click(ByVal sender As Object, ByVal e As System.EventArgs) _
             Handles toolStripSave.Click
 
         ' save the document
@@ -1465,7 +1465,7 @@ Partial Public Class frmEditor
     '
     ' Stampa
     '
-    Private Sub toolStripButton4_Click(ByVal sender As Object, ByVal e As System.EventArgs) _
+    Private Sub toolStripPrint_Click(ByVal sender As Object, ByVal e As System.EventArgs) _
             Handles toolStripPrint.Click
 
         ' Start printing
@@ -1476,7 +1476,7 @@ Partial Public Class frmEditor
     '
     ' Anteprima di stampa
     '
-    Private Sub toolStripButton5_Click(ByVal sender As Object, ByVal e As System.EventArgs) _
+    Private Sub toolStripPrintPreview_Click(ByVal sender As Object, ByVal e As System.EventArgs) _
             Handles toolStripPrintPreview.Click
 
         ' Show print preview
@@ -1498,7 +1498,7 @@ Partial Public Class frmEditor
     '
     ' Taglia
     '
-    Private Sub toolStripButton6_Click(ByVal sender As Object, ByVal e As System.EventArgs) _
+    Private Sub toolStripCut_Click(ByVal sender As Object, ByVal e As System.EventArgs) _
             Handles toolStripCut.Click
 
         ' Cut selected text
@@ -1509,7 +1509,7 @@ Partial Public Class frmEditor
     '
     ' Copia
     '
-    Private Sub toolStripButton7_Click(ByVal sender As Object, ByVal e As System.EventArgs) _
+    Private Sub toolStripCopy_Click(ByVal sender As Object, ByVal e As System.EventArgs) _
             Handles toolStripCopy.Click
 
         ' Copy selected text
@@ -1520,7 +1520,7 @@ Partial Public Class frmEditor
     '
     ' Incolla
     '
-    Private Sub toolStripButton8_Click(ByVal sender As Object, ByVal e As System.EventArgs) _
+    Private Sub toolStripPaste_Click(ByVal sender As Object, ByVal e As System.EventArgs) _
             Handles toolStripPaste.Click
 
         ' Paste the text contained in the clipboard 
@@ -1532,7 +1532,7 @@ Partial Public Class frmEditor
     '
     ' Cancella
     '
-    Private Sub toolStripButton9_Click(ByVal sender As Object, ByVal e As System.EventArgs) _
+    Private Sub toolStripDelete_Click(ByVal sender As Object, ByVal e As System.EventArgs) _
             Handles toolStripDelete.Click
 
         ' Delete selected text
@@ -1543,7 +1543,7 @@ Partial Public Class frmEditor
     '
     ' Annulla
     '
-    Private Sub toolStripButton10_Click(ByVal sender As Object, ByVal e As System.EventArgs) _
+    Private Sub toolStripUndo_Click(ByVal sender As Object, ByVal e As System.EventArgs) _
             Handles toolStripUndo.Click
 
         _textControl.Undo()
@@ -1553,7 +1553,7 @@ Partial Public Class frmEditor
     '
     ' Ripeti
     '
-    Private Sub toolStripButton11_Click(ByVal sender As Object, ByVal e As System.EventArgs) _
+    Private Sub toolStripRedo_Click(ByVal sender As Object, ByVal e As System.EventArgs) _
             Handles toolStripRedo.Click
 
         ' Redo previous action
@@ -1564,7 +1564,7 @@ Partial Public Class frmEditor
     '
     ' Trova
     '
-    Private Sub toolStripButton12_Click(ByVal sender As Object, ByVal e As System.EventArgs) _
+    Private Sub toolStripFind_Click(ByVal sender As Object, ByVal e As System.EventArgs) _
             Handles toolStripFind.Click
 
         ' Display find dialog
