@@ -43,7 +43,7 @@ Public Class frmSimpleTest
         MyBase.ShowDialog(owner)
     End Sub
 
-    Private Sub Form1_Paint(sender As Object, e As PaintEventArgs) Handles Me.Paint
+    Private Sub frmSimpleTest_Paint(sender As Object, e As PaintEventArgs) Handles Me.Paint
         Dim ResoruceName As String = String.Concat(Assembly.GetExecutingAssembly().GetName().Name, ".Resources.resources")
         Dim strm As IO.Stream = Assembly.GetExecutingAssembly().GetManifestResourceStream(ResoruceName)
         Dim ResourcesImages = New ResourceReader(strm)
