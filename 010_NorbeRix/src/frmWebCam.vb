@@ -103,7 +103,7 @@ Public Class frmWebCam
             AvviaWebCAm()
         End If
     End Sub
-    Private Sub Form1_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmWebCam_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         ' The border is the outer size minus the client size. For example, with Width 828 and
         ' client width 812 the border is 16, so Width becomes 666 + 140 + 16 + 6 = 828.
@@ -235,7 +235,7 @@ Public Class frmWebCam
 
     End Sub
 
-    Private Sub Form1_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
+    Private Sub frmWebCam_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
         ' Stop is enabled only while a preview is connected. This keeps a disconnect from going to
         ' a window that is already destroyed.
         If BtnStop.Enabled = True Then
