@@ -1,7 +1,7 @@
 Imports Xunit
 Imports MappeN
 
-''' <summary>J3: the geodesy helpers against points computed independently.</summary>
+''' <summary>The geodesy helpers against points computed independently.</summary>
 Public Class CalcGPSTests
     Private Const Deg As Double = Math.PI / 180
 

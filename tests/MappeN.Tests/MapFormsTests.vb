@@ -4,7 +4,7 @@ Imports GMap.NET
 Imports GMap.NET.WindowsForms
 Imports MappeN
 
-''' <summary>J1 and J2: the map picker and the static-map export, driven as a user does.</summary>
+''' <summary>The map picker and the static-map export, driven as a user does.</summary>
 Public Class MapFormsTests
     Implements IDisposable
     Private Const Deg As Double = Math.PI / 180
