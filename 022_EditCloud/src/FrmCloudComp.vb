@@ -646,10 +646,8 @@ Public Class FrmCloudComp
         TraduciControlli(Me.Controls)
 
         If TypeOf Me Is Form Then
-            Dim frm As Form = CType(Me, Form)
-
             ' Traduci i controlli dinamici nel ContextMenuStrip
-            For Each ctrl As Object In frm.Controls
+            For Each ctrl As Object In Me.Controls
                 If TypeOf (ctrl) Is ToolStrip Then
                     TraduciToolStrip(CType(ctrl, ToolStrip))
                 End If

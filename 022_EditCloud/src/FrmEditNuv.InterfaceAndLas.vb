@@ -265,9 +265,9 @@ Partial Public Class FrmEditNuv
         ' The offset is the centre of the active extents. This keeps the scaled integers as small
         ' as possible. With no active points the sentinels cancel out, the offset comes out as 0,
         ' and the header extents keep the ±9.0E+30 values.
-        CoupTemp.x = xMin + CDbl((xMax - xMin) / 2)
-        CoupTemp.y = yMin + CDbl((yMax - yMin) / 2)
-        CoupTemp.z = zMin + CDbl((zMax - zMin) / 2)
+        CoupTemp.x = xMin + (xMax - xMin) / 2
+        CoupTemp.y = yMin + (yMax - yMin) / 2
+        CoupTemp.z = zMin + (zMax - zMin) / 2
 
         ' 'Scrittura su file LAS------------------------------------------------------------------------
         buf = New Byte(3) {}

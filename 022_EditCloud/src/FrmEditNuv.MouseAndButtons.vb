@@ -117,9 +117,9 @@ Partial Public Class FrmEditNuv
                     If VarCmdS = 2 Then
                         myBrushRed.Color = Color.FromArgb(64, 0, 255, 255)
                         BufferGraphicTemp.FillRectangle(myBrushRed,
-                        CType(Min(RealToScreenX3D(PZoom.X), e.X), Single), CType(Min(RealToScreenY3D(PZoom.Y), e.Y), Single), Abs(e.X - RealToScreenX3D(PZoom.X)), Abs(e.Y - RealToScreenY3D(PZoom.Y)))
+                        Min(RealToScreenX3D(PZoom.X), e.X), Min(RealToScreenY3D(PZoom.Y), e.Y), Abs(e.X - RealToScreenX3D(PZoom.X)), Abs(e.Y - RealToScreenY3D(PZoom.Y)))
                         BufferGraphicTemp.DrawRectangle(myPen00,
-                        CType(Min(RealToScreenX3D(PZoom.X), e.X), Single), CType(Min(RealToScreenY3D(PZoom.Y), e.Y), Single), Abs(e.X - RealToScreenX3D(PZoom.X)), Abs(e.Y - RealToScreenY3D(PZoom.Y)))
+                        Min(RealToScreenX3D(PZoom.X), e.X), Min(RealToScreenY3D(PZoom.Y), e.Y), Abs(e.X - RealToScreenX3D(PZoom.X)), Abs(e.Y - RealToScreenY3D(PZoom.Y)))
                     End If
 
                 Case ""
@@ -127,12 +127,12 @@ Partial Public Class FrmEditNuv
                     If BtnSelRett.Checked Then
                         If SelFin Then
                             myBrushRed.Color = Color.FromArgb(64, 255, 0, 0)
-                            BufferGraphicTemp.FillRectangle(myBrushRed, CType(Min(RealToScreenX3D(P1Click.x), e.X), Single),
-                                                            CType(Min(RealToScreenY3D(P1Click.y), e.Y), Single),
+                            BufferGraphicTemp.FillRectangle(myBrushRed, Min(RealToScreenX3D(P1Click.x), e.X),
+                                                            Min(RealToScreenY3D(P1Click.y), e.Y),
                                                             Abs(e.X - RealToScreenX3D(P1Click.x)),
                                                             Abs(e.Y - RealToScreenY3D(P1Click.y)))
-                            BufferGraphicTemp.DrawRectangle(myPen00, CType(Min(RealToScreenX3D(P1Click.x), e.X), Single),
-                                                            CType(Min(RealToScreenY3D(P1Click.y), e.Y), Single),
+                            BufferGraphicTemp.DrawRectangle(myPen00, Min(RealToScreenX3D(P1Click.x), e.X),
+                                                            Min(RealToScreenY3D(P1Click.y), e.Y),
                                                             Abs(e.X - RealToScreenX3D(P1Click.x)),
                                                             Abs(e.Y - RealToScreenY3D(P1Click.y)))
                         End If

@@ -197,9 +197,7 @@ Public Class FrmPointCab
         TraduciControlli(Me.Controls)
 
         If TypeOf Me Is Form Then
-            Dim frm As Form = DirectCast(Me, Form)
-
-            For Each ctrl In frm.Controls
+            For Each ctrl In Me.Controls
                 If TypeOf ctrl Is ToolStrip Then
                     TraduciToolStrip(CType(ctrl, ToolStrip))
                 End If
