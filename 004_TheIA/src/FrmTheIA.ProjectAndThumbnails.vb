@@ -556,7 +556,7 @@ Partial Public Class FrmTheIA
         If IdxImg = IndexSel Then
             ' Lets the label repaint with its new image before the check mark is drawn on top.
             Application.DoEvents()
-            CType(thumb, Label).CreateGraphics().DrawImage(My.Resources.conferma_32, 4, (128 - 32 - 4), 32, 32)
+            thumb.CreateGraphics().DrawImage(My.Resources.conferma_32, 4, (128 - 32 - 4), 32, 32)
         End If
 
         bmpT.Dispose()
@@ -599,7 +599,7 @@ Partial Public Class FrmTheIA
         If imgOld IsNot Nothing Then imgOld.Dispose()
         If IdxImg = IndexSel Then
             Application.DoEvents()
-            CType(thumb, Label).CreateGraphics().DrawImage(My.Resources.conferma_32, 4, (128 - 32 - 4), 32, 32)
+            thumb.CreateGraphics().DrawImage(My.Resources.conferma_32, 4, (128 - 32 - 4), 32, 32)
         End If
 
         bmpT.Dispose()

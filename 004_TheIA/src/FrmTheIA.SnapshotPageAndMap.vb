@@ -598,8 +598,7 @@ Partial Public Class FrmTheIA
         ' FrmTheIA inherits Form, so this branch always runs. Top-level ToolStrips are passed to
         ' TraduciToolStrip here as well as in TraduciControlli.
         If TypeOf Me Is Form Then
-            Dim frm As Form = DirectCast(Me, Form)
-            For Each ctrl In frm.Controls
+            For Each ctrl In Me.Controls
                 If TypeOf ctrl Is ToolStrip Then
                     TraduciToolStrip(DirectCast(ctrl, ToolStrip))
                 End If
