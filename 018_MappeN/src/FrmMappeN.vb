@@ -444,8 +444,7 @@ Public Class FrmMappeN
 
         ' Traduce i Menu (MenuStrip o ContextMenuStrip)
         If TypeOf Me Is Form Then
-            Dim frm As Form = CType(Me, Form)
-            For Each ctrl As Object In frm.Controls
+            For Each ctrl As Object In Me.Controls
                 If TypeOf ctrl Is ToolStrip Then
                     TraduciToolStrip(CType(ctrl, ToolStrip))
                 End If
