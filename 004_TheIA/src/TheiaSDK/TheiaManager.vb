@@ -275,7 +275,7 @@ Namespace TheiaSDK
                 End If
 
                 ' Verifica che non ci siano troppi punti
-                If imagePoints.Count > 10 Then
+                If imagePoints.Count > TheiaWrapper.MAX_IMAGES Then
                     Throw New ArgumentException(Language.Lingue.ModGlobalTranslate.TradGlob.Traduci("Numero massimo di immagini superato", StriLingua, "TabMsg"))
                 End If
 
@@ -296,10 +296,10 @@ Namespace TheiaSDK
                 Dim imageList As String = String.Join(",", imageNames)
 
                 ' Prepara il buffer per il messaggio NMEA
-                Dim nmeaMessage As New StringBuilder(1024)
+                Dim nmeaMessage As New StringBuilder(TheiaWrapper.BUFFER_SIZE)
 
                 ' Esegui il calcolo
-                Dim result = TheiaWrapper.QCorePositionCompute(nmeaMessage, 1024, pixels.ToArray(), imageList)
+                Dim result = TheiaWrapper.QCorePositionCompute(nmeaMessage, TheiaWrapper.BUFFER_SIZE, pixels.ToArray(), imageList)
 
                 ' Parsa il risultato
                 Dim positionResult = ParsePositionResult(nmeaMessage.ToString(), imagePoints)
