@@ -74,10 +74,10 @@ Partial Public Class FrmEditNuv
         Try
             ' Angles are in gradians: a value of 100 becomes PI/2 radians. They are computed once
             ' and passed to From3Dto2DX/Y for every point.
-            CosA = Math.Sin(AngOriz * Math.PI / 200)
-            SinA = Math.Cos(AngOriz * Math.PI / 200)
-            CosV = Math.Sin(AngVert * Math.PI / 200)
-            SinV = Math.Cos(AngVert * Math.PI / 200)
+            SinA = Math.Sin(AngOriz * Math.PI / 200)
+            CosA = Math.Cos(AngOriz * Math.PI / 200)
+            SinV = Math.Sin(AngVert * Math.PI / 200)
+            CosV = Math.Cos(AngVert * Math.PI / 200)
 
             'calcola anche i punti esterni per non creare buchi
             Pt0.x = ScreenToRealX3D(3)
@@ -133,8 +133,8 @@ Partial Public Class FrmEditNuv
                 If PFlag(N) = 0 Or PFlag(N) = 1 Then
 
                     'Ruota
-                    Pt2.x = From3Dto2DX(Nxs(N) - CoPtOss.x, Nys(N) - CoPtOss.y, Nzs(N) - CoPtOss.z, CosA, SinA, CosV, SinV)
-                    Pt2.y = From3Dto2DY(Nxs(N) - CoPtOss.x, Nys(N) - CoPtOss.y, Nzs(N) - CoPtOss.z, CosA, SinA, CosV, SinV)
+                    Pt2.x = From3Dto2DX(Nxs(N) - CoPtOss.x, Nys(N) - CoPtOss.y, Nzs(N) - CoPtOss.z, SinA, CosA, SinV, CosV)
+                    Pt2.y = From3Dto2DY(Nxs(N) - CoPtOss.x, Nys(N) - CoPtOss.y, Nzs(N) - CoPtOss.z, SinA, CosA, SinV, CosV)
 
                     'Filtra punti fuori finestra
                     If Pt2.x > Pt0.x And Pt2.x < Pt1.x And Pt2.y > Pt0.y And Pt2.y < Pt1.y Then
@@ -289,10 +289,10 @@ Partial Public Class FrmEditNuv
         Dim PixSizeTmp As Short, PassoEnt As Integer
         Dim Colors As Color()
         Try
-            CosA = Math.Sin(AngOriz * Math.PI / 200)
-            SinA = Math.Cos(AngOriz * Math.PI / 200)
-            CosV = Math.Sin(AngVert * Math.PI / 200)
-            SinV = Math.Cos(AngVert * Math.PI / 200)
+            SinA = Math.Sin(AngOriz * Math.PI / 200)
+            CosA = Math.Cos(AngOriz * Math.PI / 200)
+            SinV = Math.Sin(AngVert * Math.PI / 200)
+            CosV = Math.Cos(AngVert * Math.PI / 200)
 
             'calcola anche i punti esterni per non creare buchi
             Pt0.x = ScreenToRealX3D(3)
@@ -336,8 +336,8 @@ Partial Public Class FrmEditNuv
                 If PFlag(N) = 0 Or PFlag(N) = 1 Then
 
                     'Ruota
-                    Pt2.x = From3Dto2DX(Nxs(N) - CoPtOss.x, Nys(N) - CoPtOss.y, Nzs(N) - CoPtOss.z, CosA, SinA, CosV, SinV)
-                    Pt2.y = From3Dto2DY(Nxs(N) - CoPtOss.x, Nys(N) - CoPtOss.y, Nzs(N) - CoPtOss.z, CosA, SinA, CosV, SinV)
+                    Pt2.x = From3Dto2DX(Nxs(N) - CoPtOss.x, Nys(N) - CoPtOss.y, Nzs(N) - CoPtOss.z, SinA, CosA, SinV, CosV)
+                    Pt2.y = From3Dto2DY(Nxs(N) - CoPtOss.x, Nys(N) - CoPtOss.y, Nzs(N) - CoPtOss.z, SinA, CosA, SinV, CosV)
 
                     'Filtra punti fuori finestra
                     If Pt2.x > Pt0.x And Pt2.x < Pt1.x And Pt2.y > Pt0.y And Pt2.y < Pt1.y Then
@@ -487,10 +487,10 @@ Partial Public Class FrmEditNuv
         Dim PiInTmp As Integer, PfInTmp As Integer, PixSizeTmp As Short
         Dim Colors() As Color
 
-        CosA = Math.Sin(AngOriz * Math.PI / 200)
-        SinA = Math.Cos(AngOriz * Math.PI / 200)
-        CosV = Math.Sin(AngVert * Math.PI / 200)
-        SinV = Math.Cos(AngVert * Math.PI / 200)
+        SinA = Math.Sin(AngOriz * Math.PI / 200)
+        CosA = Math.Cos(AngOriz * Math.PI / 200)
+        SinV = Math.Sin(AngVert * Math.PI / 200)
+        CosV = Math.Cos(AngVert * Math.PI / 200)
 
         'calcola anche i punti esterni per non creare buchi
         Pt0.x = ScreenToRealX3D(3)
@@ -547,8 +547,8 @@ Partial Public Class FrmEditNuv
             If PFlag(N) = 0 Or PFlag(N) = 1 Then
 
                 'Ruota
-                Pt2.x = From3Dto2DX(Nxs(N) - CoPtOss.x, Nys(N) - CoPtOss.y, Nzs(N) - CoPtOss.z, CosA, SinA, CosV, SinV)
-                Pt2.y = From3Dto2DY(Nxs(N) - CoPtOss.x, Nys(N) - CoPtOss.y, Nzs(N) - CoPtOss.z, CosA, SinA, CosV, SinV)
+                Pt2.x = From3Dto2DX(Nxs(N) - CoPtOss.x, Nys(N) - CoPtOss.y, Nzs(N) - CoPtOss.z, SinA, CosA, SinV, CosV)
+                Pt2.y = From3Dto2DY(Nxs(N) - CoPtOss.x, Nys(N) - CoPtOss.y, Nzs(N) - CoPtOss.z, SinA, CosA, SinV, CosV)
 
                 'Filtra punti fuori finestra
                 If Pt2.x > Pt0.x And Pt2.x < Pt1.x And Pt2.y > Pt0.y And Pt2.y < Pt1.y Then
