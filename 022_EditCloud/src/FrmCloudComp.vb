@@ -314,9 +314,9 @@ Public Class FrmCloudComp
             Exit Sub
         End If
 
-        Dim StogliaTaglio As Single
-        StogliaTaglio = Val(TxtCSF_OffSet.Text.Replace(",", "."))
-        If StogliaTaglio <= 0 Then
+        Dim SogliaTaglio As Single
+        SogliaTaglio = Val(TxtCSF_OffSet.Text.Replace(",", "."))
+        If SogliaTaglio <= 0 Then
             MessageBox.Show(TradGlob.Traduci("Soglia di taglio non valida", striLingua, "TabMsg"), TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Error)
             Exit Sub
         End If
@@ -330,7 +330,7 @@ Public Class FrmCloudComp
             startInfo.FileName = CloudCompareEXE
             ' Resolution and threshold were both checked to be above zero, and are written with a
             ' dot decimal.
-            startInfo.Arguments = " -O -GLOBAL_SHIFT AUTO " & Convert.ToChar(34) & FileLasInput & Convert.ToChar(34) & " -C_EXPORT_FMT LAS -NO_TIMESTAMP -CSF -SCENES " & TipoOrograf & " -CLOTH_RESOLUTION " & Risoluzione.ToString.Trim.Replace(",", ".") & " -CLASS_THRESHOLD " & StogliaTaglio.ToString.Trim.Replace(",", ".") & " -EXPORT_GROUND"
+            startInfo.Arguments = " -O -GLOBAL_SHIFT AUTO " & Convert.ToChar(34) & FileLasInput & Convert.ToChar(34) & " -C_EXPORT_FMT LAS -NO_TIMESTAMP -CSF -SCENES " & TipoOrograf & " -CLOTH_RESOLUTION " & Risoluzione.ToString.Trim.Replace(",", ".") & " -CLASS_THRESHOLD " & SogliaTaglio.ToString.Trim.Replace(",", ".") & " -EXPORT_GROUND"
 
             startInfo.WindowStyle = ProcessWindowStyle.Normal
             Dim StartProcess As Process = System.Diagnostics.Process.Start(startInfo)
@@ -488,17 +488,17 @@ Public Class FrmCloudComp
     End Sub
 
     Private Sub ApplicaRiduzioneRumore()
-        Dim until As String = ""            'RADIUS oppure KNN
+        Dim modoVicini As String = ""       'RADIUS oppure KNN
         Dim parametro As String = ""        'distanza raggio oppure numero punti
         Dim R_Temp As Single                'distanza raggio
         Dim K_Temp As Integer               'numero punti
 
         ' Both options sit in PanelNoise and OpNoiseSfera starts checked, so exactly one is
-        ' checked. until picks the tool's neighbour mode, and parametro carries either the radius
+        ' checked. modoVicini picks the tool's neighbour mode, and parametro carries either the radius
         ' or the count.
         If OpNoiseSfera.Checked = True Then
             'Si seleziona numero punti in base al raggio
-            until = "RADIUS"
+            modoVicini = "RADIUS"
             R_Temp = Val(TxtNoiseSfera.Text.Replace(",", "."))
             ' parametro is built before the check; nothing is launched when the check fails.
             parametro = R_Temp.ToString.Trim.Replace(",", ".")
@@ -510,7 +510,7 @@ Public Class FrmCloudComp
 
         If OpNoiseVicini.Checked = True Then
             'si seleziona solo numero punti
-            until = "KNN"
+            modoVicini = "KNN"
             ' Same rounding as the SOR count: "3.5" becomes 4. Counts of 2 or less are refused
             ' below.
             K_Temp = Convert.ToInt32(Val(TxtNoisePunti.Text.Replace(",", ".")))
@@ -529,7 +529,7 @@ Public Class FrmCloudComp
             'Parametri cloud compare 005
             startInfo.FileName = CloudCompareEXE
             ' "REL 1.0 RIP" is fixed and cannot be changed from the dialog.
-            startInfo.Arguments = " -O -GLOBAL_SHIFT AUTO " & Convert.ToChar(34) & FileLasInput & Convert.ToChar(34) & " -C_EXPORT_FMT LAS -NO_TIMESTAMP -NOISE " & until & " " & parametro & " REL 1.0 RIP"  'RIP = rimuovi punti chiamati noise, chiara l'opzione di mantenere solo i punti validi con "-NOISE_KEEP"
+            startInfo.Arguments = " -O -GLOBAL_SHIFT AUTO " & Convert.ToChar(34) & FileLasInput & Convert.ToChar(34) & " -C_EXPORT_FMT LAS -NO_TIMESTAMP -NOISE " & modoVicini & " " & parametro & " REL 1.0 RIP"  'RIP = rimuovi punti chiamati noise, chiara l'opzione di mantenere solo i punti validi con "-NOISE_KEEP"
 
             startInfo.WindowStyle = ProcessWindowStyle.Normal
             Dim StartProcess As Process = System.Diagnostics.Process.Start(startInfo)
