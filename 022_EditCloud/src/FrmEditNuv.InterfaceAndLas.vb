@@ -340,9 +340,9 @@ Partial Public Class FrmEditNuv
         aBinaryW.Write(buf.ToArray)
         buf = BitConverter.GetBytes(yMin)
         aBinaryW.Write(buf.ToArray)
-        buf = BitConverter.GetBytes(Convert.ToDouble(zMax))
+        buf = BitConverter.GetBytes(zMax)
         aBinaryW.Write(buf.ToArray)
-        buf = BitConverter.GetBytes(Convert.ToDouble(zMin))
+        buf = BitConverter.GetBytes(zMin)
         aBinaryW.Write(buf.ToArray)                                                 'Max and Min Coordinate Extent
         buf = New Byte(7) {}
         aBinaryW.Write(buf)
