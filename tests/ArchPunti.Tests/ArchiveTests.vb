@@ -2,7 +2,7 @@ Imports System.IO
 Imports Xunit
 Imports MappeN
 
-''' <summary>J1, J2, J11, J12: archives made, filled, returned and looked up as the program does.</summary>
+''' <summary>Archives made, filled, returned and looked up as the program does.</summary>
 Public Class ArchiveTests
     Implements IDisposable
     Private res, tmp As String
@@ -29,7 +29,7 @@ Public Class ArchiveTests
                                 End Sub)
         Assert.Equal({"A001", "RTAA12", "Rilievo_1_2"}, Query(res, "SELECT name FROM sqlite_master WHERE type='table' ORDER BY name"))
 
-        ' J11: the points file goes into the chosen archive and is then deleted.
+        ' The points file goes into the chosen archive and is then deleted.
         Dim punti = Path.Combine(tmp, "punti.txt")
         File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "examples", "punti_rilievo.txt"), punti)
         Dim fin As New frmInPunti With {.ThpResDir = res, .FilePunti = punti}
@@ -43,7 +43,7 @@ Public Class ArchiveTests
         Assert.Equal({"S1|1000.000|2000.000|100.50", "S2|1050.250|2010.750|101.20", "P100|1020.125|1990.500|99.80"},
                      Query(res, "SELECT nome,cx,cy,cz FROM RTAA12"))
 
-        ' J12: with PregeoTipo RTAA a municipality code "0012" names the table RTAA12.
+        ' With PregeoTipo RTAA a municipality code "0012" names the table RTAA12.
         ConfigLib.ConfigManager.SetSettingOnMemory("PregeoTipo", "RTAA")
         Dim cx, cy, cz As Double, descr As String = ""
         Dim ga As New GestArch With {.ThpResDir = res}
@@ -118,7 +118,7 @@ Public Class ArchiveTests
 
     <Fact>
     Public Sub APointsFileWithAStoredNameStoresNothingAndIsKept()
-        ' J11: the second name is already in A001, so no point of the file is stored and the file stays.
+        ' The second name is already in A001, so no point of the file is stored and the file stays.
         Dim punti = Path.Combine(tmp, "punti.txt")
         File.WriteAllLines(punti, {"N1", "PF01/0010/A001"}.Select(Function(n) n & New String(Chr(1), 10)), Text.Encoding.Default)
         Dim tm = AnswerMessages()

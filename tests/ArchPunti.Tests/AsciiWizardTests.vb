@@ -1,7 +1,7 @@
 Imports System.IO
 Imports Xunit
 
-''' <summary>J13 and J14: the ASCII import wizards, each column labelled from its header menu.</summary>
+''' <summary>The ASCII import wizards, each column labelled from its header menu.</summary>
 Public Class AsciiWizardTests
     Public Sub New()
         TestHost.Init()

@@ -2,7 +2,7 @@ Imports System.IO
 Imports Xunit
 Imports MappeN
 
-''' <summary>J5, J7 and the sexagesimal text stored in lat/longi.</summary>
+''' <summary>Lat/long added from a TAF-WGS84 file, missing lat/long computed, and the sexagesimal text stored in lat/longi.</summary>
 Public Class LatLongTests
     Implements IDisposable
     Private res, tmp As String

@@ -1,7 +1,7 @@
 Imports System.IO
 Imports Xunit
 
-''' <summary>J3: a TAF archive downloaded as a zip, unpacked, and one municipality imported as an archive.</summary>
+''' <summary>A TAF archive downloaded as a zip, unpacked, and one municipality imported as an archive.</summary>
 Public Class TafImportTests
     Implements IDisposable
     Private res, tmp As String
