@@ -65,7 +65,7 @@ Public Class DemTests
         End Using
     End Sub
 
-    ''' <summary>J10: an http server of the list, reached through http_proxy (the stand-in), gives the tile; it is unzipped.</summary>
+    ''' <summary>An http server of the list, reached through http_proxy (the stand-in), gives the tile; it is unzipped.</summary>
     <Fact>
     Public Sub SrtmTileDownloadedThroughProxyAndUnzipped()
         Dim port As Integer

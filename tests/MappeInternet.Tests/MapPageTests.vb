@@ -7,7 +7,7 @@ Imports MappeInternet
 Imports MapServer
 
 ''' <summary>
-''' The map dialogs (J6-J9) on the shipped map pages, as a user works them: the internet check and the Bing
+''' The map dialogs on the shipped map pages, as a user works them: the internet check and the Bing
 ''' services go through the map-server stand-in as the http proxy, the clicks land on the map control.
 ''' </summary>
 Public Class MapPageTests
@@ -58,7 +58,7 @@ Public Class MapPageTests
         Return g.OndulazioneEGM2008(latDeg * Math.PI / 180, lonDeg * Math.PI / 180, False)
     End Function
 
-    ''' <summary>J6: the point clicked on the Google map comes back in radians with its ellipsoidal height; in the geoid
+    ''' <summary>The point clicked on the Google map comes back in radians with its ellipsoidal height; in the geoid
     ''' grid's last row, past its last node, with its map height and a warning.</summary>
     <Theory>
     <InlineData(Lat, Lon, 0)>
@@ -89,7 +89,7 @@ Public Class MapPageTests
         Near(ground + Geoid(la, lo), h, 0.01)
     End Sub
 
-    ''' <summary>J6 from Google Earth (016's ge_exe, its own process): the point comes back and the host's window gets the focus.</summary>
+    ''' <summary>From Google Earth (016's ge_exe, its own process): the point comes back and the host's window gets the focus.</summary>
     <Fact>
     Public Sub CoordinateFromGoogleEarth()
         ' ge_exe's two buttons are pressed through X.
@@ -111,7 +111,7 @@ Public Class MapPageTests
         Assert.Matches("LatP: 0\.\d+", out.ToString())
     End Sub
 
-    ''' <summary>J7: a point captured on Google (page height + EGM2008) and two on Bing (REST heights), the last deleted, exported 1-based.</summary>
+    ''' <summary>A point captured on Google (page height + EGM2008) and two on Bing (REST heights), the last deleted, exported 1-based.</summary>
     <Fact>
     Public Sub PointsCapturedOnBothMaps()
         Dim log As New List(Of String)
@@ -160,7 +160,7 @@ Public Class MapPageTests
         End Using
     End Sub
 
-    ''' <summary>J8: a scan of the area round the survey gives the sea-level heights of all grid nodes, none missing:
+    ''' <summary>A scan of the area round the survey gives the sea-level heights of all grid nodes, none missing:
     ''' 5 x 5 cells, and 35 x 10 cells, whose summed steps end just past the last column and row.</summary>
     <Theory>
     <InlineData(0, 0)>
@@ -191,7 +191,7 @@ Public Class MapPageTests
         End Using
     End Sub
 
-    ''' <summary>J7: after a point named without digits, the next name proposed is that name numbered 1.</summary>
+    ''' <summary>After a point named without digits, the next name proposed is that name numbered 1.</summary>
     <Fact>
     Public Sub NextNameAfterNameWithoutDigits()
         Dim proposed As String = Nothing
@@ -211,7 +211,7 @@ Public Class MapPageTests
         Assert.Equal("Casa1", proposed)
     End Sub
 
-    ''' <summary>J9: a line and a circle drawn on the map are exported to dismapgoog.tmp.</summary>
+    ''' <summary>A line and a circle drawn on the map are exported to dismapgoog.tmp.</summary>
     <Fact>
     Public Sub DrawnShapesExported()
         TestHost.OnNextForm(Sub(f)
@@ -247,7 +247,7 @@ Public Class MapPageTests
 
     <Fact>
     Public Sub CoordinateFromBingMap()
-        ' J6 on the Bing tab: the place search and the heights come from the Bing REST service, the
+        ' On the Bing tab: the place search and the heights come from the Bing REST service, the
         ' program's fixed http host reached through the map-server stand-in as proxy.
         Dim c As New cls_mappe(TestHost.ResDir, dir, "")
         c.SetProp(1, 0)

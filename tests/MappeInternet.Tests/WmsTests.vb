@@ -136,7 +136,7 @@ Public Class WmsTests
         Assert.Equal("WMS_Cat_2 = new Microsoft.Maps.TileLayer({", b(5))
     End Sub
 
-    ''' <summary>J1: the capabilities are shown in the text editor, then Yes fills version and image size.</summary>
+    ''' <summary>The capabilities are shown in the text editor, then Yes fills version and image size.</summary>
     <Fact>
     Public Sub CatastoSettingsFromCapabilities()
         Dim version As String = Nothing, width As String = Nothing, others As New List(Of String)
@@ -163,7 +163,7 @@ Public Class WmsTests
         Assert.Equal({"1.3.0", "2048"}, {version, width})
     End Sub
 
-    ''' <summary>J1: an image width that is not a number is refused with a warning, and the dialog stays open.</summary>
+    ''' <summary>An image width that is not a number is refused with a warning, and the dialog stays open.</summary>
     <Fact>
     Public Sub CatastoSettingsWithNonNumericWidthRefused()
         Dim messages As New List(Of String), stillOpen As Boolean
@@ -185,7 +185,7 @@ Public Class WmsTests
         Assert.True(stillOpen)
     End Sub
 
-    ''' <summary>J1 typed settings saved, then J5 reads them: the parcel report from GetFeatureInfo.</summary>
+    ''' <summary>Cadastral WMS settings typed and saved, then read by the parcel lookup: the parcel report from GetFeatureInfo.</summary>
     <Fact>
     Public Sub ParcelReportFromSavedServer()
         Steps(Sub(f)
