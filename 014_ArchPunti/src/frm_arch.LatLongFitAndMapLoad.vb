@@ -90,8 +90,8 @@ Partial Public Class frm_arch
         For i = 1 To GridPunti.RowCount
             If GridPunti.Item("nome", i - 1).Value.ToString <> "" Then
                 'coordinate note a piano terra
-                x = CDbl(Val(GridPunti.Item("cx", i - 1).Value))
-                y = CDbl(Val(GridPunti.Item("cy", i - 1).Value))
+                x = Val(GridPunti.Item("cx", i - 1).Value)
+                y = Val(GridPunti.Item("cy", i - 1).Value)
                 'determino il fuso
                 lprec = GridPunti.Item("lat", i - 1).Value.ToString
                 lat = fGPS.DegToRad(lprec)
@@ -389,8 +389,8 @@ Partial Public Class frm_arch
                 If GridPunti.Item("nome", i - 1).Value.ToString <> "" Then
                     'coordinate note a piano terra
                     nomePunto = GridPunti.Item("nome", i - 1).Value.ToString
-                    x = CDbl(Val(GridPunti.Item("cx", i - 1).Value))
-                    y = CDbl(Val(GridPunti.Item("cy", i - 1).Value))
+                    x = Val(GridPunti.Item("cx", i - 1).Value)
+                    y = Val(GridPunti.Item("cy", i - 1).Value)
                     lprec = GridPunti.Item("lat", i - 1).Value.ToString
                     lat = fGPS.DegToRad(lprec)
                     lprec = GridPunti.Item("longi", i - 1).Value.ToString

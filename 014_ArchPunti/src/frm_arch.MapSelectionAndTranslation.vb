@@ -262,7 +262,7 @@ Partial Public Class frm_arch
 
             objwrite.Close()
         Finally
-            If objwrite IsNot Nothing Then CType(objwrite, IDisposable).Dispose()
+            If objwrite IsNot Nothing Then objwrite.Dispose()
         End Try
 
         ' Chiude il form
@@ -347,7 +347,7 @@ Partial Public Class frm_arch
                 ' Determina lo stato attuale della selezione
                 Dim selezionato As Boolean = False
                 If TypeOf ListPuntiMappa Is CheckedListBox Then
-                    selezionato = CType(ListPuntiMappa, CheckedListBox).GetItemChecked(indice)
+                    selezionato = ListPuntiMappa.GetItemChecked(indice)
                 End If
 
                 ' Toggle della selezione
@@ -503,7 +503,7 @@ Partial Public Class frm_arch
     Public Sub SelezionaTuttiIPunti()
         Try
             If TypeOf ListPuntiMappa Is CheckedListBox Then
-                With CType(ListPuntiMappa, CheckedListBox)
+                With ListPuntiMappa
                     For i As Integer = 0 To .Items.Count - 1
                         ' Each SetItemChecked raises ItemCheck, which marks the point in
                         ' PuntiMappa later through BeginInvoke.
@@ -525,7 +525,7 @@ Partial Public Class frm_arch
     Public Sub DeselezionaTuttiIPunti()
         Try
             If TypeOf ListPuntiMappa Is CheckedListBox Then
-                With CType(ListPuntiMappa, CheckedListBox)
+                With ListPuntiMappa
                     For i As Integer = 0 To .Items.Count - 1
                         .SetItemChecked(i, False)
                     Next

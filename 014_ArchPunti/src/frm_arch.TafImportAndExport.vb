@@ -156,7 +156,7 @@ Partial Public Class frm_arch
             objCmd.Dispose()
         Finally
             objconn.Close()
-            If Not Fp1 Is Nothing Then CType(Fp1, IDisposable).Dispose()
+            If Not Fp1 Is Nothing Then Fp1.Dispose()
         End Try
 
         ListTabelle.Items.Add(NomeArch)
@@ -251,7 +251,7 @@ Partial Public Class frm_arch
             Next
             swOut.Close()
         Finally
-            If Not swOut Is Nothing Then CType(swOut, IDisposable).Dispose()
+            If Not swOut Is Nothing Then swOut.Dispose()
         End Try
         Me.Close()
     End Sub
@@ -388,7 +388,7 @@ Partial Public Class frm_arch
             Fp1.Dispose()
             calc = Nothing
         Finally
-            If Not Fp1 Is Nothing Then CType(Fp1, IDisposable).Dispose()
+            If Not Fp1 Is Nothing Then Fp1.Dispose()
         End Try
     End Sub
 
@@ -472,7 +472,7 @@ Partial Public Class frm_arch
             objCmd.Dispose()
         Finally
             objconn.Close()
-            If Not Fp1 Is Nothing Then CType(Fp1, IDisposable).Dispose()
+            If Not Fp1 Is Nothing Then Fp1.Dispose()
         End Try
 
         ListTabelle.Items.Add(NomeArch)
@@ -603,10 +603,10 @@ Partial Public Class frm_arch
 
                             Loop
                         Finally
-                            If Not StrByOrd Is Nothing Then CType(StrByOrd, IDisposable).Dispose()
+                            If Not StrByOrd Is Nothing Then StrByOrd.Dispose()
                         End Try
                     Finally
-                        If Not Fp1 Is Nothing Then CType(Fp1, IDisposable).Dispose()
+                        If Not Fp1 Is Nothing Then Fp1.Dispose()
                     End Try
                 End If
             Finally
