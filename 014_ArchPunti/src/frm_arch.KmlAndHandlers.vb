@@ -512,10 +512,7 @@ Partial Public Class frm_arch
     ''' 30' 12.345" goes back to "45.3012345" for editing.
     ''' </summary>
     Private Function DispToInput(ByVal MyAng As String) As String
-        Dim MyStr As String
-
-        MyStr = MyAng.Replace("'", "").Replace(".", "").Replace("""", "").Replace(" ", "").Replace("°", ".").Trim()
-        Return MyStr
+        Return MyAng.Replace("'", "").Replace(".", "").Replace("""", "").Replace(" ", "").Replace("°", ".").Trim()
     End Function
 
     Private Sub BtnClose_Click(sender As Object, e As EventArgs) Handles BtnClose.Click

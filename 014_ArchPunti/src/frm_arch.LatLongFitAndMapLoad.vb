@@ -495,8 +495,7 @@ Partial Public Class frm_arch
             GMapControl.Overlays.Add(OverlayPunti)
             InizializzaOverlaySelezioni()
         Catch ex As Exception
-            Dim exc As Exception = ex
-            MessageBox.Show(Lingue.ModGlobalTranslate.TradGlob.Traduci("Errore inaspettato : ", striLingua, "TabMsg") & exc.Message, Lingue.ModGlobalTranslate.TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show(Lingue.ModGlobalTranslate.TradGlob.Traduci("Errore inaspettato : ", striLingua, "TabMsg") & ex.Message, Lingue.ModGlobalTranslate.TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
 
         GMapControl.MinZoom = 1
