@@ -48,8 +48,8 @@ Public Class FrmImpASCII_graf
 
     Private Sub btnEditFile_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnEditFile.Click
         If IO.File.Exists(txt_file.Text) Then
-            Dim Vaa As New NorbeRix.ShowEditor
-            Vaa.VisualizzaEditor(txt_file.Text, 4, Nothing, Nothing, Nothing)
+            Dim fEdit As New NorbeRix.ShowEditor
+            fEdit.VisualizzaEditor(txt_file.Text, 4, Nothing, Nothing, Nothing)
         End If
     End Sub
 
