@@ -35,14 +35,14 @@ Module taf_rtaa
     End Sub
     Private Function estrai(ByVal cr As String, ByVal StriTot As String) As Short
         Dim delimStr(0) As String
-        Dim i As Exception
+        Dim ex As Exception
         delimStr(0) = cr
         ' StringSplitOptions.None keeps empty fields, so each value keeps its position:
         ' "1~a.mdb~12~out.txt" gives four fields.
         StrEstr = StriTot.Split(delimStr, System.StringSplitOptions.None)
         Try
             estrai = StrEstr.GetUpperBound(0) + 1
-        Catch i
+        Catch ex
             estrai = 0
         End Try
     End Function
