@@ -663,7 +663,6 @@ Public Class FrmCfgWMS
         Dim Rosso As Int16
         Dim Verde As Int16
         Dim Blu As Int16
-        Dim TmpClr As Color
 
         Try
             'lettura del sistema
@@ -686,8 +685,7 @@ Public Class FrmCfgWMS
             Verde = CInt(StriClr.Substring(StriClr.IndexOf(",") + 1, StriClr.LastIndexOf(",") - StriClr.IndexOf(",") - 1))
             Blu = CInt(StriClr.Substring(StriClr.LastIndexOf(",") + 1))
 
-            TmpClr = Color.FromArgb(Rosso, Verde, Blu)
-            Return TmpClr
+            Return Color.FromArgb(Rosso, Verde, Blu)
 
         Catch ex As Exception
             Return Color.Gray
