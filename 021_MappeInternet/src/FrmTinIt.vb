@@ -30,7 +30,7 @@ Public Class FrmTinIt
     Private Sub FrmTinIt_Paint(sender As Object, e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         Using brshTopb As New SolidBrush(GetColorTheme(2))
             ' The top band starts at x 224, just right of lblMappa, which ends at 218.
-            e.Graphics.FillRectangle(brshTopb, 224, 0, Me.ClientRectangle.Width - 224, CInt(60)) 'sfondo angolo alto
+            e.Graphics.FillRectangle(brshTopb, 224, 0, Me.ClientRectangle.Width - 224, 60) 'sfondo angolo alto
             lbl_istruz.BackColor = brshTopb.Color
             lbl_istruz.ForeColor = GetColorTheme(4)
         End Using
