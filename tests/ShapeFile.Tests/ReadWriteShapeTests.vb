@@ -1,7 +1,7 @@
 Imports System.IO
 Imports Xunit
 
-''' <summary>Each geometry kind: exchange file -> shapefile (J2-J5), then shapefile -> exchange file (J1).</summary>
+''' <summary>Each geometry kind: exchange file -> shapefile, then shapefile -> exchange file.</summary>
 Public Class ReadWriteShapeTests
     Implements IDisposable
     Private ReadOnly dir As String = Path.Combine(Path.GetTempPath(), "shp005_" & Guid.NewGuid().ToString("N"))
@@ -23,7 +23,7 @@ Public Class ReadWriteShapeTests
         Return file
     End Function
 
-    ''' <summary>Runs J1 on the shapefile and returns the exchange file's lines and the EPSG code handed back.</summary>
+    ''' <summary>Runs ImportaFileShape on the shapefile and returns the exchange file's lines and the EPSG code handed back.</summary>
     Private Function Import(shp As String, ByRef epsg As Integer) As String()
         Dim txt = Path.Combine(dir, Path.GetFileNameWithoutExtension(shp) & "_out.txt")
         Assert.True(shape.ImportaFileShape(shp, txt, epsg))
