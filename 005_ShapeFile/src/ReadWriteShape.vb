@@ -262,13 +262,13 @@ Public Class ReadWriteShape
 
                 'legge il numero di elementi da leggere
                 Buffer = StreamR.ReadLine()
-                Dim totElemetns As Int32 = Convert.ToInt32(Buffer)
+                Dim totElements As Int32 = Convert.ToInt32(Buffer)
 
                 'legge il numero di campi
                 Buffer = StreamR.ReadLine()
                 totCampi = Convert.ToInt32(Buffer)
 
-                For i = 1 To totElemetns
+                For i = 1 To totElements
                     'legge le coordinate
                     Buffer = StreamR.ReadLine()
                     ' Val reads the leading number with a dot decimal separator and returns 0 for
@@ -365,13 +365,13 @@ Public Class ReadWriteShape
 
                 'legge il numero di elementi da leggere
                 Buffer = StreamR.ReadLine()
-                Dim totElemetns As Int32 = Convert.ToInt32(Buffer)
+                Dim totElements As Int32 = Convert.ToInt32(Buffer)
 
                 'legge il numero di campi
                 Buffer = StreamR.ReadLine()
                 totCampi = Convert.ToInt32(Buffer)
 
-                For i = 1 To totElemetns
+                For i = 1 To totElements
                     Dim points As New List(Of Coordinate) ' Lista delle coordinate della polilinea
                     Dim Attributes As New Dictionary(Of String, Object)
 
@@ -468,13 +468,13 @@ Public Class ReadWriteShape
 
                 'legge il numero di elementi da leggere
                 Buffer = StreamR.ReadLine()
-                Dim totElemetns As Int32 = Convert.ToInt32(Buffer)
+                Dim totElements As Int32 = Convert.ToInt32(Buffer)
 
                 'legge il numero di campi
                 Buffer = StreamR.ReadLine()
                 totCampi = Convert.ToInt32(Buffer)
 
-                For i = 1 To totElemetns
+                For i = 1 To totElements
                     Dim points As New List(Of Coordinate) ' Lista delle coordinate del poligono
                     Dim Attributes As New Dictionary(Of String, Object)
 
@@ -569,13 +569,13 @@ Public Class ReadWriteShape
 
                 'legge il numero di elementi da leggere
                 Buffer = StreamR.ReadLine()
-                Dim totElemetns As Int32 = Convert.ToInt32(Buffer)
+                Dim totElements As Int32 = Convert.ToInt32(Buffer)
 
                 'legge il numero di campi
                 Buffer = StreamR.ReadLine()
                 totCampi = Convert.ToInt32(Buffer)
 
-                For i = 1 To totElemetns
+                For i = 1 To totElements
                     Dim points As New List(Of Coordinate) ' Lista delle coordinate della faccia
                     Dim Attributes As New Dictionary(Of String, Object)
 
@@ -755,7 +755,7 @@ Public Class ReadWriteShape
 
         Try
             ' Crea un nuovo file shapefile per i poligoni
-            Dim PolyFeetureSet As New DotSpatial.Data.FeatureSet(DotSpatial.Data.FeatureType.Polygon)
+            Dim PolyFeatureSet As New DotSpatial.Data.FeatureSet(DotSpatial.Data.FeatureType.Polygon)
 
             For i As Integer = 0 To polygons.Count - 1 ' Itera attraverso le linee e le coordinate per creare i nuovi poligoni e aggiungere gli attributi
 
@@ -768,7 +768,7 @@ Public Class ReadWriteShape
                 Dim poly As Polygon = New Polygon(ringLinear)
 
                 'scrive i poligoni
-                Dim featureIndex = PolyFeetureSet.AddFeature(poly)
+                Dim featureIndex = PolyFeatureSet.AddFeature(poly)
                 Dim newFeature As DotSpatial.Data.IFeature = featureIndex
 
                 'scrive gli attributi
@@ -776,9 +776,9 @@ Public Class ReadWriteShape
 
                 ' Aggiungi gli attributi alla nuova geometria
                 For Each attribute In attributes
-                    If Not PolyFeetureSet.DataTable.Columns.Contains(attribute.Key) Then
+                    If Not PolyFeatureSet.DataTable.Columns.Contains(attribute.Key) Then
                         Dim tipo As Type = attribute.Value.GetType()
-                        PolyFeetureSet.DataTable.Columns.Add(attribute.Key, tipo)
+                        PolyFeatureSet.DataTable.Columns.Add(attribute.Key, tipo)
                     End If
                     newFeature.DataRow(attribute.Key) = attribute.Value
                 Next
@@ -786,14 +786,14 @@ Public Class ReadWriteShape
 
             If epsgCode > 0 Then
                 ' Assegna il codice EPSG al nuovo file shapefile
-                PolyFeetureSet.Projection = ProjectionInfo.FromEpsgCode(epsgCode)
+                PolyFeatureSet.Projection = ProjectionInfo.FromEpsgCode(epsgCode)
             End If
             ' Salva i nuovi file shapefile sul disco
-            PolyFeetureSet.SaveAs(outputPath, True)
+            PolyFeatureSet.SaveAs(outputPath, True)
 
             ' Chiudi il file shapefile e rilascia le risorse
-            PolyFeetureSet.Close()
-            PolyFeetureSet.Dispose()
+            PolyFeatureSet.Close()
+            PolyFeatureSet.Dispose()
 
         Catch ex As Exception
             MessageBox.Show("Errore inaspettato " & ex.Message, "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Warning)
@@ -809,7 +809,7 @@ Public Class ReadWriteShape
                                        epsgCode As Integer)
         Try
             ' Crea un nuovo file shapefile per i poligoni
-            Dim PolyFeetureSet As New DotSpatial.Data.FeatureSet(DotSpatial.Data.FeatureType.Polygon)
+            Dim PolyFeatureSet As New DotSpatial.Data.FeatureSet(DotSpatial.Data.FeatureType.Polygon)
 
             For i As Integer = 0 To polygons.Count - 1 ' Itera attraverso le linee e le coordinate per creare i nuovi poligoni e aggiungere gli attributi
 
@@ -820,7 +820,7 @@ Public Class ReadWriteShape
                 Dim poly As Polygon = New Polygon(ringLinear)
 
                 'scrive i poligoni
-                Dim featureIndex = PolyFeetureSet.AddFeature(poly)
+                Dim featureIndex = PolyFeatureSet.AddFeature(poly)
                 Dim newFeature As DotSpatial.Data.IFeature = featureIndex
 
                 'scrive gli attributi
@@ -828,9 +828,9 @@ Public Class ReadWriteShape
 
                 ' Aggiungi gli attributi alla nuova geometria
                 For Each attribute In attributes
-                    If Not PolyFeetureSet.DataTable.Columns.Contains(attribute.Key) Then
+                    If Not PolyFeatureSet.DataTable.Columns.Contains(attribute.Key) Then
                         Dim tipo As Type = attribute.Value.GetType()
-                        PolyFeetureSet.DataTable.Columns.Add(attribute.Key, tipo)
+                        PolyFeatureSet.DataTable.Columns.Add(attribute.Key, tipo)
                     End If
                     newFeature.DataRow(attribute.Key) = attribute.Value
                 Next
@@ -838,14 +838,14 @@ Public Class ReadWriteShape
 
             If epsgCode > 0 Then
                 ' Assegna il codice EPSG al nuovo file shapefile
-                PolyFeetureSet.Projection = ProjectionInfo.FromEpsgCode(epsgCode)
+                PolyFeatureSet.Projection = ProjectionInfo.FromEpsgCode(epsgCode)
             End If
             ' Salva i nuovi file shapefile sul disco
-            PolyFeetureSet.SaveAs(outputPath, True)
+            PolyFeatureSet.SaveAs(outputPath, True)
 
             ' Chiudi il file shapefile e rilascia le risorse
-            PolyFeetureSet.Close()
-            PolyFeetureSet.Dispose()
+            PolyFeatureSet.Close()
+            PolyFeatureSet.Dispose()
 
         Catch ex As Exception
             MessageBox.Show("Errore inaspettato " & ex.Message, "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Warning)
