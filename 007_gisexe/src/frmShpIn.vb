@@ -248,16 +248,16 @@ Public Class frmShpIn
                                 Map.Shapefile(HandleLayers(i)).Shape(v).ShapeType = ShpfileType.SHP_POLYLINEZ Then
 
                             shap = Map.Shapefile(HandleLayers(i)).Shape(v)
-                            If CType(shap, Shape).numPoints > 1 Then
+                            If shap.numPoints > 1 Then
                                 ' A shape is taken whole when its center falls inside the visible
                                 ' window, even if part of it lies outside. A shape whose center
                                 ' lies outside is skipped even when it crosses the window.
-                                If CType(shap, Shape).Center.x >= a And CType(shap, Shape).Center.x <= u And _
-                                    CType(shap, Shape).Center.y >= b And CType(shap, Shape).Center.y <= z Then
+                                If shap.Center.x >= a And shap.Center.x <= u And _
+                                    shap.Center.y >= b And shap.Center.y <= z Then
 
                                     pz = 0
-                                    For np = 0 To CType(shap, Shape).NumParts - 1
-                                        py = CType(shap, Shape).EndOfPart(np)
+                                    For np = 0 To shap.NumParts - 1
+                                        py = shap.EndOfPart(np)
                                         ' EndOfPart gives the index of the part's last point and
                                         ' pz its first, so the vertex count is py - pz + 1 (pz =
                                         ' 4, py = 9 gives 6). Only parts with three or more
@@ -296,9 +296,9 @@ Public Class frmShpIn
 
                                             For l = pz To py
                                                 NumPoint += 1
-                                                ArrayPointX(NumPoint) = CType(shap, Shape).Point(l).x * scala
-                                                ArrayPointY(NumPoint) = CType(shap, Shape).Point(l).y * scala
-                                                ArrayPointZ(NumPoint) = CType(shap, Shape).Point(l).Z * scala
+                                                ArrayPointX(NumPoint) = shap.Point(l).x * scala
+                                                ArrayPointY(NumPoint) = shap.Point(l).y * scala
+                                                ArrayPointZ(NumPoint) = shap.Point(l).Z * scala
                                             Next
                                         End If
                                         ' The next part starts after this one, also when this one is skipped.
@@ -310,8 +310,8 @@ Public Class frmShpIn
                                 Map.Shapefile(HandleLayers(i)).Shape(v).ShapeType = ShpfileType.SHP_POINTZ Then
 
                             shap = Map.Shapefile(HandleLayers(i)).Shape(v)
-                            If CType(shap, Shape).Center.x >= a And CType(shap, Shape).Center.x <= u And _
-                                CType(shap, Shape).Center.y >= b And CType(shap, Shape).Center.y <= z Then
+                            If shap.Center.x >= a And shap.Center.x <= u And _
+                                shap.Center.y >= b And shap.Center.y <= z Then
                                 NumEnt += 1
                                 If NumEnt > Arr Then
                                     Arr += 500
@@ -327,9 +327,9 @@ Public Class frmShpIn
                                 ReDim Preserve ArrayPointY(NumPoint + 1)
                                 ReDim Preserve ArrayPointZ(NumPoint + 1)
                                 NumPoint += 1
-                                ArrayPointX(NumPoint) = CType(shap, Shape).Point(0).x * scala
-                                ArrayPointY(NumPoint) = CType(shap, Shape).Point(0).y * scala
-                                ArrayPointZ(NumPoint) = CType(shap, Shape).Point(0).Z * scala
+                                ArrayPointX(NumPoint) = shap.Point(0).x * scala
+                                ArrayPointY(NumPoint) = shap.Point(0).y * scala
+                                ArrayPointZ(NumPoint) = shap.Point(0).Z * scala
                             End If
                         End If
                     Next
