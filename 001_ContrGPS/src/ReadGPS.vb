@@ -1564,7 +1564,7 @@ Public Class ReadGPS
                             ' been counted since the last loss. An invalid GGA does not reset the
                             ' count, so the 10 need not be consecutive. After acceptance NumSiPos
                             ' is held at NumCicli, so every later valid GGA is applied at once.
-                            If NumSiPos < CType(NumCicli, Short) Then Exit Sub
+                            If NumSiPos < NumCicli Then Exit Sub
                             LatRad = NMEA_to_rad(StrEstr(2), 2)
                             LonRad = NMEA_to_rad(StrEstr(4), 3)
                             Fix = Convert.ToInt16(StrEstr(6))
@@ -1577,7 +1577,7 @@ Public Class ReadGPS
                             QtEll = Val(StrEstr(9)) + Val(StrEstr(11))
                             'assegnata la posizione valida resetta il contatore
                             'di posizione non attiva e posizione attiva
-                            NumNoPos = 0 : NumSiPos = CType(NumCicli, Int16)
+                            NumNoPos = 0 : NumSiPos = NumCicli
                         End If
                     Case "GST"
                         'estrae le precisioni
@@ -1635,9 +1635,9 @@ Public Class ReadGPS
                                 ' NumNoPos at NumCicli stops it growing, and any later zero report
                                 ' then clears at once. Setting NumSiPos to 0 forces a fresh run of
                                 ' 10 valid GGA lines before a position is shown again.
-                                If CType(NumNoPos, Short) >= CType(NumCicli, Short) Then
+                                If NumNoPos >= NumCicli Then
                                     Fix = 0 : LatRad = 0 : LonRad = 0 : QtEll = 0 'resetta i parametri di stato attuale
-                                    NumNoPos = CType(NumCicli, Short)
+                                    NumNoPos = NumCicli
                                     NumSiPos = 0
                                 End If
                             End If
