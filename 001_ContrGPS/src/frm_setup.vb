@@ -827,7 +827,7 @@ Public Class frm_setup
         If LblLog.Text = "LOG Attivo" Then log = True
         ' The log file is opened and truncated on every run, even with logging off, so the
         ' previous log is always replaced.
-        Dim tom1 As New System.IO.StreamWriter(ThpTempDir & "\loggnsscfg.txt", False, System.Text.Encoding.Default)
+        Dim strlog As New System.IO.StreamWriter(ThpTempDir & "\loggnsscfg.txt", False, System.Text.Encoding.Default)
         'CONFIGURA IL RICEVITORE CARICANDO IL FILE PER RIGHE E INVIANDOLE SEQUENZIALMENTE
         Using strconf As New System.IO.StreamReader(percprofilo, System.Text.Encoding.Default)
             Try
@@ -841,11 +841,11 @@ Public Class frm_setup
                             ProgBar.Value = i
                             Strisend = strconf.ReadLine & vbCrLf
                             SerialPort.Write(Strisend)
-                            If log Then tom1.Write("[Tx]" & Strisend)
+                            If log Then strlog.Write("[Tx]" & Strisend)
                         End If
                         stririsp = ""
                         ReadAnswer(stririsp)
-                        If log Then tom1.Write("[Rx]" & stririsp + vbCrLf)
+                        If log Then strlog.Write("[Rx]" & stririsp + vbCrLf)
                         ' Any reply containing "ERROR", or an error flagged by ErrorReceived,
                         ' stops the run. The port is closed and the log is shown if logging is on.
                         If stririsp.IndexOf("ERROR") >= 0 Or ErrCom = True Then
@@ -853,12 +853,12 @@ Public Class frm_setup
                             SerialPort.Close()
                             Cursor.Current = Cursors.Default
                             If log Then
-                                tom1.Close()
+                                strlog.Close()
                                 MostraLog()
                             Else
-                                tom1.Close()
+                                strlog.Close()
                             End If
-                            tom1.Dispose()
+                            strlog.Dispose()
                             Exit Sub
                         End If
                         If stririsp = "timeout" Then
@@ -866,12 +866,12 @@ Public Class frm_setup
                             SerialPort.Close()
                             Cursor.Current = Cursors.Default
                             If log Then
-                                tom1.Close()
+                                strlog.Close()
                                 MostraLog()
                             Else
-                                tom1.Close()
+                                strlog.Close()
                             End If
-                            tom1.Dispose()
+                            strlog.Dispose()
                             Exit Sub
                         End If
                         ' The next command is sent only once a reply contains the command just
@@ -897,12 +897,12 @@ Public Class frm_setup
         'CHIUDO I FILES E LA PORTA SERIALE
         SerialPort.Close()
         If log Then
-            tom1.Close()
+            strlog.Close()
             MostraLog()
         Else
-            tom1.Close()
+            strlog.Close()
         End If
-        tom1.Dispose()
+        strlog.Dispose()
         'Salvo le impostazioni di connessione
         SalvaImpostazioni()
         'Inserisco il nuovo profilo come profilo corrente
