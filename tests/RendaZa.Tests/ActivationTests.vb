@@ -2,7 +2,7 @@ Imports System.IO
 Imports ConfigLib
 Imports Xunit
 
-''' <summary>J3–J5: activation, verification and deactivation against the licence stand-in, which always refuses.</summary>
+''' <summary>Activation, verification and deactivation against the licence stand-in, which always refuses.</summary>
 Public Class ActivationTests
     Implements IDisposable
 

@@ -4,7 +4,7 @@ Imports System.Security.Cryptography
 Imports System.Text
 Imports Xunit
 
-''' <summary>J6, J11–J14: licence request, component download, FTP publish, demo splash, connection strings.</summary>
+''' <summary>Licence request, component download, FTP publish, demo splash, connection strings.</summary>
 Public Class ToolsTests
     Public Sub New()
         TestHost.Init()
@@ -102,7 +102,7 @@ Public Class ToolsTests
 
     <Fact>
     Public Sub CloudFolderNamedLikeItsParentIsPublished()
-        ' Issue 31: the remote subfolder path starts at the work folder, not at the first folder of that name.
+        ' The remote subfolder path starts at the work folder, not at the first folder of that name.
         Dim remote = NewTemp(), nuv = Path.Combine(NewTemp(), "Rilievo", "Rilievo")
         Directory.CreateDirectory(Path.Combine(nuv, "img"))
         File.WriteAllText(Path.Combine(nuv, "img", "p.txt"), "1 2 3")
@@ -125,7 +125,7 @@ Public Class ToolsTests
 
     <Fact>
     Public Sub FailedUpdateDownloadIsAnError()
-        ' Issue 31: a download that fails is reported as such and no installer is handed over.
+        ' A download that fails is reported as such and no installer is handed over.
         Dim tmp = NewTemp()
         Using f As New FrmAgg With {.FileAgg = "http://127.0.0.1:1/agg.exe", .DownDir = tmp, .Ute = "LIC01", .VerSoft = 1000000}
             Dim msgs = Dialogs.Run(Sub() f.ShowDialog(),

@@ -1,7 +1,7 @@
 Imports ConfigLib
 Imports Xunit
 
-''' <summary>J1, J2, J7–J10: trial, update and registration paths; the trial and update calls refuse here.</summary>
+''' <summary>Trial, update and registration paths; the trial and update calls refuse here.</summary>
 Public Class TrialTests
     Public Sub New()
         TestHost.Init()
