@@ -235,9 +235,8 @@ Public Class frmAnteEDM
         ' is 2456, so X 1000 lands at 4 and X 1200 lands at 496.
         XFinale = Minx * Ftrasf - 4
         YFinale = Miny * Ftrasf - 4
-        Dim bb As Integer = ElemDis.GetUpperBound(0)
 
-        For K = 1 To bb
+        For K = 1 To ElemDis.GetUpperBound(0)
             If ElemDis(K).rot < 2 Then Continue For
 
             Select Case ElemDis(K).tipo
@@ -411,10 +410,8 @@ Public Class frmAnteEDM
             R = CInt(tmp.Substring(0, tmp.IndexOf(",")))
             G = CInt(tmp.Substring(tmp.IndexOf(",") + 1, tmp.LastIndexOf(",") - tmp.IndexOf(",") - 1))
             B = CInt(tmp.Substring(tmp.LastIndexOf(",") + 1))
-            Dim myColor As Color
 
-            myColor = Color.FromArgb(R, G, B)
-            Return myColor
+            Return Color.FromArgb(R, G, B)
         Catch ex As Exception
             Return Color.Gray
         End Try
