@@ -110,7 +110,7 @@ Public Class FrmInputBox
 
         Dim myForm As Form, myControl As Object
         If TypeOf Me Is Form Then
-            myForm = DirectCast(Me, Form)
+            myForm = Me
             For Each myControl In myForm.Controls
                 If TypeOf myControl Is ToolStrip Then TraduciToolStrip(DirectCast(myControl, ToolStrip))
                 If TypeOf myControl Is ToolStripMenuItem Then TraduciToolStripMenuItems(DirectCast(myControl, ToolStripMenuItem))
