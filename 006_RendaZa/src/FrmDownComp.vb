@@ -158,7 +158,7 @@ Public Class FrmDownComp
         TraduciControlli(Me.Controls)
 
         If TypeOf Me Is Form Then
-            Dim frm As Form = DirectCast(Me, Form)
+            Dim frm As Form = Me
             For Each c As Object In frm.Controls
                 If TypeOf c Is ToolStrip Then
                     TraduciToolStrip(DirectCast(c, ToolStrip))
