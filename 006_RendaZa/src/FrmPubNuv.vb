@@ -297,15 +297,15 @@ Public Class FrmPubNuv
         Dim allfiles() As String
 
         allfiles = Directory.GetFiles(localpath)
-        Dim dirs As String
+        Dim localFile As String
         Dim filename As String
 
         ' Upload all files
-        For Each dirs In allfiles
+        For Each localFile In allfiles
             ' The remote path is built with "\" like the local one; Upload turns it into "/" for
             ' the FTP URI.
-            filename = remotepath & "\" & Path.GetFileName(dirs)
-            Dim fullname As String = Path.GetFullPath(dirs)
+            filename = remotepath & "\" & Path.GetFileName(localFile)
+            Dim fullname As String = Path.GetFullPath(localFile)
             Upload(fullname, filename)
             If Interrompi Then Exit For
         Next
@@ -368,11 +368,11 @@ Public Class FrmPubNuv
     ''' </summary>
     Private Function RenameDir(ByVal dirname As String) As Boolean
 
-        Dim below As String = "ftp://" & FtpServerUrl & "/" & dirname
+        Dim dirUrl As String = "ftp://" & FtpServerUrl & "/" & dirname
 
         Try
             'Create the FTP rename request
-            Dim renameRequest As FtpWebRequest = DirectCast(WebRequest.Create(below), FtpWebRequest)
+            Dim renameRequest As FtpWebRequest = DirectCast(WebRequest.Create(dirUrl), FtpWebRequest)
             ' RenameTo is the local time as 14 digits, yyyyMMddHHmmss, so each run keeps the older
             ' copy under its own name unless two runs fall within the same second.
             renameRequest.Method = WebRequestMethods.Ftp.Rename
