@@ -26,10 +26,10 @@ namespace PDF2PNG
                 string output = "";
                 string input = args[0];
                 if (args.Length >= 2) { output = args[1]; }
-                int dim = 200;
+                int dpi = 200;
                 // Parsed outside the try, so a non-numeric resolution throws out of Main instead
                 // of setting exit code 1.
-                if (args.Length >= 3) { dim = Convert.ToInt32(args[2]); }
+                if (args.Length >= 3) { dpi = Convert.ToInt32(args[2]); }
 
                 try
                 {
@@ -44,7 +44,7 @@ namespace PDF2PNG
                         doc.LoadFromFile(input);
                         // The same value is passed for both axes, e.g. 200 gives 200 DPI
                         // horizontally and vertically.
-                        image = doc.SaveAsImage(0, dim, dim);  // Page index starts at 0
+                        image = doc.SaveAsImage(0, dpi, dpi);  // Page index starts at 0
                         image.Save(output, System.Drawing.Imaging.ImageFormat.Png); 
                         image.Dispose();
                         doc.Dispose();
