@@ -667,7 +667,7 @@ Public Class ClassTri
         Dim maxpt As Integer = 1000
         Dim e() As EDGE = New EDGE(maxpt) {}
 
-        Dim t4ba() As Boolean = New Boolean(maxpt) {}
+        Dim Complete() As Boolean = New Boolean(maxpt) {}
         Dim p As Short
         Dim x, y As Double
         Dim xmin, ymin, xmax, ymax As Double
@@ -678,7 +678,7 @@ Public Class ClassTri
         Dim maxtri As Integer = 1000
         Dim tmp As Double
 
-        ReDim t4ba(maxpt) '	Inhibition flag array
+        ReDim Complete(maxpt) '	Inhibition flag array
 
         ReDim v(maxtri)   'Array triangles
 
@@ -719,8 +719,8 @@ Public Class ClassTri
         v(1).p1 = nv + 1
         v(1).p2 = nv + 2
         v(1).p3 = nv + 3
-        ' t4ba(j) True means triangle j is complete and no longer tested.
-        t4ba(1) = False
+        ' Complete(j) True means triangle j is complete and no longer tested.
+        Complete(1) = False
         ntri_i = 1
 
         RaiseEvent LabelInfo("Triangola punti ...")
@@ -734,7 +734,7 @@ Public Class ClassTri
             j = 0
             Do
                 j = j + 1
-                If Not t4ba(j) Then
+                If Not Complete(j) Then
 
                     x2n = pxyz(v(j).p1).Pro.X : y2n = pxyz(v(j).p1).Pro.Y
                     x3n = pxyz(v(j).p2).Pro.X : y3n = pxyz(v(j).p2).Pro.Y
@@ -747,7 +747,7 @@ Public Class ClassTri
                     ' them. Once a circumcircle ends left of the current point, no later point can
                     ' fall inside it. The triangle is then flagged complete and never tested
                     ' again.
-                    If xcntr + rd2 < xp Then t4ba(j) = True
+                    If xcntr + rd2 < xp Then Complete(j) = True
                     x = xcntr - xp
                     y = ycntr - yp
                     ' When the point is inside the circumcircle, the triangle is removed and its
@@ -762,7 +762,7 @@ Public Class ClassTri
                         e(nedge + 2).p1 = v(j).p2 : e(nedge + 2).p2 = v(j).p3
                         e(nedge + 3).p1 = v(j).p3 : e(nedge + 3).p2 = v(j).p1
                         nedge = nedge + 3
-                        v(j) = v(ntri_i) : t4ba(j) = t4ba(ntri_i)
+                        v(j) = v(ntri_i) : Complete(j) = Complete(ntri_i)
                         j = j - 1 : ntri_i = ntri_i - 1
                     End If
                 End If
@@ -783,19 +783,19 @@ Public Class ClassTri
                 Next
 
             Next
-            ' Each remaining outline edge forms a new triangle with point i; v and t4ba grow
+            ' Each remaining outline edge forms a new triangle with point i; v and Complete grow
             ' together in steps of 1000.
             For j = 1 To nedge
                 If e(j).p1 <> 0 And e(j).p2 <> 0 Then
                     ntri_i = ntri_i + 1
                     If ntri_i > maxtri Then
                         maxtri = maxtri + 1000
-                        ReDim Preserve v(maxtri), t4ba(maxtri)
+                        ReDim Preserve v(maxtri), Complete(maxtri)
                     End If
                     v(ntri_i).p1 = e(j).p1
                     v(ntri_i).p2 = e(j).p2
                     v(ntri_i).p3 = i
-                    t4ba(ntri_i) = False
+                    Complete(ntri_i) = False
                 End If
             Next
         Next
@@ -815,7 +815,7 @@ Public Class ClassTri
         ' Trimmed so UBound(v) is the triangle count.
         ReDim Preserve v(ntri_i)
 
-        e = Nothing : t4ba = Nothing
+        e = Nothing : Complete = Nothing
         RaiseEvent LabelInfo("Controllo vincoli ...")
 
         Dim CollPoint As Boolean
