@@ -2031,7 +2031,7 @@ avanti:
     ''' </summary>
     Private Function TriangoloIpotenusaEsterna(ByVal XTri() As Double, ByVal YTri() As Double, ByVal idxT As Integer) As Boolean
         'Controlla 
-        Dim Az, Dist, Ang As Double
+        Dim Az, Dist, maxLato As Double
         Dim r As Integer
         Dim CoordMaxLato As Co2D
 
@@ -2050,14 +2050,14 @@ avanti:
         '-------------------------------
 
         '-------------------------------
-        Ang = Dist
-        ' Ang holds the longest side length so far; a later side replaces it only when strictly
+        maxLato = Dist
+        ' maxLato holds the longest side length so far; a later side replaces it only when strictly
         ' longer.
         dx = XTri(idxT * 3) - XTri(idxT * 3 - 1)
         dy = YTri(idxT * 3) - YTri(idxT * 3 - 1)
         Dist = Math.Sqrt(dx * dx + dy * dy)
-        If Dist > Ang Then
-            Ang = Dist
+        If Dist > maxLato Then
+            maxLato = Dist
             DistTrasl = Dist * 0.33
             Azimut(dx, dy, Az)
             '------------------------
@@ -2072,8 +2072,8 @@ avanti:
         dx = XTri(idxT * 3 - 2) - XTri(idxT * 3)
         dy = YTri(idxT * 3 - 2) - YTri(idxT * 3)
         Dist = Math.Sqrt(dx * dx + dy * dy)
-        If Dist > Ang Then
-            Ang = Dist
+        If Dist > maxLato Then
+            maxLato = Dist
             DistTrasl = Dist * 0.33
             Azimut(dx, dy, Az)
             '------------------------
