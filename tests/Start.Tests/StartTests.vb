@@ -8,7 +8,7 @@ Public Class StartTests
 
     <Fact>
     Public Sub OpensAClassByNameAndCallsItsMember()
-        ' 012 and 020: split a line into fields through the start, as a user runs it.
+        ' Pregeo212 and Pregeo208: split a line into fields through the start, as a user runs it.
         Assert.Equal(0, Start.Program.Run({"Pregeo212.VarGlobal", "estrai", "|", "8|P1|100.5|200.25"}))
         Dim fields = CType(Start.Program.FindType("Pregeo212.VarGlobal").GetField("StrEstr").GetValue(Nothing), String())
         Assert.Equal({"8", "P1", "100.5", "200.25"}, fields)
@@ -57,7 +57,7 @@ Public Class StartTests
 
     <Fact>
     Public Sub CallsSeveralMembersOnOneObjectWithACallerWindow()
-        ' 001 J8: StartMeasure + MisuraPunto Form ... on one ReadGPS; the caller's window closes at the end.
+        ' Several members on one object, as StartMeasure + MisuraPunto Form ... on one ReadGPS; the caller's window closes at the end.
         Assert.Equal(0, Start.Program.Run({"Start.Tests.Sample", "Attach", "Form", "+", "Join", "2", "x"}))
         Assert.Equal("Form:x|x", Sample.Last)
         Assert.True(Sample.Window.IsDisposed)
