@@ -12,7 +12,7 @@ Namespace TXTextControl
     Public Class TextControl
         Inherits Control
 
-        Friend ReadOnly Box As New PictureBox With {.Dock = DockStyle.Fill, .HideSelection = False, .AcceptsTab = True, .WordWrap = True, .DetectUrls = False}
+        Friend ReadOnly Box As New TransparentRichTextBox With {.Dock = DockStyle.Fill, .HideSelection = False, .AcceptsTab = True, .WordWrap = True, .DetectUrls = False}
         Friend ReadOnly Anchors As New List(Of Anchor)
         ''' <summary>The background colour of each character of the box's text (Color.Empty: none).</summary>
         Private ReadOnly _shades As New List(Of Color)
@@ -965,7 +965,7 @@ Namespace TXTextControl
 
     ''' <summary>The RichTextBox that shows the text over its owner's page (it is transparent); after it paints, the pictures of the
     ''' anchored images and frames are drawn over their place.</summary>
-    Friend Class PictureBox
+    Friend Class TransparentRichTextBox
         Inherits RichTextBox
         Friend Owner As TextControl
 
