@@ -405,15 +405,15 @@ Public Class FrmHiSurvey
         Try
             ' The device is looked up again by FriendlyName on every step, because each step
             ' disposes its connection. With two devices of the same name, the first one is used.
-            Using Devie As MediaDevice = (MediaDevice.GetDevices).First(Function(d) d.FriendlyName = ListaTablet.SelectedItems(0).Text)
-                Devie.Connect()
-                Dim Dischi = Devie.GetDrives
+            Using Device As MediaDevice = (MediaDevice.GetDevices).First(Function(d) d.FriendlyName = ListaTablet.SelectedItems(0).Text)
+                Device.Connect()
+                Dim Dischi = Device.GetDrives
 
                 ListaMemorie.Items.Clear()
                 For Each Disko In Dischi
                     ListaMemorie.Items.Add(Disko.VolumeLabel, 1)
                 Next
-                Devie.Disconnect()
+                Device.Disconnect()
             End Using
         Catch ex As Exception
             MessageBox.Show(TradGlob.Traduci("Errore nel caricamento delle memorie ", striLingua, "TabMsg") & ex.Message, TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -427,11 +427,11 @@ Public Class FrmHiSurvey
 
         Try
             Cursor.Current = Cursors.WaitCursor
-            Using Devie As MediaDevice = (MediaDevice.GetDevices).First(Function(d) d.FriendlyName = ListaTablet.SelectedItems(0).Text)
-                Devie.Connect()
+            Using Device As MediaDevice = (MediaDevice.GetDevices).First(Function(d) d.FriendlyName = ListaTablet.SelectedItems(0).Text)
+                Device.Connect()
                 ' Project files are searched recursively under the memory label plus the folder
                 ' from the HiSurveyDirProj setting.
-                ListaFile = Devie.GetDirectoryInfo("\" & ListaMemorie.SelectedItems(0).Text & ConfigManager.GetSetting("HiSurveyDirProj", "\ZHD\Projet\Road")).EnumerateFiles("*.db", SearchOption.AllDirectories)
+                ListaFile = Device.GetDirectoryInfo("\" & ListaMemorie.SelectedItems(0).Text & ConfigManager.GetSetting("HiSurveyDirProj", "\ZHD\Projet\Road")).EnumerateFiles("*.db", SearchOption.AllDirectories)
                 ListaRilievi.Items.Clear()
                 ' Sized for every .db file found, then trimmed to the accepted ones. With none
                 ' accepted, PuntCf stays -1 and the array ends up empty, so ImportaFile finds no
@@ -452,7 +452,7 @@ Public Class FrmHiSurvey
                 Next
 
                 ReDim Preserve ListaLavoriLS(PuntCf)
-                Devie.Disconnect()
+                Device.Disconnect()
             End Using
 
             Cursor.Current = Cursors.Default
@@ -510,7 +510,7 @@ Public Class FrmHiSurvey
         Try
 
             'Apro la periferica
-            Using Devie As MediaDevice = MediaDevice.GetDevices.First(Function(d) d.FriendlyName = ListaTablet.SelectedItems(0).Text)
+            Using Device As MediaDevice = MediaDevice.GetDevices.First(Function(d) d.FriendlyName = ListaTablet.SelectedItems(0).Text)
                 Dim PuntCf As Short = -1
                 ' Matches by file name only, ignoring case. Because the search is recursive, two
                 ' projects with the same name in different folders resolve to the first one
@@ -526,10 +526,10 @@ Public Class FrmHiSurvey
                     Return False
                 End If
 
-                Devie.Connect()
+                Device.Connect()
 
                 Dim Ricezione As New MemoryStream()
-                Devie.DownloadFile(ListaLavoriLS(PuntCf).FullName, Ricezione)
+                Device.DownloadFile(ListaLavoriLS(PuntCf).FullName, Ricezione)
 
                 ' Any copy left by an earlier import is removed before the new one is written.
                 If File.Exists(ThpTempDir & "\landstar_project.db") Then
@@ -553,9 +553,9 @@ Public Class FrmHiSurvey
                 ' Copied when present, so that SQLite opens the local copy in the same state as
                 ' the file on the tablet, whether that file uses a rollback journal or a
                 ' write-ahead log.
-                If Devie.FileExists(ListaLavoriLS(PuntCf).FullName & "-journal") Then
+                If Device.FileExists(ListaLavoriLS(PuntCf).FullName & "-journal") Then
                     Dim RicezioneJournal As New MemoryStream()
-                    Devie.DownloadFile(ListaLavoriLS(PuntCf).FullName & "-journal", RicezioneJournal)
+                    Device.DownloadFile(ListaLavoriLS(PuntCf).FullName & "-journal", RicezioneJournal)
                     Dim FileLocJournal = New FileStream(ThpTempDir & "\landstar_project.db-journal", FileMode.Create, FileAccess.Write)
                     RicezioneJournal.WriteTo(FileLocJournal)
                     FileLocJournal.Close()
@@ -564,9 +564,9 @@ Public Class FrmHiSurvey
                 If File.Exists(ThpTempDir & "\landstar_project.db-shm") Then
                     File.Delete(ThpTempDir & "\landstar_project.db-shm")
                 End If
-                If Devie.FileExists(ListaLavoriLS(PuntCf).FullName & "-shm") Then
+                If Device.FileExists(ListaLavoriLS(PuntCf).FullName & "-shm") Then
                     Dim RicezioneShm As New MemoryStream()
-                    Devie.DownloadFile(ListaLavoriLS(PuntCf).FullName & "-shm", RicezioneShm)
+                    Device.DownloadFile(ListaLavoriLS(PuntCf).FullName & "-shm", RicezioneShm)
                     Dim FileLocShm = New FileStream(ThpTempDir & "\landstar_project.db-shm", FileMode.Create, FileAccess.Write)
                     RicezioneShm.WriteTo(FileLocShm)
                     FileLocShm.Close()
@@ -575,9 +575,9 @@ Public Class FrmHiSurvey
                 If File.Exists(ThpTempDir & "\landstar_project.db-wal") Then
                     File.Delete(ThpTempDir & "\landstar_project.db-wal")
                 End If
-                If Devie.FileExists(ListaLavoriLS(PuntCf).FullName & "-wal") Then
+                If Device.FileExists(ListaLavoriLS(PuntCf).FullName & "-wal") Then
                     Dim RicezioneWal As New MemoryStream()
-                    Devie.DownloadFile(ListaLavoriLS(PuntCf).FullName & "-wal", RicezioneWal)
+                    Device.DownloadFile(ListaLavoriLS(PuntCf).FullName & "-wal", RicezioneWal)
                     Dim FileLocWal = New FileStream(ThpTempDir & "\landstar_project.db-wal", FileMode.Create, FileAccess.Write)
                     RicezioneWal.WriteTo(FileLocWal)
                     FileLocWal.Close()
@@ -592,7 +592,7 @@ Public Class FrmHiSurvey
                     pathPun = pathPun.Replace(ListaLavoriLS(PuntCf).Name, "")
                     pathPun = pathPun & "\Media\Picture"
 
-                    Dim ListaImg = Devie.GetDirectoryInfo(pathPun).EnumerateFiles("*.jpg", SearchOption.TopDirectoryOnly)
+                    Dim ListaImg = Device.GetDirectoryInfo(pathPun).EnumerateFiles("*.jpg", SearchOption.TopDirectoryOnly)
                     ' Cleared first, so a folder chosen in an earlier import is not reused when
                     ' there are no pictures or the user cancels the folder dialog.
                     JobImgFolder = ""
@@ -607,7 +607,7 @@ Public Class FrmHiSurvey
                                 If FilImg.Name.ToLower.EndsWith(".jpg") Then
 
                                     Using RicezioneIMG As New MemoryStream()
-                                        Devie.DownloadFile(FilImg.FullName, RicezioneIMG)
+                                        Device.DownloadFile(FilImg.FullName, RicezioneIMG)
                                         FileImg = JobImgFolder & "\" & FilImg.Name
                                         ' A picture with the same name already in the target
                                         ' folder is replaced.
@@ -630,7 +630,7 @@ Public Class FrmHiSurvey
 
                 ' The device connection and the download buffer are released here, after the
                 ' pictures are copied. The copy is complete only once this method returns True.
-                Devie.Disconnect()
+                Device.Disconnect()
                 Ricezione.Close()
                 Ricezione.Dispose()
                 FileLoc.Close()
