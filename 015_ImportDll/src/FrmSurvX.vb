@@ -754,7 +754,7 @@ Public Class FrmSurvX
         Dim CoordCentOid As Co3D
         Dim UnitMisur As String
         Dim dataora As DateTime
-        Dim CalcloGPS As New CalcGPS
+        Dim CalcoloGPS As New CalcGPS
         Dim Latit As Double
         Dim Longit As Double
         Dim H_Ell As Single
@@ -776,7 +776,7 @@ Public Class FrmSurvX
         'contatori utilizzati
         Dim ii As Integer
 
-        Dim NomeFileIzi As String
+        Dim TitoloLavoro As String
 
         'inizializzazione delle variabili
         EntCAD = New EntitaCAD(NumEntCorr) {}
@@ -792,7 +792,7 @@ Public Class FrmSurvX
 
         NumRec = 0
 
-        NomeFileIzi = NomeLib
+        TitoloLavoro = NomeLib
         '###################### INTESTAZIONE LAVORO ###########################
         Libretto.Annotazioni = "SurvX file format" & vbCrLf & FileStrum.Substring(FileStrum.LastIndexOf("\") + 1)
         Libretto.DataOra = Format(Now, "dd/MM/yyyy HH:mm")
@@ -958,7 +958,7 @@ Public Class FrmSurvX
                                     ' The same option value 3 is passed to every geocentric
                                     ' conversion in this file, so base and rover positions are
                                     ' computed alike and their differences stay consistent.
-                                    CalcloGPS.GeograficheToGeocentriche(Latit, Longit, H_Ell, 3, CoordCentOid.x, CoordCentOid.y, CoordCentOid.z)
+                                    CalcoloGPS.GeograficheToGeocentriche(Latit, Longit, H_Ell, 3, CoordCentOid.x, CoordCentOid.y, CoordCentOid.z)
                                     PuntiGPS(ii).PosBase = CoordCentOid
                                 Else
                                     PuntiGPS(ii).PosBase.x = 0
@@ -1108,7 +1108,7 @@ Public Class FrmSurvX
                         Dim Nome As String
                         Dim Value As String
                         Dim strEllips As String = ""
-                        Dim strProjot As String = ""
+                        Dim strProj As String = ""
 
                         ' Only two Title rows are used. If one repeats, the last value wins, and
                         ' both are compared exactly, case and spelling included.
@@ -1121,13 +1121,13 @@ Public Class FrmSurvX
                             End If
                             ' se info su modalita di proiezione
                             If Nome = "Modalità Proiezioni" Then
-                                strProjot = Value
+                                strProj = Value
                             End If
                         Loop
                         ' imposto sistema di riferimento
                         Select Case strEllips
                             Case "WGS-84", "GRS80"
-                                Select Case strProjot
+                                Select Case strProj
                                     Case "UTM"
                                         Libretto.TipoTrasfGPS = 2
                                     Case "Mercatore Trasversa"
@@ -1136,7 +1136,7 @@ Public Class FrmSurvX
                                         Libretto.TipoTrasfGPS = 0
                                 End Select
                             Case "International 1924"
-                                Select Case strProjot
+                                Select Case strProj
                                     Case "UTM"
                                         Libretto.TipoTrasfGPS = 3
                                     Case "Mercatore Trasversale"
@@ -1149,7 +1149,7 @@ Public Class FrmSurvX
                                         Libretto.TipoTrasfGPS = 0
                                 End Select
                             Case "Bessel-1841"
-                                Select Case strProjot
+                                Select Case strProj
                                     Case "Cassini Soldner"
                                         Libretto.TipoTrasfGPS = 9
                                     Case Else
@@ -1227,7 +1227,7 @@ Public Class FrmSurvX
                         Libretto.LibGPS(NumStazGps).DataRil(NumRigRitor) = PuntiGPS(ii).DataRil
                         Libretto.LibGPS(NumStazGps).OraRil(NumRigRitor) = PuntiGPS(ii).OraRil
                         'trovo coordinate geocentriche rispetto alla stazione
-                        CalcloGPS.GeograficheToGeocentriche(PuntiGPS(ii).Lat, PuntiGPS(ii).Lon, PuntiGPS(ii).H_Ell, 3, CoordCentOid.x, CoordCentOid.y, CoordCentOid.z)
+                        CalcoloGPS.GeograficheToGeocentriche(PuntiGPS(ii).Lat, PuntiGPS(ii).Lon, PuntiGPS(ii).H_Ell, 3, CoordCentOid.x, CoordCentOid.y, CoordCentOid.z)
                         ' The baseline is the rover's geocentric position minus the station's.
                         ' Example: rover X 4500010.250 and station X 4500000.000 give 10.250.
                         Libretto.LibGPS(NumStazGps).BaselinePtoRil(NumRigRitor).x = CoordCentOid.x - Libretto.LibGPS(NumStazGps).Geocentriche.x
@@ -1294,7 +1294,7 @@ Public Class FrmSurvX
 
 
         'imposto intestazione del lavoro
-        Libretto.Titolo = NomeFileIzi
+        Libretto.Titolo = TitoloLavoro
 
         'verifico la presenza di misure valide
         If NumStaz = 0 And Libretto.LibGPS.GetUpperBound(0) = 0 And NumAllin = 0 And NumLatLong = 0 And NumXYZ = 0 Then
@@ -1346,7 +1346,7 @@ Public Class FrmSurvX
         'se sono presenti punti reference etichetta "Reference"
         Dim ii, jj As Integer
         Dim PtiRef(0) As String
-        Dim NumRefrence As Short = 0
+        Dim NumReference As Short = 0
         Dim PresentRef As Boolean
         Dim dataora As DateTime
 
@@ -1362,15 +1362,15 @@ Public Class FrmSurvX
                     End If
                 Next
                 If Not PresentRef Then
-                    NumRefrence = NumRefrence + 1
-                    ReDim Preserve PtiRef(NumRefrence)
-                    PtiRef(NumRefrence) = PuntiLetti(ii).Reference.ToUpper
+                    NumReference = NumReference + 1
+                    ReDim Preserve PtiRef(NumReference)
+                    PtiRef(NumReference) = PuntiLetti(ii).Reference.ToUpper
                 End If
             End If
         Next
-        If Not NumRefrence = 0 Then
-            ReDim Libretto.LibGPS(NumRefrence)
-            For ii = 1 To NumRefrence
+        If Not NumReference = 0 Then
+            ReDim Libretto.LibGPS(NumReference)
+            For ii = 1 To NumReference
                 Libretto.LibGPS(ii).NomeStaz = PtiRef(ii)
                 'verifico se almeno un punto rilevato per la staz definita
                 For jj = 1 To PuntiLetti.GetUpperBound(0)
