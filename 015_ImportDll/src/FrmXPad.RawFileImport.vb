@@ -37,7 +37,7 @@ Partial Public Class FrmXPad
 
         Dim CoordTrovate As Boolean
 
-        Dim indicegpory As Short
+        Dim indiceInquadr As Short
         Dim CalcoloGPS As New CalcGPS
         ' The reference point name comes from an L1P GP tag or, failing that, from the first LMP.
         Dim idRiferimentoPresenteGPS As String = ""
@@ -63,11 +63,11 @@ Partial Public Class FrmXPad
         Dim LatD, LongD, AltD As Double
         Dim CartX, CartY, CartZ As Double 'Geocentriche
         Dim NomeScambio As String
-        Dim Azim89 As Single
+        Dim ValScambio As Single
         Dim giacodice As String
         Dim NumPunti As Short
 
-        indicegpory = 0
+        indiceInquadr = 0
         IndiceStaz = 0
         IdCoor = 0
         IndiceRif = 0
@@ -374,13 +374,13 @@ Partial Public Class FrmXPad
                                 Libretto.LibLatLong(IndiceRif).Matrice = "0,0,0,0,0,0"
                                 ' Each LMP also adds a framing point that pairs the geographic and
                                 ' the grid position under the same name.
-                                indicegpory += 1
-                                ReDim Preserve Libretto.Inquadramenti(indicegpory)
-                                Libretto.Inquadramenti(indicegpory).NomePto = Libretto.LibLatLong(IndiceRif).NomePtoRil
+                                indiceInquadr += 1
+                                ReDim Preserve Libretto.Inquadramenti(indiceInquadr)
+                                Libretto.Inquadramenti(indiceInquadr).NomePto = Libretto.LibLatLong(IndiceRif).NomePtoRil
 
-                                Libretto.Inquadramenti(indicegpory).PosPto.x = Val(StrEstr(10).Replace("ET", ""))
-                                Libretto.Inquadramenti(indicegpory).PosPto.y = Val(StrEstr(9).Replace("NO", ""))
-                                Libretto.Inquadramenti(indicegpory).PosPto.z = Val(StrEstr(11).Replace("EL", ""))
+                                Libretto.Inquadramenti(indiceInquadr).PosPto.x = Val(StrEstr(10).Replace("ET", ""))
+                                Libretto.Inquadramenti(indiceInquadr).PosPto.y = Val(StrEstr(9).Replace("NO", ""))
+                                Libretto.Inquadramenti(indiceInquadr).PosPto.z = Val(StrEstr(11).Replace("EL", ""))
 
                                 ' The first LMP sets the reference only if no GP name has been
                                 ' read yet. An L1P read later overwrites the position.
@@ -793,21 +793,21 @@ Partial Public Class FrmXPad
                                     Libretto.LibStaz(IndiceStaz).CodePtoRil(IdStaz - 2) = Libretto.LibStaz(IndiceStaz).CodePtoRil(IdStaz - 1)
                                     Libretto.LibStaz(IndiceStaz).CodePtoRil(IdStaz - 1) = NomeScambio
 
-                                    Azim89 = Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2)
+                                    ValScambio = Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2)
                                     Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) = Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1)
-                                    Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) = Azim89
+                                    Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) = ValScambio
 
-                                    Azim89 = Libretto.LibStaz(IndiceStaz).ZenPtoRil(IdStaz - 2)
+                                    ValScambio = Libretto.LibStaz(IndiceStaz).ZenPtoRil(IdStaz - 2)
                                     Libretto.LibStaz(IndiceStaz).ZenPtoRil(IdStaz - 2) = Libretto.LibStaz(IndiceStaz).ZenPtoRil(IdStaz - 1)
-                                    Libretto.LibStaz(IndiceStaz).ZenPtoRil(IdStaz - 1) = Azim89
+                                    Libretto.LibStaz(IndiceStaz).ZenPtoRil(IdStaz - 1) = ValScambio
 
-                                    Azim89 = Libretto.LibStaz(IndiceStaz).HPrPtoRil(IdStaz - 2)
+                                    ValScambio = Libretto.LibStaz(IndiceStaz).HPrPtoRil(IdStaz - 2)
                                     Libretto.LibStaz(IndiceStaz).HPrPtoRil(IdStaz - 2) = Libretto.LibStaz(IndiceStaz).HPrPtoRil(IdStaz - 1)
-                                    Libretto.LibStaz(IndiceStaz).HPrPtoRil(IdStaz - 1) = Azim89
+                                    Libretto.LibStaz(IndiceStaz).HPrPtoRil(IdStaz - 1) = ValScambio
 
-                                    Azim89 = Libretto.LibStaz(IndiceStaz).DistPtoRil(IdStaz - 2)
+                                    ValScambio = Libretto.LibStaz(IndiceStaz).DistPtoRil(IdStaz - 2)
                                     Libretto.LibStaz(IndiceStaz).DistPtoRil(IdStaz - 2) = Libretto.LibStaz(IndiceStaz).DistPtoRil(IdStaz - 1)
-                                    Libretto.LibStaz(IndiceStaz).DistPtoRil(IdStaz - 1) = Azim89
+                                    Libretto.LibStaz(IndiceStaz).DistPtoRil(IdStaz - 1) = ValScambio
                                 End If
                                 '----------------------------------------------------------------------
 
@@ -842,9 +842,9 @@ Partial Public Class FrmXPad
                                     ' azimuths trade places; zeniths, distances and texts stay
                                     ' where they are.
                                     If Abs(Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) - Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz)) > 100 Then
-                                        Azim89 = Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2)
+                                        ValScambio = Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2)
                                         Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) = Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1)
-                                        Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) = Azim89
+                                        Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) = ValScambio
                                     End If
                                 ElseIf lastsist = Libretto.LibStaz(IndiceStaz).NomeStaz And OrientaManuale = 2 Then
                                 ElseIf (Abs(Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2)) > 0.1 And Abs(Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1)) > 0.1) Then
@@ -868,9 +868,9 @@ Partial Public Class FrmXPad
                                         Libretto.LibStaz(IndiceStaz).CodePtoRil(IdStaz - 2) = Libretto.LibStaz(IndiceStaz).CodePtoRil(IdStaz - 2) + "-AC"
                                         Libretto.LibStaz(IndiceStaz).CodePtoRil(IdStaz - 1) = Libretto.LibStaz(IndiceStaz).CodePtoRil(IdStaz - 1) + "-AC"
                                         If Abs(Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) - Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz)) > 100 Then
-                                            Azim89 = Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2)
+                                            ValScambio = Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2)
                                             Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 2) = Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1)
-                                            Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) = Azim89
+                                            Libretto.LibStaz(IndiceStaz).AzimPtoRil(IdStaz - 1) = ValScambio
                                         End If
                                     End If
                                 End If

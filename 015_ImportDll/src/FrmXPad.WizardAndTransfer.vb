@@ -180,13 +180,13 @@ Partial Public Class FrmXPad
     Private Function EsportaFile() As Boolean
 
 
-        Dim NIssaPD As String
-        NIssaPD = TxtNomeJob.Text.Trim
+        Dim NomeLavoro As String
+        NomeLavoro = TxtNomeJob.Text.Trim
         ' Separators that would break the device path become underscores. For example "Lotto 3/A"
         ' becomes "Lotto_3_A".
-        NIssaPD = NIssaPD.Replace(",", "_").Replace(" ", "_").Replace("\", "_").Replace("/", "_").Replace(":", "_").Replace(";", "_").Replace("*", "_")
+        NomeLavoro = NomeLavoro.Replace(",", "_").Replace(" ", "_").Replace("\", "_").Replace("/", "_").Replace(":", "_").Replace(";", "_").Replace("*", "_")
 
-        If NIssaPD.Trim = "" Then
+        If NomeLavoro.Trim = "" Then
             MessageBox.Show(TradGlob.Traduci("Inserire il nome del lavoro da ricaricare", striLingua, "TabMsg"), TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Return False
         End If
@@ -203,7 +203,7 @@ Partial Public Class FrmXPad
         If File.Exists(NomeFileRaw) Then
             File.Delete(NomeFileRaw)
         End If
-        If Esporta_XPadRaw(NomeFileRaw, NIssaPD) = False Then
+        If Esporta_XPadRaw(NomeFileRaw, NomeLavoro) = False Then
             Return False
         End If
 
@@ -219,7 +219,7 @@ Partial Public Class FrmXPad
                     ' The path is built as "\" + storage + XPadDirProj + "\" + site + "\" + name +
                     ' ".raw", for example "\Storage\X-PAD\Site1\Lotto_3_A.raw". XPadDirProj must
                     ' start with "\" and must not end with one.
-                    FilePd = "\" & ListaMemorie.SelectedItems(0).Text & ConfigManager.GetSetting("XPadDirProj", "\X-PAD") & "\" & ListCantieri.SelectedItems(0).Text & "\" & NIssaPD & ".raw"
+                    FilePd = "\" & ListaMemorie.SelectedItems(0).Text & ConfigManager.GetSetting("XPadDirProj", "\X-PAD") & "\" & ListCantieri.SelectedItems(0).Text & "\" & NomeLavoro & ".raw"
                     ' A job with the same name in that site is replaced, not kept beside the new
                     ' one.
                     If tablet.FileExists(FilePd) Then
