@@ -30,12 +30,12 @@ Partial Public Class FrmLandStar
         Dim tmpDate As Date
         Dim Titolo As String
         Dim strDatabase As String
-        Dim sheetnodo As String = ""
+        Dim NomeBase As String = ""
         Dim strNomePto2 As String = ""
-        Dim SottoVarco As String
+        Dim IdPuntoLinea As String
         Dim punto_vs_landstar As PuntoGPS()
         Dim NumP As Integer
-        Dim Aggg As Integer
+        Dim IdxPto As Integer
         Dim varr As Integer
         Dim NumEntCAD As Short
         Dim totaleRif As Integer
@@ -200,13 +200,13 @@ Partial Public Class FrmLandStar
                         ' makes the row order significant. Rows before the first base keep
                         ' Reference "" and PosBase 0,0,0.
                         If dataReader.Item("role") = 2 Then
-                            sheetnodo = punto_vs_landstar(NumP).Nome
+                            NomeBase = punto_vs_landstar(NumP).Nome
                             Call ar.GeograficheToGeocentriche(punto_vs_landstar(NumP).Lat, _
                                                     punto_vs_landstar(NumP).Lon, _
                                                     punto_vs_landstar(NumP).H_Ell, 3, tmpGeoKm.x, tmpGeoKm.y, tmpGeoKm.z)
                             tmpPosBase = tmpGeoKm
                         End If
-                        punto_vs_landstar(NumP).Reference = sheetnodo
+                        punto_vs_landstar(NumP).Reference = NomeBase
                         punto_vs_landstar(NumP).PosBase = tmpPosBase
                     Else
                         ' The generated name uses NumP, for example AUX_CAD17. It cannot clash
@@ -276,13 +276,13 @@ Partial Public Class FrmLandStar
                             End If
 
                             If dataReader.Item("role") = 2 Then
-                                sheetnodo = punto_vs_landstar(NumP).Nome
+                                NomeBase = punto_vs_landstar(NumP).Nome
                                 Call ar.GeograficheToGeocentriche(punto_vs_landstar(NumP).Lat, _
                                                         punto_vs_landstar(NumP).Lon, _
                                                         punto_vs_landstar(NumP).H_Ell, 3, tmpGeoKm.x, tmpGeoKm.y, tmpGeoKm.z)
                                 tmpPosBase = tmpGeoKm
                             End If
-                            punto_vs_landstar(NumP).Reference = sheetnodo
+                            punto_vs_landstar(NumP).Reference = NomeBase
                             punto_vs_landstar(NumP).PosBase = tmpPosBase
                         End If
                     End If
@@ -305,56 +305,56 @@ Partial Public Class FrmLandStar
                     ' Properties are matched to points by database id, and only the first point
                     ' with that id is updated. Points with no property row keep precision 0 and
                     ' quality 7.
-                    For Aggg = 1 To NumP
-                        If punto_vs_landstar(Aggg).PtoId1 = strNomePto2 Then
-                            punto_vs_landstar(Aggg).Gdop = CSng(dataReader.Item("dopsgDop"))
-                            punto_vs_landstar(Aggg).Pdop = CSng(dataReader.Item("dopspDop"))
+                    For IdxPto = 1 To NumP
+                        If punto_vs_landstar(IdxPto).PtoId1 = strNomePto2 Then
+                            punto_vs_landstar(IdxPto).Gdop = CSng(dataReader.Item("dopsgDop"))
+                            punto_vs_landstar(IdxPto).Pdop = CSng(dataReader.Item("dopspDop"))
                             ' Horizontal precision is the length of the x and y precisions, for
                             ' example sqrt(0.006² + 0.008²) = 0.010.
-                            punto_vs_landstar(Aggg).H_Prec = CSng(Math.Sqrt((dataReader.Item("xPrecision") ^ 2) + (dataReader.Item("yPrecision") ^ 2)))
-                            punto_vs_landstar(Aggg).V_Prec = CSng(dataReader.Item("verPrecision"))
-                            punto_vs_landstar(Aggg).NSat = CShort(dataReader.Item("satInfoInUseTotal"))
+                            punto_vs_landstar(IdxPto).H_Prec = CSng(Math.Sqrt((dataReader.Item("xPrecision") ^ 2) + (dataReader.Item("yPrecision") ^ 2)))
+                            punto_vs_landstar(IdxPto).V_Prec = CSng(dataReader.Item("verPrecision"))
+                            punto_vs_landstar(IdxPto).NSat = CShort(dataReader.Item("satInfoInUseTotal"))
                             ' A negative satellite count is stored as 0.
-                            If punto_vs_landstar(Aggg).NSat < 0 Then
-                                punto_vs_landstar(Aggg).NSat = 0
+                            If punto_vs_landstar(IdxPto).NSat < 0 Then
+                                punto_vs_landstar(IdxPto).NSat = 0
                             End If
 
                             ' Any covariance term that is missing is written as 0 instead of being
                             ' left unset.
                             If RecordOK(dataReader, "matrixInfoVx") Then
-                                punto_vs_landstar(Aggg).MatrixVarCov(1) = CSng(dataReader.Item("matrixInfoVx"))
+                                punto_vs_landstar(IdxPto).MatrixVarCov(1) = CSng(dataReader.Item("matrixInfoVx"))
                             Else
-                                punto_vs_landstar(Aggg).MatrixVarCov(1) = 0.0
+                                punto_vs_landstar(IdxPto).MatrixVarCov(1) = 0.0
                             End If
 
                             If RecordOK(dataReader, "matrixInfoXY") Then
-                                punto_vs_landstar(Aggg).MatrixVarCov(2) = CSng(dataReader.Item("matrixInfoXY"))
+                                punto_vs_landstar(IdxPto).MatrixVarCov(2) = CSng(dataReader.Item("matrixInfoXY"))
                             Else
-                                punto_vs_landstar(Aggg).MatrixVarCov(2) = 0.0
+                                punto_vs_landstar(IdxPto).MatrixVarCov(2) = 0.0
                             End If
 
                             If RecordOK(dataReader, "matrixInfoXZ") Then
-                                punto_vs_landstar(Aggg).MatrixVarCov(3) = CSng(dataReader.Item("matrixInfoXZ"))
+                                punto_vs_landstar(IdxPto).MatrixVarCov(3) = CSng(dataReader.Item("matrixInfoXZ"))
                             Else
-                                punto_vs_landstar(Aggg).MatrixVarCov(3) = 0.0
+                                punto_vs_landstar(IdxPto).MatrixVarCov(3) = 0.0
                             End If
 
                             If RecordOK(dataReader, "matrixInfoVY") Then
-                                punto_vs_landstar(Aggg).MatrixVarCov(4) = CSng(dataReader.Item("matrixInfoVY"))
+                                punto_vs_landstar(IdxPto).MatrixVarCov(4) = CSng(dataReader.Item("matrixInfoVY"))
                             Else
-                                punto_vs_landstar(Aggg).MatrixVarCov(4) = 0.0
+                                punto_vs_landstar(IdxPto).MatrixVarCov(4) = 0.0
                             End If
 
                             If RecordOK(dataReader, "matrixInfoYZ") Then
-                                punto_vs_landstar(Aggg).MatrixVarCov(5) = CSng(dataReader.Item("matrixInfoYZ"))
+                                punto_vs_landstar(IdxPto).MatrixVarCov(5) = CSng(dataReader.Item("matrixInfoYZ"))
                             Else
-                                punto_vs_landstar(Aggg).MatrixVarCov(5) = 0.0
+                                punto_vs_landstar(IdxPto).MatrixVarCov(5) = 0.0
                             End If
 
                             If RecordOK(dataReader, "matrixInfoVZ") Then
-                                punto_vs_landstar(Aggg).MatrixVarCov(6) = CSng(dataReader.Item("matrixInfoVZ"))
+                                punto_vs_landstar(IdxPto).MatrixVarCov(6) = CSng(dataReader.Item("matrixInfoVZ"))
                             Else
-                                punto_vs_landstar(Aggg).MatrixVarCov(6) = 0.0
+                                punto_vs_landstar(IdxPto).MatrixVarCov(6) = 0.0
                             End If
 
                             strNomePto2 = dataReader.Item("solutionStatus").ToString.Trim.ToUpper
@@ -363,19 +363,19 @@ Partial Public Class FrmLandStar
                             ' quality. Any other value, including blank, gives 1.
                             Select Case strNomePto2
                                 Case Is = "2"
-                                    punto_vs_landstar(Aggg).Qual = 4
+                                    punto_vs_landstar(IdxPto).Qual = 4
                                 Case Is = "1"
-                                    punto_vs_landstar(Aggg).Qual = 5
+                                    punto_vs_landstar(IdxPto).Qual = 5
                                 Case Is = "0"
-                                    punto_vs_landstar(Aggg).Qual = 7
+                                    punto_vs_landstar(IdxPto).Qual = 7
                                 Case Else
-                                    punto_vs_landstar(Aggg).Qual = 1
+                                    punto_vs_landstar(IdxPto).Qual = 1
                             End Select
 
                             Exit For
 
                         End If
-                    Next Aggg
+                    Next IdxPto
                 Loop
 
                 dataReader.Close()
@@ -400,14 +400,14 @@ Partial Public Class FrmLandStar
                 Do While dataReader.Read
                     strNomePto2 = dataReader.Item("station_point_id").ToString.Trim
 
-                    For Aggg = 1 To NumP
-                        If punto_vs_landstar(Aggg).PtoId1 = strNomePto2 Then
+                    For IdxPto = 1 To NumP
+                        If punto_vs_landstar(IdxPto).PtoId1 = strNomePto2 Then
                             idStaz = CInt(dataReader.Item("id").ToString.Trim)
                             descrizione = dataReader.Item("pt_name")
 
                             ' A history row becomes a station only when its pt_name equals the
                             ' point's name, ignoring case.
-                            If descrizione.ToUpper.Trim = punto_vs_landstar(Aggg).Nome.ToUpper.Trim Then
+                            If descrizione.ToUpper.Trim = punto_vs_landstar(IdxPto).Nome.ToUpper.Trim Then
                                 hStaz = Val(dataReader.Item("InstrumentHeight").ToString.Replace(",", "."))
 
                                 ' x keeps the last station index touched. It is also one of the
@@ -422,7 +422,7 @@ Partial Public Class FrmLandStar
                                 Libretto.LibStaz(x).OrientBack = Libretto.LibStaz(x).OrientBack * 200 / Math.PI
                             End If
                         End If
-                    Next Aggg
+                    Next IdxPto
                 Loop
 
                 dataReader.Close()
@@ -438,15 +438,15 @@ Partial Public Class FrmLandStar
                 Do While dataReader.Read
                     strNomePto2 = dataReader.Item("id").ToString.Trim
 
-                    For Aggg = 1 To NumP
-                        If punto_vs_landstar(Aggg).PtoId1 = strNomePto2 Then
+                    For IdxPto = 1 To NumP
+                        If punto_vs_landstar(IdxPto).PtoId1 = strNomePto2 Then
 
                             ' One backsight point can belong to several stations. Each station
                             ' with a matching idBack gets its own reading.
                             For varr = 1 To Libretto.LibStaz.GetUpperBound(0)
                                 If Libretto.LibStaz(varr).idBack = strNomePto2 Then
                                     ' A station is never given a reading to its own point.
-                                    If Libretto.LibStaz(varr).NomeStaz <> punto_vs_landstar(Aggg).Nome Then
+                                    If Libretto.LibStaz(varr).NomeStaz <> punto_vs_landstar(IdxPto).Nome Then
                                         ' This appends one slot to all seven observation arrays,
                                         ' so they keep equal lengths.
                                         Conta = Libretto.LibStaz(varr).NomePtoRil.GetUpperBound(0) + 1
@@ -458,7 +458,7 @@ Partial Public Class FrmLandStar
                                         ReDim Preserve Libretto.LibStaz(x).DistPtoRil(Conta)
                                         ReDim Preserve Libretto.LibStaz(x).DescrPtoRil(Conta)
                                         ReDim Preserve Libretto.LibStaz(x).CodePtoRil(Conta)
-                                        Libretto.LibStaz(x).NomePtoRil(Conta) = punto_vs_landstar(Aggg).Nome
+                                        Libretto.LibStaz(x).NomePtoRil(Conta) = punto_vs_landstar(IdxPto).Nome
                                         Libretto.LibStaz(x).AzimPtoRil(Conta) = Libretto.LibStaz(x).OrientBack
                                         ' A backsight reading has no measured vertical angle or
                                         ' distance. It is stored as horizontal (100 gon) with no
@@ -467,15 +467,15 @@ Partial Public Class FrmLandStar
                                         Libretto.LibStaz(x).ZenPtoRil(Conta) = 100.0
                                         Libretto.LibStaz(x).HPrPtoRil(Conta) = 0.0
                                         Libretto.LibStaz(x).DistPtoRil(Conta) = 0.0
-                                        Libretto.LibStaz(x).DescrPtoRil(Conta) = punto_vs_landstar(Aggg).Descr
-                                        Libretto.LibStaz(x).CodePtoRil(Conta) = punto_vs_landstar(Aggg).Code
+                                        Libretto.LibStaz(x).DescrPtoRil(Conta) = punto_vs_landstar(IdxPto).Descr
+                                        Libretto.LibStaz(x).CodePtoRil(Conta) = punto_vs_landstar(IdxPto).Code
                                     End If
                                 End If
                             Next varr
                             Exit For
 
                         End If
-                    Next Aggg
+                    Next IdxPto
                 Loop
 
                 dataReader.Close()
@@ -490,15 +490,15 @@ Partial Public Class FrmLandStar
                 Do While dataReader.Read
                     strNomePto2 = dataReader.Item("id").ToString.Trim
 
-                    For Aggg = 1 To NumP
-                        If punto_vs_landstar(Aggg).PtoId1 = strNomePto2 Then
+                    For IdxPto = 1 To NumP
+                        If punto_vs_landstar(IdxPto).PtoId1 = strNomePto2 Then
                             ' HistoryId links an observation to a station row through that
                             ' station's id, not through a point id.
                             idStaz = CInt(dataReader.Item("HistoryId").ToString.Trim)
 
                             For varr = 1 To Libretto.LibStaz.GetUpperBound(0)
                                 If Libretto.LibStaz(varr).id = idStaz Then
-                                    If Libretto.LibStaz(varr).NomeStaz <> punto_vs_landstar(Aggg).Nome Then
+                                    If Libretto.LibStaz(varr).NomeStaz <> punto_vs_landstar(IdxPto).Nome Then
                                         Conta = Libretto.LibStaz(varr).NomePtoRil.GetUpperBound(0) + 1
                                         x = varr
                                         ReDim Preserve Libretto.LibStaz(x).NomePtoRil(Conta)
@@ -508,7 +508,7 @@ Partial Public Class FrmLandStar
                                         ReDim Preserve Libretto.LibStaz(x).DistPtoRil(Conta)
                                         ReDim Preserve Libretto.LibStaz(x).DescrPtoRil(Conta)
                                         ReDim Preserve Libretto.LibStaz(x).CodePtoRil(Conta)
-                                        Libretto.LibStaz(x).NomePtoRil(Conta) = punto_vs_landstar(Aggg).Nome
+                                        Libretto.LibStaz(x).NomePtoRil(Conta) = punto_vs_landstar(IdxPto).Nome
 
                                         Libretto.LibStaz(x).AzimPtoRil(Conta) = Val(dataReader.Item("Orientation").ToString.Trim.Replace(",", "."))
                                         Libretto.LibStaz(x).AzimPtoRil(Conta) = Libretto.LibStaz(x).AzimPtoRil(Conta) * 200 / Math.PI
@@ -521,8 +521,8 @@ Partial Public Class FrmLandStar
                                         Libretto.LibStaz(x).HPrPtoRil(Conta) = Val(dataReader.Item("TargetHeight").ToString.Trim.Replace(",", "."))
                                         Libretto.LibStaz(x).DistPtoRil(Conta) = Val(dataReader.Item("SlopeDist").ToString.Trim.Replace(",", "."))
 
-                                        Libretto.LibStaz(x).DescrPtoRil(Conta) = punto_vs_landstar(Aggg).Descr
-                                        Libretto.LibStaz(x).CodePtoRil(Conta) = punto_vs_landstar(Aggg).Code
+                                        Libretto.LibStaz(x).DescrPtoRil(Conta) = punto_vs_landstar(IdxPto).Descr
+                                        Libretto.LibStaz(x).CodePtoRil(Conta) = punto_vs_landstar(IdxPto).Code
                                         ' The observation goes only to the first station with that
                                         ' id.
                                         Exit For
@@ -532,7 +532,7 @@ Partial Public Class FrmLandStar
                             Exit For
 
                         End If
-                    Next Aggg
+                    Next IdxPto
                 Loop
 
                 dataReader.Close()
@@ -552,19 +552,19 @@ Partial Public Class FrmLandStar
                     Do While dataReader.Read
                         strNomePto2 = dataReader.Item("ID").ToString.Trim
 
-                        For Aggg = 1 To NumP
-                            If punto_vs_landstar(Aggg).PtoId1 = strNomePto2 Then
+                        For IdxPto = 1 To NumP
+                            If punto_vs_landstar(IdxPto).PtoId1 = strNomePto2 Then
 
-                                punto_vs_landstar(Aggg).Risorsa = dataReader.Item("PicturePaths")
+                                punto_vs_landstar(IdxPto).Risorsa = dataReader.Item("PicturePaths")
                                 ' The stored path is the folder, a backslash, the PicturePaths
                                 ' value and ".jpg", for example IMG_0001 becomes
                                 ' <folder>\IMG_0001.jpg.
-                                punto_vs_landstar(Aggg).Risorsa = JobImgFolder & _
-                                                                  "\" & punto_vs_landstar(Aggg).Risorsa & ".jpg"
+                                punto_vs_landstar(IdxPto).Risorsa = JobImgFolder & _
+                                                                  "\" & punto_vs_landstar(IdxPto).Risorsa & ".jpg"
                                 Exit For
 
                             End If
-                        Next Aggg
+                        Next IdxPto
                     Loop
 
                 Catch ex As System.Exception
@@ -588,16 +588,16 @@ Partial Public Class FrmLandStar
                 dataReader = command.ExecuteReader
 
                 Do While dataReader.Read
-                    SottoVarco = dataReader.Item("survey_point_id").ToString.Trim.ToUpper
+                    IdPuntoLinea = dataReader.Item("survey_point_id").ToString.Trim.ToUpper
 
-                    For Aggg = 1 To NumP
+                    For IdxPto = 1 To NumP
                         ' Matched without regard to case. Points that are not on any line keep
                         ' PtoId2 as "".
-                        If punto_vs_landstar(Aggg).PtoId1.ToUpper = SottoVarco Then
-                            punto_vs_landstar(Aggg).PtoId2 = dataReader.Item("id")
+                        If punto_vs_landstar(IdxPto).PtoId1.ToUpper = IdPuntoLinea Then
+                            punto_vs_landstar(IdxPto).PtoId2 = dataReader.Item("id")
                             Exit For
                         End If
-                    Next Aggg
+                    Next IdxPto
                 Loop
 
                 dataReader.Close()
@@ -630,16 +630,16 @@ Partial Public Class FrmLandStar
                             EntCAD(NumEntCAD).Flag = 0
                             EntCAD(NumEntCAD).Layer = nomeLayer
 
-                            ' Vertex Aggg of StrEstr goes to ListPoint(Aggg + 1), because the list
+                            ' Vertex IdxPto of StrEstr goes to ListPoint(IdxPto + 1), because the list
                             ' is 1-based. A vertex with no matching point leaves its slot empty.
-                            For Aggg = 0 To totaleRif - 1
+                            For IdxPto = 0 To totaleRif - 1
                                 For varr = 1 To NumP
-                                    If punto_vs_landstar(varr).PtoId2.ToUpper = StrEstr(Aggg).ToUpper Then
-                                        EntCAD(NumEntCAD).ListPoint(Aggg + 1) = punto_vs_landstar(varr).Nome
+                                    If punto_vs_landstar(varr).PtoId2.ToUpper = StrEstr(IdxPto).ToUpper Then
+                                        EntCAD(NumEntCAD).ListPoint(IdxPto + 1) = punto_vs_landstar(varr).Nome
                                         Exit For
                                     End If
                                 Next varr
-                            Next Aggg
+                            Next IdxPto
                         End If
                     End If
                 Loop
@@ -675,9 +675,9 @@ Partial Public Class FrmLandStar
 
                 ' The fourteen arrays are enlarged together, so index y refers to the same point
                 ' in each of them.
-                For Aggg = 1 To punto_vs_landstar.GetUpperBound(0)
+                For IdxPto = 1 To punto_vs_landstar.GetUpperBound(0)
 
-                    If punto_vs_landstar(Aggg).Reference = Libretto.LibGPS(z).NomeStaz Then
+                    If punto_vs_landstar(IdxPto).Reference = Libretto.LibGPS(z).NomeStaz Then
                         y = y + 1
                         ReDim Preserve Libretto.LibGPS(z).NomePtoRil(y)
                         ReDim Preserve Libretto.LibGPS(z).BaselinePtoRil(y)
@@ -694,35 +694,35 @@ Partial Public Class FrmLandStar
                         ReDim Preserve Libretto.LibGPS(z).DataRil(y)
                         ReDim Preserve Libretto.LibGPS(z).OraRil(y)
 
-                        Libretto.LibGPS(z).NomePtoRil(y) = punto_vs_landstar(Aggg).Nome
+                        Libretto.LibGPS(z).NomePtoRil(y) = punto_vs_landstar(IdxPto).Nome
                         ' The six terms become one comma-separated text. Decimal commas are turned
                         ' into points first so they cannot be mistaken for separators, for example
                         ' "0.0001,0,0,0.0001,0,0.0004".
-                        Libretto.LibGPS(z).Matrice(y) = punto_vs_landstar(Aggg).MatrixVarCov(1).ToString.Trim.Replace(",", ".") & "," & _
-                                        punto_vs_landstar(Aggg).MatrixVarCov(2).ToString.Trim.Replace(",", ".") & "," & _
-                                        punto_vs_landstar(Aggg).MatrixVarCov(3).ToString.Trim.Replace(",", ".") & "," & _
-                                        punto_vs_landstar(Aggg).MatrixVarCov(4).ToString.Trim.Replace(",", ".") & "," & _
-                                        punto_vs_landstar(Aggg).MatrixVarCov(5).ToString.Trim.Replace(",", ".") & "," & _
-                                        punto_vs_landstar(Aggg).MatrixVarCov(6).ToString.Trim.Replace(",", ".")
+                        Libretto.LibGPS(z).Matrice(y) = punto_vs_landstar(IdxPto).MatrixVarCov(1).ToString.Trim.Replace(",", ".") & "," & _
+                                        punto_vs_landstar(IdxPto).MatrixVarCov(2).ToString.Trim.Replace(",", ".") & "," & _
+                                        punto_vs_landstar(IdxPto).MatrixVarCov(3).ToString.Trim.Replace(",", ".") & "," & _
+                                        punto_vs_landstar(IdxPto).MatrixVarCov(4).ToString.Trim.Replace(",", ".") & "," & _
+                                        punto_vs_landstar(IdxPto).MatrixVarCov(5).ToString.Trim.Replace(",", ".") & "," & _
+                                        punto_vs_landstar(IdxPto).MatrixVarCov(6).ToString.Trim.Replace(",", ".")
                         Call VerificaMatrice(Libretto.LibGPS(z).Matrice(y))
-                        Libretto.LibGPS(z).Pdop(y) = punto_vs_landstar(Aggg).Pdop
-                        Libretto.LibGPS(z).Gdop(y) = punto_vs_landstar(Aggg).Gdop
-                        Libretto.LibGPS(z).DescrPtoRil(y) = punto_vs_landstar(Aggg).Descr
-                        Libretto.LibGPS(z).CodePtoRil(y) = punto_vs_landstar(Aggg).Code
-                        Libretto.LibGPS(z).Hprec(y) = punto_vs_landstar(Aggg).H_Prec
-                        Libretto.LibGPS(z).Vprec(y) = punto_vs_landstar(Aggg).V_Prec
-                        Libretto.LibGPS(z).NSat(y) = punto_vs_landstar(Aggg).NSat
-                        Libretto.LibGPS(z).Qual(y) = punto_vs_landstar(Aggg).Qual
+                        Libretto.LibGPS(z).Pdop(y) = punto_vs_landstar(IdxPto).Pdop
+                        Libretto.LibGPS(z).Gdop(y) = punto_vs_landstar(IdxPto).Gdop
+                        Libretto.LibGPS(z).DescrPtoRil(y) = punto_vs_landstar(IdxPto).Descr
+                        Libretto.LibGPS(z).CodePtoRil(y) = punto_vs_landstar(IdxPto).Code
+                        Libretto.LibGPS(z).Hprec(y) = punto_vs_landstar(IdxPto).H_Prec
+                        Libretto.LibGPS(z).Vprec(y) = punto_vs_landstar(IdxPto).V_Prec
+                        Libretto.LibGPS(z).NSat(y) = punto_vs_landstar(IdxPto).NSat
+                        Libretto.LibGPS(z).Qual(y) = punto_vs_landstar(IdxPto).Qual
 
-                        Libretto.LibGPS(z).HAntenna(y) = punto_vs_landstar(Aggg).H_Ant
-                        Libretto.LibGPS(z).DataRil(y) = punto_vs_landstar(Aggg).DataRil
-                        Libretto.LibGPS(z).OraRil(y) = punto_vs_landstar(Aggg).OraRil
+                        Libretto.LibGPS(z).HAntenna(y) = punto_vs_landstar(IdxPto).H_Ant
+                        Libretto.LibGPS(z).DataRil(y) = punto_vs_landstar(IdxPto).DataRil
+                        Libretto.LibGPS(z).OraRil(y) = punto_vs_landstar(IdxPto).OraRil
 
                         ' The height used here already includes the antenna height added while
                         ' reading.
-                        Call ar.GeograficheToGeocentriche(punto_vs_landstar(Aggg).Lat, _
-                                                punto_vs_landstar(Aggg).Lon, _
-                                                punto_vs_landstar(Aggg).H_Ell, 3, tmpGeoKm.x, tmpGeoKm.y, tmpGeoKm.z)
+                        Call ar.GeograficheToGeocentriche(punto_vs_landstar(IdxPto).Lat, _
+                                                punto_vs_landstar(IdxPto).Lon, _
+                                                punto_vs_landstar(IdxPto).H_Ell, 3, tmpGeoKm.x, tmpGeoKm.y, tmpGeoKm.z)
 
                         ' The baseline is the point minus the base in geocentric coordinates. For
                         ' example, a point X of 4500010.0 with a base X of 4500000.0 gives 10.0.
@@ -730,65 +730,65 @@ Partial Public Class FrmLandStar
                         Libretto.LibGPS(z).BaselinePtoRil(y).y = tmpGeoKm.y - Libretto.LibGPS(z).Geocentriche.y
                         Libretto.LibGPS(z).BaselinePtoRil(y).z = tmpGeoKm.z - Libretto.LibGPS(z).Geocentriche.z
                     End If
-                Next Aggg
+                Next IdxPto
 
             Next z
 
             ap = 0
 
-            For Aggg = 1 To punto_vs_landstar.GetUpperBound(0)
+            For IdxPto = 1 To punto_vs_landstar.GetUpperBound(0)
 
                 ' Only points without a base go here, since points with a base were already stored
                 ' as baselines. A point at exactly 0,0 latitude and longitude counts as having no
                 ' position and is skipped.
-                If punto_vs_landstar(Aggg).Reference = "" _
-                And (punto_vs_landstar(Aggg).Lat <> 0.0 Or punto_vs_landstar(Aggg).Lon <> 0.0) Then
+                If punto_vs_landstar(IdxPto).Reference = "" _
+                And (punto_vs_landstar(IdxPto).Lat <> 0.0 Or punto_vs_landstar(IdxPto).Lon <> 0.0) Then
                     ap = ap + 1
                     ReDim Preserve Libretto.LibLatLong(ap)
-                    Libretto.LibLatLong(ap).NomePtoRil = punto_vs_landstar(Aggg).Nome
+                    Libretto.LibLatLong(ap).NomePtoRil = punto_vs_landstar(IdxPto).Nome
 
-                    Libretto.LibLatLong(ap).LatPtoRil = punto_vs_landstar(Aggg).Lat
-                    Libretto.LibLatLong(ap).LongPtoRil = punto_vs_landstar(Aggg).Lon
-                    Libretto.LibLatLong(ap).HEllPtoRil = punto_vs_landstar(Aggg).H_Ell
-                    Libretto.LibLatLong(ap).HAnt = punto_vs_landstar(Aggg).H_Ant
-                    Libretto.LibLatLong(ap).DescrPtoRil = punto_vs_landstar(Aggg).Descr
-                    Libretto.LibLatLong(ap).CodePtoRil = punto_vs_landstar(Aggg).Code
-                    Libretto.LibLatLong(ap).PDop = punto_vs_landstar(Aggg).Pdop
-                    Libretto.LibLatLong(ap).GDop = punto_vs_landstar(Aggg).Gdop
-                    Libretto.LibLatLong(ap).HPrec = punto_vs_landstar(Aggg).H_Prec
-                    Libretto.LibLatLong(ap).VPrec = punto_vs_landstar(Aggg).V_Prec
-                    Libretto.LibLatLong(ap).NSat = punto_vs_landstar(Aggg).NSat
-                    Libretto.LibLatLong(ap).Matrice = punto_vs_landstar(Aggg).MatrixVarCov(1).ToString.Trim.Replace(",", ".") & "," & _
-                                    punto_vs_landstar(Aggg).MatrixVarCov(2).ToString.Trim.Replace(",", ".") & "," & _
-                                    punto_vs_landstar(Aggg).MatrixVarCov(3).ToString.Trim.Replace(",", ".") & "," & _
-                                    punto_vs_landstar(Aggg).MatrixVarCov(4).ToString.Trim.Replace(",", ".") & "," & _
-                                    punto_vs_landstar(Aggg).MatrixVarCov(5).ToString.Trim.Replace(",", ".") & "," & _
-                                    punto_vs_landstar(Aggg).MatrixVarCov(6).ToString.Trim.Replace(",", ".")
+                    Libretto.LibLatLong(ap).LatPtoRil = punto_vs_landstar(IdxPto).Lat
+                    Libretto.LibLatLong(ap).LongPtoRil = punto_vs_landstar(IdxPto).Lon
+                    Libretto.LibLatLong(ap).HEllPtoRil = punto_vs_landstar(IdxPto).H_Ell
+                    Libretto.LibLatLong(ap).HAnt = punto_vs_landstar(IdxPto).H_Ant
+                    Libretto.LibLatLong(ap).DescrPtoRil = punto_vs_landstar(IdxPto).Descr
+                    Libretto.LibLatLong(ap).CodePtoRil = punto_vs_landstar(IdxPto).Code
+                    Libretto.LibLatLong(ap).PDop = punto_vs_landstar(IdxPto).Pdop
+                    Libretto.LibLatLong(ap).GDop = punto_vs_landstar(IdxPto).Gdop
+                    Libretto.LibLatLong(ap).HPrec = punto_vs_landstar(IdxPto).H_Prec
+                    Libretto.LibLatLong(ap).VPrec = punto_vs_landstar(IdxPto).V_Prec
+                    Libretto.LibLatLong(ap).NSat = punto_vs_landstar(IdxPto).NSat
+                    Libretto.LibLatLong(ap).Matrice = punto_vs_landstar(IdxPto).MatrixVarCov(1).ToString.Trim.Replace(",", ".") & "," & _
+                                    punto_vs_landstar(IdxPto).MatrixVarCov(2).ToString.Trim.Replace(",", ".") & "," & _
+                                    punto_vs_landstar(IdxPto).MatrixVarCov(3).ToString.Trim.Replace(",", ".") & "," & _
+                                    punto_vs_landstar(IdxPto).MatrixVarCov(4).ToString.Trim.Replace(",", ".") & "," & _
+                                    punto_vs_landstar(IdxPto).MatrixVarCov(5).ToString.Trim.Replace(",", ".") & "," & _
+                                    punto_vs_landstar(IdxPto).MatrixVarCov(6).ToString.Trim.Replace(",", ".")
                     Call VerificaMatrice(Libretto.LibLatLong(ap).Matrice)
 
-                    Libretto.LibLatLong(ap).Qual = punto_vs_landstar(Aggg).Qual
-                    Libretto.LibLatLong(ap).DataRil = punto_vs_landstar(Aggg).DataRil
-                    Libretto.LibLatLong(ap).OraRil = punto_vs_landstar(Aggg).OraRil
+                    Libretto.LibLatLong(ap).Qual = punto_vs_landstar(IdxPto).Qual
+                    Libretto.LibLatLong(ap).DataRil = punto_vs_landstar(IdxPto).DataRil
+                    Libretto.LibLatLong(ap).OraRil = punto_vs_landstar(IdxPto).OraRil
 
                 End If
 
-            Next Aggg
+            Next IdxPto
 
             aq = 0
 
             ' With this option every point gets its local coordinates, including the generated
             ' AUX_CAD points and points that were also stored as GNSS.
             If OpPuntiLandStar.Checked Then
-                For Aggg = 1 To punto_vs_landstar.GetUpperBound(0)
+                For IdxPto = 1 To punto_vs_landstar.GetUpperBound(0)
                     aq = aq + 1
                     ReDim Preserve Libretto.LibXYZ(aq)
-                    Libretto.LibXYZ(aq).NomePtoRil = punto_vs_landstar(Aggg).Nome
+                    Libretto.LibXYZ(aq).NomePtoRil = punto_vs_landstar(IdxPto).Nome
 
-                    Libretto.LibXYZ(aq).PosPtoRil = punto_vs_landstar(Aggg).PosLoc
+                    Libretto.LibXYZ(aq).PosPtoRil = punto_vs_landstar(IdxPto).PosLoc
 
-                    Libretto.LibXYZ(aq).DescrPtoRil = punto_vs_landstar(Aggg).Descr
-                    Libretto.LibXYZ(aq).CodePtoRil = punto_vs_landstar(Aggg).Code
-                Next Aggg
+                    Libretto.LibXYZ(aq).DescrPtoRil = punto_vs_landstar(IdxPto).Descr
+                    Libretto.LibXYZ(aq).CodePtoRil = punto_vs_landstar(IdxPto).Code
+                Next IdxPto
             End If
 
             Libretto.Titolo = Titolo

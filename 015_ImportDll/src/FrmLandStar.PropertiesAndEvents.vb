@@ -264,28 +264,28 @@ Partial Public Class FrmLandStar
 
     Private Sub BtnRicarica_Click(sender As Object, e As EventArgs) Handles BtnRicarica.Click
         Dim kmlCreato As Boolean
-        Dim sichiave As String
+        Dim sMess As String
         ' CreaFilePerLandstar sets kmlCreato. The summary is written only when both creation and
         ' the upload succeed.
         If CreaFilePerLandstar(kmlCreato) Then
             If RicaricaSuLandStar() Then
-                sichiave = TradGlob.Traduci("Nella cartella ", striLingua, "TabMsg")
+                sMess = TradGlob.Traduci("Nella cartella ", striLingua, "TabMsg")
                 ' When the setting is absent, "\CHCNAV\Projects" is the folder shown.
-                sichiave &= ConfigManager.GetSetting("LandStarDirProj", "\CHCNAV\Projects")
-                sichiave &= TradGlob.Traduci(" del tablet sono stati creati i file:", striLingua, "TabMsg")
-                sichiave &= vbCrLf & vbCrLf
+                sMess &= ConfigManager.GetSetting("LandStarDirProj", "\CHCNAV\Projects")
+                sMess &= TradGlob.Traduci(" del tablet sono stati creati i file:", striLingua, "TabMsg")
+                sMess &= vbCrLf & vbCrLf
                 ' With "Punti1" in the text box, the summary lists "Punti1_cartesiane.txt" and, if
                 ' a KML was made, "Punti1.kml".
-                sichiave &= TxtNomeFileRic.Text & "_cartesiane.txt" & vbCrLf
-                sichiave &= TradGlob.Traduci("( formato: nome, descrizione, nord, est, quota )", striLingua, "TabMsg") & vbCrLf & vbCrLf
+                sMess &= TxtNomeFileRic.Text & "_cartesiane.txt" & vbCrLf
+                sMess &= TradGlob.Traduci("( formato: nome, descrizione, nord, est, quota )", striLingua, "TabMsg") & vbCrLf & vbCrLf
                 If kmlCreato Then
-                    sichiave &= TxtNomeFileRic.Text & ".kml" & vbCrLf
-                    sichiave &= "( Google KML )" & vbCrLf & vbCrLf
+                    sMess &= TxtNomeFileRic.Text & ".kml" & vbCrLf
+                    sMess &= "( Google KML )" & vbCrLf & vbCrLf
                 End If
 
-                sichiave &= TradGlob.Traduci("Utilizzare la funzione di importazione di LandStar per caricare le coordinate.", striLingua, "TabMsg")
+                sMess &= TradGlob.Traduci("Utilizzare la funzione di importazione di LandStar per caricare le coordinate.", striLingua, "TabMsg")
 
-                LblInfoRic.Text = sichiave
+                LblInfoRic.Text = sMess
             End If
         End If
     End Sub
