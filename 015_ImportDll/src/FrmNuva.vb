@@ -1126,7 +1126,7 @@ ProxPunto:
         Dim i As Short
         Dim IndBase As Short = 0
         Dim NumPunBase As Short = 0
-        Dim piget As Co3D
+        Dim PtoGeoc As Co3D
         Dim NumPuntoA As Short
         Dim NumNewPunB As Short
 
@@ -1164,7 +1164,7 @@ ProxPunto:
                         ' here and only the other points become baselines of base 1.
                         For i = 1 To Libretto.LibLatLong.GetUpperBound(0)
                             If Libretto.LibLatLong(i).NomePtoRil <> "" Then
-                                CalcPGPS1.GeograficheToGeocentriche(Libretto.LibLatLong(i).LatPtoRil, Libretto.LibLatLong(i).LongPtoRil, Libretto.LibLatLong(i).HEllPtoRil, 3, piget.x, piget.y, piget.z)
+                                CalcPGPS1.GeograficheToGeocentriche(Libretto.LibLatLong(i).LatPtoRil, Libretto.LibLatLong(i).LongPtoRil, Libretto.LibLatLong(i).HEllPtoRil, 3, PtoGeoc.x, PtoGeoc.y, PtoGeoc.z)
 
                                 NumNewPunB += 1
 
@@ -1184,9 +1184,9 @@ ProxPunto:
                                 ReDim Preserve Libretto.LibGPS(NumPuntoA).OraRil(NumNewPunB)
 
                                 Libretto.LibGPS(NumPuntoA).NomePtoRil(NumNewPunB) = Libretto.LibLatLong(i).NomePtoRil
-                                Libretto.LibGPS(NumPuntoA).BaselinePtoRil(NumNewPunB).x = piget.x - Libretto.LibGPS(NumPuntoA).Geocentriche.x
-                                Libretto.LibGPS(NumPuntoA).BaselinePtoRil(NumNewPunB).y = piget.y - Libretto.LibGPS(NumPuntoA).Geocentriche.y
-                                Libretto.LibGPS(NumPuntoA).BaselinePtoRil(NumNewPunB).z = piget.z - Libretto.LibGPS(NumPuntoA).Geocentriche.z
+                                Libretto.LibGPS(NumPuntoA).BaselinePtoRil(NumNewPunB).x = PtoGeoc.x - Libretto.LibGPS(NumPuntoA).Geocentriche.x
+                                Libretto.LibGPS(NumPuntoA).BaselinePtoRil(NumNewPunB).y = PtoGeoc.y - Libretto.LibGPS(NumPuntoA).Geocentriche.y
+                                Libretto.LibGPS(NumPuntoA).BaselinePtoRil(NumNewPunB).z = PtoGeoc.z - Libretto.LibGPS(NumPuntoA).Geocentriche.z
                                 Libretto.LibGPS(NumPuntoA).HAntenna(NumNewPunB) = Libretto.LibLatLong(i).HAnt
                                 Libretto.LibGPS(NumPuntoA).CodePtoRil(NumNewPunB) = Libretto.LibLatLong(i).CodePtoRil
                                 Libretto.LibGPS(NumPuntoA).DescrPtoRil(NumNewPunB) = Libretto.LibLatLong(i).DescrPtoRil
@@ -1234,7 +1234,7 @@ ProxPunto:
             For j = 1 To Libretto.LibLatLong.GetUpperBound(0)
                 If Libretto.LibLatLong(j).NomePtoRil <> "" Then
 
-                    CalcPGPS1.GeograficheToGeocentriche(Libretto.LibLatLong(j).LatPtoRil, Libretto.LibLatLong(j).LongPtoRil, Libretto.LibLatLong(j).HEllPtoRil, 3, piget.x, piget.y, piget.z)
+                    CalcPGPS1.GeograficheToGeocentriche(Libretto.LibLatLong(j).LatPtoRil, Libretto.LibLatLong(j).LongPtoRil, Libretto.LibLatLong(j).HEllPtoRil, 3, PtoGeoc.x, PtoGeoc.y, PtoGeoc.z)
 
                     NumNewPunB += 1
 
@@ -1255,9 +1255,9 @@ ProxPunto:
 
 
                     Libretto.LibGPS(IndBase).NomePtoRil(NumNewPunB) = Libretto.LibLatLong(j).NomePtoRil
-                    Libretto.LibGPS(IndBase).BaselinePtoRil(NumNewPunB).x = piget.x - Libretto.LibGPS(IndBase).Geocentriche.x
-                    Libretto.LibGPS(IndBase).BaselinePtoRil(NumNewPunB).y = piget.y - Libretto.LibGPS(IndBase).Geocentriche.y
-                    Libretto.LibGPS(IndBase).BaselinePtoRil(NumNewPunB).z = piget.z - Libretto.LibGPS(IndBase).Geocentriche.z
+                    Libretto.LibGPS(IndBase).BaselinePtoRil(NumNewPunB).x = PtoGeoc.x - Libretto.LibGPS(IndBase).Geocentriche.x
+                    Libretto.LibGPS(IndBase).BaselinePtoRil(NumNewPunB).y = PtoGeoc.y - Libretto.LibGPS(IndBase).Geocentriche.y
+                    Libretto.LibGPS(IndBase).BaselinePtoRil(NumNewPunB).z = PtoGeoc.z - Libretto.LibGPS(IndBase).Geocentriche.z
                     Libretto.LibGPS(IndBase).HAntenna(NumNewPunB) = Libretto.LibLatLong(j).HAnt
                     Libretto.LibGPS(IndBase).CodePtoRil(NumNewPunB) = Libretto.LibLatLong(j).CodePtoRil
                     Libretto.LibGPS(IndBase).DescrPtoRil(NumNewPunB) = Libretto.LibLatLong(j).DescrPtoRil
@@ -1286,7 +1286,7 @@ ProxPunto:
 
 
                 If Not PuntoBaselinePresente(Libretto.LibLatLong(j).NomePtoRil) Then
-                    CalcPGPS1.GeograficheToGeocentriche(Libretto.LibLatLong(j).LatPtoRil, Libretto.LibLatLong(j).LongPtoRil, Libretto.LibLatLong(j).HEllPtoRil, 3, piget.x, piget.y, piget.z)
+                    CalcPGPS1.GeograficheToGeocentriche(Libretto.LibLatLong(j).LatPtoRil, Libretto.LibLatLong(j).LongPtoRil, Libretto.LibLatLong(j).HEllPtoRil, 3, PtoGeoc.x, PtoGeoc.y, PtoGeoc.z)
 
                     NumNewPunB += 1
 
@@ -1307,9 +1307,9 @@ ProxPunto:
 
 
                     Libretto.LibGPS(IndBase).NomePtoRil(NumNewPunB) = Libretto.LibLatLong(j).NomePtoRil
-                    Libretto.LibGPS(IndBase).BaselinePtoRil(NumNewPunB).x = piget.x - Libretto.LibGPS(IndBase).Geocentriche.x
-                    Libretto.LibGPS(IndBase).BaselinePtoRil(NumNewPunB).y = piget.y - Libretto.LibGPS(IndBase).Geocentriche.y
-                    Libretto.LibGPS(IndBase).BaselinePtoRil(NumNewPunB).z = piget.z - Libretto.LibGPS(IndBase).Geocentriche.z
+                    Libretto.LibGPS(IndBase).BaselinePtoRil(NumNewPunB).x = PtoGeoc.x - Libretto.LibGPS(IndBase).Geocentriche.x
+                    Libretto.LibGPS(IndBase).BaselinePtoRil(NumNewPunB).y = PtoGeoc.y - Libretto.LibGPS(IndBase).Geocentriche.y
+                    Libretto.LibGPS(IndBase).BaselinePtoRil(NumNewPunB).z = PtoGeoc.z - Libretto.LibGPS(IndBase).Geocentriche.z
                     Libretto.LibGPS(IndBase).HAntenna(NumNewPunB) = Libretto.LibLatLong(j).HAnt
                     Libretto.LibGPS(IndBase).CodePtoRil(NumNewPunB) = Libretto.LibLatLong(j).CodePtoRil
                     Libretto.LibGPS(IndBase).DescrPtoRil(NumNewPunB) = Libretto.LibLatLong(j).DescrPtoRil
