@@ -423,7 +423,7 @@ Partial Public Class FrmCube
 
         ' Traduzione dei ToolStrips e ToolStripItems in MenuStrip
         If TypeOf Me Is Form Then
-            Dim frm As Form = CType(Me, Form)
+            Dim frm As Form = Me
 
             ' Only the form's direct children are visited here. MenuStrip derives from ToolStrip,
             ' so a menu bar on the form matches the first test.

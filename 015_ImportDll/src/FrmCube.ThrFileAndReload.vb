@@ -296,7 +296,7 @@ Partial Public Class FrmCube
         ' Only the first row decides whether the geocentric file is written. Val reads "." as the
         ' decimal point whatever the culture and gives 0 for non-numeric text, so a blank or text
         ' latitude means no geocentric file.
-        If CDbl(Val(StrEstr(5))) <> 0 Then
+        If Val(StrEstr(5)) <> 0 Then
             SiLL = True
         Else
             SiLL = False
@@ -330,9 +330,9 @@ Partial Public Class FrmCube
                         ' Fields 5 to 7 of the row are latitude, longitude and height. The
                         ' converted X, Y and Z take the place of fields 1 to 3, and field 4 is
                         ' kept.
-                        CoordLat = CDbl(Val(StrEstr(5)))
-                        CoordLong = CDbl(Val(StrEstr(6)))
-                        CoordH = CDbl(Val(StrEstr(7)))
+                        CoordLat = Val(StrEstr(5))
+                        CoordLong = Val(StrEstr(6))
+                        CoordH = Val(StrEstr(7))
                         Call CalcoloGPS.GeograficheToGeocentriche(CoordLat, CoordLong, CoordH, 3,
                                                                   CoordGeoC.x, CoordGeoC.y, CoordGeoC.z)
                         ' Geocentric coordinates are written with four decimals.

@@ -340,10 +340,10 @@ Public Class FrmExpMiss
         'Questa parte traduce i controlli presenti sulla form
         Me.Text = Language.Lingue.ModGlobalTranslate.TradGlob.TraduciDaMemoria(Me.Text)
         ' Walks nested controls, so the contents of Panel1 and Panel2 are translated too.
-        Me.TraduciControlli(DirectCast(Me.Controls, Control.ControlCollection))
+        Me.TraduciControlli(Me.Controls)
 
         If TypeOf Me Is Form Then
-            Dim oFrm As Form = CType(Me, Form)
+            Dim oFrm As Form = Me
             ' This loop sees only top-level controls. Nested tool strips are handled inside
             ' TraduciControlli.
             For Each c In oFrm.Controls

@@ -2218,7 +2218,7 @@ Public Class FrmHiSurvey
         TraduciControlli(Me.Controls)
 
         If TypeOf Me Is Form Then
-            Dim myForm As Form = CType(Me, Form)
+            Dim myForm As Form = Me
             For Each ctl In myForm.Controls
                 If TypeOf ctl Is ToolStrip Then
                     TraduciToolStrip(CType(ctl, ToolStrip))

@@ -540,7 +540,7 @@ Partial Public Class FrmLandStar
 
         If TypeOf Me Is System.Windows.Forms.Form Then
             ' Ricorsione sui toolbars per tradurli
-            Dim frm As Form = CType(Me, Form)
+            Dim frm As Form = Me
             ' Traduzione toolstrip
             For Each ts As Object In frm.Controls
                 If TypeOf ts Is System.Windows.Forms.ToolStrip Then

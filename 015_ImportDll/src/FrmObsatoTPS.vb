@@ -2153,7 +2153,7 @@ Public Class FrmObsatoTPS
         rs = (CDec(n) - CDec(m)) * 100
         n = (rs - Int(rs)) * 100
         rs = n / 3600
-        DegToRad_1 = (CDbl(m) + CDbl(s) + CDbl(rs)) / 57.29577951308232
+        DegToRad_1 = (m + s + rs) / 57.29577951308232
         If b Then DegToRad_1 = DegToRad_1 * -1
 
     End Function
@@ -2189,7 +2189,7 @@ Public Class FrmObsatoTPS
 
         ' Verifica se il form eredita da Form
         If TypeOf Me Is System.Windows.Forms.Form Then
-            Dim parentForm As System.Windows.Forms.Form = CType(Me, System.Windows.Forms.Form)
+            Dim parentForm As System.Windows.Forms.Form = Me
 
             ' Traduce i controlli all'interno di un form derivato
             For Each ctrl As Object In parentForm.Controls

@@ -136,7 +136,7 @@ Public Class FrmSelBase
 
         ' Scorri tutti i controlli alla ricerca del ToolStrip
         If TypeOf Me Is Form Then
-            For Each ctrl As Object In CType(Me, Form).Controls
+            For Each ctrl As Object In Me.Controls
                 If TypeOf ctrl Is ToolStrip Then
                     TraduciToolStrip(CType(ctrl, ToolStrip))
                 End If

@@ -3012,7 +3012,7 @@ Sciroto:
         TraduciControlli(Me.Controls)  ' Traduce i controlli del form
 
         ' 2. Traduzione dei controlli di primo livello del form
-        Dim frm As Form = TryCast(Me, Form)
+        Dim frm As Form = Me
         If frm IsNot Nothing Then
             For Each ctlItem As Object In frm.Controls
                 ' 2. Traduzione dei ToolStrip nel form
