@@ -654,7 +654,6 @@ Public Class FrmHiSurvey
             Dim RedByte As Short
             Dim GreenByte As Short
             Dim BlueByte As Short
-            Dim RetColor As Color
 
             Select Case TypeC
                 Case 1
@@ -681,9 +680,7 @@ Public Class FrmHiSurvey
             RedByte = CInt(ReadColor.Substring(0, ReadColor.IndexOf(",")))
             GreenByte = CInt(ReadColor.Substring(ReadColor.IndexOf(",") + 1, ReadColor.LastIndexOf(",") - ReadColor.IndexOf(",") - 1))
             BlueByte = CInt(ReadColor.Substring(ReadColor.LastIndexOf(",") + 1))
-            RetColor = Color.FromArgb(RedByte, GreenByte, BlueByte)
-
-            Return RetColor
+            Return Color.FromArgb(RedByte, GreenByte, BlueByte)
         Catch ex As Exception
             Return Color.Gray
         End Try
