@@ -320,7 +320,7 @@ Public Class FrmSurvX
         ListaRilievi.MultiSelect = False
         ListaRilievi.LargeImageList = ImageList1
 
-        Me.BackColor = GetColorTheme(1)
+        Me.BackColor = GetColorTheme(ThemeClr.BackGroundColor)
 
         'verifico le dimensioni della form
         Dim deltaW As Short = Me.Width - Me.ClientRectangle.Width
