@@ -104,7 +104,7 @@ Partial Public Class FrmCube
         End Set
     End Property
 
-    Private Sub FrmImpTPad_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub FrmCube_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         'Forzo la vista icone grandi
         ListaTablet.View = View.LargeIcon
         ' Single selection is needed because later steps read only SelectedItems(0).
@@ -175,7 +175,7 @@ Partial Public Class FrmCube
         SalvaOpzioni()
     End Sub
 
-    Private Sub FrmImpTPad_Paint(sender As Object, e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
+    Private Sub FrmCube_Paint(sender As Object, e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
         Using tBrush As New SolidBrush(GetColorTheme(ThemeColor.PrimoSfumato))
             ' The 60 px title band is drawn directly on the form. The label takes the same colour
             ' so it blends into the band.
@@ -191,7 +191,7 @@ Partial Public Class FrmCube
         End Using
     End Sub
 
-    Private Sub FrmImpTpad_Shown(sender As Object, e As System.EventArgs) Handles MyBase.Shown
+    Private Sub FrmCube_Shown(sender As Object, e As System.EventArgs) Handles MyBase.Shown
         ' Devices are listed once the form is visible, so a slow enumeration does not delay the
         ' first paint.
         ListaDevice()

@@ -312,7 +312,7 @@ Public Class FrmHiSurvey
             e.Graphics.DrawLine(PennaBordo, 0, 0, Me.ClientRectangle.Width, 0)
         End Using
     End Sub
-    Private Sub FrmImpTpad_Shown(sender As Object, e As EventArgs) Handles MyBase.Shown
+    Private Sub FrmHiSurvey_Shown(sender As Object, e As EventArgs) Handles MyBase.Shown
         ListaDevice()
     End Sub
     '*** Gestione bottoni

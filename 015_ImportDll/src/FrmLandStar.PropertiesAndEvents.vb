@@ -176,7 +176,7 @@ Partial Public Class FrmLandStar
     ''' Devices are listed on Shown rather than Load, so the window is visible before the device
     ''' enumeration runs.
     ''' </summary>
-    Private Sub FrmImpTpad_Shown(sender As Object, e As EventArgs) Handles Me.Shown
+    Private Sub FrmLandStar_Shown(sender As Object, e As EventArgs) Handles Me.Shown
         ListaDevice()
     End Sub
 

@@ -305,7 +305,7 @@ Public Class FrmNuva
         End Using
     End Sub
 
-    Private Sub FrmImpTpad_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Shown
+    Private Sub FrmNuva_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Shown
         ListaDevice()
     End Sub
 

@@ -312,7 +312,7 @@ Public Class FrmObsatoTPS
 
 #Region "Gestione della form"
 
-    Private Sub FrmImpTPad_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub FrmObsatoTPS_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
 
         ListaTablet.View = View.LargeIcon
         ListaTablet.MultiSelect = False

@@ -299,7 +299,7 @@ Public Class FrmSurvPad
         End Using
     End Sub
 
-    Private Sub FrmImpTpad_Shown(sender As Object, e As EventArgs) Handles MyBase.Shown
+    Private Sub FrmSurvPad_Shown(sender As Object, e As EventArgs) Handles MyBase.Shown
 
         ListaDevice() 'Riempio la lista delle periferiche
 

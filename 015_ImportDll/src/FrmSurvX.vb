@@ -358,7 +358,7 @@ Public Class FrmSurvX
         End Using
     End Sub
 
-    Private Sub FrmImpTpad_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
+    Private Sub FrmSurvX_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
         ' carico la lista dei device disponibili
         ListaDevice()
     End Sub

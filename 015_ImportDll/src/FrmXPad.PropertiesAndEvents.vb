@@ -131,7 +131,7 @@ Partial Public Class FrmXPad
     ''' Devices are listed after the form is first displayed. The same call runs again when the user
     ''' asks to refresh.
     ''' </summary>
-    Private Sub FrmImpXPad_Shown(sender As Object, e As EventArgs) Handles Me.Shown
+    Private Sub FrmXPad_Shown(sender As Object, e As EventArgs) Handles Me.Shown
 
         ' Lista dei tablet connessi al pc
         ListaDevice()
