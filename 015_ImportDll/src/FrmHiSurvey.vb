@@ -202,7 +202,7 @@ Public Class FrmHiSurvey
     Private Libretto As LibrettoMisureTot
     Private EntCAD() As EntitaCAD
     Private StrEstr() As String
-    Private ListaLavoriLS() As MediaFileInfo
+    Private ListaLavoriHS() As MediaFileInfo
     Dim striLingua As String = ConfigManager.GetSetting("Language", "ITA")
     Public Sub New()
         InitializeComponent()
@@ -436,7 +436,7 @@ Public Class FrmHiSurvey
                 ' Sized for every .db file found, then trimmed to the accepted ones. With none
                 ' accepted, PuntCf stays -1 and the array ends up empty, so ImportaFile finds no
                 ' match.
-                ReDim ListaLavoriLS(ListaFile.Count - 1)
+                ReDim ListaLavoriHS(ListaFile.Count - 1)
                 PuntCf = -1
 
                 For Each FileLavoro As MediaFileInfo In ListaFile
@@ -447,11 +447,11 @@ Public Class FrmHiSurvey
                         FileLavoro.Name.ToLower <> "option.db" Then
                         ListaRilievi.Items.Add(FileLavoro.Name, "rilievo_landstar")
                         PuntCf += 1
-                        ListaLavoriLS(PuntCf) = FileLavoro
+                        ListaLavoriHS(PuntCf) = FileLavoro
                     End If
                 Next
 
-                ReDim Preserve ListaLavoriLS(PuntCf)
+                ReDim Preserve ListaLavoriHS(PuntCf)
                 Device.Disconnect()
             End Using
 
@@ -515,8 +515,8 @@ Public Class FrmHiSurvey
                 ' Matches by file name only, ignoring case. Because the search is recursive, two
                 ' projects with the same name in different folders resolve to the first one
                 ' listed.
-                For Puntos As Short = 0 To ListaLavoriLS.GetUpperBound(0)
-                    If ListaLavoriLS(Puntos).Name.ToLower = ListaRilievi.SelectedItems(0).Text.ToLower Then
+                For Puntos As Short = 0 To ListaLavoriHS.GetUpperBound(0)
+                    If ListaLavoriHS(Puntos).Name.ToLower = ListaRilievi.SelectedItems(0).Text.ToLower Then
                         PuntCf = Puntos
                         Exit For
                     End If
@@ -529,7 +529,7 @@ Public Class FrmHiSurvey
                 Device.Connect()
 
                 Dim Ricezione As New MemoryStream()
-                Device.DownloadFile(ListaLavoriLS(PuntCf).FullName, Ricezione)
+                Device.DownloadFile(ListaLavoriHS(PuntCf).FullName, Ricezione)
 
                 ' Any copy left by an earlier import is removed before the new one is written.
                 If File.Exists(ThpTempDir & "\landstar_project.db") Then
@@ -541,7 +541,7 @@ Public Class FrmHiSurvey
                 NomeFilePD = ThpTempDir & "\landstar_project.db"
                 ' Removes ".db" and ".DB" from the device file name, so Rilievo1.db gives
                 ' Rilievo1. The result becomes the title of the output.
-                NomeLib = ListaLavoriLS(PuntCf).Name.Replace(".db", "").Replace(".DB", "")
+                NomeLib = ListaLavoriHS(PuntCf).Name.Replace(".db", "").Replace(".DB", "")
 
                 ' SQLite applies a -journal or -wal file that lies next to a database when it
                 ' opens it. Sidecar files from an earlier download must therefore be deleted even
@@ -553,9 +553,9 @@ Public Class FrmHiSurvey
                 ' Copied when present, so that SQLite opens the local copy in the same state as
                 ' the file on the tablet, whether that file uses a rollback journal or a
                 ' write-ahead log.
-                If Device.FileExists(ListaLavoriLS(PuntCf).FullName & "-journal") Then
+                If Device.FileExists(ListaLavoriHS(PuntCf).FullName & "-journal") Then
                     Dim RicezioneJournal As New MemoryStream()
-                    Device.DownloadFile(ListaLavoriLS(PuntCf).FullName & "-journal", RicezioneJournal)
+                    Device.DownloadFile(ListaLavoriHS(PuntCf).FullName & "-journal", RicezioneJournal)
                     Dim FileLocJournal = New FileStream(ThpTempDir & "\landstar_project.db-journal", FileMode.Create, FileAccess.Write)
                     RicezioneJournal.WriteTo(FileLocJournal)
                     FileLocJournal.Close()
@@ -564,9 +564,9 @@ Public Class FrmHiSurvey
                 If File.Exists(ThpTempDir & "\landstar_project.db-shm") Then
                     File.Delete(ThpTempDir & "\landstar_project.db-shm")
                 End If
-                If Device.FileExists(ListaLavoriLS(PuntCf).FullName & "-shm") Then
+                If Device.FileExists(ListaLavoriHS(PuntCf).FullName & "-shm") Then
                     Dim RicezioneShm As New MemoryStream()
-                    Device.DownloadFile(ListaLavoriLS(PuntCf).FullName & "-shm", RicezioneShm)
+                    Device.DownloadFile(ListaLavoriHS(PuntCf).FullName & "-shm", RicezioneShm)
                     Dim FileLocShm = New FileStream(ThpTempDir & "\landstar_project.db-shm", FileMode.Create, FileAccess.Write)
                     RicezioneShm.WriteTo(FileLocShm)
                     FileLocShm.Close()
@@ -575,9 +575,9 @@ Public Class FrmHiSurvey
                 If File.Exists(ThpTempDir & "\landstar_project.db-wal") Then
                     File.Delete(ThpTempDir & "\landstar_project.db-wal")
                 End If
-                If Device.FileExists(ListaLavoriLS(PuntCf).FullName & "-wal") Then
+                If Device.FileExists(ListaLavoriHS(PuntCf).FullName & "-wal") Then
                     Dim RicezioneWal As New MemoryStream()
-                    Device.DownloadFile(ListaLavoriLS(PuntCf).FullName & "-wal", RicezioneWal)
+                    Device.DownloadFile(ListaLavoriHS(PuntCf).FullName & "-wal", RicezioneWal)
                     Dim FileLocWal = New FileStream(ThpTempDir & "\landstar_project.db-wal", FileMode.Create, FileAccess.Write)
                     RicezioneWal.WriteTo(FileLocWal)
                     FileLocWal.Close()
@@ -588,8 +588,8 @@ Public Class FrmHiSurvey
                 If OpImpImg.Checked Then
                     ' The picture folder is built from the folder of the project file plus
                     ' Media\Picture.
-                    Dim pathPun As String = ListaLavoriLS(PuntCf).FullName
-                    pathPun = pathPun.Replace(ListaLavoriLS(PuntCf).Name, "")
+                    Dim pathPun As String = ListaLavoriHS(PuntCf).FullName
+                    pathPun = pathPun.Replace(ListaLavoriHS(PuntCf).Name, "")
                     pathPun = pathPun & "\Media\Picture"
 
                     Dim ListaImg = Device.GetDirectoryInfo(pathPun).EnumerateFiles("*.jpg", SearchOption.TopDirectoryOnly)

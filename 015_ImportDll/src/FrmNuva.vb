@@ -29,7 +29,7 @@ Public Class FrmNuva
 
 
     Private StrEstr() As String
-    Private ListLavoriCube() As MediaFileInfo
+    Private ListLavoriNuva() As MediaFileInfo
 
 
     Private Structure Co2D
@@ -427,19 +427,19 @@ Public Class FrmNuva
                 Me.ListaRilievi.Items.Clear()
                 ' Sized to every file found, then trimmed to the ones kept. With none kept, i
                 ' stays -1 and ReDim Preserve to -1 leaves an empty array.
-                ReDim ListLavoriCube(FilesInfo.Count - 1)
+                ReDim ListLavoriNuva(FilesInfo.Count - 1)
                 Dim i As Short = -1
                 For Each FileIn As MediaFileInfo In FilesInfo
                     If FileIn.Name.ToLower.EndsWith(".tw") Then
                         Me.ListaRilievi.Items.Add(FileIn.Name, "rilievo_nuwa")
                         i += 1
-                        ' ListLavoriCube holds the files in the same order as the list items.
+                        ' ListLavoriNuva holds the files in the same order as the list items.
                         ' ImportaFile finds the chosen one by comparing names without regard to
                         ' case.
-                        ListLavoriCube(i) = FileIn
+                        ListLavoriNuva(i) = FileIn
                     End If
                 Next
-                ReDim Preserve ListLavoriCube(i)
+                ReDim Preserve ListLavoriNuva(i)
                 device.Disconnect()
             End Using
             Cursor.Current = Cursors.Default
@@ -503,8 +503,8 @@ Public Class FrmNuva
 
                 Dim xx As Short
                 Dim i As Short = -1
-                For xx = 0 To Me.ListLavoriCube.GetUpperBound(0)
-                    If Me.ListLavoriCube(xx).Name.ToLower = Me.ListaRilievi.SelectedItems(0).Text.ToLower Then
+                For xx = 0 To Me.ListLavoriNuva.GetUpperBound(0)
+                    If Me.ListLavoriNuva(xx).Name.ToLower = Me.ListaRilievi.SelectedItems(0).Text.ToLower Then
                         i = xx
                         Exit For
                     End If
@@ -520,7 +520,7 @@ Public Class FrmNuva
                 Dim ms As New MemoryStream
                 ' The project is downloaded into memory and then written to a fixed temp file, so
                 ' each import replaces the previous copy in ThpTempDir.
-                device.DownloadFile(Me.ListLavoriCube(i).FullName, ms)
+                device.DownloadFile(Me.ListLavoriNuva(i).FullName, ms)
 
                 If File.Exists(ThpTempDir & "\nuwa_project.tw") Then
                     File.Delete(ThpTempDir & "\nuwa_project.tw")
@@ -530,7 +530,7 @@ Public Class FrmNuva
                     ms.WriteTo(fileStream)
                     NomeFilePD = ThpTempDir & "\nuwa_project.tw"
                     ' The extension is removed only in the exact forms ".tw" and ".TW".
-                    NomeLib = Me.ListLavoriCube(i).Name.Replace(".tw", "").Replace(".TW", "")
+                    NomeLib = Me.ListLavoriNuva(i).Name.Replace(".tw", "").Replace(".TW", "")
 
                     device.Disconnect()
 

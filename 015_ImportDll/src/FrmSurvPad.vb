@@ -25,7 +25,7 @@ Public Class FrmSurvPad
     ''' Files found by ListaLavori. At import they are matched to the ListaRilievi entries by name,
     ''' not by position.
     ''' </summary>
-    Dim ListLavoriCube() As MediaFileInfo
+    Dim ListLavoriSurvPad() As MediaFileInfo
     ''' <summary>
     ''' Path of the exchange file. It must hold a path before an import, because CreaFileTHR writes
     ''' to it; Cancel sets it to "".
@@ -500,7 +500,7 @@ Public Class FrmSurvPad
 
                 ' The array is sized to all matches and then trimmed to kK. With no files, both
                 ' steps give an empty array.
-                ReDim ListLavoriCube(Files.Count - 1)
+                ReDim ListLavoriSurvPad(Files.Count - 1)
 
                 Dim kK As Short = -1
 
@@ -513,13 +513,13 @@ Public Class FrmSurvPad
 
                         kK += 1
 
-                        ListLavoriCube(kK) = fiCube
+                        ListLavoriSurvPad(kK) = fiCube
 
                     End If
 
                 Next
 
-                ReDim Preserve ListLavoriCube(kK)
+                ReDim Preserve ListLavoriSurvPad(kK)
 
                 device.Disconnect()  'Disconnette il device
 
@@ -606,11 +606,11 @@ Public Class FrmSurvPad
 
                 Dim kK As Short = -1
 
-                For iPos = 0 To ListLavoriCube.GetUpperBound(0)
+                For iPos = 0 To ListLavoriSurvPad.GetUpperBound(0)
 
                     ' Names are matched without regard to case. If projects in different
                     ' subfolders share a name, the first one found is used.
-                    If ListLavoriCube(iPos).Name.ToLower = ListaRilievi.SelectedItems(0).Text.ToLower Then kK = iPos : Exit For
+                    If ListLavoriSurvPad(iPos).Name.ToLower = ListaRilievi.SelectedItems(0).Text.ToLower Then kK = iPos : Exit For
 
                 Next
 
@@ -624,7 +624,7 @@ Public Class FrmSurvPad
                 Dim DevFileS As New MemoryStream
 
                 ' The whole file is buffered in memory before it is written to disk.
-                device.DownloadFile(ListLavoriCube(kK).FullName, DevFileS)
+                device.DownloadFile(ListLavoriSurvPad(kK).FullName, DevFileS)
 
                 ' The temporary copy always has the same name, so each import replaces the
                 ' previous one.
@@ -642,7 +642,7 @@ Public Class FrmSurvPad
 
                 NomeFilePD = ThpTempDir + "\survpad_project.pd"
 
-                NomeLib = ListLavoriCube(kK).Name.Replace(".pd", "").Replace(".PD", "")
+                NomeLib = ListLavoriSurvPad(kK).Name.Replace(".pd", "").Replace(".PD", "")
 
                 ' SQLite reads the -journal, -wal and -shm files found next to a database when it
                 ' opens it. Stale copies from an earlier import are deleted first so they are
@@ -654,11 +654,11 @@ Public Class FrmSurvPad
 
                 End If
 
-                If device.FileExists(ListLavoriCube(kK).FullName + "-journal") Then
+                If device.FileExists(ListLavoriSurvPad(kK).FullName + "-journal") Then
 
                     Dim DevFileSJ As New MemoryStream
 
-                    device.DownloadFile(ListLavoriCube(kK).FullName + "-journal", DevFileSJ)
+                    device.DownloadFile(ListLavoriSurvPad(kK).FullName + "-journal", DevFileSJ)
 
                     Dim newFileSJ As New FileStream(ThpTempDir + "\survpad_project.pd-journal", FileMode.Create, FileAccess.Write)
 
@@ -675,11 +675,11 @@ Public Class FrmSurvPad
 
                 End If
 
-                If device.FileExists(ListLavoriCube(kK).FullName + "-shm") Then
+                If device.FileExists(ListLavoriSurvPad(kK).FullName + "-shm") Then
 
                     Dim DevFileSJ As New MemoryStream
 
-                    device.DownloadFile(ListLavoriCube(kK).FullName + "-shm", DevFileSJ)
+                    device.DownloadFile(ListLavoriSurvPad(kK).FullName + "-shm", DevFileSJ)
 
                     Dim newFileSJ As New FileStream(ThpTempDir + "\survpad_project.pd-shm", FileMode.Create, FileAccess.Write)
 
@@ -696,11 +696,11 @@ Public Class FrmSurvPad
 
                 End If
 
-                If device.FileExists(ListLavoriCube(kK).FullName + "-wal") Then
+                If device.FileExists(ListLavoriSurvPad(kK).FullName + "-wal") Then
 
                     Dim DevFileSJ As New MemoryStream
 
-                    device.DownloadFile(ListLavoriCube(kK).FullName + "-wal", DevFileSJ)
+                    device.DownloadFile(ListLavoriSurvPad(kK).FullName + "-wal", DevFileSJ)
 
                     Dim newFileSJ As New FileStream(ThpTempDir + "\survpad_project.pd-wal", FileMode.Create, FileAccess.Write)
 

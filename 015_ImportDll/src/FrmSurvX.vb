@@ -22,7 +22,7 @@ Public Class FrmSurvX
     Dim StrEstr() As String
 
     ' legato alla lettura rilievi da tablet con SurveyPad
-    Dim ListLavoriCube() As MediaFileInfo
+    Dim ListLavoriSurvX() As MediaFileInfo
     Private striLingua As String
 
     ''' <summary>
@@ -534,9 +534,9 @@ Public Class FrmSurvX
                 ListaRilievi.Items.Clear()
                 ' The array is sized for every enumerated file, then trimmed by ReDim Preserve to
                 ' the count kept. With no match its upper bound becomes -1, an empty array, and
-                ' ImportaFile then finds no selection. ListLavoriCube(i) always matches the i-th
+                ' ImportaFile then finds no selection. ListLavoriSurvX(i) always matches the i-th
                 ' item of ListaRilievi.
-                ReDim ListLavoriCube(filesList.Count - 1)
+                ReDim ListLavoriSurvX(filesList.Count - 1)
                 Dim ii As Short = -1
                 For Each filecfg In filesList
                     ' The suffix is checked again, ignoring case. Only names ending in ".pd" enter
@@ -544,10 +544,10 @@ Public Class FrmSurvX
                     If filecfg.Name.ToLower.EndsWith(".pd") Then
                         ListaRilievi.Items.Add(filecfg.Name, "rilievo_surv_x")
                         ii += 1
-                        ListLavoriCube(ii) = filecfg
+                        ListLavoriSurvX(ii) = filecfg
                     End If
                 Next
-                ReDim Preserve ListLavoriCube(ii)
+                ReDim Preserve ListLavoriSurvX(ii)
 
                 phone.Disconnect()
             End Using
@@ -619,11 +619,11 @@ Public Class FrmSurvX
                 ' Trovo il percorso del file selezionato
                 Dim NumFile As Short
                 Dim NumSel As Short = -1
-                For NumFile = 0 To ListLavoriCube.GetUpperBound(0)
+                For NumFile = 0 To ListLavoriSurvX.GetUpperBound(0)
                     ' Lookup is by file name only, ignoring case. The enumeration recurses into
                     ' subfolders, so two projects with the same file name in different folders
                     ' resolve to the first one listed.
-                    If ListLavoriCube(NumFile).Name.ToLower = ListaRilievi.SelectedItems(0).Text.ToLower Then
+                    If ListLavoriSurvX(NumFile).Name.ToLower = ListaRilievi.SelectedItems(0).Text.ToLower Then
                         NumSel = NumFile
                         Exit For
                     End If
@@ -637,7 +637,7 @@ Public Class FrmSurvX
                 mtpDevice.Connect()
 
                 Dim memStream As New MemoryStream()
-                mtpDevice.DownloadFile(ListLavoriCube(NumSel).FullName, memStream)
+                mtpDevice.DownloadFile(ListLavoriSurvX(NumSel).FullName, memStream)
                 ' The copy always has this fixed name, so each import replaces the previous one.
                 ' The name shown to the user travels separately in NomeLib.
                 If IO.File.Exists(ThpTempDir & "\survx_project.pd") Then IO.File.Delete(ThpTempDir & "\survx_project.pd")
@@ -645,7 +645,7 @@ Public Class FrmSurvX
                 fileStream = New FileStream(ThpTempDir & "\survx_project.pd", FileMode.Create, FileAccess.Write)
                 memStream.WriteTo(fileStream)
                 NomeFilePD = ThpTempDir & "\survx_project.pd"
-                NomeLib = ListLavoriCube(NumSel).Name.Replace(".pd", "").Replace(".PD", "")
+                NomeLib = ListLavoriSurvX(NumSel).Name.Replace(".pd", "").Replace(".PD", "")
 
                 ' SQLite picks up a rollback journal or write-ahead log sitting beside a database
                 ' when it opens it, matched by the database name plus "-journal", "-wal" or
@@ -656,9 +656,9 @@ Public Class FrmSurvX
                 ' In WAL mode, recently committed rows can live only in the -wal file until a
                 ' checkpoint, so the companions are copied with the same suffixes for the copy to
                 ' see them.
-                If mtpDevice.FileExists(ListLavoriCube(NumSel).FullName & "-journal") Then
+                If mtpDevice.FileExists(ListLavoriSurvX(NumSel).FullName & "-journal") Then
                     Dim memStr As New MemoryStream()
-                    mtpDevice.DownloadFile(ListLavoriCube(NumSel).FullName & "-journal", memStr)
+                    mtpDevice.DownloadFile(ListLavoriSurvX(NumSel).FullName & "-journal", memStr)
                     Using fileStr As New FileStream(ThpTempDir & "\survx_project.pd-journal", FileMode.Create, FileAccess.Write)
                         memStr.WriteTo(fileStr)
                         fileStr.Close()
@@ -666,9 +666,9 @@ Public Class FrmSurvX
                 End If
 
                 If IO.File.Exists(ThpTempDir & "\survx_project.pd-shm") Then IO.File.Delete(ThpTempDir & "\survx_project.pd-shm")
-                If mtpDevice.FileExists(ListLavoriCube(NumSel).FullName & "-shm") Then
+                If mtpDevice.FileExists(ListLavoriSurvX(NumSel).FullName & "-shm") Then
                     Dim memStr As New MemoryStream()
-                    mtpDevice.DownloadFile(ListLavoriCube(NumSel).FullName & "-shm", memStr)
+                    mtpDevice.DownloadFile(ListLavoriSurvX(NumSel).FullName & "-shm", memStr)
                     Using fileStr As New FileStream(ThpTempDir & "\survx_project.pd-shm", FileMode.Create, FileAccess.Write)
                         memStr.WriteTo(fileStr)
                         fileStr.Close()
@@ -676,9 +676,9 @@ Public Class FrmSurvX
                 End If
 
                 If IO.File.Exists(ThpTempDir & "\survx_project.pd-wal") Then IO.File.Delete(ThpTempDir & "\survx_project.pd-wal")
-                If mtpDevice.FileExists(ListLavoriCube(NumSel).FullName & "-wal") Then
+                If mtpDevice.FileExists(ListLavoriSurvX(NumSel).FullName & "-wal") Then
                     Dim memStr As New MemoryStream()
-                    mtpDevice.DownloadFile(ListLavoriCube(NumSel).FullName & "-wal", memStr)
+                    mtpDevice.DownloadFile(ListLavoriSurvX(NumSel).FullName & "-wal", memStr)
                     Using fileStr As New FileStream(ThpTempDir & "\survx_project.pd-wal", FileMode.Create, FileAccess.Write)
                         memStr.WriteTo(fileStr)
                         fileStr.Close()
