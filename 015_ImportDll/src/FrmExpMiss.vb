@@ -97,9 +97,7 @@ Public Class FrmExpMiss
     End Sub
 
     Private Sub BtnCarica_Click(sender As Object, e As EventArgs) Handles BtnCarica.Click
-        Dim inRis As Boolean
-        inRis = RicaricaSuTablet()
-        If inRis Then
+        If RicaricaSuTablet() Then
             Me.Close()
         End If
     End Sub

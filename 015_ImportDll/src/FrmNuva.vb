@@ -1156,8 +1156,7 @@ ProxPunto:
             Else
                 If FrmBase.OpSelBase.Checked Then
                     Dim PuntoBase As String = FrmBase.ListPuntiLL1.Text
-                    Dim EsitoOk As Boolean = AggiungiBaseDaLatLong(PuntoBase)
-                    If EsitoOk Then
+                    If AggiungiBaseDaLatLong(PuntoBase) Then
                         NumNewPunB = 0
                         NumPuntoA = 1
                         ' The chosen base was blanked by AggiungiBaseDaLatLong, so it is skipped

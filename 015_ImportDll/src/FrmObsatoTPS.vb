@@ -333,9 +333,7 @@ Public Class FrmObsatoTPS
         ListStrum.Items.Add("Obsato TPS R20")
         ListStrum.SelectedIndex = 0
 
-        Dim NewColor As Color
-        NewColor = GetColorTheme(1)
-        Me.BackColor = NewColor
+        Me.BackColor = GetColorTheme(1)
 
         Dim DifW, DifH As Short
         DifW = Me.Width - Me.ClientRectangle.Width

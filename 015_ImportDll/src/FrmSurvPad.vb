@@ -373,13 +373,10 @@ Public Class FrmSurvPad
     Private Sub BtnImpFile_Click(sender As Object, e As EventArgs) Handles BtnImpFile.Click
 
         Dim objReader As New OpenFileDialog()
-        Dim Filtro As String
         Dim PDAnomelav As String = ""
 
         objReader.FileName = ""
-        Filtro = "File SurPad (*.pd)|*.pd"
-
-        objReader.Filter = Filtro
+        objReader.Filter = "File SurPad (*.pd)|*.pd"
         objReader.FilterIndex = 0
 
         If objReader.ShowDialog() = DialogResult.OK Then

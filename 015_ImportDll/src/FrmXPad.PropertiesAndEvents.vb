@@ -285,8 +285,7 @@ Partial Public Class FrmXPad
 
             If BrowserFileExp.ShowDialog = Windows.Forms.DialogResult.OK Then
                 'creo il file raw
-                Dim Sep As String = ConfigManager.GetSetting("AppName", "Drasanex")
-                If Esporta_XPadRaw(BrowserFileExp.FileName, Sep) = True Then
+                If Esporta_XPadRaw(BrowserFileExp.FileName, ConfigManager.GetSetting("AppName", "Drasanex")) = True Then
                     BrowserFileExp.Dispose()
                     Me.Close()
                 End If
