@@ -1086,7 +1086,7 @@ Public Class FrmSurvPad
 
                         End If
 
-                        StriTemp = CStr(reader("Pos_State").ToString.Trim).ToUpper
+                        StriTemp = reader("Pos_State").ToString.Trim.ToUpper
 
                         ' Pos_State text maps to a quality code: FIXED or FISSATO give 4, FLOAT 5,
                         ' DGNSS 2, SINGLE 1, and PPP or anything else 0. The same table appears in
@@ -1239,7 +1239,7 @@ Public Class FrmSurvPad
 
                                 End If
 
-                                StriTemp = CStr(reader("Pos_State").ToString.Trim).ToUpper
+                                StriTemp = reader("Pos_State").ToString.Trim.ToUpper
 
                                 Select Case StriTemp
 
