@@ -752,7 +752,7 @@ Public Class FrmSurvX
         'controlla e verifica database
         '#############################################CONTROLLI PRELIMINARI#########################################
         Dim CoordCentOid As Co3D
-        Dim UnitMisur As String
+        Dim StatoSoluzione As String
         Dim dataora As DateTime
         Dim CalcoloGPS As New CalcGPS
         Dim Latit As Double
@@ -969,10 +969,10 @@ Public Class FrmSurvX
                             End If
 
                             ' imposto il tipo di punto
-                            UnitMisur = reader("Pos_State").ToString.Trim.ToUpper
+                            StatoSoluzione = reader("Pos_State").ToString.Trim.ToUpper
                             ' Pos_State is compared after Trim and ToUpper: FIXED or FISSATO gives
                             ' 4, FLOAT 5, DGNSS 2, SINGLE 1, anything else 0.
-                            Select Case UnitMisur
+                            Select Case StatoSoluzione
                                 Case "FIXED", "FISSATO"
                                     PuntiGPS(ii).Qual = 4
                                 Case "FLOAT"
