@@ -2557,8 +2557,7 @@ Prossimo:
 
         ' Traduzione delle ToolStrip e dei menù del Form
         If TypeOf Me Is Form Then
-            Dim frm As Form = CType(Me, Form)
-            For Each ctr As Object In frm.Controls
+            For Each ctr As Object In Me.Controls
                 If TypeOf ctr Is ToolStrip Then TraduciToolStrip(CType(ctr, ToolStrip))
                 If TypeOf ctr Is ToolStripMenuItem Then TraduciToolStripMenuItems(CType(ctr, ToolStripMenuItem))
             Next

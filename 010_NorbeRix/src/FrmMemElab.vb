@@ -238,7 +238,7 @@ Public Class FrmMemElab
         ' Poi -> Traduco i singoli Controlli che più mi interessano
         Dim tForm As Form
         If TypeOf Me Is Form Then
-            tForm = CType(Me, Form)
+            tForm = Me
 
             ' Scorro tutti i Controlli della Form
             For Each ctrl As Object In tForm.Controls

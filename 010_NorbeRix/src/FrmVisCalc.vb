@@ -290,8 +290,7 @@ Public Class FrmVisCalc
 
         ' Traduci la ToolStrip se è gestita separatamente
         If TypeOf Me Is Form Then
-            Dim frm As Form = CType(Me, Form)
-            For Each item As Object In frm.Controls
+            For Each item As Object In Me.Controls
                 If TypeOf item Is ToolStrip Then
                     TraduciToolStrip(CType(item, ToolStrip))
                 End If

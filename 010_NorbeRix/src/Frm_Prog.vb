@@ -88,9 +88,7 @@ Public Class frm_prog
         Me.Text = TradGlob.TraduciDaMemoria(Me.Text)
         TraduciControlli(Me.Controls)
         If TypeOf Me Is Form Then
-            Dim formToTranslate As Form = CType(Me, Form)
-
-            For Each control As Object In formToTranslate.Controls
+            For Each control As Object In Me.Controls
                 If TypeOf control Is ToolStrip Then
                     TraduciToolStrip(control)
                 End If

@@ -2251,8 +2251,7 @@ osnap4:         'os4
 
         'Traduzione automatica di Toolstrip e ToolstripManu
         If TypeOf Me Is Form Then
-            Dim frmInterf As Form = CType(Me, Form)
-            For Each ctrl As Object In frmInterf.Controls
+            For Each ctrl As Object In Me.Controls
                 If TypeOf ctrl Is ToolStrip Then
                     TraduciToolStrip(CType(ctrl, ToolStrip))
                 End If

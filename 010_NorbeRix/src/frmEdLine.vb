@@ -1619,8 +1619,7 @@ EndProvaID:
         Me.Text = TradGlob.TraduciDaMemoria(Me.Text)
         TraduciControlli(Me.Controls)
         If TypeOf Me Is Form Then
-            Dim frm As Form = CType(Me, Form)
-            For Each ctrl As Object In frm.Controls
+            For Each ctrl As Object In Me.Controls
                 If TypeOf ctrl Is ToolStrip Then
                     TraduciToolStrip(CType(ctrl, ToolStrip))
                 End If

@@ -184,7 +184,7 @@ Public Class frmTxtEditor
 
         ' questa sezione effettua la traduzione di tutti i tasti della toolstrip del form
         If TypeOf Me Is Form Then
-            With DirectCast(Me, Form)
+            With Me
                 ' Only top-level controls are scanned here. Nested tool strips are reached through
                 ' TraduciControlli.
                 For Each ctr As Object In .Controls

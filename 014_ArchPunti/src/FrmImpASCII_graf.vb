@@ -566,7 +566,7 @@ Public Class FrmImpASCII_graf
 
         'traduct Form elements
         If (TypeOf Me Is Form) Then
-            Dim form As Form = DirectCast(Me, Form)
+            Dim form As Form = Me
             For Each Ctrl As Object In form.Controls
                 If (TypeOf Ctrl Is ToolStrip) Then
                     TraduciToolStrip(DirectCast(Ctrl, ToolStrip))

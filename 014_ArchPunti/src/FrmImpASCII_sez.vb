@@ -609,8 +609,7 @@ Public Class FrmImpASCII_sez
 
         ' Traduci i MenuStrip e altri controlli dinamici
         If TypeOf Me Is Form Then
-            Dim frm As Form = CType(Me, Form)
-            For Each ctl As Object In frm.Controls
+            For Each ctl As Object In Me.Controls
                 If TypeOf ctl Is ToolStrip Then
                     TraduciToolStrip(CType(ctl, ToolStrip))
                 End If

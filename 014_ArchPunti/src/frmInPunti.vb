@@ -364,7 +364,7 @@ Public Class frmInPunti
         Call TraduciControlli(Me.Controls)
         ' eventuali toolstrip
         If TypeOf Me Is Form Then
-            With DirectCast(Me, Form)
+            With Me
                 For Each ctrl In .Controls
                     If TypeOf ctrl Is ToolStrip Then
                         Call TraduciToolStrip(ctrl)

@@ -608,7 +608,7 @@ Partial Public Class frm_arch
         ' 3. Traduci contenuto della Form
         ' Traduzione pulsanti toolbar 
         If TypeOf Me Is Form Then
-            With CType(Me, Form)
+            With Me
                 ' Only the top-level controls are checked here. TraduciControlli has already
                 ' reached ToolStrips at every depth.
                 For Each C In .Controls

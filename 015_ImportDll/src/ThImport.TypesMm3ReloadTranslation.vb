@@ -390,7 +390,7 @@ Partial Public Class ThImport
         Me.Text = ModGlobalTranslate.TradGlob.TraduciDaMemoria(Me.Text)
         TraduciControlli(Me.Controls)
         If TypeOf Me Is Form Then
-            For Each c In CType(Me, Form).Controls
+            For Each c In Me.Controls
                 If TypeOf c Is ToolStrip Then
                     TraduciToolStrip(CType(c, ToolStrip))
                 End If
