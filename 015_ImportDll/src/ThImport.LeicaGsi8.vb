@@ -158,7 +158,7 @@ Partial Public Class ThImport
                                             ' back, so 00PALO0A becomes PALO0A, and a text made
                                             ' only of zeros becomes NN.
                                             If SoloNumeri(temp) Then
-                                                temp = Trim(Str(CDbl(Val(temp))))
+                                                temp = Trim(Str(Val(temp)))
                                             Else
                                                 temp = Replace(temp, "0", " ")
                                                 temp = LTrim(temp)
@@ -360,7 +360,7 @@ Partial Public Class ThImport
                                         Case "71", "79", "41" 'descrizione punto
                                             temp = Mid(StrEstr(k), 8)
                                             If SoloNumeri(temp) Then
-                                                temp = Trim(Str(CDbl(Val(temp))))
+                                                temp = Trim(Str(Val(temp)))
                                             Else
                                                 temp = Replace(temp, "0", " ")
                                                 temp = LTrim(temp)
@@ -487,7 +487,7 @@ Partial Public Class ThImport
                                         Case "71", "79", "41" 'descrizione punto
                                             temp = Mid(StrEstr(k), 8)
                                             If SoloNumeri(temp) Then
-                                                temp = Trim(Str(CDbl(Val(temp))))
+                                                temp = Trim(Str(Val(temp)))
                                             Else
                                                 temp = Replace(temp, "0", " ")
                                                 temp = LTrim(temp)
@@ -576,7 +576,7 @@ Partial Public Class ThImport
                                         Case "41" 'descrizione punto
                                             temp = Mid(StrEstr(k), 8)
                                             If SoloNumeri(temp) Then
-                                                temp = Trim(Str(CDbl(Val(temp))))
+                                                temp = Trim(Str(Val(temp)))
                                             Else
                                                 temp = Replace(temp, "0", " ")
                                                 temp = LTrim(temp)
