@@ -236,12 +236,9 @@ Public Class FrmMemElab
         TraduciControlli(Controls)
 
         ' Poi -> Traduco i singoli Controlli che più mi interessano
-        Dim tForm As Form
         If TypeOf Me Is Form Then
-            tForm = Me
-
             ' Scorro tutti i Controlli della Form
-            For Each ctrl As Object In tForm.Controls
+            For Each ctrl As Object In Me.Controls
                 ' Traduzione dei controlli ToolStrip/ToolStripButtonStrip/ToolStripContainerStrip
                 If TypeOf ctrl Is ToolStrip Then
                     TraduciToolStrip(ctrl)

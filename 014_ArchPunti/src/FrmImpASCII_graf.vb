@@ -566,8 +566,7 @@ Public Class FrmImpASCII_graf
 
         'traduct Form elements
         If (TypeOf Me Is Form) Then
-            Dim form As Form = Me
-            For Each Ctrl As Object In form.Controls
+            For Each Ctrl As Object In Me.Controls
                 If (TypeOf Ctrl Is ToolStrip) Then
                     TraduciToolStrip(DirectCast(Ctrl, ToolStrip))
                 End If

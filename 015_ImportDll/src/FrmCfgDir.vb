@@ -163,8 +163,7 @@ Public Class FrmCfgDir
         TraduciControlli(Me.Controls)
         'barre dei menu
         If TypeOf Me Is Form Then
-            Dim f As Form = Me
-            For Each c As Object In f.Controls
+            For Each c As Object In Me.Controls
                 If TypeOf c Is ToolStrip Then TraduciToolStrip(CType(c, ToolStrip))
                 If TypeOf c Is ToolStripMenuItem Then TraduciToolStripMenuItems(CType(c, ToolStripMenuItem))
             Next

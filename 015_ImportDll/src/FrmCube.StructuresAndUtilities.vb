@@ -423,11 +423,10 @@ Partial Public Class FrmCube
 
         ' Traduzione dei ToolStrips e ToolStripItems in MenuStrip
         If TypeOf Me Is Form Then
-            Dim frm As Form = Me
 
             ' Only the form's direct children are visited here. MenuStrip derives from ToolStrip,
             ' so a menu bar on the form matches the first test.
-            For Each ctrl As Object In frm.Controls
+            For Each ctrl As Object In Me.Controls
                 If TypeOf ctrl Is ToolStrip Then
                     TraduciToolStrip(CType(ctrl, ToolStrip))
                 End If

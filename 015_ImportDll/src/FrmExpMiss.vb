@@ -341,10 +341,9 @@ Public Class FrmExpMiss
         Me.TraduciControlli(Me.Controls)
 
         If TypeOf Me Is Form Then
-            Dim oFrm As Form = Me
             ' This loop sees only top-level controls. Nested tool strips are handled inside
             ' TraduciControlli.
-            For Each c In oFrm.Controls
+            For Each c In Me.Controls
                 If TypeOf c Is ToolStrip Then TraduciToolStrip(CType(c, ToolStrip))
                 If TypeOf c Is ToolStripMenuItem Then TraduciToolStripMenuItems(CType(c, ToolStripMenuItem))
             Next

@@ -2215,8 +2215,7 @@ Public Class FrmHiSurvey
         TraduciControlli(Me.Controls)
 
         If TypeOf Me Is Form Then
-            Dim myForm As Form = Me
-            For Each ctl In myForm.Controls
+            For Each ctl In Me.Controls
                 If TypeOf ctl Is ToolStrip Then
                     TraduciToolStrip(CType(ctl, ToolStrip))
                 End If

@@ -540,9 +540,8 @@ Partial Public Class FrmLandStar
 
         If TypeOf Me Is System.Windows.Forms.Form Then
             ' Ricorsione sui toolbars per tradurli
-            Dim frm As Form = Me
             ' Traduzione toolstrip
-            For Each ts As Object In frm.Controls
+            For Each ts As Object In Me.Controls
                 If TypeOf ts Is System.Windows.Forms.ToolStrip Then
                     TraduciToolStrip(CType(ts, System.Windows.Forms.ToolStrip))
                 End If

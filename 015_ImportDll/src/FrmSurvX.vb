@@ -2478,8 +2478,7 @@ Public Class FrmSurvX
         TraduciControlli(Me.Controls)
 
         If TypeOf Me Is Form Then
-            Dim m_FormSelezionato As Form = Me
-            For Each c As Object In m_FormSelezionato.Controls
+            For Each c As Object In Me.Controls
                 If TypeOf c Is ToolStrip Then
                     TraduciToolStrip(DirectCast(c, ToolStrip))
                 End If

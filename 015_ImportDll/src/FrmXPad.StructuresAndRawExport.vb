@@ -408,8 +408,7 @@ Partial Public Class FrmXPad
         Me.Text = Language.Lingue.ModGlobalTranslate.TradGlob.TraduciDaMemoria(Me.Text)
         TraduciControlli(Me.Controls)
         If TypeOf Me Is Form Then
-            Dim mioForm As Form = Me
-            For Each oggetto As Object In mioForm.Controls
+            For Each oggetto As Object In Me.Controls
                 If TypeOf oggetto Is ToolStrip Then TraduciToolStrip(CType(oggetto, ToolStrip))
                 If TypeOf oggetto Is ToolStripMenuItem Then TraduciToolStripMenuItems(CType(oggetto, ToolStripMenuItem))
             Next
