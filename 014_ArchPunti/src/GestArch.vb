@@ -81,7 +81,7 @@ Public Class GestArch
                     cx = Val(MyReader.Item("cx"))
                     cy = Val(MyReader.Item("cy"))
                     cz = Val(MyReader.Item("cz"))
-                    Descr = MyReader.Item("descr")
+                    Descr = MyReader.Item("descr").ToString
                     MyReader.Close()
                     MyConn.Close()
                     cmd.Dispose()
@@ -149,7 +149,7 @@ Public Class GestArch
                     Lat = GpsCalc.DegToRad(MyReader.Item("lat"))
                     Lon = GpsCalc.DegToRad(MyReader.Item("longi"))
                     QtEll = Val(MyReader.Item("qt"))
-                    Descr = MyReader.Item("descr")
+                    Descr = MyReader.Item("descr").ToString
                     MyReader.Close()
                     MyConn.Close()
                     cmd.Dispose()

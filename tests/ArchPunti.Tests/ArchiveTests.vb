@@ -59,6 +59,19 @@ Public Class ArchiveTests
     End Sub
 
     <Fact>
+    Public Sub LooksUpAPointWithoutADescription()
+        Query(res, "UPDATE A001 SET descr=NULL WHERE nome='PF01/0010/A001'")
+        Dim tm = AnswerMessages()
+        Dim ga As New GestArch With {.ThpResDir = res}
+        Dim cx, cy, cz As Double, descr As String = "x", descr2 As String = "x"
+        Dim found = ga.RicavaCoordPunto("PF01/0010/A001", "A001", cx, cy, cz, descr, False)
+        Dim foundLatLong = ga.RicavaLatLongPunto("PF01/0010/A001", "A001", cx, cy, cz, descr2)
+        tm.Stop()
+        Assert.Equal({True, True}, {found, foundLatLong})
+        Assert.Equal({"", ""}, {descr, descr2})
+    End Sub
+
+    <Fact>
     Public Sub SearchesFiducialPointsWithinARadius()
         ' PF05 and PF06 have no lat/long: they are not found at the previous point's place.
         Dim nomi() As String = Nothing, descr() As String = Nothing
