@@ -252,7 +252,7 @@ Public Class GestArch
                             NomiPF(NumPFTrov) = MyReader.Item("nome").ToString
                             LatPF(NumPFTrov) = Lat
                             LonPF(NumPFTrov) = Lon
-                            DescrPF(NumPFTrov) = MyReader.Item("descr")
+                            DescrPF(NumPFTrov) = MyReader.Item("descr").ToString
                         End If
                     End If
                 Loop

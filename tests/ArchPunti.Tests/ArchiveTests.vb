@@ -74,11 +74,17 @@ Public Class ArchiveTests
     <Fact>
     Public Sub SearchesFiducialPointsWithinARadius()
         ' PF05 and PF06 have no lat/long: they are not found at the previous point's place.
+        ' PF01 has no description: it is found with an empty one.
+        Query(res, "UPDATE A001 SET descr=NULL WHERE nome='PF01/0010/A001'")
         Dim nomi() As String = Nothing, descr() As String = Nothing
         Dim lat() As Double = Nothing, lon() As Double = Nothing
         Dim c As New CalcGPS()
-        Assert.True(New GestArch With {.ThpResDir = res}.RicercaPFsuZona(c.DegToRad("45°27'51.12"""), c.DegToRad("9°11'24.00"""), 32, 1500, nomi, lat, lon, descr))
+        Dim tm = AnswerMessages()
+        Dim found = New GestArch With {.ThpResDir = res}.RicercaPFsuZona(c.DegToRad("45°27'51.12"""), c.DegToRad("9°11'24.00"""), 32, 1500, nomi, lat, lon, descr)
+        tm.Stop()
+        Assert.True(found)
         Assert.Equal({Nothing, "PF01/0010/A001", "PF02/0010/A001", "PF03/0010/A001", "PF04/0010/A001"}, nomi)
+        Assert.Equal({Nothing, "", "Spigolo fabbricato 2", "Spigolo fabbricato 3", "Spigolo fabbricato 4"}, descr)
     End Sub
 
     <Fact>
