@@ -349,7 +349,7 @@ Partial Public Class frmEditor
                 ' These characters are replaced so the title yields a single file name inside
                 ' Relazioni, and ".brt" stays the only dot. A title equal to an existing block
                 ' overwrites it.
-                NomeBlocco = NomeBlocco.Replace(":", "_").Replace("/", "_").Replace("\", "_").Replace(".", "_").Replace(";", "_")
+                NomeBlocco = NomeBlocco.Replace(":", "_").Replace("/", "_").Replace("\", "_").Replace(".", "_").Replace(";", "_").Replace("?", "_").Replace("*", "_").Replace("""", "_").Replace("<", "_").Replace(">", "_").Replace("|", "_")
 
                 If NomeBlocco.Trim = "" Then
                     MessageBox.Show(TradGlob.Traduci("Inserire il titolo del blocco", striLingua, "TabMsg"), TradGlob.Traduci("Attenzione", striLingua, "TabMsg"), MessageBoxButtons.OK, MessageBoxIcon.Warning)
