@@ -117,6 +117,17 @@ Public Class frmShpIn
             Exit Sub
         End If
 
+        NumEntMem = 0
+        For i = 1 To NumShp
+            ' The shapes of all layers; the sum only serves as the zero test below.
+            NumEntMem += Map.Shapefile(HandleLayers(i)).NumShapes
+        Next
+
+        If NumEntMem = 0 Then
+            MessageBox.Show("Il file selezionato non contiene entità valide", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            Exit Sub
+        End If
+
         BtnOpen.Enabled = False
         BtnExit.Enabled = False
         BtnImpShp.Enabled = False
@@ -148,16 +159,6 @@ Public Class frmShpIn
         End Select
 
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
-        NumEntMem = 0
-        For i = 1 To NumShp
-            ' The shapes of all layers; the sum only serves as the zero test below.
-            NumEntMem += Map.Shapefile(HandleLayers(i)).NumShapes
-        Next
-
-        If NumEntMem = 0 Then
-            MessageBox.Show("Il file selezionato non contiene entità valide", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Warning)
-            Exit Sub
-        End If
 
         ProgBar.Minimum = 0
         ProgBar.Maximum = 101

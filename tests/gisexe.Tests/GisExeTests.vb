@@ -119,6 +119,16 @@ Public Class GisExeTests
     End Sub
 
     <Fact>
+    Public Sub AShapefileWithoutShapesLeavesTheFormUsable()
+        NetTopologySuite.IO.Esri.Shapefile.OpenWrite(Path.Combine(Cartella, "vuoto.shp"),
+            New NetTopologySuite.IO.Esri.Shapefiles.Writers.ShapefileWriterOptions(NetTopologySuite.IO.Esri.ShapeType.Polygon, New NetTopologySuite.IO.Esri.Dbf.Fields.DbfNumericInt32Field("ID"))).Dispose()
+        Dim r = Importa("vuoto.shp", Sub(f)
+                                     End Sub)
+        Assert.Equal({"Attenzione"}, Messaggi)
+        Assert.True(r.Controls.Find("BtnExit", True)(0).Enabled)
+    End Sub
+
+    <Fact>
     Public Sub ExportsTheRasterWithItsWorldFile()
         Dim src = Path.Combine(Cartella, "foto.png"), dest = Path.Combine(Cartella, "uscita.jpg")
         Using b As New Bitmap(40, 30)
