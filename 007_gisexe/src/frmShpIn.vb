@@ -30,6 +30,7 @@ Public Class frmShpIn
         If NumShp > 0 Then
             If MessageBox.Show("Scaricare il file shape in memoria?", "Nuova immagine", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then
                 Map.RemoveAllLayers()
+                ListLayer.Items.Clear()
                 NumShp = 0
                 HandleLayers = Nothing
                 Map.SendMouseMove = False
@@ -53,8 +54,8 @@ Public Class frmShpIn
 
                 Try
                     ' NumShp is always 0 here, because an earlier load is either discarded above
-                    ' or the sub has exited. So slots 1..Count are filled and slot 0 stays unused,
-                    ' and the arrays are trimmed to NumShp after the loop.
+                    ' or the sub has exited. So the files the map adds fill slots 1..NumShp, slot 0
+                    ' stays unused, and the arrays are trimmed to NumShp after the loop.
                     ReDim Preserve HandleLayers(shapeFileOpener.FileNames.Count)
                     ReDim shapefile(shapeFileOpener.FileNames.Count)
 
@@ -69,6 +70,7 @@ Public Class frmShpIn
 
                         If HandleLayers(NumShp) = -1 Then
                             MessageBox.Show("Errore nel caricamento del file. File corrotto o formato non riconosciuto", "Attenzione", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                            NumShp -= 1
 
                             LblFile.Text = ""
                             LblCoord.Text = ""

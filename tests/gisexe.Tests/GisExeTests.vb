@@ -129,6 +129,15 @@ Public Class GisExeTests
     End Sub
 
     <Fact>
+    Public Sub AFileTheMapCannotAddIsLeftOut()
+        File.WriteAllText(Path.Combine(Cartella, "rotto.shp"), "non una forma")
+        Dim r = Importa("""rotto.shp"" ""edificio.shp""", Sub(f)
+                                                        End Sub)
+        Assert.Equal({"Attenzione"}, Messaggi)
+        Assert.Equal(1, r.NumEnt)
+    End Sub
+
+    <Fact>
     Public Sub ExportsTheRasterWithItsWorldFile()
         Dim src = Path.Combine(Cartella, "foto.png"), dest = Path.Combine(Cartella, "uscita.jpg")
         Using b As New Bitmap(40, 30)
