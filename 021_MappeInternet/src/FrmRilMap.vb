@@ -959,9 +959,10 @@ Public Class FrmRilMap
         Dim userFolder As String = System.IO.Path.GetTempPath() & "thptmpedge"
         Dim options = New WebView2.Core.CoreWebView2EnvironmentOptions("--incognito ")
         Dim asyncResult = WebView2.Core.CoreWebView2Environment.CreateAsync(Nothing, userFolder, options)
-        ' .Result blocks the UI thread until the environment exists. Both views use the same user
-        ' data folder and identical options, which WebView2 requires for environments that share a
-        ' folder.
+        ' The environment arrives through the UI thread's message queue, so messages are pumped
+        ' until it exists. Both views use the same user data folder and identical options, which
+        ' WebView2 requires for environments that share a folder.
+        Do Until asyncResult.IsCompleted : Application.DoEvents() : Thread.Sleep(10) : Loop
         _environmentGoogle = asyncResult.Result
 
         _webViewGoogle = New WebView2.WinForms.WebView2()
@@ -1009,6 +1010,7 @@ Public Class FrmRilMap
         Dim userFolder As String = System.IO.Path.GetTempPath() & "thptmpedge"
         Dim options = New WebView2.Core.CoreWebView2EnvironmentOptions("--incognito ")
         Dim asyncResult = WebView2.Core.CoreWebView2Environment.CreateAsync(Nothing, userFolder, options)
+        Do Until asyncResult.IsCompleted : Application.DoEvents() : Thread.Sleep(10) : Loop
         _environmentBing = asyncResult.Result
 
         _webViewBing = New WebView2.WinForms.WebView2()

@@ -323,7 +323,9 @@ Public Class frmDTM_maps
         Dim options As New CoreWebView2EnvironmentOptions("--incognito ")
         ' Crea l'ambiente WebView2 asincrono
         Dim environmentTask = CoreWebView2Environment.CreateAsync(Nothing, userDataFolder, options)
-        ' Result blocks the constructor until the browser environment exists.
+        ' The environment arrives through the UI thread's message queue, so the constructor pumps
+        ' messages until it exists.
+        Do Until environmentTask.IsCompleted : Application.DoEvents() : Threading.Thread.Sleep(10) : Loop
         _environmentGoogle = environmentTask.Result
         '* Crea e inizializza il WebView2 Control
         _webViewGoogle = New WebView2()

@@ -237,9 +237,10 @@ Public Class frmDisMap
         Dim PathTmpEd As String = System.IO.Path.GetTempPath & "thptmpedge"
         ' Define the CoreWebView2EnvironmentOptions
         Dim options As CoreWebView2EnvironmentOptions = New CoreWebView2EnvironmentOptions("--incognito ", Nothing, Nothing, False, Nothing)
-        ' The environment is awaited synchronously, with the user data folder thptmpedge under the
-        ' system temp path.
+        ' The environment arrives through this thread's message queue, so messages are pumped until
+        ' it exists; the user data folder is thptmpedge under the system temp path.
         Dim env = CoreWebView2Environment.CreateAsync(Nothing, PathTmpEd, options)
+        Do Until env.IsCompleted : Application.DoEvents() : Thread.Sleep(10) : Loop
         _environmentGoogle = env.Result
 
         ' Creazione di un'istanza di WebView2

@@ -66,9 +66,9 @@ Public Class frm_CoordMap
         ' La chiamata è richiesta dalla finestra di progettazione.
         InitializeComponent()
 
-        ' Both views wait on CreateAsync(...).Result, blocking the UI thread until each
-        ' environment exists. They share one user data folder, which WebView2 accepts only when
-        ' the options match, so the two option sets must stay identical.
+        ' Both views pump messages until CreateAsync's environment, which arrives through the UI
+        ' thread's message queue, exists. They share one user data folder, which WebView2 accepts
+        ' only when the options match, so the two option sets must stay identical.
         InitializeWebViewGoogle()
         InitializeWebViewBing()
 
@@ -840,6 +840,7 @@ Public Class frm_CoordMap
         Dim options As CoreWebView2EnvironmentOptions = New CoreWebView2EnvironmentOptions("--incognito ", Nothing, Nothing, False, Nothing)
 
         Dim environmentAsync = CoreWebView2Environment.CreateAsync(Nothing, UserDataFolder, options)
+        Do Until environmentAsync.IsCompleted : Application.DoEvents() : Threading.Thread.Sleep(10) : Loop
         _environmentGoogle = environmentAsync.Result
 
         _webViewGoogle = New Microsoft.Web.WebView2.WinForms.WebView2
@@ -900,6 +901,7 @@ Public Class frm_CoordMap
         Dim options As CoreWebView2EnvironmentOptions = New CoreWebView2EnvironmentOptions("--incognito ", Nothing, Nothing, False, Nothing)
 
         Dim environmentAsync = CoreWebView2Environment.CreateAsync(Nothing, UserDataFolder, options)
+        Do Until environmentAsync.IsCompleted : Application.DoEvents() : Threading.Thread.Sleep(10) : Loop
         _environmentBing = environmentAsync.Result
 
         _webViewBing = New Microsoft.Web.WebView2.WinForms.WebView2

@@ -1,6 +1,7 @@
 ' Stand-in for the Microsoft.Web.WebView2.Core types that 010_NorbeRix and 021_MappeInternet call:
 ' the browser environment and the event arguments of the WebView2 control. Only the members called
-' by those parts exist. The environment is created at once (callers block on .Result).
+' by those parts exist. As with the real runtime, the environment comes back through the calling
+' thread's message queue, so a caller must keep pumping messages until it arrives.
 Imports System.Threading.Tasks
 
 Namespace Microsoft.Web.WebView2.Core
@@ -38,7 +39,10 @@ Namespace Microsoft.Web.WebView2.Core
         Public Shared Function CreateAsync(Optional browserExecutableFolder As String = Nothing, Optional userDataFolder As String = Nothing,
                                            Optional options As CoreWebView2EnvironmentOptions = Nothing) As Task(Of CoreWebView2Environment)
             If Not String.IsNullOrEmpty(userDataFolder) Then IO.Directory.CreateDirectory(userDataFolder)
-            Return Task.FromResult(New CoreWebView2Environment(browserExecutableFolder, userDataFolder, options))
+            Dim done As New TaskCompletionSource(Of CoreWebView2Environment)
+            Dim env As New CoreWebView2Environment(browserExecutableFolder, userDataFolder, options)
+            Call New System.Windows.Forms.WindowsFormsSynchronizationContext().Post(Sub(s) done.SetResult(env), Nothing)
+            Return done.Task
         End Function
     End Class
 

@@ -245,6 +245,23 @@ Public Class MapPageTests
         Assert.InRange(Double.Parse(circle(1), Globalization.CultureInfo.InvariantCulture), 12.5, 14.0)
     End Sub
 
+    ''' <summary>Each map window is made from the start, although the browser environment comes back through the
+    ''' window thread's message queue (its own process: a hang must not stop the other tests).</summary>
+    <Theory>
+    <InlineData("frmDisMap", "")>
+    <InlineData("FrmRilMap", "")>
+    <InlineData("frmDTM_maps", " 0.7382742 0.2164208")>
+    <InlineData("frm_CoordMap", "")>
+    Public Sub MapWindowMadeWhileBrowserStarts(cls As String, more As String)
+        Dim args = "Start.exe MappeInternet." & cls & " """ & TestHost.ResDir & """ """ & dir & """ """"" & more & " Dispose"
+        Using p = Process.Start(New ProcessStartInfo("mono", args) With {.UseShellExecute = False, .WorkingDirectory = AppDomain.CurrentDomain.BaseDirectory})
+            Dim made = p.WaitForExit(30000)
+            If Not made Then p.Kill()
+            Assert.True(made)
+            Assert.Equal(0, p.ExitCode)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub CoordinateFromBingMap()
         ' On the Bing tab: the place search and the heights come from the Bing REST service, the
