@@ -201,6 +201,7 @@ Partial Public Class ThImport
                                 Libretto.LibLatLong(LNPR).DescrPtoRil = StrEstr(6)
                                 Libretto.LibLatLong(LNPR).CodePtoRil = UCase(StrEstr(6))
                                 Libretto.LibLatLong(LNPR).HAnt = Val(StrEstr(5))
+                                Libretto.LibLatLong(LNPR).Matrice = "0,0,0,0,0,0"
                                 Occorrenze = estrai("§", LineaStr, 20)
                                 For i = 0 To Occorrenze - 1
                                     StrEstr(i) = StrEstr(i).Replace("Â", "")
@@ -223,7 +224,6 @@ Partial Public Class ThImport
                                 Next i
                                 Libretto.LibLatLong(LNPR).LatPtoRil = Lat
                                 Libretto.LibLatLong(LNPR).LongPtoRil = Lon
-                                Libretto.LibLatLong(LNPR).Matrice = "0,0,0,0,0,0"
                             End If
                     End Select
                 End If
