@@ -336,7 +336,7 @@ Partial Public Class ThImport
                                         StrEstr(i) = Replace(StrEstr(i), "RE", "")
                                         RE = Val(StrEstr(i))
                                     Case "RV", "RH"
-                                        StrEstr(i) = Replace(StrEstr(i), "RV", "")
+                                        StrEstr(i) = Replace(Replace(StrEstr(i), "RV", ""), "RH", "")
                                         RV = Val(StrEstr(i))
                                     Case "DH"
                                         StrEstr(i) = Replace(StrEstr(i), "DH", "")
