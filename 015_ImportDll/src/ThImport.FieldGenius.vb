@@ -264,6 +264,7 @@ Partial Public Class ThImport
                             StrEstr(3) = Trim(StrEstr(3))
                             StrEstr(4) = Replace(StrEstr(4), "EL", "")
                             StrEstr(4) = Trim(StrEstr(4))
+                            StrEstr(5) = Replace(StrEstr(5), "--", "")
 
                             If OpAgg2.Checked = True Then
                                 NumXYZ += 1
