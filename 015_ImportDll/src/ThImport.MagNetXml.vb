@@ -147,9 +147,9 @@ Partial Public Class ThImport
                     calcGPS.GeograficheToGeocentriche(Lat_, Lon_, H_ellips, 3, ptbase3d.x, ptbase3d.y, ptbase3d.z)
                     Dim node2 As XmlNodeList
                     ' following-sibling only finds GPSPosition elements after this base under the
-                    ' same parent. Positions placed before the base, or inside another element,
-                    ' are not read here.
-                    node2 = GpsBase.SelectNodes("following-sibling::tps:GPSPosition", nsMgr)
+                    ' same parent, and the count keeps those that come before the next base.
+                    ' Positions placed before the base, or inside another element, are not read here.
+                    node2 = GpsBase.SelectNodes("following-sibling::tps:GPSPosition[count(preceding-sibling::tps:GPSBaseStation) = " & (GpsBase.SelectNodes("preceding-sibling::tps:GPSBaseStation", nsMgr).Count + 1) & "]", nsMgr)
                     For Each marker As XmlNode In node2
                         Dim CodeNode As XmlNode
                         CodeNode = marker.SelectSingleNode("tps:Station", nsMgr)
