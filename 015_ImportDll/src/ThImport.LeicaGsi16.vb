@@ -103,7 +103,8 @@ Partial Public Class ThImport
                         RiferimentoString = Trim(Str(CInt(Val(RiferimentoString))))
                     Else
                         RiferimentoString = Replace(RiferimentoString, "0", " ")
-                        RiferimentoString = Trim(RiferimentoString)
+                        RiferimentoString = LTrim(RiferimentoString)
+                        RiferimentoString = Replace(RiferimentoString, " ", "0")
                         If RiferimentoString = "" Then
                             RiferimentoString = "NN"
                         End If

@@ -248,14 +248,15 @@ Partial Public Class ThImport
                                                 StringaT = Mid(StrEstr(i), 8)
                                                 ' A value starting with nonzero digits keeps only
                                                 ' that number, e.g. "00000012" gives "12". Otherwise
-                                                ' zeros are blanked and trimmed, and an all-zero
+                                                ' the leading zeros are trimmed, and an all-zero
                                                 ' value gives "NN".
                                                 n = CInt(Val(StringaT))
                                                 If n <> 0 Then
                                                     StringaT = Trim(Str(n))
                                                 Else
                                                     StringaT = Replace(StringaT, "0", " ")
-                                                    StringaT = Trim(StringaT)
+                                                    StringaT = LTrim(StringaT)
+                                                    StringaT = Replace(StringaT, " ", "0")
                                                     If StringaT = "" Then
                                                         StringaT = "NN"
                                                     End If
