@@ -16,6 +16,7 @@ Partial Public Class FrmCube
         Dim MaxCad As Int32
         Dim nVertTemp As Short
         Dim Temp() As String
+        Dim OrdTemp() As Integer
         Dim NumVert As Short
 
         MaxCad = EntCAD.GetUpperBound(0)
@@ -26,21 +27,29 @@ Partial Public Class FrmCube
         For i = 1 To MaxCad
             nVertTemp = 0
             ReDim Temp(EntCAD(i).Numv)
+            ReDim OrdTemp(EntCAD(i).Numv)
             For j = 1 To EntCAD(i).Numv
-                ' Drops null or blank vertices while keeping their order. ListPoint is only
-                ' rebuilt when at least one vertex was removed.
+                ' Drops null or blank vertices while keeping their order. ListPoint and
+                ' OrdineVertici are only rebuilt when at least one vertex was removed.
                 If Not IsNothing(EntCAD(i).ListPoint(j)) AndAlso EntCAD(i).ListPoint(j).Trim <> "" Then
                     nVertTemp = nVertTemp + 1
                     Temp(nVertTemp) = EntCAD(i).ListPoint(j)
+                    OrdTemp(nVertTemp) = EntCAD(i).OrdineVertici(j)
                 End If
             Next
 
             If nVertTemp <> EntCAD(i).Numv Then
                 ReDim EntCAD(i).ListPoint(nVertTemp)
+                ReDim EntCAD(i).OrdineVertici(nVertTemp)
                 EntCAD(i).Numv = nVertTemp
                 NumVert = nVertTemp
                 For j = 1 To NumVert
                     EntCAD(i).ListPoint(j) = Temp(j)
+                    ' A kept vertex's slot becomes its rank among the kept ones, so the slots
+                    ' of the dropped vertices leave no gap.
+                    For k = 1 To NumVert
+                        If OrdTemp(k) < OrdTemp(j) Then EntCAD(i).OrdineVertici(j) += 1
+                    Next
                 Next
             End If
             'Sistemazione ordine vertici

@@ -114,6 +114,23 @@ Public Class DeviceTests
         Assert.Contains("P2|", thr)
     End Sub
 
+    <Fact>
+    Public Sub CubePolylineKeepsItsVertexOrderWhenAPointWithoutNameIsDropped()
+        Dim dir = Path.Combine(Root, "Tablet1", "Interna", "ObsatoCube", "Project", "Lotto1", "Data")
+        File.Copy(Path.Combine(dir, "Lotto1.pd"), Path.Combine(dir, "Lotto2.pd"))
+        ' Stored in the order P1, (no name), P2, P3; by their Ordering the line runs (no name), P2, P1, P3.
+        Using cn As New System.Data.SQLite.SQLiteConnection("Data Source=" & Path.Combine(dir, "Lotto2.pd"))
+            cn.Open()
+            Using cmd As New System.Data.SQLite.SQLiteCommand("INSERT INTO Point VALUES(4,104,'','','',0,1040,2060,103,45.467,9.193,152.5); DELETE FROM CADEntityVertices;" &
+                                                              "INSERT INTO CADEntityVertices VALUES(1,1,0,0,0,2),(1,4,0,0,0,0),(1,2,0,0,0,1),(1,3,0,0,0,3)", cn)
+                cmd.ExecuteNonQuery()
+            End Using
+        End Using
+        ImportFrom(New ImportDll.FrmCube, "Lotto2.pd")
+        ' The polyline is written from its last vertex back.
+        Assert.EndsWith(vbLf & "P3" & vbLf & "P1" & vbLf & "P2" & vbLf, File.ReadAllText(Path.Combine(Tmp, "cadstrum.tdl")).Replace(vbCr, ""))
+    End Sub
+
     ''' <summary>Instrument (index in ListStrum) and job chosen on the Obsato wizard's drive "E:", then Import.</summary>
     Private Function ImportObsato(strum As Integer, job As String) As String
         Dim thr = Path.Combine(Tmp, "out.thr")
