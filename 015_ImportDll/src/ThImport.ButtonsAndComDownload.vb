@@ -234,9 +234,10 @@ Partial Public Class ThImport
     ''' after the loop ends.
     ''' </summary>
     Private Sub ImportaDaCOM()
-        Dim Input As String, DatiSeriali As String, ss As Integer, ErSeriale As String
+        Dim Input As String, DatiSeriali As String, ss As Integer, ErSeriale As String, Riga As String
         Dim EndFile As Boolean, x As Short
         Input = ""
+        Riga = ""
         Interrompi = False
         EndFile = False
 
@@ -364,6 +365,15 @@ Partial Public Class ThImport
             ' control events be handled while waiting.
             System.Windows.Forms.Application.DoEvents()
 
+            ' A last line that came without its line end is taken once the line has been idle
+            ' for the timeout.
+            If Secondi > ss AndAlso Riga <> "" Then
+                ErSeriale = Riga.Replace(vbCr, "")
+                Riga = ""
+                ProcessaStringaIn(ErSeriale, EndFile)
+                DatiSeriali = DatiSeriali & ErSeriale
+            End If
+
             ' Both exits need Secondi > ss, so with ss = 10 the loop stops at Secondi = 11. A
             ' timeout with nothing received shows a warning; a timeout after some data ends
             ' quietly and keeps the data for import.
@@ -383,15 +393,19 @@ Partial Public Class ThImport
             If PortCOM.BytesToRead > 0 Then
 
                 If OPNoEndLine.Checked = True Then
-                    ' ReadTimeout is -1, so ReadLine waits for a full line without limit, and the
-                    ' timeout and Interrompi are not checked until it returns.
-                    ErSeriale = PortCOM.ReadLine()
-                    ' Line terminators are stripped first so ProcessaStringaIn can compare the
-                    ' whole line with the end marker and then append the configured end-of-line
-                    ' characters.
-                    ErSeriale = ErSeriale.Replace(vbCrLf, "").Replace(vbCr, "").Replace(vbLf, "")
-                    ProcessaStringaIn(ErSeriale, EndFile)
-                    DatiSeriali = DatiSeriali & ErSeriale
+                    ' What has come is kept in Riga until its line end arrives, so a line still
+                    ' incomplete holds up neither the timeout nor Interrompi.
+                    Riga = Riga & PortCOM.ReadExisting()
+                    Do While Riga.Contains(vbLf) And EndFile = False
+                        ErSeriale = Riga.Substring(0, Riga.IndexOf(vbLf))
+                        Riga = Riga.Substring(Riga.IndexOf(vbLf) + 1)
+                        ' Line terminators are stripped first so ProcessaStringaIn can compare the
+                        ' whole line with the end marker and then append the configured end-of-line
+                        ' characters.
+                        ErSeriale = ErSeriale.Replace(vbCrLf, "").Replace(vbCr, "").Replace(vbLf, "")
+                        ProcessaStringaIn(ErSeriale, EndFile)
+                        DatiSeriali = DatiSeriali & ErSeriale
+                    Loop
                 Else
                     ErSeriale = PortCOM.ReadExisting()
                     ProcessaStringaDiretta(ErSeriale, EndFile)

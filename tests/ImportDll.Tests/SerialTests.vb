@@ -67,29 +67,41 @@ Public Class SerialTests
         Return tm
     End Function
 
-    <Fact>
-    Public Sub ReceivesTheInstrumentsMemoryIntoTheFieldBook()
+    ' Read as it comes, and line by line, on a memory that the instrument sends with a blank first line and no line
+    ' end after its last one; a read still waiting for that line end is ended by unplugging the line after a while.
+    <Theory>
+    <InlineData(False, "")>
+    <InlineData(True, "gsi16memoria.gsi")>
+    Public Sub ReceivesTheInstrumentsMemoryIntoTheFieldBook(perRiga As Boolean, memoria As String)
         Dim tmp = NewTemp()
         Dim boxes As New List(Of String)
-        Dim sample = Path.Combine(TestHost.ResDir, "DrasanexN", "Strumenti", "Esempi", "leicagsi16.gsi")
+        Dim sample = If(memoria = "", Path.Combine(TestHost.ResDir, "DrasanexN", "Strumenti", "Esempi", "leicagsi16.gsi"), Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "imp", memoria))
+        Dim unplugged As Boolean
         Line("start -p " & Port & " file --send """ & sample & """")
-        Try
-            WithThImport(tmp, 1, Sub(frm)
-                                     SelectFormat(frm, "Leica GSI codifica a 16 caratteri")
-                                     Ctl(Of ComboBox)(frm, "lst_porta").Text = Port
-                                     Ctl(Of ComboBox)(frm, "lst_baud").Text = "9600"
-                                     Ctl(Of ComboBox)(frm, "ListEndRiga").Text = "CR LF ; 13 ; 10"
-                                     Ctl(Of ComboBox)(frm, "ListStartFile").Text = "Nothing"
-                                     Ctl(Of ComboBox)(frm, "ListEndFile").Text = "Nothing"
-                                     Ctl(Of CheckBox)(frm, "OPNoEndLine").Checked = False
-                                     Ctl(Of TextBox)(frm, "TxtTimeOut").Text = "2"
-                                     Using AnswerBoxes(boxes)
-                                         Click(frm, "BtnScarico")
-                                     End Using
-                                 End Sub)
-        Finally
-            Line("stop -p " & Port)
-        End Try
+        Using unplug As New CancellationTokenSource(30000)
+            unplug.Token.Register(Sub()
+                                      unplugged = True
+                                      Line("stop -p " & Port)
+                                  End Sub)
+            Try
+                WithThImport(tmp, 1, Sub(frm)
+                                         SelectFormat(frm, "Leica GSI codifica a 16 caratteri")
+                                         Ctl(Of ComboBox)(frm, "lst_porta").Text = Port
+                                         Ctl(Of ComboBox)(frm, "lst_baud").Text = "9600"
+                                         Ctl(Of ComboBox)(frm, "ListEndRiga").Text = "CR LF ; 13 ; 10"
+                                         Ctl(Of ComboBox)(frm, "ListStartFile").Text = "Nothing"
+                                         Ctl(Of ComboBox)(frm, "ListEndFile").Text = "Nothing"
+                                         Ctl(Of CheckBox)(frm, "OPNoEndLine").Checked = perRiga
+                                         Ctl(Of TextBox)(frm, "TxtTimeOut").Text = "2"
+                                         Using AnswerBoxes(boxes)
+                                             Click(frm, "BtnScarico")
+                                         End Using
+                                     End Sub)
+            Finally
+                Line("stop -p " & Port)
+            End Try
+        End Using
+        Assert.False(unplugged, "reception ended only when the line was unplugged")
         Dim thr = Path.Combine(tmp, "out.thr")
         Assert.True(File.Exists(thr), "no field book; boxes: " & String.Join(" | ", boxes))
         ' The memory came in two bursts (the key pressed twice): reception goes on until the line is idle,
